@@ -1,0 +1,32 @@
+Option Strict On
+Imports System.Runtime.InteropServices
+
+<Guid("9C984899-1B00-4B37-8651-AECC7226D4E7")> _
+Public Interface INSChart
+
+    Property NumRec() As Integer
+    Property RightDate() As Date
+    Property BTStartDate() As Date
+    Property BTEndDate() As Date
+    ReadOnly Property DP() As IOTDP
+    ''' <summary>
+    ''' As the default property, chart(nPeriodicity, nCompression) reads the same as
+    ''' chart.DPEx(nPeriodicity, nCompression).
+    ''' </summary>
+    Default ReadOnly Property DPEx(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As IOTDP
+    Sub SetDirty(ByVal sReason As String)
+
+    Sub PeriodicityCompression(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+
+    Sub SetMenuEvent(ByVal oEvent As INSChartMenuEvents)
+    Property AutoScale() As Boolean
+    Property AutoScaleLockVisible() As Boolean
+
+    ''' <summary>
+    ''' Typed Object, so Option Strict callers must cast before using its members.
+    ''' </summary>
+    Property Template() As Object
+
+    ReadOnly Property ChartHandle() As Integer
+
+End Interface

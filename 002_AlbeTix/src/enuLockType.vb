@@ -1,0 +1,12 @@
+<System.Runtime.InteropServices.Guid("870B1E9D-3F50-4509-A22F-9A8505C67363")>
+Public Enum enuLockType
+    ''' <summary>
+    ''' enuLockSymbolCurrent is 0, and the rest follow in order up to enuLockSymbolSymbol at 5.
+    ''' </summary>
+    enuLockSymbolCurrent = 0
+    enuLockSymbolSector
+    enuLockSymbolGroup
+    enuLockSymbolSubGroup
+    enuLockSymbolIndex
+    enuLockSymbolSymbol
+End Enum

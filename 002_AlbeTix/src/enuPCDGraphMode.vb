@@ -1,0 +1,23 @@
+<System.Runtime.InteropServices.Guid("349F27FC-2B77-45A8-A78C-744539E92882")>
+Public Enum enuPCDGraphMode
+    ''' <summary>
+    ''' Numbering differs from enuGraphType: Line is 1 here and 2 there. A direct cast between the
+    ''' two gives the wrong kind.
+    ''' </summary>
+    enuGraphModeNone = 0
+    enuGraphModeLine
+    enuGraphModeSupport
+    enuGraphModeSegment
+    enuGraphModeRay
+    enuGraphModeText
+    enuGraphModeAlert
+    enuGraphModeEights
+    enuGraphModeLongSignal
+    enuGraphModeReinforcingLongSignal
+    enuGraphModeShortSignal
+    enuGraphModeReinforcingShortSignal
+    enuGraphModeFibonacciRetracement
+    enuGraphModeRewardRisk
+    enuGraphModeDelete
+    enuGraphModeFulcrum
+End Enum

@@ -1,0 +1,9 @@
+<System.Runtime.InteropServices.Guid("D9769A2D-0A80-4186-B91E-B1EACC906C53")>
+Public Enum enuPivotPointType
+    ''' <summary>
+    ''' enuPeak is 0, enuValley 1 and enuAny 2.
+    ''' </summary>
+    enuPeak = 0
+    enuValley
+    enuAny
+End Enum

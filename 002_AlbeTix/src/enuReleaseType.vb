@@ -1,0 +1,11 @@
+<System.Runtime.InteropServices.Guid("9AE30C98-B159-482b-9BF0-6C46211258DF")>
+Public Enum enuReleaseType
+    ''' <summary>
+    ''' ALPHARELEASE is 0 and OFFICIALRELEASE is 4, in listed order.
+    ''' </summary>
+    ALPHARELEASE = 0
+    BETARELEASE
+    AUTOBUILD
+    PRERELEASE
+    OFFICIALRELEASE
+End Enum

@@ -1,0 +1,11 @@
+<System.Runtime.InteropServices.Guid("3051B191-8EA7-4437-9948-6F908B34E423")>
+Public Enum enuScanList
+    ''' <summary>
+    ''' enuScanListAll is 0 and enuScanListFocusList is 4, in listed order.
+    ''' </summary>
+    enuScanListAll = 0
+    enuScanListCurrent
+    enuScanListMySymbols
+    enuScanListSpecific
+    enuScanListFocusList
+End Enum

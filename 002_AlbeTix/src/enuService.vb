@@ -1,0 +1,10 @@
+<System.Runtime.InteropServices.Guid("08B177F4-AE8A-459D-8B66-37C7650394ED")>
+Public Enum enuService
+    enuServiceQuotes = &H1
+    enuServiceIntraday = &H2
+    enuServiceHistorical = &H4
+    ''' <summary>
+    ''' enuServiceAll is &amp;HFFFF, so it also sets bits that no service here uses.
+    ''' </summary>
+    enuServiceAll = &HFFFF
+End Enum

@@ -1,0 +1,4 @@
+Imports AlbeTix
+
+Partial Public Class PositionData
+End Class

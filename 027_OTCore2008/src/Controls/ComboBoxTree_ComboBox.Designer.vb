@@ -1,0 +1,24 @@
+Namespace Controls
+	Partial Class ComboBoxTree_ComboBox
+		Inherits System.Windows.Forms.ComboBox
+		
+		'Form overrides dispose to clean up the component list.
+		Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+			If disposing Then
+				If Not (components Is Nothing) Then
+					components.Dispose()
+				End If
+			End If
+			MyBase.Dispose(disposing)
+		End Sub
+		
+		Private components As System.ComponentModel.IContainer
+		
+		'NOTE: The following procedure is required by the Windows Form Designer
+		'It can be modified using the Windows Form Designer.
+		'Do not modify it using the code editor.
+		Private Sub InitializeComponent()
+			components = New System.ComponentModel.Container
+		End Sub
+	End Class
+End Namespace

@@ -1,0 +1,34 @@
+Imports AlbeTix
+Imports System.Windows.Forms
+
+Partial Class frmChartOptions
+    Inherits AlbeTix.frmBase
+
+    Friend WithEvents cmdPaneMoveDownRule As System.Windows.Forms.Button
+    Friend WithEvents tabColorCharts As System.Windows.Forms.TabPage
+    Friend WithEvents mnuColorCharts As System.Windows.Forms.ContextMenu
+    Friend WithEvents muiAddColorChartRule As System.Windows.Forms.MenuItem
+    Friend WithEvents muiEditColorChartRule As System.Windows.Forms.MenuItem
+    Friend WithEvents muiDeleteColorChartRule As System.Windows.Forms.MenuItem
+    Friend WithEvents muiColorChartRuleSeperator As System.Windows.Forms.MenuItem
+    Friend WithEvents muiMoveUpColorChartRule As System.Windows.Forms.MenuItem
+    Friend WithEvents muiMoveDownColorChartRule As System.Windows.Forms.MenuItem
+    Friend WithEvents ctlLibrary As OTUtility2008.ctlDropDownButton
+    Friend WithEvents mnuLibrary As System.Windows.Forms.ContextMenu
+    Friend WithEvents cmbTemplates As OTCore2008.Controls.ComboBoxTree
+    Friend WithEvents imglstTemplatesTree As System.Windows.Forms.ImageList
+    Friend WithEvents chkMarkForwardTest As System.Windows.Forms.CheckBox
+    Friend WithEvents lblDatePixelOffset As System.Windows.Forms.Label
+    Friend WithEvents cmbDateScaleOffset As System.Windows.Forms.ComboBox
+    Friend WithEvents lblChevronFont As System.Windows.Forms.Label
+    Friend WithEvents lblChevronFontDisplay As System.Windows.Forms.Label
+    Friend WithEvents cmdChevronFont As System.Windows.Forms.Button
+    Friend WithEvents lblTPMarkersStrategies As System.Windows.Forms.Label
+    Friend WithEvents lblColorTPMarkersStrategies As System.Windows.Forms.Label
+    Friend WithEvents cmdColorTPMarkersStrategies As System.Windows.Forms.Button
+    Friend WithEvents lblColorTPMarkersBrokerage As System.Windows.Forms.Label
+    Friend WithEvents cmdColorTPMarkersBrokerage As System.Windows.Forms.Button
+    Friend WithEvents lblTPMarkersBrokerage As System.Windows.Forms.Label
+    Friend WithEvents chkPlotVotedSignals As System.Windows.Forms.CheckBox
+    Friend WithEvents chkLogScale As System.Windows.Forms.CheckBox
+End Class

@@ -1,0 +1,163 @@
+''' <summary>
+''' Holds the shared constants, the symbol and commodity records, and the module-wide singletons.
+''' </summary>
+Module modMain
+
+    ' *****************************************************************
+    ' Created:  12/17/1999
+    ' Purpose:  Main Running Module
+    ' *****************************************************************
+
+#Region " Logic Flow "
+
+	' 1. Login to Communication Manager
+	' 2. After a successful login, the Data Manager will be asked
+	'    to login to the database and Symbol Repository.
+	' 3. Data Manager will ask for Properties Table
+	' 4. After the successful completion, Data Manager will
+	'    load the Symbol Repository.
+	' 5. Data Manager will ask for Core Object
+	' 6. Core Object will ask for details of various work spaces
+	' 7. Core Object will fire initialized event
+	' 8. MdiMain will read various profiles set in the properties
+	'    table
+	' 9. MdiMain will load appropriate ToolPads
+	' 10. The Core Object will raise the loadprofile event
+	' 11. The Core Object with pass modified Work Space Detail
+	'     to various ToolPads
+	' 12. The various ToolPads are loaded at this point in ToolPads
+	' 13. After loading the various ToolPads, MDIMain will cause 
+	'     COre Object to fire ToolPadLoaded event.
+	' 14. The various ToolPads will be shown by the MdiMain in
+	'     response to the ToolPadLoaded. MdiMain will then pass
+	'     work space detail to toolpads to resize them. The work
+	'     space details comes from the profile settings. The various
+	'     tool pads will be resized in responses to WorkSpaceEvents
+	'     which originate in Core Object from MdiMain.
+
+#End Region
+
+	' *****************************************************************
+	' General Section
+	' *****************************************************************
+	
+	Friend Const PROJECT_NAME As String = "Core Library"
+	
+	Friend Const PROJECT_NAME_SHORT As String = "Core"
+    Friend Const PROJECT_NAMESPACE As String = "OTCore2008"
+
+    ' constants
+    Public Const NATIVEDATASOURCE As String = "Nirvana"
+    Friend Const ALLSTRATEGIES As String = "All Strategies"
+	
+	'database related stuff
+	Friend Const STRATEGY_DIR As String = "\Strategies"
+	''' <summary>
+	''' Extensions include their leading dot. Folder constants start with a backslash so they can be
+	''' appended to a base folder.
+	''' </summary>
+	Friend Const STRATEGY_EXTENSION As String = ".ots"
+	Friend Const MAX_STRATEGY_LEN As Integer = 34
+	
+	Friend Const PROFILE_DIR As String = "\Profiles"
+	Friend Const PROFILE_EXTENSION As String = ".otp"
+	
+	' Results file location/extension
+	Friend Const RESULTS_DIR As String = "\RESULTS"
+	Friend Const RESULTS_EXTENSION As String = ".otr"
+	
+	Friend Const TRADEPLANS_DIR As String = "\TradePlans"
+	Friend Const TRADEPLANS_EXTENSION As String = ".ott"
+	
+	' VBA Directory
+	Friend Const VBA_DIR As String = "\VBA"
+	
+	' ChartTemplate dir
+	Friend Const CHARTTEMPLATE_DIR As String = "\ChartTemplates"
+	
+	''' <summary>
+	''' Same extension as the OTMDB database file name.
+	''' </summary>
+	Friend Const TEMPLATEEXTENSION As String = ".otd"
+	
+	' Old Web file
+	Friend Const OTWEBINI As String = "\Database\OTWeb.ini"
+    Public Const INI_SECT_GENERAL As String = "General"
+
+
+    ''' <summary>
+    ''' In a new SymbolList the string fields are Nothing, not empty strings.
+    ''' </summary>
+    Structure SymbolList
+
+        Dim sName As String
+        Dim sCountry As String
+        Dim sExchange As String
+        Dim sSymbol As String
+        Dim sBaseSym As String
+        Dim sGroup As String
+        Dim nTradeSession As Integer
+        Dim nType As AlbeTix.enuSymbolType
+    End Structure
+
+    ''' <summary>
+    ''' Structures are value types. Assigning a Commodity copies it, including the nested
+    ''' SymbolList.
+    ''' </summary>
+    Structure Commodity
+        Dim tSymbol As SymbolList
+
+
+        Dim nContractSize As Integer
+        Dim dTickSize As Double
+        Dim fMargin As Double
+        Dim sDaySession As String
+        Dim sNigntSession As String
+        Dim sBrokerRoute As String
+        Dim sTradingMonths As String
+        Dim fPfactor As Double
+        Dim sFNDay As String
+        Dim dFnDay As Date
+
+        Dim fTypical As Double
+        Dim sLastTradingDay As String
+        Dim sQuotedIn As String
+        Dim nSpread As Integer
+    End Structure
+
+
+    ' chart
+    Public goChartBook As New CBook
+
+    ' glChartCounter gets incremented whenever a new chart is created
+    ' or chart data are refreshed.
+    Friend glChartCounter As Integer
+    Friend mfrmPatternExamples As frmPatternExamples
+    Friend gfrmActiveChart As frmChart
+
+#Region "Singleton Objects"
+    Friend goBaseLib As AlbeTix.CBaseLib
+    Friend goVotingEngineLib As OTVotingEngine2008.CVotingEngineLib
+    Friend goPatternEngineLib As OTPatternEngine2008.CPatternEngineLib
+    Friend goPatternMgr As OTPatternEngine2008.CPatternManager
+    Friend goSecurity As CSecurity
+    Public goSimulation As CPortfolioSimulation
+
+#End Region
+    Public Sub DrawCommand(ByVal oChartCtl As ctlChart, ByVal oChart As CChart, ByVal nCommand As AlbeTix.enuDrawCommand)
+
+    End Sub
+    ''' <summary>
+    ''' The "A" alias is the ANSI entry point, so the strings are marshalled as ANSI. ShellExecute
+    ''' returns a value greater than 32 on success.
+    ''' </summary>
+    Friend Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hWnd As Integer, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As Integer
+
+    ''' <summary>
+    ''' #12:00:00 AM# is the default value of a Date. An unset Date, such as Commodity.dFnDay,
+    ''' therefore compares equal to this constant.
+    ''' </summary>
+    Friend Const DATE_INVALID As Date = #12:00:00 AM#
+
+
+End Module
