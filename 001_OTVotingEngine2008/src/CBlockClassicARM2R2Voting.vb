@@ -50,7 +50,7 @@ Option Explicit On
         ' returning Nothing.
         Try
             Return "ARM2R2"
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -65,7 +65,7 @@ Option Explicit On
 
             Try
                 Return msUniqueID
-            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
                 AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -88,7 +88,7 @@ Option Explicit On
 
         Try
             Return AlbeTix.modLocalize.TL("ARM2 Release 2 Voting")
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -103,7 +103,7 @@ Option Explicit On
         Try
             Return AlbeTix.modLocalize.TL("Vote arrays of signals and generates a voteline." &
                     " Then filter the signals using the ARM2 Release 2 Knowledge Base.")
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -119,7 +119,7 @@ Option Explicit On
             Try
                 ' Always empty; this block reports no symbol of its own.
                 Return ""
-            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
                 AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -137,7 +137,7 @@ Option Explicit On
                 ' Always 0; this block reports no timeframe of its own.
                 Return 0
 
-            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
                 AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -155,7 +155,7 @@ Option Explicit On
                 ' Follows the voting block alone; the ARM2R2 block is not consulted.
                 Return moVote.AcceptsMultipleConnections
 
-            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
                 AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -174,7 +174,7 @@ Option Explicit On
                 ' True if either has tracks.
                 Return moVote.HasTracks Or moARM2R2.HasTracks
 
-            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
                 AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -191,7 +191,7 @@ Option Explicit On
             Try
                 Return moVote.HasVote Or moARM2R2.HasVote
 
-            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
                 AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -208,7 +208,7 @@ Option Explicit On
             Try
                 Return moVote.HasFilters Or moARM2R2.HasFilters
 
-            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
                 AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -225,7 +225,7 @@ Option Explicit On
             Try
                 ' Dirty if either child has unsaved changes, so both need saving together.
                 Return moVote.Dirty Or moARM2R2.Dirty
-            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
                 AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -247,7 +247,7 @@ Option Explicit On
                 ' an error, the default Date is returned.
                 Return Date.FromOADate(Math.Max(dtVote.ToOADate, moARM2R2.SettingsDate.ToOADate))
 
-            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+            Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
                 AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -266,7 +266,7 @@ Option Explicit On
             ' This overload forwards with no DAO database and no OLE DB connection.
             LoadSettings(sStrategyPath, sProfilePath, sResultsPath, sStrategyPassWord, Nothing, Nothing)
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -290,7 +290,7 @@ Option Explicit On
 
             SynchronizeVoteProperties()
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
         End Try
@@ -308,7 +308,7 @@ Option Explicit On
             ' Re-applies the same two synchronize rules after both children have saved.
             SynchronizeVoteProperties()
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -342,7 +342,7 @@ Option Explicit On
             moVote.DeleteSettings(sPath)
             moARM2R2.DeleteSettings(sPath)
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -359,7 +359,7 @@ Option Explicit On
             ' delegate check below.
             Return EditSettingsEx(sProfileName, sStrategyPath, Nothing)
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -420,7 +420,7 @@ Option Explicit On
             ' On an error caught by the filter, the function falls through and returns False.
             Return bOK
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -440,7 +440,7 @@ Option Explicit On
             moVote.SetTimeFrames(nNumPCs, anPeriodicity, anCompression)
             moARM2R2.SetTimeFrames(nNumPCs, anPeriodicity, anCompression)
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -457,7 +457,7 @@ Option Explicit On
 
         Try
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -474,7 +474,7 @@ Option Explicit On
 
         Try
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -499,7 +499,7 @@ Option Explicit On
             moVote.Plot(sUniqueID, sName, oDP, nPeriodicity, nCompression, nStartRec, nNumRec, oSymbol, oResult, oSignals, oPlot, oDisplaySettings)
             moARM2R2.Plot(sUniqueID, sName, oDP, nPeriodicity, nCompression, nStartRec, nNumRec, oSymbol, oResult, oSignals, oPlot, oDisplaySettings)
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -527,7 +527,7 @@ Option Explicit On
                 DoVoteProbe(oSignals, oDP, oSymbol, lRec)
             End If
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -549,7 +549,7 @@ Option Explicit On
             ' Track clicks go only to the voting block; the ARM2R2 block never sees them.
             moVote.ClickTrack(nButton, nShift, sUniqueID, oDP, oResult, oSignals, nPeriodicity, nCompression, sName, nType)
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)
@@ -578,7 +578,7 @@ Option Explicit On
             moARM2R2.Analyze(oDP, nPeriodicity, nCompression, lStartRec, lNumRec,
                           bOptimize, tSettings, oSymbol, oResult, oSignals)
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERR_RETURN)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sERR_RETURN)
 
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf &
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERR_RETURN, False)

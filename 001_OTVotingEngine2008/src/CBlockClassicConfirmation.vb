@@ -37,7 +37,7 @@ Public Class CBlockClassicConfirmation
     Dim sNativeStack As String = String.Empty
     Try
       Return "Confirm"
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Function
@@ -46,7 +46,7 @@ Public Class CBlockClassicConfirmation
       Dim sNativeStack As String = String.Empty
       Try
         Return msUniqueID
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
         Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
     End Get
@@ -67,7 +67,7 @@ Public Class CBlockClassicConfirmation
       End If
       'Used for DuplicateBlock
       Return TL("Confirms signals")
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Function
@@ -76,7 +76,7 @@ Public Class CBlockClassicConfirmation
     Dim sNativeStack As String = String.Empty
     Try
       Return TL("Performs signal's confirmaton between different signals lines, that can be the same periodicity or different periodicities")
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Function
@@ -90,7 +90,7 @@ Public Class CBlockClassicConfirmation
       Dim sNativeStack As String = String.Empty
       Try
         Return ""
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
         Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
     End Get
@@ -105,7 +105,7 @@ Public Class CBlockClassicConfirmation
       Dim sNativeStack As String = String.Empty
       Try
         Return 0
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
         Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
     End Get
@@ -117,7 +117,7 @@ Public Class CBlockClassicConfirmation
       Try
         ' Only the confirmation stage decides whether several connections are accepted.
         Return moConfirmation.AcceptsMultipleConnections
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
         Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
     End Get
@@ -130,7 +130,7 @@ Public Class CBlockClassicConfirmation
         ' VB's Or evaluates both sides, so both children are always queried and neither may be
         ' Nothing.
         Return moSystems.HasTracks() Or moConfirmation.HasTracks()
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
         Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
     End Get
@@ -140,7 +140,7 @@ Public Class CBlockClassicConfirmation
       Dim sNativeStack As String = String.Empty
       Try
         Return moSystems.HasVote Or moConfirmation.HasVote()
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
         Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
     End Get
@@ -150,7 +150,7 @@ Public Class CBlockClassicConfirmation
       Dim sNativeStack As String = String.Empty
       Try
         Return moSystems.HasFilters Or moConfirmation.HasFilters
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
         Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
     End Get
@@ -161,7 +161,7 @@ Public Class CBlockClassicConfirmation
       Dim sNativeStack As String = String.Empty
       Try
         Return moSystems.Dirty Or moConfirmation.Dirty
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
         Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
     End Get
@@ -173,7 +173,7 @@ Public Class CBlockClassicConfirmation
       Try
         ' Returns the later of the two children's dates. For example, 2 May and 9 May give 9 May.
         Return Date.FromOADate(Math.Max(moSystems.SettingsDate.ToOADate, moConfirmation.SettingsDate.ToOADate))
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
         Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
     End Get
@@ -183,7 +183,7 @@ Public Class CBlockClassicConfirmation
     Dim sNativeStack As String = String.Empty
     Try
       LoadSettings(sStrategyPath, sProfilePath, sResultsPath, sStrategyPassWord, Nothing, Nothing)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub
@@ -194,7 +194,7 @@ Public Class CBlockClassicConfirmation
       ' exception in the first call skips the second.
       moSystems.LoadSettings(sStrategyPath, sProfilePath, sResultsPath, sStrategyPassWord, oDB, oADOConn)
       moConfirmation.LoadSettings(sStrategyPath, sProfilePath, sResultsPath, sStrategyPassWord, oDB, oADOConn)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub
@@ -204,7 +204,7 @@ Public Class CBlockClassicConfirmation
     Try
       moSystems.SaveSettings(sPath, bReSave)
       moConfirmation.SaveSettings(sPath, bReSave)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub
@@ -214,7 +214,7 @@ Public Class CBlockClassicConfirmation
     Try
       moSystems.DeleteSettings(sPath)
       moConfirmation.DeleteSettings(sPath)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub
@@ -223,7 +223,7 @@ Public Class CBlockClassicConfirmation
     Dim sNativeStack As String = String.Empty
     Try
       Return EditSettingsEx(sProfileName, sStrategyPath, Nothing)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Function
@@ -261,7 +261,7 @@ Public Class CBlockClassicConfirmation
       End If
       oForm.Dispose()
       Return bReturn
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Function
@@ -285,7 +285,7 @@ Public Class CBlockClassicConfirmation
       Next k
       moSystems.SetTimeFrames(nNumPCs, anPeriodicity, anCompression)
       moConfirmation.SetTimeFrames(nNumPCs, anPeriodicity, anCompression)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
 
@@ -296,7 +296,7 @@ Public Class CBlockClassicConfirmation
     Try
       moSystems.GetParameterList(colList)
       moConfirmation.GetParameterList(colList)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub
@@ -307,7 +307,7 @@ Public Class CBlockClassicConfirmation
       'Once this business class is created, set its parameters from the collection.
       moSystems.SetParameters(colList)
       moConfirmation.SetParameters(colList)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub
@@ -319,7 +319,7 @@ Public Class CBlockClassicConfirmation
     Try
       moSystems.Plot(sUniqueID, sName, oDP, nPeriodicity, nCompression, nStartRec, nNumRec, oSymbol, oResult, oSignals, oPlot, oDisplaySettings)
       moConfirmation.Plot(sUniqueID, sName, oDP, nPeriodicity, nCompression, nStartRec, nNumRec, oSymbol, oResult, oSignals, oPlot, oDisplaySettings)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub
@@ -336,7 +336,7 @@ Public Class CBlockClassicConfirmation
       ElseIf nButton = 1 And nShift = 1 Then
         Call DoVoteProbe(oSignals, oDP, lRec)
       End If
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub
@@ -349,7 +349,7 @@ Public Class CBlockClassicConfirmation
       'Fire the block Track Selection Event
 
       moSystems.ClickTrack(nButton, nShift, sUniqueID, oDP, oResult, oSignals, nPeriodicity, nCompression, sName, nType)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub
@@ -456,7 +456,7 @@ Public Class CBlockClassicConfirmation
       ' The confirmation stage always runs on the caller's original series, range, settings,
       ' symbol and result, whatever the systems stage used.
       moConfirmation.Analyze(oDP, nPeriodicity, nCompression, nStartRec, nNumRec, bOptimize, tSettings, oSymbol, oResult, oSignals)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub
@@ -466,7 +466,7 @@ Public Class CBlockClassicConfirmation
     Try
       ' Only the systems stage decides whether optimization is skipped.
       Return moSystems.NoOptimization()
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Function
@@ -479,7 +479,7 @@ Public Class CBlockClassicConfirmation
       Dim sNativeStack As String = String.Empty
       Try
         Return Name()
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
         Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
     End Get
@@ -489,7 +489,7 @@ Public Class CBlockClassicConfirmation
       Dim sNativeStack As String = String.Empty
       Try
         Return enumNotifyPriority.Medium
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
         Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
     End Get
@@ -499,7 +499,7 @@ Public Class CBlockClassicConfirmation
     Try
       moSystems.VBAScriptDeleted(nType, sProgID)
       moConfirmation.VBAScriptDeleted(nType, sProgID)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub
@@ -508,7 +508,7 @@ Public Class CBlockClassicConfirmation
     Try
       moSystems.VBAScriptChanged(anType, asProgID)
       moConfirmation.VBAScriptChanged(anType, asProgID)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub
@@ -517,7 +517,7 @@ Public Class CBlockClassicConfirmation
     Try
       moSystems.VBAScriptChangedFinalCall()
       moConfirmation.VBAScriptChangedFinalCall()
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
   End Sub

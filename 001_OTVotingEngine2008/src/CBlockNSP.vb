@@ -29,7 +29,7 @@ Imports System.Security.Permissions
 
         Try
             MyBase.GetObjectData(oData, oContext)
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -44,7 +44,7 @@ Imports System.Security.Permissions
 
             Name = "NSP"
 
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -59,7 +59,7 @@ Imports System.Security.Permissions
 
             Description = "NSP-31"
 
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -92,7 +92,7 @@ Imports System.Security.Permissions
             ' This is reached only if the load did not throw, so a failed load leaves mbDirty as
             ' it was.
             mbDirty = False
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -125,7 +125,7 @@ Imports System.Security.Permissions
             End If
 
             MyBase.Analyze(oDP, nPeriodicity, nCompression, nStartRec, nNumRec, bOptimize, tSettings, oSymbol, oResult, oSignals)
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -138,7 +138,7 @@ Imports System.Security.Permissions
 
         Try
             EditSettings = EditSettingsEx(sProfileName, sStrategyPath, Nothing)
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -165,7 +165,7 @@ Imports System.Security.Permissions
             End If
             Return False
 
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try

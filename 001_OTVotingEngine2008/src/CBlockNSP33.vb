@@ -29,7 +29,7 @@ Imports System.Security.Permissions
             ' "mbNSPFilter" is the key this value is written under, so any code reading it back
             ' must use the same name.
             oData.AddValue("mbNSPFilter", mbNSPFilter)
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -44,7 +44,7 @@ Imports System.Security.Permissions
 
             Name = "NSP-33"
 
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -59,7 +59,7 @@ Imports System.Security.Permissions
 
             Description = "NSP-33"
 
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -96,7 +96,7 @@ Imports System.Security.Permissions
             ' used here.
             moStrategy.LoadSettings(sPath, sProfilePath, sResultsPath, Mid("ABCDEFGHIJKLMNOPQRSTUVWXYZ", 17, 2) & 132.ToString & "wkucbaerk" & Mid("wkucbaerk", 3, 1) & "534", Nothing, Nothing)
             mbDirty = False
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -119,7 +119,7 @@ Imports System.Security.Permissions
 
             oIni.Dispose()
 
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -151,7 +151,7 @@ Imports System.Security.Permissions
             End If
 
             MyBase.Analyze(oDP, nPeriodicity, nCompression, nStartRec, nNumRec, bOptimize, tSettings, oSymbol, oResult, oSignals)
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -164,7 +164,7 @@ Imports System.Security.Permissions
 
         Try
             EditSettings = EditSettingsEx(sProfileName, sStrategyPath, Nothing)
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try
@@ -213,7 +213,7 @@ Imports System.Security.Permissions
             ' detect the change, which also needs a reload to load the other file.
             EditSettingsEx = False
 
-        Catch ex As Exception When ModOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
             ModOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & _
                "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError))
         End Try

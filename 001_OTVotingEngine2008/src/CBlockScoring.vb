@@ -246,7 +246,7 @@ Imports System.Runtime.InteropServices
 
         Try
             Name = "NN Score"
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -293,7 +293,7 @@ Imports System.Runtime.InteropServices
             End If
 
             Description = TL(sDesc)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -304,7 +304,7 @@ Imports System.Runtime.InteropServices
 
         Try
             LongDescription = "Assings a score to the signal line using neural network technology"
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -316,7 +316,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 Symbol = ""
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
             End Try
 
@@ -329,7 +329,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 Timeframe = 0
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
             End Try
 
@@ -342,7 +342,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 AcceptsMultipleConnections = False
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
             End Try
 
@@ -355,7 +355,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 HasTracks = False
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
             End Try
 
@@ -368,7 +368,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 HasVote = True
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
             End Try
 
@@ -381,7 +381,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 HasFilters = False
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
             End Try
 
@@ -394,7 +394,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 AllowedAsLastBlock = True
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
             End Try
 
@@ -414,7 +414,7 @@ Imports System.Runtime.InteropServices
                 Else
                     Trainable = AlbeTix.enuAITrain.kNo
                 End If
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
             End Try
 
@@ -426,7 +426,7 @@ Imports System.Runtime.InteropServices
 
         Try
             LoadSettings(sStrategyPath, sProfilePath, sResultsPath, sStrategyPassWord, Nothing, Nothing)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -495,7 +495,7 @@ Imports System.Runtime.InteropServices
 
             ' A freshly loaded block has nothing to save.
             mbDirty = False
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -583,7 +583,7 @@ Imports System.Runtime.InteropServices
             oIni = Nothing
             ' Reached only when every step succeeded. After an exception the block stays dirty.
             mbDirty = False
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -594,7 +594,7 @@ Imports System.Runtime.InteropServices
 
         Try
             EditSettings = EditSettingsEx(sProfileName, sStrategyPath, Nothing)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -692,7 +692,7 @@ Imports System.Runtime.InteropServices
 
             'Finally, return local OK variable.
             EditSettingsEx = bOK
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -724,7 +724,7 @@ Imports System.Runtime.InteropServices
             msVBARootName = OTVBA2008.CIDE.ScriptNameFix(sVBARoot & "_" & msUniqueID & "_")
             'Delete the VBA script.
             Call CStrategyManager.DeleteScriptsOfThisBlock(sVBARoot, msVBARootName)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -744,7 +744,7 @@ Imports System.Runtime.InteropServices
                 oPer = New CPeriod(CType(anPeriodicity.GetValue(nCount), AlbeTix.enuPeriodicity), anCompression.GetValue(nCount))
                 mcolTimeframes.Add(oPer, oPer)
             Next nCount
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -796,7 +796,7 @@ Imports System.Runtime.InteropServices
                 colList.Add("Input " & nCount, AlbeTix.enuFieldType.Boolean)
 
             Next nCount
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -1000,7 +1000,7 @@ Imports System.Runtime.InteropServices
             oIni.Dispose()
 
             mdSettingsDate = Now
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -1011,7 +1011,7 @@ Imports System.Runtime.InteropServices
 
         Try
             'Plot function is not currently used.
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -1031,7 +1031,7 @@ Imports System.Runtime.InteropServices
             If nButton = 1 And nShift = 1 Then
                 DoVoteProbe(oDP, oSignals, lRec, oSymbol, oResult)
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -1042,7 +1042,7 @@ Imports System.Runtime.InteropServices
 
         Try
             'No track for this block.
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -1063,7 +1063,7 @@ Imports System.Runtime.InteropServices
             If Not mdsData Is Nothing Then
                 mdsData.Dispose()
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -1105,7 +1105,7 @@ Imports System.Runtime.InteropServices
                     Score(oDP, lStartRec, lNumRec, tSettings, oSignals, nPeriodicity, oSymbol, 0, 0, 0, Nothing)
 
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -1117,7 +1117,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 VBAScriptNotifyName = Name()
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
             End Try
 
@@ -1130,7 +1130,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 VBAScriptNotifyPriority = enumNotifyPriority.NOTIFY_DO_NOT_NOTIFY
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
             End Try
 
@@ -1142,7 +1142,7 @@ Imports System.Runtime.InteropServices
 
         Try
             'Do nothing.
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -1153,7 +1153,7 @@ Imports System.Runtime.InteropServices
 
         Try
             'Do nothing.
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -1164,7 +1164,7 @@ Imports System.Runtime.InteropServices
 
         Try
             'Do nothing.
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -1404,7 +1404,7 @@ Imports System.Runtime.InteropServices
             mbLogScore = oIni.LoadData("Settings", "LogScore", False)
             msVBATargetLong = oIni.LoadData("Settings", "VBATargetLong", "")
             msVBATargetshort = oIni.LoadData("Settings", "VBATargetShort", "")
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -1959,7 +1959,7 @@ Imports System.Runtime.InteropServices
 
             oConn.Close()
             oConn.Dispose()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -2885,7 +2885,7 @@ Imports System.Runtime.InteropServices
         Dim sERR As String = String.Empty
 
         Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 
@@ -2993,7 +2993,7 @@ Imports System.Runtime.InteropServices
 
             'Initiate the probing process.
             oPropertiesForm.ShowDialog()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERR)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERR)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERR, False)
         End Try
 

@@ -58,7 +58,7 @@ Partial Public Class CBlockTradePlans
             Dim info As String = String.Empty
             Try
                 OneOrderOnly = mbOneOrderOnly
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
                 'The code in this Catch handles any native exceptions that might occur
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
             End Try
@@ -118,7 +118,7 @@ Partial Public Class CBlockTradePlans
 
         Try
             Name = BLOCK_NAME
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -140,7 +140,7 @@ Partial Public Class CBlockTradePlans
                 Return (sTemplateBase)
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -154,7 +154,7 @@ Partial Public Class CBlockTradePlans
 
             Return ("Evaluates signals and executes trade plans.")
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -171,7 +171,7 @@ Partial Public Class CBlockTradePlans
 
                 Return (sSymbol)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
                 'The code in this Catch handles any native exceptions that might occur
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
             End Try
@@ -190,7 +190,7 @@ Partial Public Class CBlockTradePlans
 
                 Return (nTimeframe)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
                 'The code in this Catch handles any native exceptions that might occur
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
             End Try
@@ -209,7 +209,7 @@ Partial Public Class CBlockTradePlans
 
                 Return (bAcceptsMultipleConnections)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
                 'The code in this Catch handles any native exceptions that might occur
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
             End Try
@@ -228,7 +228,7 @@ Partial Public Class CBlockTradePlans
 
                 Return (bHasTracks)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
                 'The code in this Catch handles any native exceptions that might occur
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
             End Try
@@ -247,7 +247,7 @@ Partial Public Class CBlockTradePlans
 
                 Return (bHasVote)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
                 'The code in this Catch handles any native exceptions that might occur
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
             End Try
@@ -265,7 +265,7 @@ Partial Public Class CBlockTradePlans
 
                 Return (bHasFilters)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
                 'The code in this Catch handles any native exceptions that might occur
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
             End Try
@@ -284,7 +284,7 @@ Partial Public Class CBlockTradePlans
 
                 Return (bAllowedAsLastBlock)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
                 'The code in this Catch handles any native exceptions that might occur
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
             End Try
@@ -299,7 +299,7 @@ Partial Public Class CBlockTradePlans
 
             LoadSettings(sStrategyPath, sProfilePath, sResultsPath, sStrategyPassWord, Nothing, Nothing)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -394,7 +394,7 @@ Partial Public Class CBlockTradePlans
             ' The loaded state matches storage, so the block starts clean.
             mbDirty = False
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -478,7 +478,7 @@ Partial Public Class CBlockTradePlans
 
             oADOConn.Dispose()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -489,7 +489,7 @@ Partial Public Class CBlockTradePlans
         Dim info As String = String.Empty
         Try
             EditSettings = EditSettingsEx(sProfileName, sStrategyPath, Nothing)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -570,7 +570,7 @@ Partial Public Class CBlockTradePlans
             ' OR keeps an earlier unsaved edit dirty even when this edit changed nothing.
             mbDirty = mbDirty Or bChanged
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -603,7 +603,7 @@ Partial Public Class CBlockTradePlans
             oADOConn.Close()
             oADOConn.Dispose()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -628,7 +628,7 @@ Partial Public Class CBlockTradePlans
                 ' SortedList.Add throws on a duplicate key, as judged by the CPeriod comparer.
                 mcolTimeframes.Add(oPeriod, oPeriod)
             Next
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -728,7 +728,7 @@ Partial Public Class CBlockTradePlans
                 If fBoth Then Exit For
             Next
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -852,7 +852,7 @@ Partial Public Class CBlockTradePlans
             oConn.Close()
             oConn.Dispose()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -948,7 +948,7 @@ Partial Public Class CBlockTradePlans
 
             TraceTiming(lStartTime, "Analyzing Trade Plans: ")
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -1040,7 +1040,7 @@ Partial Public Class CBlockTradePlans
 
             TraceTiming(lStartTime, "Plotting Trade Plans: ")
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -1053,7 +1053,7 @@ Partial Public Class CBlockTradePlans
         Try
 
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -1066,7 +1066,7 @@ Partial Public Class CBlockTradePlans
         Try
 
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -1083,7 +1083,7 @@ Partial Public Class CBlockTradePlans
             ElseIf (nButton) = enuMouseButtons.mbRightButton And CInt(nShift) = enuShiftHeldDown.shShift Then
                 DoVoteProbe(oDP, oSignals, lRec)
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -1122,7 +1122,7 @@ Partial Public Class CBlockTradePlans
 
             ' The result is stored on each order as bMechanical.
             MechanicalExits = True
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -1153,7 +1153,7 @@ Partial Public Class CBlockTradePlans
             Try
                 VBAScriptNotifyName = Name()
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
                 'The code in this Catch handles any native exceptions that might occur
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
             End Try
@@ -1168,7 +1168,7 @@ Partial Public Class CBlockTradePlans
             Try
                 VBAScriptNotifyPriority = enumNotifyPriority.Support_Script_Changed
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
                 'The code in this Catch handles any native exceptions that might occur
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
             End Try
@@ -1190,7 +1190,7 @@ Partial Public Class CBlockTradePlans
             moTradePlanMgr.UpdateSDKCollections()
 
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -1225,7 +1225,7 @@ Partial Public Class CBlockTradePlans
                     PrepareVBAStops(moTemplate.ShortPlan)
                 End If
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -1237,7 +1237,7 @@ Partial Public Class CBlockTradePlans
 
         Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -1260,7 +1260,7 @@ Partial Public Class CBlockTradePlans
                 End If
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -1330,7 +1330,7 @@ Partial Public Class CBlockTradePlans
             oAssist = New FrmSystemAssistant("Assistant for " & msUniqueID, Nothing, msUniqueID, "", "", "", "", False, enuSystemClass.eVoting)
             oAssist.ShowDialog()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -1344,7 +1344,7 @@ Partial Public Class CBlockTradePlans
         Try
 
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try
@@ -2934,7 +2934,7 @@ Partial Public Class CBlockTradePlans
             ApplyPlan(oDP, oOTDP, oOTDP.ArrTBO, oOTDP.ArrClose, oOTDP.TradePeriodPC.NumBarsPerYear, tSettings.tCommissions, Nothing, Nothing, _
                 anSig, Nothing, 1, aoOrders, nRec, oDP.NumRec - 1, MechanicalExits)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), info)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, info)
             'The code in this Catch handles any native exceptions that might occur
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & info, False)
         End Try

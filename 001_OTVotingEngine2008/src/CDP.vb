@@ -84,7 +84,7 @@ Public Class CDP
         Try
             moCOTCmdtyData = oCOTData
             mbCOTUpdate = True
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -137,7 +137,7 @@ Public Class CDP
             mafClose(mlNumRec - 1) = fClose
             mafVolume(mlNumRec - 1) = fVolume
             mafOpenInt(mlNumRec - 1) = fOpenInt
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -155,7 +155,7 @@ Public Class CDP
 
             ' ** Calculate for entire DP
             oCalculation.Calculate(Me, 0)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -175,7 +175,7 @@ Public Class CDP
             ' ** Ensure we return the data, not a reference to the data.
             fArr = CType(mafClose.Clone, Single())
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -191,7 +191,7 @@ Public Class CDP
             If madDate Is Nothing Then Return Nothing
 
             dt = CType(madDate.Clone, Date())
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -208,7 +208,7 @@ Public Class CDP
 
             fArr = CType(mafHigh.Clone, Single())
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -225,7 +225,7 @@ Public Class CDP
 
             fArr = CType(mafLow.Clone, Single())
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -242,7 +242,7 @@ Public Class CDP
 
             fArr = CType(mafOpen.Clone, Single())
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -259,7 +259,7 @@ Public Class CDP
 
                 fArr = CType(mafOpenInt.Clone, Single())
 
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -277,7 +277,7 @@ Public Class CDP
 
                 njArr = CType(malTBO.Clone, Integer())
 
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -295,7 +295,7 @@ Public Class CDP
 
             fArr = CType(mafVolume.Clone, Single())
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -314,7 +314,7 @@ Public Class CDP
                 Dim oATRCalc As CCalculationsBase = GetDPCalculation(enuDPCalculationType.DPCALC_VOLATILITY, enuTerm.TERM_LONG, New Single() {14})
 
                 fATR = oATRCalc.SingleData(0, nRec)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -336,7 +336,7 @@ Public Class CDP
 
                 fATR = oATRCalc.SingleData(0, nRec)
 
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -351,7 +351,7 @@ Public Class CDP
 
         Try
             bExist = mcolCalculations.ContainsKey(sIdentifier)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -369,7 +369,7 @@ Public Class CDP
 
             Try
                 fClose = mafClose(nRec)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -384,7 +384,7 @@ Public Class CDP
 
             Try
                 nCompression = mnCompression
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -405,7 +405,7 @@ Public Class CDP
                 Else
                     mdFoo = mdTickSize
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -420,7 +420,7 @@ Public Class CDP
 
             Try
                 lSize = mnInitialSize
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -452,7 +452,7 @@ Public Class CDP
                     lTBO = moDPMgr.GetTradePeriod(.Symbol, .Country, .Exchange, nPeriodicity, nCompression).ConvertDateToTBO(dDate)
                 End If
             End With
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -477,7 +477,7 @@ Public Class CDP
                     dDate = moDPMgr.GetTradePeriod(.Symbol, .Country, .Exchange, nPeriodicity, nCompression).ConvertTBOToDate(lTBO)
                 End If
             End With
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -501,7 +501,7 @@ Public Class CDP
                         oTradePeriod = moDPMgr.GetTradePeriod(.Symbol, .Country, .Exchange, nPeriodicity, nCompression)
                     End If
                 End With
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -516,7 +516,7 @@ Public Class CDP
 
             Try
                 sCountry = msCountry
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -531,7 +531,7 @@ Public Class CDP
 
             Try
                 dDate = madDate(nRec)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -549,7 +549,7 @@ Public Class CDP
 
             Try
                 bDirty = mbDirty
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -564,7 +564,7 @@ Public Class CDP
 
             Try
                 sExchange = msExchange
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -584,7 +584,7 @@ Public Class CDP
             ' Non-exact search: a date between bars returns the earlier bar, and a date before the
             ' first bar returns -1.
             nIndex = FindDate(dDate, False)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -597,7 +597,7 @@ Public Class CDP
         Dim nIndex As Integer
         Try
             nIndex = FindTBO(lTBO, False)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -611,7 +611,7 @@ Public Class CDP
 
         Try
             oCalc = CType(mcolCalculations.Item(sIdentifier), CCalculationsBase)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -636,7 +636,7 @@ Public Class CDP
             Else
                 oDP = Nothing
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -706,7 +706,7 @@ Public Class CDP
             ' ** Reset
             mbCOTUpdate = False
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -738,7 +738,7 @@ Public Class CDP
 
             oDP = CType(moDPMgr.GetDPEx(sSymbol, sCountry, sExchange, nSymbolType, oKey, nPeriodicity, nCompression, bAlreadyCreated), CNSDPBase)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -752,7 +752,7 @@ Public Class CDP
 
             Try
                 fHigh = mafHigh(nRec)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -780,7 +780,7 @@ Public Class CDP
             moDPMgr = oDPMgr
             moCOTCmdtyData = oCOTCmdtyData
             moSeasonalityData = oSeasonalityData
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -792,7 +792,7 @@ Public Class CDP
 
             Try
                 fLow = mafLow(nRec)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -807,7 +807,7 @@ Public Class CDP
 
             Try
                 lNumRec = mlNumRec
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -822,7 +822,7 @@ Public Class CDP
 
             Try
                 fOpen = mafOpen(nRec)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -837,7 +837,7 @@ Public Class CDP
 
             Try
                 fOpenInt = mafOpenInt(nRec)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -853,7 +853,7 @@ Public Class CDP
 
             Try
                 oData = moProfitData
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -871,7 +871,7 @@ Public Class CDP
 
             Try
                 nPeriodicity = mnPeriodicity
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -978,7 +978,7 @@ Public Class CDP
             ' Calculations are rerun from lStartRec whether or not validation ran.
             Call UpdateCalculations(lStartRec)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -989,7 +989,7 @@ Public Class CDP
         Try
 
             oDP = Copy(mlNumRec)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
         Return oDP
@@ -1042,7 +1042,7 @@ Public Class CDP
             ' ** Now setup the calculations.
             Call oCopy.UpdateCalculations(0)
             oDP = oCopy
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -1055,7 +1055,7 @@ Public Class CDP
         Try
 
             oCmdtyData = moCOTCmdtyData
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
         Return oCmdtyData
@@ -1067,7 +1067,7 @@ Public Class CDP
 
         Try
             mcolCalculations.Remove(oCalculation.UniqueID)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -1077,7 +1077,7 @@ Public Class CDP
         Dim oData As CSeasonalityBase
         Try
             oData = moSeasonalityData
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -1095,7 +1095,7 @@ Public Class CDP
         Try
             malTBO = alTBO
             mbDirty = True
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -1107,7 +1107,7 @@ Public Class CDP
         Try
             madDate(nRec) = dDate
             mbDirty = True
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -1126,7 +1126,7 @@ Public Class CDP
             End If
             ResizeArrays(True, lNumRec)
             mlNumRec = lNumRec
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -1143,7 +1143,7 @@ Public Class CDP
             mafClose(nRec) = fClose
             mafVolume(nRec) = fVolume
             mbDirty = True
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -1181,7 +1181,7 @@ Public Class CDP
                 End If
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -1193,7 +1193,7 @@ Public Class CDP
 
             Try
                 sSymbol = msSymbol
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -1208,7 +1208,7 @@ Public Class CDP
 
             Try
                 nSymbolType = mnSymbolType
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -1223,7 +1223,7 @@ Public Class CDP
 
             Try
                 lTBO = malTBO(nRec)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -1244,7 +1244,7 @@ Public Class CDP
 
             Try
                 oTradePeriod = moTradePeriodPC
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -1278,7 +1278,7 @@ Public Class CDP
             For Each oCalc In suSortedColl.Values
                 Call oCalc.Calculate(Me, lStartRec)
             Next
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -1290,7 +1290,7 @@ Public Class CDP
 
             Try
                 fVolume = mafVolume(nRec)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -1305,7 +1305,7 @@ Public Class CDP
         Try
 
             oSym = moDPMgr.GetSymbolObject(Me)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
         Return oSym
@@ -1333,7 +1333,7 @@ Public Class CDP
             msCountry = sCountry
             msExchange = sExchange
             mnSymbolType = nSymbolType
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -1344,7 +1344,7 @@ Public Class CDP
         Try
 
             oDPMgr = moDPMgr
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
         Return oDPMgr
@@ -1408,7 +1408,7 @@ Public Class CDP
                 ' request type returns the larger of the two.
                 Return Math.Max(oZZ.IntegerData(0, nIndex), oZZ.IntegerData(1, nIndex))
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -1712,7 +1712,7 @@ Public Class CDP
 
             Try
                 sName = msName
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -1730,7 +1730,7 @@ Public Class CDP
 
             Try
                 sGroup = msGroup
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
 
@@ -1772,7 +1772,7 @@ Public Class CDP
             ResizeArrays(True, lNumRec)
 
             Return True
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
 
@@ -1897,7 +1897,7 @@ Public Class CDP
             ' existing bars replaced by a 300-bar series that starts earlier return -200.
             AddBarsToDP = mlNumRec - InitialNumRec
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Function
@@ -1997,7 +1997,7 @@ Public Class CDP
 
             nNumBars = lOutputIndex
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -2030,7 +2030,7 @@ Public Class CDP
 
             Exit Sub
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -2059,7 +2059,7 @@ Public Class CDP
             Next nIndex
 
             Return nNumBarsAdded
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Function
@@ -2096,7 +2096,7 @@ Public Class CDP
                 Next
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub
@@ -2129,7 +2129,7 @@ Public Class CDP
             RemoveCalculations(True)
 
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub

@@ -41,7 +41,7 @@ Implements OTUtility2008.IStrategyManager
          Catch oEx As Exception
             ' Errors are logged only when FilterNativeException returns True. In either case they
             ' are swallowed, and the default Date is returned.
-            If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+            If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
                modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
             End If
          End Try
@@ -99,7 +99,7 @@ Implements OTUtility2008.IStrategyManager
          moResultsMgr.DeleteSymbolResults(sSymbol, sCountry, sExchange, nSymbolType)
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -123,7 +123,7 @@ Implements OTUtility2008.IStrategyManager
          GetResult = moResultsMgr.GetResult(msUniqueID, sSymbol, sCountry, sExchange, nSymbolType)
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -140,7 +140,7 @@ Implements OTUtility2008.IStrategyManager
          GetSignals = New CVotingSignals(oBinReader)
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -270,7 +270,7 @@ Implements OTUtility2008.IStrategyManager
          Call frmProgress.Close()
          frmProgress = Nothing
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -288,7 +288,7 @@ Implements OTUtility2008.IStrategyManager
          Call CResultsMgr.DeleteAllResults(sResultsPath, sStrategy)
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -362,7 +362,7 @@ Implements OTUtility2008.IStrategyManager
          End Try
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -388,7 +388,7 @@ Implements OTUtility2008.IStrategyManager
          moResultsMgr.Dispose()
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -414,7 +414,7 @@ Implements OTUtility2008.IStrategyManager
          moResultsMgr.Initialize(sResultsDB, msUniqueID)
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -444,7 +444,7 @@ Implements OTUtility2008.IStrategyManager
          oOrders.Dispose()
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -470,7 +470,7 @@ Implements OTUtility2008.IStrategyManager
          oOrders = Nothing
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -497,7 +497,7 @@ Implements OTUtility2008.IStrategyManager
          GetStrategyNames = i
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -514,7 +514,7 @@ Implements OTUtility2008.IStrategyManager
             BestStrategy = goProfileIni.LoadData("General", "BestStrategy", "")
 
          Catch oEx As Exception
-            If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+            If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
                modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
             End If
          End Try
@@ -537,7 +537,7 @@ Implements OTUtility2008.IStrategyManager
 
 
          Catch oEx As Exception
-            If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+            If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
                modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
             End If
          End Try
@@ -556,7 +556,7 @@ Implements OTUtility2008.IStrategyManager
          Return ValidateStrategySystems(sStrategyPath, sStrategyPassWord, False)
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -574,7 +574,7 @@ Implements OTUtility2008.IStrategyManager
          Return ValidateStrategySystems(sStrategyPath, sStrategyPassWord, bSilent, Nothing, Nothing)
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -682,7 +682,7 @@ Implements OTUtility2008.IStrategyManager
          Return bAllOK
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try
@@ -703,7 +703,7 @@ Implements OTUtility2008.IStrategyManager
          End If
 
       Catch oEx As Exception
-         If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sBackTrace) Then
+         If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
          End If
       End Try

@@ -436,7 +436,7 @@ Partial Public Class CStrategyManager
                 Throw ex
 
             End Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sbError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sbError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sbError, False)
         End Try
     End Function
@@ -448,7 +448,7 @@ Partial Public Class CStrategyManager
         Try
             Call CIDE.DeleteProjectScripts(enuVBACompileProject.vbcpStrategy, sStrategy)
             Return True
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sbError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sbError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sbError, False)
         End Try
     End Function
@@ -458,7 +458,7 @@ Partial Public Class CStrategyManager
         Dim sbError As String = String.Empty
         Try
             InitStrategy(oStrategy, sStrategyPath, Nothing, Nothing)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sbError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sbError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sbError, False)
         End Try
     End Sub
@@ -519,7 +519,7 @@ Partial Public Class CStrategyManager
                 Call EnableStrategyTimeframes(oStrategy, bAll, nTimeFrames, anEnabledPeriodicity, anEnabledCompression)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sbError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sbError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sbError, False)
         End Try
     End Sub
@@ -553,7 +553,7 @@ Partial Public Class CStrategyManager
             ' filled. If mcolPeriods is empty, the arrays are left as passed and the count is 0.
             Return GetAllTimeFrames(sStrategy, bRT, bAll, anPeriodicity, anCompression)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sbError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sbError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sbError, False)
         End Try
     End Function
@@ -657,7 +657,7 @@ Partial Public Class CStrategyManager
             End If
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sbError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sbError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sbError, False)
         End Try
 
@@ -667,7 +667,7 @@ Partial Public Class CStrategyManager
         Dim sbError As String = String.Empty
         Try
             Call goProfileIni.SaveData("TimeFrameEnabled_" & sStrategy, sDescription, bEnable)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sbError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sbError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sbError, False)
         End Try
     End Sub
@@ -676,7 +676,7 @@ Partial Public Class CStrategyManager
         Dim sbError As String = String.Empty
         Try
             Call oIni.SaveData("TimeFrameEnabled_" & sStrategy, sDescription, bEnable)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sbError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sbError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sbError, False)
         End Try
     End Sub

@@ -44,7 +44,7 @@ Partial Public Class CStrategyManager
             ' profile database.
             LoadSettings(sStrategyPath, sProfilePath, sResultsPath, sStrategyPassWord, Nothing, Nothing)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             ' Errors are logged and not rethrown, so callers see the default result and no
             ' exception.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
@@ -115,7 +115,7 @@ Partial Public Class CStrategyManager
 
             goProcess.ProcessMajor = ""
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
 
@@ -140,7 +140,7 @@ Partial Public Class CStrategyManager
             oIni.Dispose()
 
             goProcess.ProcessMajor = ""
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Sub
@@ -154,7 +154,7 @@ Partial Public Class CStrategyManager
 
             EditSettings = EditSettingsEx(sProfileName, sStrategyPath, Nothing)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Function
@@ -231,7 +231,7 @@ Partial Public Class CStrategyManager
                 ' but returns False.
                 EditSettingsEx = bOK And bChanged
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Function
@@ -253,7 +253,7 @@ Partial Public Class CStrategyManager
 
             oStrategy.DeleteSettings(sPath)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Sub
@@ -279,7 +279,7 @@ Partial Public Class CStrategyManager
                 SaveStrategyTimeFrames(oStrat)
             Next
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
 
@@ -303,7 +303,7 @@ Partial Public Class CStrategyManager
                 colList.Add(oStrat.UniqueID, colItem)
             Next
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Sub
@@ -324,7 +324,7 @@ Partial Public Class CStrategyManager
                 End If
             Next
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Sub
@@ -353,7 +353,7 @@ Partial Public Class CStrategyManager
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Sub
@@ -380,7 +380,7 @@ Partial Public Class CStrategyManager
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Sub
@@ -496,7 +496,7 @@ Partial Public Class CStrategyManager
             ' and the stop name stays empty.
             Return True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
 
@@ -541,7 +541,7 @@ Partial Public Class CStrategyManager
                 If oStrat Is Nothing Then Exit Sub
                 oStrat.ClickVote(nButton, nShift, sStrategyID, sBlockID, oDP, oResult, oSignals, oSymbol, nPeriodicity, nCompression, lRec, sStrategyPath)
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Sub
@@ -554,7 +554,7 @@ Partial Public Class CStrategyManager
 
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Sub

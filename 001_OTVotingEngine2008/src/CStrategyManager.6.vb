@@ -156,7 +156,7 @@ Partial Public Class CStrategyManager
 					Threading.Thread.CurrentThread.Priority = nThreadPriority
 				End If
 			End Try
-		Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sErrorDescription)
+		Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sErrorDescription)
 			AlbeTix.modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription, False)
 		End Try
 
@@ -177,7 +177,7 @@ Partial Public Class CStrategyManager
 			GetParameterList(colParameters)
 			oSFData.SetParameterData(colParameters)
 			GetSFParameterList = oSFData
-		Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sErrorDescription)
+		Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sErrorDescription)
 			AlbeTix.modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription, False)
 		End Try
 
@@ -190,7 +190,7 @@ Partial Public Class CStrategyManager
 		Try
 			colParameters = oSFParameters.GetParameterData
 			SetParameters(colParameters)
-		Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sErrorDescription)
+		Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sErrorDescription)
 			AlbeTix.modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription, False)
 		End Try
 

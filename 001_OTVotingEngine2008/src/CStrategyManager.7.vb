@@ -345,7 +345,7 @@ Partial Public Class CStrategyManager
 
             Return nADV
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
         End Try
 
@@ -413,7 +413,7 @@ Partial Public Class CStrategyManager
                 ' index returns Nothing when the filter catches the error.
                 Return mcolPeriods.GetByIndex(nIndex)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMessage)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMessage)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
             End Try
         End Get
@@ -436,7 +436,7 @@ Partial Public Class CStrategyManager
                     Period = Nothing
                 End If
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMessage)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMessage)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
             End Try
         End Get
@@ -450,7 +450,7 @@ Partial Public Class CStrategyManager
             ' True only when this exact periodicity and compression pair was added.
             IsTimeframeEnabled = mcolPeriods.ContainsKey(New CPeriod(nPeriodicity, nCompression))
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
         End Try
 
@@ -472,7 +472,7 @@ Partial Public Class CStrategyManager
                 nCount = nCount + 1
             Next
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
         End Try
 
@@ -482,7 +482,7 @@ Partial Public Class CStrategyManager
         Dim sMessage As String = String.Empty
         Try
             mcolPeriods.Clear()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
         End Try
     End Sub
@@ -493,7 +493,7 @@ Partial Public Class CStrategyManager
             ' The period is both key and value. A duplicate makes SortedList.Add throw, and the
             ' exception filter decides whether it is logged or propagates.
             mcolPeriods.Add(oPeriod, oPeriod)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
         End Try
     End Sub
@@ -503,7 +503,7 @@ Partial Public Class CStrategyManager
             Dim sMessage As String = String.Empty
             Try
                 Return mcolPeriods.Count
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMessage)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMessage)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
             End Try
         End Get
@@ -516,7 +516,7 @@ Partial Public Class CStrategyManager
             ' The returned count, not the array length, gives the number of symbols.
             atSymbols = matSymbols
             Return mnNumSymbols
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
         End Try
     End Function
@@ -526,7 +526,7 @@ Partial Public Class CStrategyManager
             Dim sMessage As String = String.Empty
             Try
                 Return Name()
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMessage)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMessage)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
             End Try
         End Get
@@ -537,7 +537,7 @@ Partial Public Class CStrategyManager
             Dim sMessage As String = String.Empty
             Try
                 Return enumNotifyPriority.ProjectLevel
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMessage)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMessage)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
             End Try
         End Get
@@ -576,7 +576,7 @@ Partial Public Class CStrategyManager
                 End If
             Next
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
         End Try
 

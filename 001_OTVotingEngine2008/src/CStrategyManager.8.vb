@@ -72,7 +72,7 @@ Partial Public Class CStrategyManager
 
             Next
 
-        Catch exc As Exception When FilterNativeException(GetExceptionPointers, sError)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sError)
             ' Only exceptions that FilterNativeException accepts are logged here. That call also
             ' fills sError. Any other exception propagates to the caller.
             LogError(exc, VB.Err.Number, VB.Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
@@ -122,7 +122,7 @@ Partial Public Class CStrategyManager
 
             Next
 
-        Catch exc As Exception When FilterNativeException(GetExceptionPointers, sError)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(exc, VB.Err.Number, VB.Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
 
@@ -260,7 +260,7 @@ Partial Public Class CStrategyManager
             ' return success
             GetNewPath = True
 
-        Catch exc As Exception When FilterNativeException(GetExceptionPointers, sError)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(exc, VB.Err.Number, VB.Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
 

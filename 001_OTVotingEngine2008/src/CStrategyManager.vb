@@ -64,7 +64,7 @@ Partial Public Class CStrategyManager
                 ' "C:\Profiles\Main.ini" gives "Main".
                 msProfileName = System.IO.Path.GetFileNameWithoutExtension(Value)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
                 ' Only exceptions for which FilterNativeException returns True are caught and
                 ' logged here. Any other exception propagates to the caller. The same pattern is
                 ' used in every member of this class.
@@ -89,7 +89,7 @@ Partial Public Class CStrategyManager
                 moResultsMgr.ResetCache()
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -124,7 +124,7 @@ Partial Public Class CStrategyManager
             ' it.
             mnNumSymbols = 0
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -139,7 +139,7 @@ Partial Public Class CStrategyManager
             ' receives neither.
             AddStrategy = AddStrategy(sPath, Nothing, Nothing)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Function
@@ -172,7 +172,7 @@ Partial Public Class CStrategyManager
             ' function returns Nothing, so callers must check the result.
             Return oStrategy
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Function
@@ -208,7 +208,7 @@ Partial Public Class CStrategyManager
 
             RaiseEvent StrategyRemoved(sStrategy)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
 
@@ -235,7 +235,7 @@ Partial Public Class CStrategyManager
             ' existing file. Under Option Strict Off, a nonzero length is taken as True.
             If Len(Dir(sPath)) Then Kill(sPath)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -249,7 +249,7 @@ Partial Public Class CStrategyManager
             ' in the profile.
             NumStrategies = mcolStrategies.Count
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Function
@@ -264,7 +264,7 @@ Partial Public Class CStrategyManager
             ' name a different strategy.
             Strategy = CType(mcolStrategies.GetByIndex(nIndex), CStrategyMain).UniqueID
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Function
@@ -283,7 +283,7 @@ Partial Public Class CStrategyManager
                 Strategy = CType(mcolStrategies.Item(sPath), CStrategyMain)
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Function
@@ -316,7 +316,7 @@ Partial Public Class CStrategyManager
 
             Return bMechanical
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Function
@@ -345,7 +345,7 @@ Partial Public Class CStrategyManager
 
             oIni.Dispose()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Function
@@ -359,7 +359,7 @@ Partial Public Class CStrategyManager
             ' disabled until it is explicitly enabled.
             Return goProfileIni.LoadData("Strategies", sStrategy, False)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Function
@@ -371,7 +371,7 @@ Partial Public Class CStrategyManager
 
             goProfileIni.SaveData("Strategies", sStrategy, True)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -383,7 +383,7 @@ Partial Public Class CStrategyManager
 
             goProfileIni.SaveData("Strategies", sStrategy, False)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -401,7 +401,7 @@ Partial Public Class CStrategyManager
                 goProfileIni.SaveData("Strategies", oStrategy.UniqueID, False)
             Next
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -413,7 +413,7 @@ Partial Public Class CStrategyManager
 
             goProfileIni.SaveData("Analysis", "Enabled", bEnable)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -427,7 +427,7 @@ Partial Public Class CStrategyManager
             ' entry.
             Return goProfileIni.LoadData("Analysis", "Enabled", True)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Function
@@ -442,7 +442,7 @@ Partial Public Class CStrategyManager
             ' stored path exactly, including the AppPath prefix.
             Return mcolStrategies.ContainsKey(OTUtility2008.modAppUtils.AppPath & "\Strategies\" & sStrategy & ".ots")
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Function
@@ -462,7 +462,7 @@ Partial Public Class CStrategyManager
                 Return oStrategy
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Function
@@ -485,7 +485,7 @@ Partial Public Class CStrategyManager
 
             Return Nothing
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
     End Function
@@ -498,7 +498,7 @@ Partial Public Class CStrategyManager
 
                 Return mbBoostPriority
 
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo) = True
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo) = True
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get

@@ -51,7 +51,7 @@ Public Class CTesting
 				Throw New Exception("The value of the focus list (" & nRating & ") for symbol " & oSignals.Symbol & " does not match the value of the advisor ( " & nAdvisor & ").")
 			End If
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			' The filter runs before the stack unwinds, so the native exception pointers are still
 			' available. Only exceptions the filter accepts are logged here; others propagate.
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
@@ -95,7 +95,7 @@ Public Class CTesting
 				lNumFailed += 1
 			End If
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -172,7 +172,7 @@ Public Class CTesting
 				If TypeOf oStrat Is IDisposable Then CType(oStrat, IDisposable).Dispose()
 			Next
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -370,7 +370,7 @@ Public Class CTesting
 			' and not this block's alone.
 			CheckForErrors("Strategy Block - " & oStrategy.Name(), lNumFailed, sResults)
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -399,7 +399,7 @@ Public Class CTesting
 			nTestSpeed = Now.Ticks
 			TestINILoadSave(bErrorOnFailure, 1, 100, nNumTests, nNumFailed)
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -577,7 +577,7 @@ Public Class CTesting
 
 			oData.Dispose()
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -835,7 +835,7 @@ Public Class CTesting
 			 "X:\VB60\Profiles\Default.otp", "Default", "X:\VB60\Models\")
 
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -909,7 +909,7 @@ Public Class CTesting
 			frmStrategy.DialogResult = DialogResult.OK
 			frmStrategy.Close()
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -999,7 +999,7 @@ Public Class CTesting
 				goProcess.ProcessMajor = "Done."
 			End Try
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -1065,7 +1065,7 @@ Public Class CTesting
 			goProcess.ProcessMajor = "Done"
 
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -1192,7 +1192,7 @@ Public Class CTesting
 				goMouse.Done()
 			End Try
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -1869,7 +1869,7 @@ Public Class CTesting
 				goProcess.ProcessMajor = "Done."
 			End Try
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -1919,7 +1919,7 @@ Public Class CTesting
 			End If
 
 			GA = Nothing
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -1972,7 +1972,7 @@ Public Class CTesting
 
 				Return True
 			End If
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -2091,7 +2091,7 @@ Public Class CTesting
 
 			oGraph.Dispose()
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, _
 							 excep.StackTrace & vbNewLine & vbNewLine & _
 							 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
@@ -2212,7 +2212,7 @@ Public Class CTesting
 
 			oGraph.Dispose()
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, _
 														 excep.StackTrace & vbNewLine & vbNewLine & _
 														 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
@@ -2476,7 +2476,7 @@ Public Class CTesting
 			' ----------------------------------------------------------------
 			goProcess.ProcessMajor = "Done"
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -2590,7 +2590,7 @@ Public Class CTesting
 				End If
 			Next
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -2696,7 +2696,7 @@ Public Class CTesting
 			oGraph.Dispose()
 			lNumTests += 1
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -2866,7 +2866,7 @@ Public Class CTesting
 			If bErr = True Then lNumFailed += 1
 
 			goProcess.ProcessMajor = ""
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -3029,7 +3029,7 @@ Public Class CTesting
 			If bErr = True Then lNumFailed += 1
 			goProcess.ProcessMajor = ""
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try
@@ -3352,7 +3352,7 @@ Public Class CTesting
 
 			Err.Clear()
 
-		Catch excep As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
 			  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallStack, False)
 		End Try

@@ -37,7 +37,7 @@ Partial Class ctlAdvisorFiltering
 		Try
 			txtMinAdvisor.Enabled = optFixed.Checked
 			ctlOptimization.Enabled = optOptimize.Checked
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, cStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, cStackTrace)
 			LogError(ex, Err.Number, Err.Description, (ex.StackTrace + (vbCrLf + (vbCrLf + ("NATIVE EXCEPTION INFO/STACK:" + (vbCrLf + cStackTrace))))), True)
 		End Try
 	End Sub

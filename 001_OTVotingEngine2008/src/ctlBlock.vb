@@ -57,7 +57,7 @@ Friend Class ctlBlock
             fraBorder.Width = Me.Width
 
             lblDescription.Width = fraBorder.Width - (lblDescription.Left * 2 + 2)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), pstrStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, pstrStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & pstrStack, True)
 
         End Try
@@ -69,7 +69,7 @@ Friend Class ctlBlock
         Try
 
             RaiseEvent Click(Me, e)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), pstrStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, pstrStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & pstrStack, True)
 
         End Try
@@ -81,7 +81,7 @@ Friend Class ctlBlock
         Try
 
             RaiseEvent DoubleClick(Me, e)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), pstrStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, pstrStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & pstrStack, True)
 
         End Try
@@ -93,7 +93,7 @@ Friend Class ctlBlock
         Try
             'Return you want to delete me option
             RaiseEvent DeleteBlock(Me)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), pstrStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, pstrStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & pstrStack, True)
 
         End Try
@@ -106,7 +106,7 @@ Friend Class ctlBlock
         Try
             'Return you want to Copy me option
             RaiseEvent CopyBlock(Me)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), pstrStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, pstrStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & pstrStack, True)
 
         End Try
@@ -118,7 +118,7 @@ Friend Class ctlBlock
         Try
             'Return you want to Paste me option
             RaiseEvent PasteBlock()
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), pstrStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, pstrStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & pstrStack, True)
 
         End Try
@@ -134,7 +134,7 @@ Friend Class ctlBlock
         Try
             'Same as double-click
             RaiseEvent DoubleClick(Me, e)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), pstrStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, pstrStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & pstrStack, True)
 
         End Try
@@ -145,7 +145,7 @@ Friend Class ctlBlock
         Try
             'Raise the Click event for Me
             RaiseEvent Click(Me, e)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), pstrStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, pstrStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & pstrStack, True)
 
         End Try
@@ -165,7 +165,7 @@ Friend Class ctlBlock
             RaiseEvent MouseDown(Me, e)
             mnLastButton = e.Button
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), pstrStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, pstrStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & pstrStack, True)
 
         End Try
@@ -178,7 +178,7 @@ Friend Class ctlBlock
             'Raise the MouseUp event for Me
             RaiseEvent MouseUp(Me, e)
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), pstrStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, pstrStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & pstrStack, True)
 
         End Try
@@ -192,7 +192,7 @@ Friend Class ctlBlock
             'Raise the MouseMove event for Me
             RaiseEvent MouseMove(Me, e)
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), pstrStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, pstrStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & pstrStack, True)
 
         End Try
@@ -206,7 +206,7 @@ Friend Class ctlBlock
 
             'Raise the DoubleClick event for Me
             RaiseEvent DoubleClick(Me, e)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), pstrStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, pstrStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & pstrStack, True)
 
         End Try

@@ -122,7 +122,7 @@ Friend Class frmBlockScore
                 File.Delete(sBaseName & "-S.txt")
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -152,7 +152,7 @@ Friend Class frmBlockScore
 
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -167,7 +167,7 @@ Friend Class frmBlockScore
 
             Me.Close()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -252,7 +252,7 @@ Friend Class frmBlockScore
 
             ofrmBlockScoring.Dispose()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -358,7 +358,7 @@ Friend Class frmBlockScore
             DisplayNNInfo(msSymbol, mdDate, mnIndividual)
             DisplayCurves(msSymbol, mdDate, mnIndividual)
             EnablePostTrainingAnalisis()
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -381,7 +381,7 @@ Friend Class frmBlockScore
             DisplayCurves(msSymbol, mdDate, mnIndividual)
             EnablePostTrainingAnalisis()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -404,7 +404,7 @@ Friend Class frmBlockScore
             DisplayCurves(msSymbol, mdDate, mnIndividual)
             EnablePostTrainingAnalisis()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -427,7 +427,7 @@ Friend Class frmBlockScore
             DisplayCurves(msSymbol, mdDate, mnIndividual)
             EnablePostTrainingAnalisis()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -450,7 +450,7 @@ Friend Class frmBlockScore
             Dim sParams() As String = {Nothing, Nothing, "Cutoff"}
             mdelAddParam.Invoke(sParams, enuFieldType.enuDouble, False, 0.0F, 0.0F, 0.0F)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -471,7 +471,7 @@ Friend Class frmBlockScore
             Dim sParams() As String = {Nothing, Nothing, "Ingore Samples"}
             mdelAddParam.Invoke(sParams, enuFieldType.enuLong, False, 0.0F, 0.0F, 0.0F)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -494,7 +494,7 @@ Friend Class frmBlockScore
             ' parameter instead.
             lstClusterMethod.SelectedIndex = mnClusterMethod
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -516,7 +516,7 @@ Friend Class frmBlockScore
             ' Index 1 means a target cutoff.
             lstFilterType.SelectedIndex = IIf(mbTargetCutoff = True, 1, 0)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -536,7 +536,7 @@ Friend Class frmBlockScore
 
             Dim sParams() As String = {Nothing, Nothing, "Cluster Method"}
             mdelAddParam.Invoke(sParams, enuFieldType.enuLong, False, 0.0F, 0.0F, 0.0F)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 
@@ -556,7 +556,7 @@ Friend Class frmBlockScore
 
             Dim sParams() As String = {Nothing, Nothing, "Filter Type"}
             mdelAddParam.Invoke(sParams, enuFieldType.enuLong, False, 0.0F, 0.0F, 0.0F)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeError, True)
 

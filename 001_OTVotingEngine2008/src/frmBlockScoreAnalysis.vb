@@ -432,7 +432,7 @@ Friend Class frmBlockScoreAnalysis
             End If
 
             Call ApplyParameters()
-        Catch exOTNativeException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLastError)
+        Catch exOTNativeException As Exception When FilterNativeException(IntPtr.Zero, sLastError)
             LogError(exOTNativeException, Err.Number, Err.Description, exOTNativeException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, True)
         End Try
 
@@ -486,7 +486,7 @@ Friend Class frmBlockScoreAnalysis
             AddHandler maoValueRange(nIndex).ValueChanged, AddressOf ParamValue_Changed
 
             ApplyParameters()
-        Catch exOTNativeException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLastError)
+        Catch exOTNativeException As Exception When FilterNativeException(IntPtr.Zero, sLastError)
             LogError(exOTNativeException, Err.Number, Err.Description, exOTNativeException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, True)
         End Try
 
@@ -516,7 +516,7 @@ Friend Class frmBlockScoreAnalysis
             End With
 
             Me.Close()
-        Catch exOTNativeException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLastError)
+        Catch exOTNativeException As Exception When FilterNativeException(IntPtr.Zero, sLastError)
             LogError(exOTNativeException, Err.Number, Err.Description, exOTNativeException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, True)
         End Try
 
@@ -545,7 +545,7 @@ Friend Class frmBlockScoreAnalysis
                 ShowPlot()
             End If
 
-        Catch exOTNativeException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLastError)
+        Catch exOTNativeException As Exception When FilterNativeException(IntPtr.Zero, sLastError)
             LogError(exOTNativeException, Err.Number, Err.Description, exOTNativeException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, True)
         End Try
 
@@ -562,7 +562,7 @@ Friend Class frmBlockScoreAnalysis
 
             ShowPlot()
 
-        Catch exOTNativeException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLastError)
+        Catch exOTNativeException As Exception When FilterNativeException(IntPtr.Zero, sLastError)
             LogError(exOTNativeException, Err.Number, Err.Description, exOTNativeException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, True)
         End Try
 
@@ -587,7 +587,7 @@ Friend Class frmBlockScoreAnalysis
             Else
                 MsgBox(TL("Select one input to analyze!"), MsgBoxStyle.Exclamation, TL("NN Post-Training Analysis"))
             End If
-        Catch exOTNativeException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLastError)
+        Catch exOTNativeException As Exception When FilterNativeException(IntPtr.Zero, sLastError)
             LogError(exOTNativeException, Err.Number, Err.Description, exOTNativeException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, True)
         End Try
 
@@ -635,7 +635,7 @@ Friend Class frmBlockScoreAnalysis
                 ShowPlot()
 
             End If
-        Catch exOTNativeException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLastError)
+        Catch exOTNativeException As Exception When FilterNativeException(IntPtr.Zero, sLastError)
             LogError(exOTNativeException, Err.Number, Err.Description, exOTNativeException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, True)
         End Try
 
@@ -650,7 +650,7 @@ Friend Class frmBlockScoreAnalysis
 
             If ValidateNumSamples(nNumSamples) = False Then Exit Sub
 
-        Catch exOTNativeException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLastError)
+        Catch exOTNativeException As Exception When FilterNativeException(IntPtr.Zero, sLastError)
             LogError(exOTNativeException, Err.Number, Err.Description, exOTNativeException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, True)
         End Try
 
@@ -664,7 +664,7 @@ Friend Class frmBlockScoreAnalysis
 
         Try
 
-        Catch exOTNativeException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLastError)
+        Catch exOTNativeException As Exception When FilterNativeException(IntPtr.Zero, sLastError)
             LogError(exOTNativeException, Err.Number, Err.Description, exOTNativeException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, True)
         End Try
 
@@ -760,7 +760,7 @@ Friend Class frmBlockScoreAnalysis
                 ShowPlot()
             End If
 
-        Catch exOTNativeException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLastError)
+        Catch exOTNativeException As Exception When FilterNativeException(IntPtr.Zero, sLastError)
             LogError(exOTNativeException, Err.Number, Err.Description, exOTNativeException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, True)
         End Try
 

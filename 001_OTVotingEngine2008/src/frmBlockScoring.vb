@@ -74,7 +74,7 @@ Friend Class frmBlockScoring
                 oIni.Dispose()
             End If
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
             'NOTE: No need to show an error to the user, the form is closed.
@@ -138,7 +138,7 @@ Friend Class frmBlockScoring
                 Me.Close()
             End If
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
         End Try
@@ -154,7 +154,7 @@ Friend Class frmBlockScoring
             'exit the form
             Me.Close()
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
         End Try
@@ -215,7 +215,7 @@ Friend Class frmBlockScoring
 
             oNN = Nothing
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
         End Try
@@ -249,7 +249,7 @@ Friend Class frmBlockScoring
             'mark the form as dirty
             Me.mbDirty = True
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
         End Try
@@ -280,7 +280,7 @@ Friend Class frmBlockScoring
             CopyTable(oConn, msUniqueID & "_Certainty-L", msUniqueID & "_Certainty-S")
             oConn.Close()
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
         End Try

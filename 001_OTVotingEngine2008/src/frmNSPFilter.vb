@@ -34,7 +34,7 @@ Friend Class frmNSPFilter
             ' the caller to test.
             Me.DialogResult = Windows.Forms.DialogResult.OK
             Me.Close()
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, True)
         End Try
     End Sub
@@ -46,7 +46,7 @@ Friend Class frmNSPFilter
 
             ' cmdCancel's designer DialogResult makes the closed dialog report Cancel.
             Me.Close()
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, True)
         End Try
     End Sub

@@ -54,7 +54,7 @@ Public Class frmSignalWithStopsSettings
             End If
             Me.Close()
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, True)
         End Try
 
@@ -68,7 +68,7 @@ Public Class frmSignalWithStopsSettings
             ' SaveSettings runs first so GetSettings returns the edited stops as the new default.
             moPicture.SetDefaultSettings(enuGraphType.SignalWithStops, moSignal.GetSettings)
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, True)
         End Try
 
@@ -85,7 +85,7 @@ Public Class frmSignalWithStopsSettings
                 moPicture.Refresh()
             End If
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, True)
         End Try
 

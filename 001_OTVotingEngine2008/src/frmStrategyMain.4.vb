@@ -91,7 +91,7 @@ Partial Friend Class frmStrategyMain
                 Call DrawReversibleRect()
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
 
             Call LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -120,7 +120,7 @@ Partial Friend Class frmStrategyMain
                 BlockPaste()
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
 
             Call LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -161,7 +161,7 @@ Partial Friend Class frmStrategyMain
                 UpdateBlockDescription(oBlock.UniqueID, oBlock.Description)
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
 
             Call LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -214,7 +214,7 @@ Partial Friend Class frmStrategyMain
 
             BlockPaste()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
 
             Call LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -355,7 +355,7 @@ Partial Friend Class frmStrategyMain
             mnY = Me.fraBlocks.Location.Y + (oControl.Location.Y) + e.Y
             mbDragging = True
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
 
             Call LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -425,7 +425,7 @@ Partial Friend Class frmStrategyMain
                 pnlFlowChart.Invalidate()
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
 
             Call LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -471,7 +471,7 @@ Partial Friend Class frmStrategyMain
                 Call HighlightBlock(msBlockID)
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
 
             Call LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -520,7 +520,7 @@ Partial Friend Class frmStrategyMain
 
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
 
             Call LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -589,7 +589,7 @@ Partial Friend Class frmStrategyMain
             'Mouse is down to signal beginning of move - set mbDrawReversibleRect to true
             mbDragging = True
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
 
             Call LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -663,7 +663,7 @@ Partial Friend Class frmStrategyMain
 
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
 
             Call LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -695,7 +695,7 @@ Partial Friend Class frmStrategyMain
 
             Call DeleteBlock(oBlock, False)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
 
             Call LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
@@ -789,7 +789,7 @@ Partial Friend Class frmStrategyMain
                     moDP, moSignals, moSymbol, moResult, (mnRec + 1))
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
 
             Call LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)

@@ -145,7 +145,7 @@ Partial Friend Class frmStrategyMain
 
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrorString)
             ' The When filter runs FilterNativeException and fills sNativeErrorString. Exceptions
             ' it rejects are not caught here and propagate.
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrorString, True)
@@ -166,7 +166,7 @@ Partial Friend Class frmStrategyMain
                 tdbTimeframes.Columns(e.ColIndex).Text = e.OldValue
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrorString)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrorString, True)
         End Try
     End Sub

@@ -111,7 +111,7 @@ Partial Friend Class frmStrategyMain
                 UpdateBlockDescription(oNewBlock.UniqueID, oNewBlock.Description())
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, True)
         End Try
 

@@ -115,7 +115,7 @@ Friend Class frmVotingAdvisor
             ' are still valid. The catch runs only when it returns True. Otherwise the
             ' exception propagates.
             Me.Close()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
 

@@ -28,7 +28,7 @@ Public Module modMathUtils
 
         Try
             ComparePrices = CompareSingles(fPrice1, fPrice2, PRICE_EPSILON)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
 
@@ -44,7 +44,7 @@ Public Module modMathUtils
 
         Try
             CompareDoubleToSingle = CompareDoubles(dDouble, fSingle, dPrecision)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
 
@@ -56,7 +56,7 @@ Public Module modMathUtils
 
         Try
             CompareSingleToDouble = CompareDoubles(fSingle, dDouble, dPrecision)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
 
@@ -84,7 +84,7 @@ Public Module modMathUtils
             Else
                 CompareSingles = 1
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Function
@@ -112,7 +112,7 @@ Public Module modMathUtils
             Else
                 CompareDoubles = 1
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Function
@@ -150,7 +150,7 @@ Public Module modMathUtils
                 Case Else
                     GetDPPricePrecission = System.Math.Max(2, nNumDec)
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Function
@@ -164,7 +164,7 @@ Public Module modMathUtils
 
         Try
             MakePercent = (fValue - 1) * 100
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Function
@@ -190,7 +190,7 @@ Public Module modMathUtils
             Else
                 CompareSinglesPct = 1
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Function
@@ -205,7 +205,7 @@ Public Module modMathUtils
         Try
             If val > max Then val = max
             If val < min Then val = min
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Sub
@@ -227,7 +227,7 @@ Public Module modMathUtils
             Next nIndex
 
             Factorial = dRet
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Function
@@ -241,7 +241,7 @@ Public Module modMathUtils
         Try
             IsBool = (StrComp(Boolean.FalseString, sData, CompareMethod.Text) = 0) _
                Or (StrComp(Boolean.TrueString, sData, CompareMethod.Text) = 0)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Function
@@ -262,7 +262,7 @@ Public Module modMathUtils
             Loop
 
             NumDecimals = nIndex
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Function

@@ -46,7 +46,7 @@ Public Module modSDK
 
         Try
             msLogFileName = sLogFileName
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -71,7 +71,7 @@ Public Module modSDK
                 Log("TLI.TLIApplication not found! Can't use VB system libraries!")
                 CriticalError("TLI.TLIApplication (tlbinfo32.dll) not found! Reinstall the product, or contact technical support!")
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -107,7 +107,7 @@ Public Module modSDK
             End If
 
             Return lpOutStr 'return the result
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -133,7 +133,7 @@ Public Module modSDK
             End If
 
             Return lpOutStr 'return the result
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -253,7 +253,7 @@ Public Module modSDK
                 Throw New Exception(ex.Message)
             End Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -418,7 +418,7 @@ Public Module modSDK
             If goSecurity.AuthorizedPRO = True Then
                 AddVBAScript(enumVBAScriptType.VBAScriptStop, gcolAllStops, gcolAllStopsPath, "VBAStop.")
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -495,7 +495,7 @@ Public Module modSDK
             If goSecurity.AuthorizedPRO = True Then
                 AddVBAScript(enumVBAScriptType.VBAScriptFilter, gcolAllFilters, gcolAllfiltersPath, "VBAFilter.")
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -529,7 +529,7 @@ Public Module modSDK
                 AddVBAScript(enumVBAScriptType.VBAScriptSystem, gcolAllSystems, gcolAllSystemsPath, gcolAllSystemObjects, "VBASystem.")
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -572,7 +572,7 @@ Public Module modSDK
                 sName = Dir()
             End While
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -632,7 +632,7 @@ Public Module modSDK
             If iOTXpress > 0 Then Log((sPath & ": ").PadRight(55) & "system-plugins: ".PadRight(25) & CStr(iOTXpress))
             InitializeSystemsByDllPath = iNumPluggins
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -715,7 +715,7 @@ Public Module modSDK
 
             ' If an exception is caught, the function falls through and returns Nothing.
             Return sName
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -747,7 +747,7 @@ Public Module modSDK
             End Select
 
             Return sProgID
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -771,7 +771,7 @@ Public Module modSDK
                 InitializeStrategyBlocksByPath(sAppPath + "\Plugins\", "*.nsl*", colPaths)
                 InitializeStrategyBlocksByPath(sAppPath + "\SDK\", "*.nsl*", colPaths)
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try
@@ -860,7 +860,7 @@ Public Module modSDK
                 oIni.SaveData("Default", "Version", "2005 R1")
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, False)
         End Try

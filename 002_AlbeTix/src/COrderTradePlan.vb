@@ -28,7 +28,7 @@
             oBin.Write(nConditionIndex)
 
 
-        Catch oEX As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeException)
+        Catch oEX As System.Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(oEX, Err.Number, Err.Description, oEX.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeException, False)
         End Try
 
@@ -54,7 +54,7 @@
             nConditionIndex = CType(oBin.ReadInt32, Integer)
 
 
-        Catch oEX As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeException)
+        Catch oEX As System.Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(oEX, Err.Number, Err.Description, oEX.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeException, False)
         End Try
 
@@ -79,7 +79,7 @@
 
             Return oNewTradeStanding
 
-        Catch oEX As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeException)
+        Catch oEX As System.Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(oEX, Err.Number, Err.Description, oEX.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeException, False)
         End Try
 

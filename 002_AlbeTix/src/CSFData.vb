@@ -27,7 +27,7 @@ Public Class CSFData
 			' This returns the stored reference, not a copy, so changes made by the caller are
 			' visible here.
 			GetParameterData = mcolParam
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), cSysErr)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, cSysErr)
 			' After a logged exception the function returns Nothing.
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSysErr, False)
 		End Try
@@ -42,7 +42,7 @@ Public Class CSFData
 		Try
 			' This stores the caller's list by reference, and later changes to it are shared.
 			mcolParam = colParam
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), cSysErr)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, cSysErr)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSysErr, False)
 		End Try
 	End Sub
@@ -56,7 +56,7 @@ Public Class CSFData
 		Dim cSysErr As String = String.Empty
 		Try
 			GetReportData = mcolReportData
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), cSysErr)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, cSysErr)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSysErr, False)
 		End Try
 	End Function
@@ -70,7 +70,7 @@ Public Class CSFData
 		Try
 			' The list passed in replaces any earlier report list without merging.
 			mcolReportData = colParam
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), cSysErr)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, cSysErr)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSysErr, False)
 		End Try
 	End Sub

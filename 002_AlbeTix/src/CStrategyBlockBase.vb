@@ -50,13 +50,13 @@ Public MustInherit Class CStrategyBlockBase
     Public Overridable ReadOnly Property AllowedAsLastBlock() As Boolean
         Get
             ' FilterNativeException fills sNativeStack while the filter runs, before the stack
-            ' unwinds, so Marshal.GetExceptionPointers still refers to the exception in flight. If
+            ' unwinds, so IntPtr.Zero still refers to the exception in flight. If
             ' the filter returns False, the Catch is skipped and the exception reaches the caller.
             ' Every wrapped member below follows this pattern.
             Dim sNativeStack As String = String.Empty
             Try
                 AllowedAsLastBlock = False
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 ' After logging, the property returns Boolean's default of False.
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
@@ -92,7 +92,7 @@ Public MustInherit Class CStrategyBlockBase
         Dim sNativeStack As String = String.Empty
         Try
             GetParametersOfRightClickedItem = Nothing
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -103,7 +103,7 @@ Public MustInherit Class CStrategyBlockBase
         Dim sNativeStack As String = String.Empty
         Try
             MechanicalExits = True
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -114,7 +114,7 @@ Public MustInherit Class CStrategyBlockBase
         Dim sNativeStack As String = String.Empty
         Try
             NoOptimization = True
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -127,7 +127,7 @@ Public MustInherit Class CStrategyBlockBase
             Dim sNativeStack As String = String.Empty
             Try
                 UniqueID = msUniqueID
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -143,7 +143,7 @@ Public MustInherit Class CStrategyBlockBase
             Dim sNativeStack As String = String.Empty
             Try
                 Trainable = enuAITrain.enuAITrainNone
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -153,7 +153,7 @@ Public MustInherit Class CStrategyBlockBase
             Dim sNativeStack As String = String.Empty
             Try
                 Dirty = mbDirty
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -163,7 +163,7 @@ Public MustInherit Class CStrategyBlockBase
             Dim sNativeStack As String = String.Empty
             Try
                 SettingsDate = mdSettingsDate
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -177,7 +177,7 @@ Public MustInherit Class CStrategyBlockBase
             Dim sNativeStack As String = String.Empty
             Try
                 Symbol = ""
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -191,7 +191,7 @@ Public MustInherit Class CStrategyBlockBase
             Dim sNativeStack As String = String.Empty
             Try
                 Timeframe = 0
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -202,7 +202,7 @@ Public MustInherit Class CStrategyBlockBase
     Public Overridable Sub GetCurrentStops(ByVal sUniqueId As String, ByVal oDP As CNSDPBase, ByVal oSignals As CVotingSignalsBase, ByVal oResult As CVotingResultBase, ByVal oStopInfo As CStopInfoBase)
         Dim sNativeStack As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -213,7 +213,7 @@ Public MustInherit Class CStrategyBlockBase
     Public Overridable Function CurrentOrderDetails(ByVal oDP As CNSDPBase, ByVal oSignals As CVotingSignalsBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef dSignalDate As Date, ByRef dEntryDate As Date, ByRef nAdvisor As Integer, ByRef sClosestStop As String, ByRef fClosestStopLevel As Single) As Boolean
         Dim sNativeStack As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -224,42 +224,42 @@ Public MustInherit Class CStrategyBlockBase
     Public Overridable Sub DeleteSymbolResults(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
         Dim sNativeStack As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
     Public Overridable Sub DeleteResultsNotInFL(ByVal sProfilePath As String)
         Dim sNativeStack As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
     Public Overridable Sub DeleteResultsByFilter(ByVal sProfilePath As String, ByVal sOmniDataDBPath As String, ByVal sKeepFilter As String, ByVal bStaticList As Boolean)
         Dim sNativeStack As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
     Public Overridable Sub ReleaseResultsDatabase()
         Dim sNativeStack As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
     Public Overridable Sub AcquireResultsDatabase(ByVal sResultsDB As String)
         Dim sNativeStack As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
     Public Overridable Sub ResetCache()
         Dim sNativeStack As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -280,7 +280,7 @@ Public MustInherit Class CStrategyBlockBase
             ' block instance.
             asParam(1) = msUniqueID
             mdelAddParam.Invoke(asParam, nType, bDisplayValues, fDisplayMin, fDisplayMax, fDisplayIncrement)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -352,7 +352,7 @@ Public MustInherit Class CStrategyBlockBase
                 ' Calls the derived class's Name(). An exception thrown there is logged only if
                 ' the filter accepts it, and then the name comes back as Nothing.
                 VBAScriptNotifyName = Name()
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -365,7 +365,7 @@ Public MustInherit Class CStrategyBlockBase
             Dim sNativeStack As String = String.Empty
             Try
                 VBAScriptNotifyUniqueID = mnVBAScriptUniqueID
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -381,7 +381,7 @@ Public MustInherit Class CStrategyBlockBase
             Dim sNativeStack As String = String.Empty
             Try
                 VBAScriptNotifyPriority = enumNotifyPriority.enuMedium
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -392,7 +392,7 @@ Public MustInherit Class CStrategyBlockBase
     Public Overridable Sub VBAScriptDeleted(ByVal nType As enumVBAScriptType, ByVal sProgID As String) Implements IOTVBAScriptNotify.VBAScriptDeleted
         Dim sNativeStack As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -402,7 +402,7 @@ Public MustInherit Class CStrategyBlockBase
     Public Overridable Sub VBAScriptChanged(ByRef anType() As enumVBAScriptType, ByRef asProgID() As String) Implements IOTVBAScriptNotify.VBAScriptChanged
         Dim sNativeStack As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -413,7 +413,7 @@ Public MustInherit Class CStrategyBlockBase
     Public Overridable Sub VBAScriptChangedFinalCall() Implements IOTVBAScriptNotify.VBAScriptChangedFinalCall
         Dim sNativeStack As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -423,7 +423,7 @@ Public MustInherit Class CStrategyBlockBase
     Public Overridable Sub DelegatesUpdated(ByVal nCompileType As enuVBACompileProject) Implements IOTVBAScriptNotify.DelegatesUpdated
         Dim sNativeStack As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub

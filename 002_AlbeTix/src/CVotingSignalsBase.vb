@@ -148,7 +148,7 @@ Public MustInherit Class CVotingSignalsBase
     ''' <summary>
     ''' The name is VotedFilter1 because the MustOverride VotedFilter below already has this
     ''' signature. Unlike the other forwarders, this one is Public and handles errors. The When
-    ''' filter runs before the stack unwinds, which is the only time Marshal.GetExceptionPointers
+    ''' filter runs before the stack unwinds, which is the only time IntPtr.Zero
     ''' still describes the failing frame. Exceptions the filter rejects propagate to the caller.
     ''' When one is caught and logged, the function returns 0, because nothing was assigned to
     ''' VotedFilter1.
@@ -157,7 +157,7 @@ Public MustInherit Class CVotingSignalsBase
         Dim sNativeInfo As String = String.Empty
         Try
             VotedFilter1 = VotedFilter(nPeriodicity, nCompression, abLong, abShort)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function

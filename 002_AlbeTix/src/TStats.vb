@@ -71,7 +71,7 @@
             ' position.
             oBin.Write(BarsPerYear)
 
-        Catch oEX As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeException)
+        Catch oEX As System.Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(oEX, Err.Number, Err.Description, oEX.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeException, False)
         End Try
 
@@ -101,7 +101,7 @@
             bttdays = CType(oBin.ReadInt16, Short)
             BarsPerYear = CType(oBin.ReadInt32, Integer)
 
-        Catch oEX As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeException)
+        Catch oEX As System.Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(oEX, Err.Number, Err.Description, oEX.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeException, False)
         End Try
 

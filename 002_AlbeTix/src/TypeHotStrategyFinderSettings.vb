@@ -120,7 +120,7 @@
             ' nResult is 0 here, since every earlier non-zero result has already returned.
             Return nResult
 
-        Catch oEX As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeException)
+        Catch oEX As System.Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(oEX, Err.Number, Err.Description, oEX.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeException, False)
         End Try
 

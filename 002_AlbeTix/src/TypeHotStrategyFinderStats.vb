@@ -27,7 +27,7 @@
             oBin.Write(fPPT)
             oBin.Write(fPPercent)
 
-        Catch oEX As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeException)
+        Catch oEX As System.Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(oEX, Err.Number, Err.Description, oEX.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeException, False)
         End Try
 
@@ -52,7 +52,7 @@
             fPPT = CType(oBin.ReadSingle, Single)
             fPPercent = CType(oBin.ReadSingle, Single)
 
-        Catch oEX As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeException)
+        Catch oEX As System.Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(oEX, Err.Number, Err.Description, oEX.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeException, False)
         End Try
 

@@ -60,9 +60,9 @@ Public Class CAnalyzeServer
             mcolAnalysis = Nothing
             moSymbolObject = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
             ' The When filter runs before the stack unwinds, while
-            ' Marshal.GetExceptionPointers still describes the exception being thrown. The
+            ' IntPtr.Zero still describes the exception being thrown. The
             ' filter is what fills sPrevStack. Exceptions it does not accept pass to the
             ' caller.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
@@ -137,7 +137,7 @@ Public Class CAnalyzeServer
                 ' If the filter accepts an exception here, the getter returns the type's
                 ' default value.
                 Busy = mbBusy
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -155,7 +155,7 @@ Public Class CAnalyzeServer
             Dim sPrevStack As String = String.Empty
             Try
                 SymbolObject = moSymbolObject
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -181,7 +181,7 @@ Public Class CAnalyzeServer
                 ' The same recordset object is returned, so moving its current record affects
                 ' GetDateField.
                 rsFocusList = mrsFocusList
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -201,7 +201,7 @@ Public Class CAnalyzeServer
                 ' The enumerator walks the live cache. Getting or freeing references while it
                 ' is in use makes it throw on the next move.
                 NewEnum = mcolAnalysis.GetEnumerator()
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -239,7 +239,7 @@ Public Class CAnalyzeServer
             'Add a client reference to the analysis object
             oAnalysis.AddReference(oNotify)
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
         End Try
     End Function
@@ -269,7 +269,7 @@ Public Class CAnalyzeServer
                 oAnalysis.Dispose()
             End If
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
         End Try
     End Sub
@@ -311,7 +311,7 @@ Public Class CAnalyzeServer
             ' votes go out in key order. For example, "A_10" is notified before "A_2".
             mcolNotify.Add(sHandle, oNotifee)
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
         End Try
     End Sub
@@ -329,7 +329,7 @@ Public Class CAnalyzeServer
                 mcolNotify.Remove(sHandle)
             End If
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
         End Try
     End Sub
@@ -345,7 +345,7 @@ Public Class CAnalyzeServer
                 oAnalysis.SaveOrders(nPeriodicity, nCompression, tSettings)
             Next oAnalysis
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
         End Try
     End Sub
@@ -367,7 +367,7 @@ Public Class CAnalyzeServer
                 oAnalysis.CheckAnalyzeStatus(nPeriodicity, nCompression)
             Next oAnalysis
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
         End Try
     End Sub
@@ -385,7 +385,7 @@ Public Class CAnalyzeServer
                 oAnalysis.RunAnalysis(False, False, enuNeuralNetworkPass.PASS_ERROR, True)
             Next oAnalysis
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
         End Try
     End Sub
@@ -409,7 +409,7 @@ Public Class CAnalyzeServer
                 goOTProcessCallback.CmdRequestAddSymbolToAnalyze("", "", oAnalysis.Symbol, oAnalysis.Country, oAnalysis.Exchange, oAnalysis.SymbolType, nAnalysisCommand, enuSymbolTestPriority.ANALYZING, (enuProcessRequire.BUSINESS_LAYER + enuProcessRequire.PERSISTENCE_LAYER), enuNeuralNetworkPass.PASS_ERROR)
             Next oAnalysis
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
         End Try
     End Sub
@@ -428,7 +428,7 @@ Public Class CAnalyzeServer
                 oAnalysis.ResetPatternStats(nPeriodicity, nCompression)
             Next oAnalysis
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
         End Try
     End Sub
@@ -442,7 +442,7 @@ Public Class CAnalyzeServer
                 oAnalysis.ClearAllSignals()
             Next oAnalysis
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
         End Try
     End Sub
@@ -456,7 +456,7 @@ Public Class CAnalyzeServer
                 oAnalysis.ClearTimeFrameSignals(nPeriodicity, nCompression)
             Next oAnalysis
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
         End Try
     End Sub
@@ -470,7 +470,7 @@ Public Class CAnalyzeServer
             Dim sPrevStack As String = String.Empty
             Try
                 AnalyzeDailyInterval = mnAnalyzeDailyInterval
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -484,7 +484,7 @@ Public Class CAnalyzeServer
             Dim sPrevStack As String = String.Empty
             Try
                 Analyze = mbAnalyze
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -498,7 +498,7 @@ Public Class CAnalyzeServer
             Dim sPrevStack As String = String.Empty
             Try
                 AnalyzeDisabled = mbAnalyzeDisabled
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -512,7 +512,7 @@ Public Class CAnalyzeServer
             Dim sPrevStack As String = String.Empty
             Try
                 ForceAnalyzeDaily = mbForceAnalyzeDaily
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -526,7 +526,7 @@ Public Class CAnalyzeServer
             Dim sPrevStack As String = String.Empty
             Try
                 AnalyzeSignals = mbAnalyzeSignals
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -540,7 +540,7 @@ Public Class CAnalyzeServer
             Dim sPrevStack As String = String.Empty
             Try
                 AnalyzePatterns = mbAnalyzePatterns
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -554,7 +554,7 @@ Public Class CAnalyzeServer
             Dim sPrevStack As String = String.Empty
             Try
                 AnalyzeUpdateOrders = mbAnalyzeUpdateOrders
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -572,7 +572,7 @@ Public Class CAnalyzeServer
             Dim sPrevStack As String = String.Empty
             Try
                 TotalTimeSignals = mdTotalTimeSignals
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -590,7 +590,7 @@ Public Class CAnalyzeServer
             Dim sPrevStack As String = String.Empty
             Try
                 TotalTimePatterns = mdTotalTimePatterns
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -604,7 +604,7 @@ Public Class CAnalyzeServer
             Dim sPrevStack As String = String.Empty
             Try
                 NumRunsSignals = mnNumRunsSignals
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get
@@ -618,7 +618,7 @@ Public Class CAnalyzeServer
             Dim sPrevStack As String = String.Empty
             Try
                 NumRunsPatterns = mnNumRunsPatterns
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sPrevStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)
             End Try
         End Get

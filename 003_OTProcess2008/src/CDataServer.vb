@@ -237,7 +237,7 @@ Public Class CDataServer
 			mcolKeep = Nothing
 			moUI = Nothing
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 	End Sub
@@ -267,7 +267,7 @@ Public Class CDataServer
 
 			goProcess.ProcessMajor = ""
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 	End Sub
@@ -296,7 +296,7 @@ Public Class CDataServer
 				End If
 			Next oRT
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 	End Sub
@@ -308,7 +308,7 @@ Public Class CDataServer
 			Try
 				RTProvider = moRTProvider
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -323,7 +323,7 @@ Public Class CDataServer
 			Try
 				goRTLoadSave = moRTLoadSave
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -348,7 +348,7 @@ Public Class CDataServer
 					Throw New ArgumentOutOfRangeException("nIndex", "nIndex needs to be less than moPCs.Count")
 				End If
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -363,7 +363,7 @@ Public Class CDataServer
 			Try
 				NumPeriodicities = moPCS.Count
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -378,7 +378,7 @@ Public Class CDataServer
 			Try
 				Periodicities = moPCS
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -402,7 +402,7 @@ Public Class CDataServer
 
 				Paused = mbPaused
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -426,7 +426,7 @@ Public Class CDataServer
 
 				PausedNative = moRTProvider.Paused
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -448,7 +448,7 @@ Public Class CDataServer
 			moRTProvider.Paused = mbPaused Or mbPausedVoting
 			If Not moUI Is Nothing Then moUI.EnableAnimation(Not Paused)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 	End Sub
@@ -460,7 +460,7 @@ Public Class CDataServer
 			Try
 				PausedVoting = mbPausedVoting
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -479,7 +479,7 @@ Public Class CDataServer
 			Try
 				PauseUIDetector = mbPauseUIDetector
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -504,7 +504,7 @@ Public Class CDataServer
 			moRTProvider.Paused = mbPaused Or mbPausedVoting
 			If Not moUI Is Nothing Then moUI.EnableAnimation(Not Paused)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 	End Sub
@@ -516,7 +516,7 @@ Public Class CDataServer
 			Try
 				Enabled = moRTProvider.Enabled
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -533,7 +533,7 @@ Public Class CDataServer
 			Try
 				InEvent = mbInEvent
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -548,7 +548,7 @@ Public Class CDataServer
 			Try
 				MaxBarsSaved = mnMaxBarsSaved
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -566,7 +566,7 @@ Public Class CDataServer
 			Try
 				RequestPrePostMarketData = mbRequestPrePostMarketData
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -587,7 +587,7 @@ Public Class CDataServer
 			Try
 				RTInitialized = mnLoginStatus = enuErrorCode.RTS_NOERROR
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -602,7 +602,7 @@ Public Class CDataServer
 			Try
 				RTVendorName = moRTProvider.VendorName
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -622,7 +622,7 @@ Public Class CDataServer
 				If nType = enuService.RTS_DEFAULT_SERVICE Then bConnected = bConnected And mbRequestsAllowed
 				RTConnected = bConnected
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -637,7 +637,7 @@ Public Class CDataServer
 			Try
 				UIObject = moUI
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -654,7 +654,7 @@ Public Class CDataServer
 			Try
 				EOD = mbEOD
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -699,7 +699,7 @@ Public Class CDataServer
 				oRT.AddPCToLoad(nPeriodicity, nCompression, oPeriodicity.MinRecs, bReloadData)
 			Next oRT
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 	End Sub
@@ -722,7 +722,7 @@ Public Class CDataServer
 				moPCS.Remove(CStr(nPeriodicity) & "_" & Format(nCompression, "0000"))
 			End If
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -734,7 +734,7 @@ Public Class CDataServer
 		Try
 			PCLoaded = moPCS.ContainsKey(CStr(nPeriodicity) & "_" & Format(nCompression, "0000"))
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -749,7 +749,7 @@ Public Class CDataServer
 		Try
 			moPCS = New SortedList(Of String, CPeriod)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -781,7 +781,7 @@ Public Class CDataServer
 
 			mdLastDataChange = Timer
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -814,7 +814,7 @@ Public Class CDataServer
 
 			mdLastDataChange = Timer
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -838,7 +838,7 @@ Public Class CDataServer
 			mcolHandles = New SortedList(Of Integer, CRTData)
 			mcolTimeout = New SortedList(Of String, CRTData)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -900,7 +900,7 @@ Public Class CDataServer
 			InitializeRealtime = InitializeRealTime_Login(sHostName, sUserName, sPassword, nTimeout)
 			PauseDone()
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1222,7 +1222,7 @@ Public Class CDataServer
 
 			KeepGetReference = oRT
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1240,7 +1240,7 @@ Public Class CDataServer
 
 			mcolKeep = New SortedList(Of String, CRTData)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1252,7 +1252,7 @@ Public Class CDataServer
 		Try
 			GetReference = GetReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, oNotify, Nothing)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1264,7 +1264,7 @@ Public Class CDataServer
 		Try
 			GetReferenceVT = GetReferenceVTEx(sSymbol, sName, sCountry, sExchange, sGroup, nSymbolType, "", "", bOpenHandle, bRequestData, oNotify, Nothing)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1321,7 +1321,7 @@ Public Class CDataServer
 
 			GetReferenceEx = oRT
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1385,7 +1385,7 @@ Public Class CDataServer
 
 			GetReferenceVTEx = oRT
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1397,7 +1397,7 @@ Public Class CDataServer
 		Try
 			FreeReferenceEx(oData, oNotify, Nothing)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1436,7 +1436,7 @@ Public Class CDataServer
 				oData.Enabled = False
 			End If
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1449,7 +1449,7 @@ Public Class CDataServer
 			Dim sKey As String = CProcessUtils.Key(sSymbol, sCountry, sExchange, nSymbolType)
 			DataObjectExist = mcolRTData.ContainsKey(sKey)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1469,7 +1469,7 @@ Public Class CDataServer
 			oRT = mcolRTData.Item(sKey)
 			ChartReferenceExists = oRT.ChartReferenceExists()
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1509,7 +1509,7 @@ Public Class CDataServer
 				End If
 			End If
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1525,7 +1525,7 @@ Public Class CDataServer
 				RequestLoadDataPC(oData, oPeriod.Periodicity, oPeriod.Compression)
 			Next oPeriod
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1542,7 +1542,7 @@ Public Class CDataServer
 				oData.RequestIntradayDataPCSpecific(nPeriodicity, nCompression)
 			End If
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1556,7 +1556,7 @@ Public Class CDataServer
 			' Duplicates are ignored, so an object appears at most once.
 			If Not mcolTimeout.ContainsKey(sKey) Then mcolTimeout.Add(sKey, oData)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1569,7 +1569,7 @@ Public Class CDataServer
 			Dim sKey As String = CProcessUtils.Key(oData.Symbol, oData.Country, oData.Exchange, oData.SymbolType)
 			If mcolTimeout.ContainsKey(sKey) Then mcolTimeout.Remove(sKey)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1607,7 +1607,7 @@ Public Class CDataServer
 				oData.SetFieldInterest()
 			End If
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1634,7 +1634,7 @@ Public Class CDataServer
 				oData.Handle = 0
 			End If
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1647,7 +1647,7 @@ Public Class CDataServer
 			Try
 				FieldInterest = moRTProvider.RequestFields(nSymbolHandle)
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 			End Try
 
@@ -1675,7 +1675,7 @@ Public Class CDataServer
 
 			mdLastDataChange = Timer
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1696,7 +1696,7 @@ Public Class CDataServer
 
 			mdLastDataChange = Timer
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1722,7 +1722,7 @@ Public Class CDataServer
 			mcolHandles = New SortedList(Of Integer, CRTData)
 			goProcess.ProcessMajor = ""
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1739,7 +1739,7 @@ Public Class CDataServer
 				oRT.Reset()
 			Next oRT
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1758,7 +1758,7 @@ Public Class CDataServer
 			nEventsProcessed = mnEventsProcessed
 			nQueuedEvents = moRTProvider.NumEvents
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1770,7 +1770,7 @@ Public Class CDataServer
 		Try
 			NumEvents = moRTProvider.NumEvents
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1782,7 +1782,7 @@ Public Class CDataServer
 		Try
 			SymbolsTotal = mcolRTData.Count
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1794,7 +1794,7 @@ Public Class CDataServer
 		Try
 			OldestDataItemDate = moRTProvider.OldestQueItem
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1812,7 +1812,7 @@ Public Class CDataServer
 				SetDataObjectGroupFields(oRT)
 			Next oRT
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1847,7 +1847,7 @@ Public Class CDataServer
 				goDataSymbolObject.Symbol = sSymbol
 			End If
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 
@@ -1869,7 +1869,7 @@ Public Class CDataServer
 			sGroup = ""
 			IsSymbolInList = False
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNExMessage)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNExMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNExMessage, False)
 		End Try
 

@@ -39,7 +39,7 @@ Public Class CProcessGlobals
         ' Nothing, since the result was never assigned. If the filter declines it, the exception
         ' reaches the caller.
         goProfile = OTUtility2008.modMain.goProfile
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -59,7 +59,7 @@ Public Class CProcessGlobals
       Dim ProcedureName As String = String.Empty
       Try
         goWorld = OTUtility2008.modMain.goWorld
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -76,7 +76,7 @@ Public Class CProcessGlobals
       Dim ProcedureName As String = String.Empty
       Try
         goProfileIni = OTUtility2008.modMain.goProfileIni
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -97,7 +97,7 @@ Public Class CProcessGlobals
         ' The stored manager must also be an INSStrategyBlock. Otherwise the cast fails inside
         ' the handler, and the getter returns Nothing when the filter accepts the exception.
         goVote = CType(OTUtility2008.modMain.goVote, INSStrategyBlock)
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -119,7 +119,7 @@ Public Class CProcessGlobals
         ' implementation fails here.
         goTradePeriodMgr = _
         CType(OTUtility2008.modMain.goTradePeriodMgr, OTExchangeMgr2008.CTradePeriodMgr)
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -136,7 +136,7 @@ Public Class CProcessGlobals
       Dim ProcedureName As String = String.Empty
       Try
         goOmniScans = modMain.goOmniScans
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -153,7 +153,7 @@ Public Class CProcessGlobals
       Dim ProcedureName As String = String.Empty
       Try
         OTProcessCallback = OTUtility2008.modMain.goOTProcessCallback
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -170,7 +170,7 @@ Public Class CProcessGlobals
       Dim ProcedureName As String = String.Empty
       Try
         goDataSymbolObject = modMain.goDataSymbolObject
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -192,7 +192,7 @@ Public Class CProcessGlobals
       Dim ProcedureName As String = String.Empty
       Try
         goDataServer = modMain.goDataServer
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -209,7 +209,7 @@ Public Class CProcessGlobals
       Dim ProcedureName As String = String.Empty
       Try
         goAnalyzeServer = modMain.goAnalyzeServer
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -226,7 +226,7 @@ Public Class CProcessGlobals
       Dim ProcedureName As String = String.Empty
       Try
         goGraphicalObjects = modMain.goGraphicalObjects
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -243,7 +243,7 @@ Public Class CProcessGlobals
       Dim ProcedureName As String = String.Empty
       Try
         goSymbolMgr = modMain.goSymbolMgr
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -260,7 +260,7 @@ Public Class CProcessGlobals
       Dim ProcedureName As String = String.Empty
       Try
         TraceData = modMain.gbTraceData
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -281,7 +281,7 @@ Public Class CProcessGlobals
       Dim ProcedureName As String = String.Empty
       Try
         COTData = modMain.goCOTData
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -299,7 +299,7 @@ Public Class CProcessGlobals
       Dim ProcedureName As String = String.Empty
       Try
         Seasonality = modMain.goSeasonality
-      Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+      Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)

@@ -36,7 +36,7 @@ Public Class CProcessLib
                 Threading.Thread.CurrentThread.Name = "Main Thread"
             End If
         Catch e As Exception When _
-            FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+            FilterNativeException(IntPtr.Zero, _
                                   ProcedureName)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -51,7 +51,7 @@ Public Class CProcessLib
                 modMain.goSecurity.Initialize() 'May come into play if/when asp.net website version launched
             End If
         Catch e As Exception When _
-            FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+            FilterNativeException(IntPtr.Zero, _
                                   ProcedureName)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -74,7 +74,7 @@ Public Class CProcessLib
                 modMain.goSeasonality = Nothing
             End If
         Catch e As Exception When _
-            FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+            FilterNativeException(IntPtr.Zero, _
                                   ProcedureName)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -86,7 +86,7 @@ Public Class CProcessLib
         Try
             Call modOTError.InitError(sPath, sLogFileName)
         Catch e As Exception When _
-            FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+            FilterNativeException(IntPtr.Zero, _
                                   ProcedureName)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -101,7 +101,7 @@ Public Class CProcessLib
         Try
             ErrorOccurred = modOTError.ErrorOccurred()
         Catch e As Exception When _
-            FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+            FilterNativeException(IntPtr.Zero, _
                                   ProcedureName)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -112,7 +112,7 @@ Public Class CProcessLib
         Try
             Call modOTError.ResetError()
         Catch e As Exception When _
-            FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+            FilterNativeException(IntPtr.Zero, _
                                   ProcedureName)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)
@@ -126,7 +126,7 @@ Public Class CProcessLib
             ' hence the CInt under Option Strict.
             Err.Raise(CInt(IIf(bErrorHasBeenSolved, -1, -2)), "CProcessLib.TestErrorHandling", "Testing error handling")
         Catch e As Exception When _
-            FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+            FilterNativeException(IntPtr.Zero, _
                                   ProcedureName)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ProcedureName, False)

@@ -31,7 +31,7 @@ Partial Public Class CRTData
 
             lReturnValue = lHandle
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 
@@ -60,7 +60,7 @@ Partial Public Class CRTData
                 SetFieldInterest()
             End If
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 
@@ -83,7 +83,7 @@ Partial Public Class CRTData
                 SetFieldInterest()
             End If
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 
@@ -197,7 +197,7 @@ Partial Public Class CRTData
                 msFieldBidIndicator = ""
             End If
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 
@@ -242,7 +242,7 @@ Partial Public Class CRTData
             ' requested are asked for.
             If bRequestData Then RequestMissingData(False)
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 
@@ -265,7 +265,7 @@ Partial Public Class CRTData
             Next n
 
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 
@@ -288,7 +288,7 @@ Partial Public Class CRTData
                 RequestIntradayDataByIndex(n)
             Next
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 
@@ -327,7 +327,7 @@ Partial Public Class CRTData
                 .bDataRequested = True
             End With
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 
@@ -358,7 +358,7 @@ Partial Public Class CRTData
                 Next
             End If
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 
@@ -379,7 +379,7 @@ Partial Public Class CRTData
                 End With
             Next
             Return -1
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 
@@ -391,7 +391,7 @@ Partial Public Class CRTData
         Try
             Dim idx As Integer = GetPCIndex(nPeriodicity, nCompression)
             RequestIntradayDataByIndex(idx)
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 
@@ -482,7 +482,7 @@ Partial Public Class CRTData
 
             IOTRTData_LoadData(sPath, nSourceIndex)
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 
@@ -577,7 +577,7 @@ Partial Public Class CRTData
                 oSymbol.EndUpdate()
             End If
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), errorString)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & errorString, False)
 

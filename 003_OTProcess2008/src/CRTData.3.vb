@@ -100,7 +100,7 @@ Partial Public Class CRTData
 
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             'Add this to the message, but don't make it the official stacktrace
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)
 
@@ -149,7 +149,7 @@ Partial Public Class CRTData
 
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             'Add this to the message, but don't make it the official stacktrace
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)
 
@@ -182,7 +182,7 @@ Partial Public Class CRTData
 
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             'Add this to the message, but don't make it the official stacktrace
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)
 
@@ -238,7 +238,7 @@ Partial Public Class CRTData
                 Call NotifyForHistoricalUpdates(lPC, bEndOfData)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             'Add this to the message, but don't make it the official stacktrace
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)
 
@@ -562,7 +562,7 @@ Partial Public Class CRTData
             'NOTES: This code doesn't kick out perfectly but I'm not sure that we should perfect it.
             bTimeout = bWaitingData
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             'Add this to the message, but don't make it the official stacktrace
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)
 
@@ -579,7 +579,7 @@ Partial Public Class CRTData
         Try
             Call IOTRTData_Dispose()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             'Add this to the message, but don't make it the official stacktrace
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)
 

@@ -48,7 +48,7 @@ Partial Public Class CRTData
       For ii As Integer = 0 To mnPCCount - 1
         ValidateDP(ii, 0, DataNow())
       Next
-    Catch exExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorStack)
+    Catch exExcept As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorStack)
       Call LogError(exExcept, Err.Number, Err.Description, exExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorStack, False)
     End Try
   End Sub
@@ -441,7 +441,7 @@ Partial Public Class CRTData
       ' wait 15 * 60 / 3 = 300 s. Every other periodicity waits 1800 s.
       fNextSendForming = IIf(maryPCS(nIndex).Periodicity = enuPeriodicity.Minute, maryPCS(nIndex).Compression * 60 / 3, 1800)
       MustNotifyFormingBars = Timer - maryPCS(nIndex).fLastUpdated >= fNextSendForming
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorStack)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorStack)
       Call LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorStack, False)
     End Try
   End Function
@@ -454,7 +454,7 @@ Partial Public Class CRTData
       End If
       maryPCS(nIndex).dLastTickNotified = maryPCS(nIndex).dLastTick
       maryPCS(nIndex).fLastUpdated = Timer
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorStack)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorStack)
       Call LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorStack, False)
     End Try
   End Sub
@@ -497,7 +497,7 @@ Partial Public Class CRTData
       ' Example: last tick 10:58:30, next bar 11:00:00 and SecondsPriorBarCompletion 120 give 90
       ' <= 120, so True.
       MustNotifyPriorBarCompletion = DateDiff("s", maryPCS(nIndex).dLastTick, maryPCS(nIndex).dNextBar) <= goProfile.SecondsPriorBarCompletion
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorStack)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorStack)
       Call LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorStack, False)
     End Try
   End Function
@@ -511,7 +511,7 @@ Partial Public Class CRTData
       maryPCS(nIndex).dLastTickNotified = maryPCS(nIndex).dLastTick
       maryPCS(nIndex).fLastUpdated = Timer
       maryPCS(nIndex).dNextBarNotified = maryPCS(nIndex).dNextBar
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorStack)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorStack)
       Call LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorStack, False)
     End Try
   End Sub
@@ -667,7 +667,7 @@ Partial Public Class CRTData
         oDP.AddCalculation(oCalcsTL)
       Next
       oDP.UpdateCalculations(0)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorStack)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorStack)
       Call LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorStack, False)
     End Try
   
@@ -687,7 +687,7 @@ Partial Public Class CRTData
           .nTicks = Int_Zero
         End With
       Next
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorStack)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorStack)
       Call LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorStack, False)
     End Try
   End Sub

@@ -134,7 +134,7 @@ Partial Public Class CRTData
                 RequestMissingData(True)
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sExMsg)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sExMsg)
             'received exception from OT Modules record error log and send report
             'fatal native error trapped and processed can rethrow exception, done processing
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExMsg, False)

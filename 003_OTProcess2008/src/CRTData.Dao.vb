@@ -137,7 +137,7 @@ Partial Public Class CRTData
                     CompositeCreateDP(maryPCS(lRow).Periodicity, maryPCS(lRow).Compression)
                 Next lRow
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExInfo)
             LogError(ex, Err.Number, Err.Description, _
                                  ex.StackTrace & vbCrLf & vbCrLf & _
                                  "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExInfo, False)

@@ -113,7 +113,7 @@ Imports OTUtility2008
             ' False) rather than the field. Every getter and accessor below follows this pattern.
             Try
                 Symbol = msSymbol
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -127,7 +127,7 @@ Imports OTUtility2008
             Dim sNativeInfo As String = String.Empty
             Try
                 BaseSymbol = msBaseSymbol
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -141,7 +141,7 @@ Imports OTUtility2008
             Dim sNativeInfo As String = String.Empty
             Try
                 Country = msCountry
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -155,7 +155,7 @@ Imports OTUtility2008
             Dim sNativeInfo As String = String.Empty
             Try
                 Exchange = msExchange
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -169,7 +169,7 @@ Imports OTUtility2008
             Dim sNativeInfo As String = String.Empty
             Try
                 SymbolType = mnSymbolType
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -183,7 +183,7 @@ Imports OTUtility2008
             Dim sNativeInfo As String = String.Empty
             Try
                 Name = msName
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -197,7 +197,7 @@ Imports OTUtility2008
             Dim sNativeInfo As String = String.Empty
             Try
                 Group = msGroup
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -213,7 +213,7 @@ Imports OTUtility2008
                 ' True only for the two group types onctGroup and onctWatchGroup. Every other
                 ' symbol type gives False.
                 IsGroupSymbol = mnSymbolType = AlbeTix.enuSymbolType.onctGroup Or mnSymbolType = AlbeTix.enuSymbolType.onctWatchGroup
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -227,7 +227,7 @@ Imports OTUtility2008
                 ' Tests a single bit of the symbol class. For example, a class of 3 or 2 gives
                 ' True, and 4 or 1 gives False.
                 IsGroupSymbolClass = (mnSymbolClass And 2) <> 0
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -239,7 +239,7 @@ Imports OTUtility2008
             Dim sNativeInfo As String = String.Empty
             Try
                 Dirty = mbDirty
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -257,7 +257,7 @@ Imports OTUtility2008
         Dim sNativeInfo As String = String.Empty
         Try
             msFocusBookMark = vFocusBookMark
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -266,7 +266,7 @@ Imports OTUtility2008
         Dim sNativeInfo As String = String.Empty
         Try
             GetFocusBookMark = msFocusBookMark
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -278,7 +278,7 @@ Imports OTUtility2008
         Dim sNativeInfo As String = String.Empty
         Try
             msWatchBookMark = vWatchBookMark
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -287,7 +287,7 @@ Imports OTUtility2008
         Dim sNativeInfo As String = String.Empty
         Try
             GetWatchBookMark = msWatchBookMark
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -299,7 +299,7 @@ Imports OTUtility2008
         Dim sNativeInfo As String = String.Empty
         Try
             msGroupBookMark = vGroupBookMark
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -308,7 +308,7 @@ Imports OTUtility2008
         Dim sNativeInfo As String = String.Empty
         Try
             GetGroupBookMark = msGroupBookMark
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -359,7 +359,7 @@ Imports OTUtility2008
                 End If
 
                 TP = o
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -371,7 +371,7 @@ Imports OTUtility2008
             Dim sNativeInfo As String = String.Empty
             Try
                 Handle = mnHandle
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -398,7 +398,7 @@ Imports OTUtility2008
                 End If
 
                 DPObject = DP
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -413,7 +413,7 @@ Imports OTUtility2008
             Dim sNativeInfo As String = String.Empty
             Try
                 PeriodDP = modDLLs.GetPeriodDP(mlDP, nPeriodicity, nCompression)
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -424,7 +424,7 @@ Imports OTUtility2008
             Dim sNativeInfo As String = String.Empty
             Try
                 DataStatus = mnDataStatus
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -443,7 +443,7 @@ Imports OTUtility2008
                 Else
                     DataSource = moLoadSave.VendorName
                 End If
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -467,7 +467,7 @@ Imports OTUtility2008
                         DataPathFull = ""
                     End If
                 End If
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -491,7 +491,7 @@ Imports OTUtility2008
                         DataPath = ""
                     End If
                 End If
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -516,7 +516,7 @@ Imports OTUtility2008
                 ' When no loader is found the source is treated as not native, not as an error.
                 mbNativeDataSource = StrComp(moLoadSave.VendorName, "Nirvana", CompareMethod.Text) = 0
             End If
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -587,7 +587,7 @@ Imports OTUtility2008
             Else
                 mbNativeDataSource = StrComp(moLoadSave.VendorName, "Nirvana", CompareMethod.Text) = 0
             End If
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -598,7 +598,7 @@ Imports OTUtility2008
             Dim sNativeInfo As String = String.Empty
             Try
                 OldParameters = msOldParameters
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -612,7 +612,7 @@ Imports OTUtility2008
             Dim sNativeInfo As String = String.Empty
             Try
                 FLFieldInterestHandle = mlFLFieldInterestHandle
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get

@@ -58,9 +58,9 @@ Public Class CParser
                          sProcDeclaration, sProcName, sParamID, sPlotFlags, bCreateWrapper, bOptimizeCode, oReturnType, bPlot, oStatus, colLineNumbers, delTranslate, delNativeArgType, delVBAArgType, _
                          delIsNETConstant, delIsNETKeyword, delIsOmniLanguageKeyword, sTokenized)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
 
-            ' The filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
+            ' The filter runs before the stack unwinds, so IntPtr.Zero still
             ' refers to the faulting context. sMsg holds whatever the filter left in it.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                      "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -108,7 +108,7 @@ Public Class CParser
 
             Return ParseInternal(oInfo, sModuleName, sScript, sProcDeclaration, sProcName, sParamID, sPlotFlags, bCreateWrapper, bOptimizeCode, bPlot, colLineNumbers, sTokenized)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                      "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)

@@ -105,7 +105,7 @@ Partial Public Class CIni
     Try
       Cleanup()
 
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -151,7 +151,7 @@ Partial Public Class CIni
       ' The result is cut at the first null and stripped of leading and trailing spaces.
       Return Trim$(CString(sz))
 
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -169,7 +169,7 @@ Partial Public Class CIni
       ' bDefault is True. The default is passed as text, so a missing item yields bDefault.
       bResult = (StrComp(sTemp, "True", CompareMethod.Text) = 0)
       Return bResult
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -224,7 +224,7 @@ Partial Public Class CIni
 
       Return collItems
 
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -255,7 +255,7 @@ Partial Public Class CIni
           Err.Raise(-1, "CIni.SaveStringToIni", "Failed to save to " & sPath & " with error code " & CStr(Err.LastDllError) & ".")
         End If
       End If
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -266,7 +266,7 @@ Partial Public Class CIni
     Try
       ' Written as "True" or "False", the text LoadStringBooleanFromIni expects.
       SaveStringToIni(sPath, sSection, sItem, CStr(IIf(bNewValue, "True", "False")))
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -299,7 +299,7 @@ Partial Public Class CIni
       mbDatabase = False
       msDatabasePath = ""
       msTable = ""
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -394,7 +394,7 @@ Partial Public Class CIni
       oData.Clear() : oData = Nothing
 
 
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -455,7 +455,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       Initialize(sPath, sTable, vbNullString)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -486,7 +486,7 @@ Partial Public Class CIni
         moDB = Nothing
       End If
       Init(sPath, sTable, sPassword, Nothing, Nothing)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -497,7 +497,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       Init(sPath, sTable, sPassword, oDB, oDBEngine)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -722,7 +722,7 @@ Partial Public Class CIni
       Else
         Initialize(msDatabasePath, msTable, vbNullString, moDB, goDBEngine)
       End If
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -756,7 +756,7 @@ Partial Public Class CIni
       Else
         Cleanup()
       End If
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -781,7 +781,7 @@ Partial Public Class CIni
         End If
       Next i
       TableExists = bExists
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -797,7 +797,7 @@ Partial Public Class CIni
       ' Each LoadData overload converts the stored object to its own return type, so a value saved
       ' with another type must be convertible or the conversion throws.
       Return LoadTypedData(sSection, sItem, bDefault)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -807,7 +807,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       Return LoadTypedData(sSection, sItem, dDefault)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -817,7 +817,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       Return LoadTypedData(sSection, sItem, sDefault)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -828,7 +828,7 @@ Partial Public Class CIni
     Try
       ' An item holding 300 throws OverflowException here instead of returning the default.
       Return LoadTypedData(sSection, sItem, nDefault)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -838,7 +838,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       Return LoadTypedData(sSection, sItem, nDefault)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -848,7 +848,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       Return LoadTypedData(sSection, sItem, nDefault)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -858,7 +858,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       Return LoadTypedData(sSection, sItem, lDefault)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -868,7 +868,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       Return LoadTypedData(sSection, sItem, fDefault)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -878,7 +878,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       Return LoadTypedData(sSection, sItem, dDefault)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -888,7 +888,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       Return LoadTypedData(sSection, sItem, fDefault)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -898,7 +898,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       Return LoadTypedData(sSection, sItem, abDefault)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -921,7 +921,7 @@ Partial Public Class CIni
       oFont.Bold = LoadData(sSection, sItem & "_FontBold", oDefaultFont.Bold)
       oFont.Italic = LoadData(sSection, sItem & "_FontItalic", oDefaultFont.Italic)
       LoadData = oFont
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -933,7 +933,7 @@ Partial Public Class CIni
       ' Colors are kept as the Int32 from ToArgb; Color.White is stored as -1. FromArgb returns an
       ' unnamed color, so the result matches a named color in ARGB but not under Color.Equals.
       Return System.Drawing.Color.FromArgb(LoadData(sSection, sItem, oColor.ToArgb))
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -952,7 +952,7 @@ Partial Public Class CIni
       Next
 
       Return oColors
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -971,7 +971,7 @@ Partial Public Class CIni
       For nIndex = 0 To aoColor.Length - 1
         SaveData(sSection, "CustomColor_" & nIndex, aoColor(nIndex))
       Next
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -981,7 +981,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       SaveTypedData(sSection, sItem, enuIniType.enuIniBoolean, bData)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -991,7 +991,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       SaveTypedData(sSection, sItem, enuIniType.enuIniDate, dData)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1006,7 +1006,7 @@ Partial Public Class CIni
         sData = ""
       End If
       SaveTypedData(sSection, sItem, enuIniType.enuIniString, sData)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1016,7 +1016,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       SaveTypedData(sSection, sItem, enuIniType.enuIniLong, nData)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1026,7 +1026,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       SaveTypedData(sSection, sItem, enuIniType.enuIniLong, nData)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1038,7 +1038,7 @@ Partial Public Class CIni
       ' Stored as type Long with CInt, so the value must fit in Int32. Memory keeps the Int64
       ' until the next reload, after which DataLong gives back an Int32.
       SaveTypedData(sSection, sItem, enuIniType.enuIniLong, lData)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1048,7 +1048,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       SaveTypedData(sSection, sItem, enuIniType.enuIniSingle, fData)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1058,7 +1058,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       SaveTypedData(sSection, sItem, enuIniType.enuIniDouble, dData)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1068,7 +1068,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       SaveTypedData(sSection, sItem, enuIniType.enuIniCurrency, fData)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1078,7 +1078,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       SaveTypedData(sSection, sItem, enuIniType.enuIniBlob, abData)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1092,7 +1092,7 @@ Partial Public Class CIni
       SaveData(sSection, sItem & "_FontHeight", oFont.Size)
       SaveData(sSection, sItem & "_FontBold", oFont.Bold)
       SaveData(sSection, sItem & "_FontItalic", oFont.Italic)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1102,7 +1102,7 @@ Partial Public Class CIni
     Dim sNativeInfo As String = String.Empty
     Try
       SaveData(sSection, sItem, oColor.ToArgb)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1120,7 +1120,7 @@ Partial Public Class CIni
 
     Try
       SaveFormPosition(oFrm, oFrm.Name)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1137,7 +1137,7 @@ Partial Public Class CIni
         SaveData(sSectionName, "Left", oFrm.Left)
         SaveData(sSectionName, "Top", oFrm.Top)
       End If
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1151,7 +1151,7 @@ Partial Public Class CIni
 
     Try
       RestoreFormPosition(oFrm, oFrm.Name, oLocationDefault, oSizeDefault)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1194,7 +1194,7 @@ Partial Public Class CIni
         End With
         oFrm.Size = oSize
       End If
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1207,7 +1207,7 @@ Partial Public Class CIni
       ' form, share the same Width and Height items.
       SaveData(oControl.Name, "Width", oControl.Width)
       SaveData(oControl.Name, "Height", oControl.Height)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1218,7 +1218,7 @@ Partial Public Class CIni
     Try
       oControl.Width = LoadData(oControl.Name, "Width", oSizeDefault.Width)
       oControl.Height = LoadData(oControl.Name, "Height", oSizeDefault.Height)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1261,7 +1261,7 @@ Partial Public Class CIni
       mnLoadCount = mnLoadCount + 1
       '-> -----
       Return vData
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1285,7 +1285,7 @@ Partial Public Class CIni
       End If
 
       Return bFound
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1334,7 +1334,7 @@ Partial Public Class CIni
       Next
 
       Return bFound
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1360,7 +1360,7 @@ Partial Public Class CIni
       End If
 
       Return bExists
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1379,7 +1379,7 @@ Partial Public Class CIni
         bExists = True
       End If
       Return bExists
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1502,7 +1502,7 @@ Partial Public Class CIni
       Dim sNativeInfo As String = String.Empty
       Try
         Return msDatabasePath
-      Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
         '-> 01/04/07
         LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
@@ -1514,7 +1514,7 @@ Partial Public Class CIni
       Dim sNativeInfo As String = String.Empty
       Try
         Return msTable
-      Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
         '-> 01/04/07
         LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
@@ -1527,7 +1527,7 @@ Partial Public Class CIni
       Dim sNativeInfo As String = String.Empty
       Try
         Return moDBEngine
-      Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
         '-> 01/04/07
         LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
@@ -1556,7 +1556,7 @@ Partial Public Class CIni
       If mcolData.Contains(sSection) Then
         mcolData.Remove(sSection)
       End If
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1590,7 +1590,7 @@ Partial Public Class CIni
         Next
         mcolData(sSection) = hList
       End If
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1616,7 +1616,7 @@ Partial Public Class CIni
         nItem = -1
       End If
       Return nItem
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1643,7 +1643,7 @@ Partial Public Class CIni
           hSection.Remove(sItem)
         End If
       End If
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1708,7 +1708,7 @@ Partial Public Class CIni
         colDestination.Add(sItem, colSource(sItem))
       Next
       mcolData.Add(sSectionDestination, colDestination)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1747,7 +1747,7 @@ Partial Public Class CIni
       'If this ini is a link DB ReLoad from DataBase with the good DBEngine
       Initialize(msDatabasePath, msTable, vbNullString, Nothing, goDBEngine)
 
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1782,7 +1782,7 @@ Partial Public Class CIni
 
       moDB.Execute(sSQL)
 
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1814,7 +1814,7 @@ Partial Public Class CIni
       Next
 
       Return oNew
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -1847,7 +1847,7 @@ Partial Public Class CIni
 
       iComp = CompareSections(hSection1, hSection2)
       Return iComp
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -2006,7 +2006,7 @@ Partial Public Class CIni
 
       oIni = oObj
       Return CompareData(mcolData, oIni.mcolData)
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -2169,7 +2169,7 @@ Partial Public Class CIni
       dbDest.Execute("DROP TABLE LinkedTable")
       CopyTableDataFromExternalDB = True
 
-    Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+    Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
       LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try

@@ -70,7 +70,7 @@ Public Module modDBUtils
 
             oIni.Dispose()
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             ' Only exceptions for which FilterNativeException returns True are caught and logged
             ' here; others propagate to the caller. After logging, each routine in this module
@@ -174,7 +174,7 @@ Public Module modDBUtils
 
             End Try
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -221,7 +221,7 @@ Public Module modDBUtils
             ' size of 0 makes every nonempty file qualify.
             NeedToCompact = bForceCompact Or nCurrentSize > MAX_DB_LENGTH Or (nCurrentSize / MIN_BENEFIT) > nLastSize
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -249,7 +249,7 @@ Public Module modDBUtils
             nSize = fiDB.Length
             oIni.SaveData(sSection, INI_ITEM_COMPACTSIZE, nSize)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -273,7 +273,7 @@ Public Module modDBUtils
             SQLFixup = sStr.Replace("'", "''")
             Exit Function
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -293,7 +293,7 @@ Public Module modDBUtils
             Dim ciUS As New CultureInfo("EN-US", False)
             NumericToUS = fValue.ToString(ciUS)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -310,7 +310,7 @@ Public Module modDBUtils
             Dim ciUS As New CultureInfo("EN-US", False)
             NumericToUS = dValue.ToString(ciUS)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -327,7 +327,7 @@ Public Module modDBUtils
             Dim ciUS As New CultureInfo("EN-US", False)
             NumericToUS = nValue.ToString(ciUS)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -344,7 +344,7 @@ Public Module modDBUtils
             Dim ciUS As New CultureInfo("EN-US", False)
             NumericToUS = cValue.ToString(ciUS)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -361,7 +361,7 @@ Public Module modDBUtils
             ' The text is fixed and does not depend on the current culture.
             BooleanToUS = CStr(IIf(bValue, "True", "False"))
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -381,7 +381,7 @@ Public Module modDBUtils
             ' text throws.
             StringToNumericUS = Single.Parse(sData, NumberStyles.Any, ciUS)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -398,7 +398,7 @@ Public Module modDBUtils
             Dim ciUS As New CultureInfo("EN-US", False)
             StringToDoubleUS = Double.Parse(sData, NumberStyles.Any, ciUS)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -417,7 +417,7 @@ Public Module modDBUtils
             ' "12.0" gives 12, while "12.5" throws OverflowException.
             StringToIntegerUS = Integer.Parse(sData, NumberStyles.Any, ciUS)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -441,7 +441,7 @@ Public Module modDBUtils
                              Format(Minute(dDate), "00") & ":" & _
                              Format(Second(dDate), "00")
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -477,7 +477,7 @@ Public Module modDBUtils
 
             DateStringToUS = New DateTime(nYear, nMonth, nDay)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -504,7 +504,7 @@ Public Module modDBUtils
 
             SafeTableName = sTableName
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -527,7 +527,7 @@ Public Module modDBUtils
 
             ScreenForNull = oField
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -557,7 +557,7 @@ Public Module modDBUtils
 
             DateStringToNS = New DateTime(nYear, nMonth, nDay)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -582,7 +582,7 @@ Public Module modDBUtils
             ' InvalidCastException.
             StringScreenForNull = rd.GetString(nOrdinal)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -602,7 +602,7 @@ Public Module modDBUtils
             ' null check.
             StringScreenForNull = StringScreenForNull(rd, rd.GetOrdinal(sField), sDefaultValue)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -627,7 +627,7 @@ Public Module modDBUtils
             ' GetDateTime needs a date column; other types are not converted.
             DateScreenForNull = rd.GetDateTime(nOrdinal)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -646,7 +646,7 @@ Public Module modDBUtils
         Try
             DateScreenForNull = DateScreenForNull(rd, rd.GetOrdinal(sField), dDefaultValue)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -672,7 +672,7 @@ Public Module modDBUtils
             ' converting.
             Int32ScreenForNull = rd.GetInt32(nOrdinal)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -690,7 +690,7 @@ Public Module modDBUtils
         Try
             Int32ScreenForNull = Int32ScreenForNull(rd, rd.GetOrdinal(sField), nDefaultValue)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -715,7 +715,7 @@ Public Module modDBUtils
             ' GetInt16 needs a 16-bit integer column; no widening or narrowing is done.
             Int16ScreenForNull = rd.GetInt16(nOrdinal)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -733,7 +733,7 @@ Public Module modDBUtils
         Try
             Int16ScreenForNull = Int16ScreenForNull(rd, rd.GetOrdinal(sField), nDefaultValue)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -758,7 +758,7 @@ Public Module modDBUtils
             ' GetDouble needs a Double column; a Single or Decimal column is not converted.
             DoubleScreenForNull = rd.GetDouble(nOrdinal)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -776,7 +776,7 @@ Public Module modDBUtils
         Try
             DoubleScreenForNull = DoubleScreenForNull(rd, rd.GetOrdinal(sField), nDefaultValue)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -837,7 +837,7 @@ Public Module modDBUtils
             ' and throws.
             sColumnList = sColumnList.Substring(0, sColumnList.Length - 1)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -885,7 +885,7 @@ Public Module modDBUtils
 
             sColumnList = sColumnList.Substring(0, sColumnList.Length - 1)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -947,7 +947,7 @@ Public Module modDBUtils
 
             Return True
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -999,7 +999,7 @@ Public Module modDBUtils
 
             Return True
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1026,7 +1026,7 @@ Public Module modDBUtils
 
             Return False
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1059,7 +1059,7 @@ Public Module modDBUtils
                 dao.DataTypeEnum.dbText, sDescription, System.Reflection.Missing.Value)
             CType(fldField, dao._Field).Properties.Append(prop)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1087,7 +1087,7 @@ Public Module modDBUtils
 
             Return False
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1118,7 +1118,7 @@ Public Module modDBUtils
 
             Return False
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1141,7 +1141,7 @@ Public Module modDBUtils
 
             Return False
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1180,7 +1180,7 @@ Public Module modDBUtils
 
             CType(oTD, dao._TableDef).Fields.Append(oNewField)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1206,7 +1206,7 @@ Public Module modDBUtils
 
             CType(tbTable, dao._TableDef).Fields.Append(fldDBField)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1237,7 +1237,7 @@ Public Module modDBUtils
 
             CType(tbTable, dao._TableDef).Fields.Append(fldDBField)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1269,7 +1269,7 @@ Public Module modDBUtils
 
             oNewTable = Nothing
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1287,7 +1287,7 @@ Public Module modDBUtils
                 oDB.TableDefs.Delete(sTable)
             End If
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1314,7 +1314,7 @@ Public Module modDBUtils
 
             DAOCreateTable = ncolsTable
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1359,7 +1359,7 @@ Public Module modDBUtils
                     ScreenForNull(CType(rsSource.Fields(CObj(sSourceField)), dao._Field).Value, 0)
             End If
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1380,7 +1380,7 @@ Public Module modDBUtils
                 rsDst.Fields(field.Name).Value = rsSrc.Fields(field.Name).Value
             Next
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1397,7 +1397,7 @@ Public Module modDBUtils
         Try
             ds.TableDefs(CType(sTableName, Object)).Fields(CType(sFieldName, Object)).AllowZeroLength = bAllowZero
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1425,7 +1425,7 @@ Public Module modDBUtils
             ssql = ssql & "[" & asFields(asFields.Length - 1) & "]) PrimaryKey"
             db.Execute(ssql)
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1447,7 +1447,7 @@ Public Module modDBUtils
 
             GetVersionNumber = CStr(ScreenForNull(rs.Fields("Number").Value, ""))
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1474,7 +1474,7 @@ Public Module modDBUtils
             rs.Fields("Number").Value = sVersion
             rs.Update()
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)
@@ -1501,7 +1501,7 @@ Public Module modDBUtils
                 GetContentNumber = 0
             End If
 
-        Catch odbcEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+        Catch odbcEx As Exception When FilterNativeException(IntPtr.Zero, _
                                                              sPreviousError)
             LogError(odbcEx, Err.Number, Err.Description, _
                      odbcEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPreviousError, False)

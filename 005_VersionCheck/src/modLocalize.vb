@@ -28,7 +28,7 @@ Public Module modLocalize
 
             TL = sFormat
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             ' Other exceptions propagate; after this handler TL is never assigned, so the caller
             ' receives Nothing.
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -44,7 +44,7 @@ Public Module modLocalize
 
         Try
             'its a no-op!
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub

@@ -49,7 +49,7 @@ Public Module modMain
         ' to the caller.
         Try
             goDBEngine = oDBEngine
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeInfoStack, False)
         End Try
@@ -81,7 +81,7 @@ Public Module modMain
                 End If
             Next i
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeInfoStack, False)
         End Try
@@ -104,7 +104,7 @@ Public Module modMain
 
             GetLists = oList
             Exit Function
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
             ' When this handler runs no value has been assigned, so the caller gets Nothing.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeInfoStack, False)
@@ -141,7 +141,7 @@ Public Module modMain
                 ReadRegistry = oRegKey.GetValue(sKey)
             End If
             Exit Function
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeInfoStack, False)
         End Try
@@ -199,7 +199,7 @@ Public Module modMain
             Next
             eLog("---------------------------------------END CHECKING REGISTRY" & sType & "----------------------------------------")
             eLog("")
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeInfoStack, False)
         End Try
@@ -361,7 +361,7 @@ Public Module modMain
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeInfoStack, False)
         End Try
@@ -402,7 +402,7 @@ Public Module modMain
             Next
             eLog(" ")
             eLog(New String("-"c, 39) & "Done Checking .NET Installs" & New String("-"c, 38))
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeInfoStack, False)
         End Try
@@ -465,7 +465,7 @@ Public Module modMain
             Next
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeInfoStack, False)
         End Try
@@ -489,7 +489,7 @@ Public Module modMain
             FileClose(nFileNum)
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeInfoStack, False)
         End Try
@@ -562,7 +562,7 @@ Public Module modMain
                     nPos = InStr(nPos + Len(sReplace), sStr, sChar, nCompareMode)
                 End If
             Loop
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeInfoStack, False)
         End Try
@@ -580,7 +580,7 @@ Public Module modMain
             i = InStr(sz, vbNullChar)
             If i > 0 Then sz = Left(sz, i - 1)
             sz = Trim(sz)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeInfoStack, False)
         End Try
@@ -609,7 +609,7 @@ Public Module modMain
                 GetDirectoryCommonApplicationData = sRetDir
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeInfoStack, False)
         End Try

@@ -436,11 +436,11 @@ Public Module modOTError
 
         ' A failed native call still yields text, so this always returns True with both a
         ' description and a call-stack part.
-        If Not NSExceptionDescription(nExceptionPointers.ToInt32(), sDescription) Then
+        If nExceptionPointers = IntPtr.Zero OrElse Not NSExceptionDescription(nExceptionPointers.ToInt32(), sDescription) Then
             sDescription = "Description N/A"
         End If
 
-        If Not NSCallStack(nExceptionPointers.ToInt32(), sCallStack) Then
+        If nExceptionPointers = IntPtr.Zero OrElse Not NSCallStack(nExceptionPointers.ToInt32(), sCallStack) Then
             sCallStack = "Call Stack N/A"
         End If
 

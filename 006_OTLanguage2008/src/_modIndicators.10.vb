@@ -45,9 +45,9 @@ Partial Public Module _modIndicators
 
         'Return function value
         CoSineH = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         ' Reached only when FilterNativeException returns True. The filter runs before the stack
-        ' unwinds, so Marshal.GetExceptionPointers still describes the faulting context and native
+        ' unwinds, so IntPtr.Zero still describes the faulting context and native
         ' details can be gathered into ErrSource. Exceptions the filter rejects are not caught
         ' here and pass up to the caller. After logging, CoSineH is never assigned, so the script
         ' gets Nothing rather than an array, and no failure flag is set. Every handler in this
@@ -69,7 +69,7 @@ End Function
     Try
         'Return function value
         CumulativeSum = CumulativeSum(_modMain.SymbolData.ArrClose())
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -92,7 +92,7 @@ End Function
 
         'Return function value
         CumulativeSum = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -113,7 +113,7 @@ End Function
 
         'Return function value
         Exponential = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -134,7 +134,7 @@ End Function
 
         'Return function value
         Fraction = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -159,7 +159,7 @@ End Function
 
         'Return function value
         GetInt = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -180,7 +180,7 @@ End Function
 
         'Return function value
         Logarithm = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -201,7 +201,7 @@ End Function
 
         'Return function value
         Logarithm10 = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -216,7 +216,7 @@ End Function
     Try
         'Return function value
         MidPoint = MidPoint(_modMain.SymbolData.ArrClose(), nPeriods)
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -239,7 +239,7 @@ End Function
 
         'Return function value
         MidPoint = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -264,7 +264,7 @@ End Function
 
         'Return function value
         Remainder = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -279,7 +279,7 @@ End Function
     Try
         'Return function value
         Mode = Mode(_modMain.SymbolData.ArrClose(), nPeriods, nType)
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -302,7 +302,7 @@ End Function
 
         'Return function value
         Mode = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -327,7 +327,7 @@ End Function
 
         'Return function value
         Power = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -349,7 +349,7 @@ End Function
 
         'Return function value
         Round = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -370,7 +370,7 @@ End Function
 
         'Return function value
         Sine = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -391,7 +391,7 @@ End Function
 
         'Return function value
         SineH = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -412,7 +412,7 @@ End Function
 
         'Return function value
         SquareRoot = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -427,7 +427,7 @@ End Function
     Try
         'Return function value
         Summation = Summation(_modMain.SymbolData.ArrClose(), nPeriods)
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -450,7 +450,7 @@ End Function
 
         'Return function value
         Summation = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -471,7 +471,7 @@ End Function
 
         'Return function value
         Tangent = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -492,7 +492,7 @@ End Function
 
         'Return function value
         Tangenth = OutData
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -509,7 +509,7 @@ End Function
     Try
         'Return function value
         TrendBreak = PluginData("TB Indicator", True, New Single() {nPeriod})
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -525,7 +525,7 @@ End Function
     Try
         'Return function value
         PriceRetracement = PluginData("Price Retracement", True, New Single() {nPoint, nPriceType})
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function
@@ -541,7 +541,7 @@ End Function
     Try
         'Return function value
         Retracement = PluginData("Retracement", True, New Single() {nTerm, nPoint})
-    Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ErrSource)
+    Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         LogError(Ex, Err.Number, Err.Description, (Ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + ErrSource), False)
     End Try
 End Function

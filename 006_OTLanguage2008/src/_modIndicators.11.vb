@@ -48,7 +48,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             ' The When filter runs before the stack unwinds, which is why GetExceptionPointers is
             ' called there and not in this block. If the filter returns False, this Catch is
@@ -97,7 +97,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -147,7 +147,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -182,7 +182,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -221,7 +221,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -255,7 +255,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -289,7 +289,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -324,7 +324,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -358,7 +358,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -393,7 +393,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -428,7 +428,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -462,7 +462,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -498,7 +498,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -533,7 +533,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -568,7 +568,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -609,7 +609,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -653,7 +653,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -693,7 +693,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -727,7 +727,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -766,7 +766,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -809,7 +809,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -850,7 +850,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -896,7 +896,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -941,7 +941,7 @@ Partial Public Module _modIndicators
             Return fSingleData
 
         Catch ex As Exception When AlbeTix.modOTError.FilterNativeException _
-              (System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack) = True
+              (IntPtr.Zero, strNativeStack) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
               ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _

@@ -46,7 +46,7 @@ Partial Public Module _modIndicators
             DetrendedPriceOscillator = afRet
             '----------------------------------------------------------------    
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             ' The filter runs before the stack unwinds, which is why GetExceptionPointers can
             ' still see the native exception there. When FilterNativeException returns False, the
             ' exception is not caught here and passes to the caller. The native detail in
@@ -79,7 +79,7 @@ Partial Public Module _modIndicators
             ' SymbolData is read. It also catches whatever the inner filter declined to catch.
             DirectionalIndexMinus = DirectionalIndexMinus(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -121,7 +121,7 @@ Partial Public Module _modIndicators
             DirectionalIndexMinus = afRet
             '----------------------------------------------------------------    
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -150,7 +150,7 @@ Partial Public Module _modIndicators
             DirectionalIndexPlus = DirectionalIndexPlus(SymbolData.ArrHigh, _
                     SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -189,7 +189,7 @@ Partial Public Module _modIndicators
             DirectionalIndexPlus = afRet
             '----------------------------------------------------------------    
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -219,7 +219,7 @@ Partial Public Module _modIndicators
             DonchianChannelUpper = DonchianChannelUpper(SymbolData.ArrHigh, SymbolData.ArrLow, _
                     nPeriods, nOffset)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -260,7 +260,7 @@ Partial Public Module _modIndicators
             DonchianChannelUpper = afUpper
             '----------------------------------------------------------------    
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -285,7 +285,7 @@ Partial Public Module _modIndicators
             DonchianChannelLower = DonchianChannelLower(SymbolData.ArrHigh, SymbolData.ArrLow, _
                     nPeriods, nOffset)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -328,7 +328,7 @@ Partial Public Module _modIndicators
             DonchianChannelLower = afLower
             '----------------------------------------------------------------    
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -356,7 +356,7 @@ Partial Public Module _modIndicators
             EaseOfMovement = EaseOfMovement(SymbolData.ArrHigh, SymbolData.ArrLow, _
                         SymbolData.ArrVolume, nPeriods)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -396,7 +396,7 @@ Partial Public Module _modIndicators
             EaseOfMovement = afRet
             '----------------------------------------------------------------    
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -421,7 +421,7 @@ Partial Public Module _modIndicators
             ' Close and volume are the only series read, matching the C,V list on the attribute.
             ForceIndex = ForceIndex(SymbolData.ArrClose, SymbolData.ArrVolume)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -460,7 +460,7 @@ Partial Public Module _modIndicators
             ForceIndex = afRet
             '----------------------------------------------------------------    
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -485,7 +485,7 @@ Partial Public Module _modIndicators
             ' Only the close series is read.
             ForecastOscillator = ForecastOscillator(SymbolData.ArrClose, nPeriods1, nPeriods2)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -523,7 +523,7 @@ Partial Public Module _modIndicators
             ForecastOscillator = afOsc
             '----------------------------------------------------------------    
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -548,7 +548,7 @@ Partial Public Module _modIndicators
 
             ForecastOscillatorTrigger = ForecastOscillatorTrigger(SymbolData.ArrClose, nPeriods1, nPeriods2)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -588,7 +588,7 @@ Partial Public Module _modIndicators
             ForecastOscillatorTrigger = afTrigger
             '----------------------------------------------------------------    
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -616,7 +616,7 @@ Partial Public Module _modIndicators
             GapCounter = GapCounter(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, _
                 fValue, enuUnits, nATRPeriods)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -658,7 +658,7 @@ Partial Public Module _modIndicators
             GapCounter = afRet
             '----------------------------------------------------------------    
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -684,7 +684,7 @@ Partial Public Module _modIndicators
             GapCounterDown = GapCounterDown(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, _
                         fValue, enuUnits, nATRPeriods)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -722,7 +722,7 @@ Partial Public Module _modIndicators
             GapCounterDown = afRet
             '----------------------------------------------------------------    
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try
@@ -748,7 +748,7 @@ Partial Public Module _modIndicators
             GapCounterUp = GapCounterUp(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, _
                 fValue, enuUnits, nATRPeriods)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sStackInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sStackInfo, False)
 
         End Try

@@ -36,8 +36,8 @@ Partial Public Module _modIndicators
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
-            ' The When filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
+            ' The When filter runs before the stack unwinds, so IntPtr.Zero still
             ' refers to the faulting exception and strStack can be filled there. Exceptions the
             ' filter rejects go on to the caller without being logged. VB fills Err from ex on
             ' entry to the Catch, so Err.Number and Err.Description describe this exception. The
@@ -59,7 +59,7 @@ Partial Public Module _modIndicators
 
             HighestHigh = HighestHigh(SymbolData.ArrHigh, nPeriods)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -85,7 +85,7 @@ Partial Public Module _modIndicators
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -101,7 +101,7 @@ Partial Public Module _modIndicators
 
             Inertia = Inertia(SymbolData.ArrHigh, SymbolData.ArrLow, nRVIPeriods, nStdDevs, nMovAvgPeriods)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -126,7 +126,7 @@ Partial Public Module _modIndicators
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -142,7 +142,7 @@ Partial Public Module _modIndicators
 
             KeltnerChannelLower = KeltnerChannelLower(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -169,7 +169,7 @@ Partial Public Module _modIndicators
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -181,7 +181,7 @@ Partial Public Module _modIndicators
 
             KeltnerChannelUpper = KeltnerChannelUpper(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -209,7 +209,7 @@ Partial Public Module _modIndicators
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -225,7 +225,7 @@ Partial Public Module _modIndicators
 
             Return KlingerOscillator(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, SymbolData.ArrVolume, nPeriods)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -253,7 +253,7 @@ Partial Public Module _modIndicators
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -269,7 +269,7 @@ Partial Public Module _modIndicators
 
             Return KlingerOscillatorTrigger(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, SymbolData.ArrVolume, nPeriods)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -293,7 +293,7 @@ Partial Public Module _modIndicators
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -309,7 +309,7 @@ Partial Public Module _modIndicators
 
             LinearRegressionCurve = LinearRegressionCurve(SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -330,7 +330,7 @@ Partial Public Module _modIndicators
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -342,7 +342,7 @@ Partial Public Module _modIndicators
 
             LinearRegressionLine = LinearRegressionLine(SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -364,7 +364,7 @@ Partial Public Module _modIndicators
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -376,7 +376,7 @@ Partial Public Module _modIndicators
 
             LinearRegressionSlope = LinearRegressionSlope(SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -400,7 +400,7 @@ Partial Public Module _modIndicators
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -412,7 +412,7 @@ Partial Public Module _modIndicators
 
             LinearRegressionSlopeHistogram = LinearRegressionSlopeHistogram(SymbolData.ArrClose, nPeriods, nMAPeriods1, nMAPeriods2)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -437,7 +437,7 @@ Partial Public Module _modIndicators
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -453,7 +453,7 @@ Partial Public Module _modIndicators
 
             LowestLow = LowestLow(SymbolData.ArrLow, nPeriods)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 
@@ -477,7 +477,7 @@ Partial Public Module _modIndicators
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & strStack, False)
         End Try
 

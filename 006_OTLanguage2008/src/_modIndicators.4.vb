@@ -21,8 +21,8 @@ Partial Public Module _modIndicators
         Dim nativeStackTrace As String = String.Empty
         Try
             MarketFacilitationIndex = MarketFacilitationIndex(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrVolume)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
-            ' The When filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
+            ' The When filter runs before the stack unwinds, so IntPtr.Zero still
             ' describes the faulting context. If the filter returns False, the exception is not
             ' caught here and goes on to the caller.
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
@@ -62,7 +62,7 @@ Partial Public Module _modIndicators
                 TempArray = New Single(CInt(afHigh.Length) - 1) {}
             End If
             data = TempArray
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -81,7 +81,7 @@ Partial Public Module _modIndicators
         Dim nativeStackTrace As String = String.Empty
         Try
             MassIndex = MassIndex(SymbolData.ArrHigh, SymbolData.ArrLow, nPeriods1, nPeriods2)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -107,7 +107,7 @@ Partial Public Module _modIndicators
                 tempArray = New Single(CInt(afHigh.Length) - 1) {}
             End If
             data = tempArray
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -126,7 +126,7 @@ Partial Public Module _modIndicators
             ' Median price takes no period, and the result has one value per bar of the current
             ' symbol.
             MedianPrice = MedianPrice(SymbolData.ArrHigh, SymbolData.ArrLow)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -148,7 +148,7 @@ Partial Public Module _modIndicators
                 tempArray = New Single(CInt(afHigh.Length) - 1) {}
             End If
             data = tempArray
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -166,7 +166,7 @@ Partial Public Module _modIndicators
         Try
             ' Momentum reads closing prices only.
             Momentum = Momentum(SymbolData.ArrClose, nPeriods)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -189,7 +189,7 @@ Partial Public Module _modIndicators
                 tempArray = New Single(CInt(afClose.Length) - 1) {}
             End If
             data = tempArray
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -208,7 +208,7 @@ Partial Public Module _modIndicators
             ' The series order H, L, C, V matches the order listed in the CProperty attribute and
             ' the parameter order of the array overload.
             MoneyFlowIndex = MoneyFlowIndex(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, SymbolData.ArrVolume, nPeriods)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -234,7 +234,7 @@ Partial Public Module _modIndicators
                 tempArray = New Single(CInt(afHigh.Length) - 1) {}
             End If
             data = tempArray
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -253,7 +253,7 @@ Partial Public Module _modIndicators
             ' This function has no logic of its own. It hands the current symbol's closes to
             ' MAXoverCount, so both script names give the same result.
             MACrossOverCount = MAXoverCount(SymbolData.ArrClose, nPeriods, nLookBack)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -271,7 +271,7 @@ Partial Public Module _modIndicators
             ' This is the same delegation as above. A change to the crossover count belongs in the
             ' array overload of MAXoverCount, because all four MA_XOCOUNT entry points end there.
             data = MAXoverCount(afData, nPeriods, nLookBack)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -286,7 +286,7 @@ Partial Public Module _modIndicators
         Dim nativeStackTrace As String = String.Empty
         Try
             MAXoverCount = MAXoverCount(SymbolData.ArrClose, nPeriods, nLookBack)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -310,7 +310,7 @@ Partial Public Module _modIndicators
                 TempArray = New Single(CInt(afData.Length) - 1) {}
             End If
             data = TempArray
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -328,7 +328,7 @@ Partial Public Module _modIndicators
             ' This runs MACD on the current symbol's closes with the two periods in the given
             ' order.
             MovingAverageConvergenceDivergence = MovingAverageConvergenceDivergence(SymbolData.ArrClose, nPeriods1, nPeriods2)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -351,7 +351,7 @@ Partial Public Module _modIndicators
                 tempArray = New Single(CInt(afData.Length) - 1) {}
             End If
             data = tempArray
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -376,7 +376,7 @@ Partial Public Module _modIndicators
                                                                                                   nPeriods1, _
                                                                                                   nPeriods2, _
                                                                                                   nPeriods3)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -421,7 +421,7 @@ Partial Public Module _modIndicators
                 data = tempArray2
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -440,7 +440,7 @@ Partial Public Module _modIndicators
         Try
             ' This uses the current symbol's closes.
             MovingAverageConvergenceDivergenceHistogram = MovingAverageConvergenceDivergenceHistogram(SymbolData.ArrClose, nPeriods1, nPeriods2, nPeriods3)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -465,7 +465,7 @@ Partial Public Module _modIndicators
                 tempArray = New Single(CInt(afData.Length) - 1) {}
             End If
             data = tempArray
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -482,7 +482,7 @@ Partial Public Module _modIndicators
         Try
             ' sType goes through unchanged, so the same type codes apply to both overloads.
             MovingAverage = MovingAverage(SymbolData.ArrClose, nPeriods, sType)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -518,7 +518,7 @@ Partial Public Module _modIndicators
                     Dim tempArray() As Single = New Single(CInt(afData.Length) - 1) {}
                     MovingAverage = tempArray
             End Select
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try
@@ -537,7 +537,7 @@ Partial Public Module _modIndicators
             ' The fast, slow and efficiency periods are passed in that order to the array
             ' overload, using the current symbol's closes.
             MovingAverageAdaptive = MovingAverageAdaptive(SymbolData.ArrClose, nFastPeriods, nSlowPeriods, nEffPeriods)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace
             modOTError.LogError(ex, Err.Number, Err.Description, nativeStackTrace, False)
         End Try

@@ -46,7 +46,7 @@ Partial Public Module _modIndicators
             'return the array
             MovingAverageAdaptive = asMAA
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             ' Err.Number and Err.Description reflect the caught exception. The last argument is
             ' False for every function in this module.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
@@ -80,7 +80,7 @@ Partial Public Module _modIndicators
                 MovingAverageEnvelopeLower(_modMain.SymbolData.ArrHigh, _modMain.SymbolData.ArrLow, _
                     nPeriods, nOffset, fPctAbove, fPctBelow)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             ' Reached only when the filter accepts the exception. The function then returns
             ' Nothing, since no result was assigned.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
@@ -127,7 +127,7 @@ Partial Public Module _modIndicators
             'return the array
             MovingAverageEnvelopeLower = asMAE
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -156,7 +156,7 @@ Partial Public Module _modIndicators
                 MovingAverageEnvelopeUpper(_modMain.SymbolData.ArrHigh, _modMain.SymbolData.ArrLow, _
                     nPeriods, nOffset, fPctAbove, fPctBelow)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             ' On a caught exception the result stays Nothing.
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
@@ -201,7 +201,7 @@ Partial Public Module _modIndicators
             'return the array
             MovingAverageEnvelopeUpper = asUpper
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -224,7 +224,7 @@ Partial Public Module _modIndicators
             ' array overload.
             Return MovingAverageExponential(_modMain.SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -261,7 +261,7 @@ Partial Public Module _modIndicators
             'return the array
             MovingAverageExponential = asEMA
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -284,7 +284,7 @@ Partial Public Module _modIndicators
             ' Closing prices are the default series for the simple average.
             Return MovingAverageSimple(_modMain.SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -321,7 +321,7 @@ Partial Public Module _modIndicators
             'return the array
             MovingAverageSimple = asSMA
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -344,7 +344,7 @@ Partial Public Module _modIndicators
             ' Closing prices are the default series for the triangular average.
             Return MovingAverageTriangular(_modMain.SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -380,7 +380,7 @@ Partial Public Module _modIndicators
             'return the array
             MovingAverageTriangular = asTMA
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -403,7 +403,7 @@ Partial Public Module _modIndicators
             ' Closing prices are the default series for the weighted average.
             Return MovingAverageWeighted(_modMain.SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -439,7 +439,7 @@ Partial Public Module _modIndicators
             'return the array
             MovingAverageWeighted = asWMA
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -460,7 +460,7 @@ Partial Public Module _modIndicators
             ' Closing prices are the default series for the zero-lag average.
             Return MovingAverageZeroLagExponential(_modMain.SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -495,7 +495,7 @@ Partial Public Module _modIndicators
             'return  array
             MovingAverageZeroLagExponential = asZEMA
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -521,7 +521,7 @@ Partial Public Module _modIndicators
             ' the same bars.
             Return NegativeVolumeIndex(_modMain.SymbolData.ArrClose, _modMain.SymbolData.ArrVolume)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -558,7 +558,7 @@ Partial Public Module _modIndicators
             'return the array
             NegativeVolumeIndex = asNVI
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -580,7 +580,7 @@ Partial Public Module _modIndicators
             ' Close and volume of the current symbol, paired by index.
             Return OnBalanceVolume(_modMain.SymbolData.ArrClose, _modMain.SymbolData.ArrVolume)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -618,7 +618,7 @@ Partial Public Module _modIndicators
             'return the array
             OnBalanceVolume = asOBV
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -646,7 +646,7 @@ Partial Public Module _modIndicators
                 ParabolicSAR(_modMain.SymbolData.ArrHigh, _modMain.SymbolData.ArrLow, _modMain.SymbolData.ArrClose, _
                     fSARStep, fSARMax)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -688,7 +688,7 @@ Partial Public Module _modIndicators
             'return the array
             ParabolicSAR = asSAR
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -711,7 +711,7 @@ Partial Public Module _modIndicators
             ' Only the volume series of the current symbol is used.
             Return PercentageVolumeOscillator(_modMain.SymbolData.ArrVolume, nPeriods1, nPeriods2)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -750,7 +750,7 @@ Partial Public Module _modIndicators
             'return the array
             PercentageVolumeOscillator = asPVO
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try
@@ -771,7 +771,7 @@ Partial Public Module _modIndicators
             ' Close and volume of the current symbol, paired by index.
             Return PositiveVolumeIndex(_modMain.SymbolData.ArrClose, _modMain.SymbolData.ArrVolume)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFUNCTION_NAME)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sFUNCTION_NAME)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFUNCTION_NAME, False)
         End Try

@@ -41,9 +41,9 @@ Partial Public Module _modIndicators
             ' Assigned after both branches, so a non-exception path always returns an array.
             PositiveVolumeIndex = afResult
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             ' This handler runs only when FilterNativeException returns True. The filter runs
-            ' before the stack unwinds, while Marshal.GetExceptionPointers still describes the
+            ' before the stack unwinds, while IntPtr.Zero still describes the
             ' fault; any exception it rejects leaves this function unhandled. No result is
             ' assigned on this path, so the caller gets Nothing, not the zero-filled series of the
             ' failure branch.
@@ -61,7 +61,7 @@ Partial Public Module _modIndicators
             ' tested again. One accepted there is logged there, and Nothing comes back through
             ' this assignment.
             PriceOscillator = PriceOscillator(SymbolData.ArrClose, nPeriods1, nPeriods2)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -86,7 +86,7 @@ Partial Public Module _modIndicators
 
             PriceOscillator = afResult
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -100,7 +100,7 @@ Partial Public Module _modIndicators
             ' Wrapper over the current symbol's closes; the same filter-and-log handling applies
             ' here and in the inner overload.
             PriceRateOfChange = PriceRateOfChange(SymbolData.ArrClose, nPeriods)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -125,7 +125,7 @@ Partial Public Module _modIndicators
 
             PriceRateOfChange = afResult
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -144,7 +144,7 @@ Partial Public Module _modIndicators
                                            SymbolData.ArrLow, _
                                            SymbolData.ArrClose, _
                                            nLBMin, nLBMax)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -180,7 +180,7 @@ Partial Public Module _modIndicators
 
             RandomWalkHigh = afHighOut
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -195,7 +195,7 @@ Partial Public Module _modIndicators
                                            SymbolData.ArrLow, _
                                            SymbolData.ArrClose, _
                                            nLBMin, nLBMax)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -231,7 +231,7 @@ Partial Public Module _modIndicators
 
             RandomWalkLow = afLowOut
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -244,7 +244,7 @@ Partial Public Module _modIndicators
         Try
             ' Uses the current symbol's closes as the series compared against sRefSymbol.
             RelativeStrength = RelativeStrength(SymbolData.ArrClose, nPeriods, sRefSymbol)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -271,7 +271,7 @@ Partial Public Module _modIndicators
 
             RelativeStrength = afResult
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -283,7 +283,7 @@ Partial Public Module _modIndicators
         Dim sNativeStack As String = String.Empty
         Try
             RelativeStrength = RelativeStrength(SymbolData.ArrClose, nPeriods, sRefSymbol, nUnit)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -308,7 +308,7 @@ Partial Public Module _modIndicators
 
             RelativeStrength = afResult
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -320,7 +320,7 @@ Partial Public Module _modIndicators
         Dim sNativeStack As String = String.Empty
         Try
             RelativeStrengthIndex = RelativeStrengthIndex(SymbolData.ArrClose, nPeriods)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -345,7 +345,7 @@ Partial Public Module _modIndicators
 
             RelativeStrengthIndex = afResult
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -357,7 +357,7 @@ Partial Public Module _modIndicators
         Dim sNativeStack As String = String.Empty
         Try
             RelativeVolatilityIndex = RelativeVolatilityIndex(SymbolData.ArrClose, nPeriods, lStdDevPeriods)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -383,7 +383,7 @@ Partial Public Module _modIndicators
 
             RelativeVolatilityIndex = afResult
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -396,7 +396,7 @@ Partial Public Module _modIndicators
         Try
             ' Wrapper over the current symbol's closes with no extra settings.
             RunningAveragePrice = RunningAveragePrice(SymbolData.ArrClose)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -421,7 +421,7 @@ Partial Public Module _modIndicators
 
             RunningAveragePrice = afResult
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -433,7 +433,7 @@ Partial Public Module _modIndicators
         Dim sNativeStack As String = String.Empty
         Try
             StandardDeviation = StandardDeviation(SymbolData.ArrClose, nPeriods)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -458,7 +458,7 @@ Partial Public Module _modIndicators
 
             StandardDeviation = afResult
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -475,7 +475,7 @@ Partial Public Module _modIndicators
         Try
             ' Wrapper over the current symbol's closes; the three settings pass through unchanged.
             StandardErrorBandLower = StandardErrorBandLower(SymbolData.ArrClose, nLRPeriods, nSmoothingPeriods, nOffset)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try
@@ -504,7 +504,7 @@ Partial Public Module _modIndicators
 
             StandardErrorBandLower = afLowerOut
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(e, Err.Number, Err.Description, e.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeStack)
         End Try

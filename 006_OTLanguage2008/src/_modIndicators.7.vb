@@ -31,14 +31,14 @@ Partial Public Module _modIndicators
 
         Dim sExceptionInfo As String = String.Empty
 
-        ' The When filter runs before the stack unwinds, while Marshal.GetExceptionPointers still
+        ' The When filter runs before the stack unwinds, while IntPtr.Zero still
         ' refers to the fault being handled. Exceptions the filter rejects go on to the caller
         ' uncaught.
         Try
 
             Return StandardErrorBandMid(SymbolData.ArrClose, nLRPeriods, nSmoothingPeriods, nOffset)
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             ' Err.Number and Err.Description reflect Exc here because entering a VB Catch sets the
             ' Err object. After logging, execution falls off the end of the function, so the
@@ -89,7 +89,7 @@ Partial Public Module _modIndicators
 
             Return afStdErrMid
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -109,7 +109,7 @@ Partial Public Module _modIndicators
 
             Return StandardErrorBandUpper(SymbolData.ArrClose, nLRPeriods, nSmoothingPeriods, nOffset)
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -144,7 +144,7 @@ Partial Public Module _modIndicators
 
             Return afStdErrUpper
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -167,7 +167,7 @@ Partial Public Module _modIndicators
 
             Return Stochastics(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriodK, nPeriodKslow, nPeriodD)
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -210,7 +210,7 @@ Partial Public Module _modIndicators
 
             Return afStoD
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -234,7 +234,7 @@ Partial Public Module _modIndicators
 
             Return StochasticDPerc(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, lPeriodK, lPeriodKslow, lPeriodD)
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -271,7 +271,7 @@ Partial Public Module _modIndicators
 
             Return afStoK
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -291,7 +291,7 @@ Partial Public Module _modIndicators
 
             Return TimeSeriesForecast(SymbolData.ArrClose, nPeriods)
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -329,7 +329,7 @@ Partial Public Module _modIndicators
 
             Return afTSF
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -353,7 +353,7 @@ Partial Public Module _modIndicators
 
             Return TradingBandLower(SymbolData.ArrHigh, SymbolData.ArrLow, nPeriods, fPercent)
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -389,7 +389,7 @@ Partial Public Module _modIndicators
 
             Return afLower
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -409,7 +409,7 @@ Partial Public Module _modIndicators
 
             Return TradingBandUpper(SymbolData.ArrHigh, SymbolData.ArrLow, nPeriods, fPercent)
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -446,7 +446,7 @@ Partial Public Module _modIndicators
 
             Return afUpper
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -466,7 +466,7 @@ Partial Public Module _modIndicators
 
             Return TradingChannelIndex(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods1, nPeriods2)
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -501,7 +501,7 @@ Partial Public Module _modIndicators
 
             Return afTRCI
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -524,7 +524,7 @@ Partial Public Module _modIndicators
 
             Return TradingRange(SymbolData.ArrHigh, SymbolData.ArrLow)
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -558,7 +558,7 @@ Partial Public Module _modIndicators
 
             Return afTRA
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -578,7 +578,7 @@ Partial Public Module _modIndicators
 
             Return TradingRangeToClose(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose)
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -612,7 +612,7 @@ Partial Public Module _modIndicators
 
             Return afTRC
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -632,7 +632,7 @@ Partial Public Module _modIndicators
 
             Return TrendIntensityIndex(SymbolData.ArrClose, nPeriods1, nPeriods2)
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -666,7 +666,7 @@ Partial Public Module _modIndicators
 
             Return afTRII
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -690,7 +690,7 @@ Partial Public Module _modIndicators
 
             Return TripleExponentialAverage(SymbolData.ArrClose, nPeriods)
 
-        Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sExceptionInfo)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 

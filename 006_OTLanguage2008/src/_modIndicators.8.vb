@@ -39,7 +39,7 @@ Partial Public Module _modIndicators
         Dim afOut() As Single
 
         ' The When filter runs before the stack unwinds, which is the point where
-        ' Marshal.GetExceptionPointers still describes the failing exception. Exceptions the
+        ' IntPtr.Zero still describes the failing exception. Exceptions the
         ' filter rejects are not caught here and propagate to the caller.
         Try
 
@@ -64,7 +64,7 @@ Partial Public Module _modIndicators
             ' path.
             TripleExponentialAverage = afOut
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             ' Err.Number and Err.Description are populated from oEx on entry to the Catch block,
             ' so they describe the same exception as oEx.
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
@@ -103,7 +103,7 @@ Partial Public Module _modIndicators
             ' SymbolData.ArrClose.
             TrixMomentum = TrixMomentum(SymbolData.ArrClose, nPeriods)
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -153,7 +153,7 @@ Partial Public Module _modIndicators
 
             TrixMomentum = afOut
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             ' Only exceptions accepted by FilterNativeException reach this line; the function then
             ' returns Nothing rather than a zero array.
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
@@ -191,7 +191,7 @@ Partial Public Module _modIndicators
             ' the CProperty attribute above.
             TypicalPrice = TypicalPrice(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose)
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
 
@@ -252,7 +252,7 @@ Partial Public Module _modIndicators
 
             TypicalPrice = afOut
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -291,7 +291,7 @@ Partial Public Module _modIndicators
             ' drives.
             UltimateOscillator = UltimateOscillator(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods1, nPeriods2, nPeriods3)
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -350,7 +350,7 @@ Partial Public Module _modIndicators
 
             UltimateOscillator = afOut
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -386,7 +386,7 @@ Partial Public Module _modIndicators
             ' This uses only the close series, matching the "C" field list on the attribute.
             VerticalHorizontalFilter = VerticalHorizontalFilter(SymbolData.ArrClose, nPeriods)
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -433,7 +433,7 @@ Partial Public Module _modIndicators
 
             VerticalHorizontalFilter = afOut
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -471,7 +471,7 @@ Partial Public Module _modIndicators
             ' the attribute.
             VolatilityBreakout = VolatilityBreakout(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods1, nPeriods2)
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -533,7 +533,7 @@ Partial Public Module _modIndicators
 
             VolatilityBreakout = afOut
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -570,7 +570,7 @@ Partial Public Module _modIndicators
             ' fPercent is passed positionally and becomes fRange in the array overload.
             VolatilityBreakoutLower = VolatilityBreakoutLower(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, fPercent)
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -634,7 +634,7 @@ Partial Public Module _modIndicators
 
             VolatilityBreakoutLower = afLower
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -672,7 +672,7 @@ Partial Public Module _modIndicators
             ' field list; fRange is passed unchanged.
             VolatilityBreakoutUpper = VolatilityBreakoutUpper(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, fRange)
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -734,7 +734,7 @@ Partial Public Module _modIndicators
 
             VolatilityBreakoutUpper = afUpper
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -772,7 +772,7 @@ Partial Public Module _modIndicators
             ' is changed on the way.
             VolatilityPriceRatio = VolatilityPriceRatio(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods1, nPeriods2)
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -831,7 +831,7 @@ Partial Public Module _modIndicators
 
             VolatilityPriceRatio = afOut
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -867,7 +867,7 @@ Partial Public Module _modIndicators
             ' This forwards the H, L, C series named in the attribute with the single period.
             VolatilityRatio = VolatilityRatio(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -924,7 +924,7 @@ Partial Public Module _modIndicators
 
             VolatilityRatio = afOut
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -962,7 +962,7 @@ Partial Public Module _modIndicators
             VolumeAccumulation = VolumeAccumulation(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, _
                                                     SymbolData.ArrClose, SymbolData.ArrVolume, nPeriods)
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -1030,7 +1030,7 @@ Partial Public Module _modIndicators
 
             VolumeAccumulation = afOut
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function
@@ -1068,7 +1068,7 @@ Partial Public Module _modIndicators
             ' the order the script gave them.
             VolumeOscillator = VolumeOscillator(SymbolData.ArrVolume, nPeriods1, nPeriods2)
 
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeTrace)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeTrace)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeTrace, False)
         End Try
     End Function

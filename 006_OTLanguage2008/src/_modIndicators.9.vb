@@ -58,11 +58,11 @@ Public Function VolumeOscillator(ByVal afData() As Single, ByVal nPeriods1 As In
             ' function in this module.
             VolumeOscillator = afResult
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             ' This handler is reached only when FilterNativeException accepts the exception. It
             ' runs as a When filter, before the stack unwinds, which is the only point where
-            ' Marshal.GetExceptionPointers can still see the exception record. An exception the
+            ' IntPtr.Zero can still see the exception record. An exception the
             ' filter rejects passes out of this function unhandled. Err.Number and Err.Description
             ' hold the caught exception, because a VB Catch block loads it into Err.
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
@@ -95,7 +95,7 @@ Public Function VolumePriceTrend(ByVal nPeriods As Integer) As Single()
             VolumePriceTrend = VolumePriceTrend(SymbolData.ArrClose, SymbolData.ArrVolume, nPeriods)
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -145,7 +145,7 @@ Public Function VolumePriceTrend(ByVal afClose() As Single, ByVal afVolume() As 
             VolumePriceTrend = afResult
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -173,7 +173,7 @@ Public Function WeightedClose() As Single()
             ' close of the current symbol.
             WeightedClose = WeightedClose(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose)
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -215,7 +215,7 @@ Public Function WeightedClose(ByVal afHigh() As Single, ByVal afLow() As Single,
 
             WeightedClose = afResult
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -245,7 +245,7 @@ Public Function WildersVolatility(ByVal nPeriods As Integer) As Single()
             WildersVolatility = WildersVolatility(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -289,7 +289,7 @@ Public Function WildersVolatility(ByVal afHigh() As Single, ByVal afLow() As Sin
 
             WildersVolatility = afResult
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -319,7 +319,7 @@ Public Function WilliamsPercentR(ByVal nPeriods As Integer) As Single()
             WilliamsPercentR = WilliamsPercentR(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -362,7 +362,7 @@ Public Function WilliamsPercentR(ByVal afHigh() As Single, ByVal afLow() As Sing
 
             WilliamsPercentR = afResult
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -401,7 +401,7 @@ Public Function Maximum(ByVal nDaysBack As Integer) As Single()
             Maximum = Maximum(SymbolData.ArrClose, nDaysBack)
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -448,7 +448,7 @@ Public Function Maximum(ByVal afData() As Single, ByVal nDaysBack As Integer) As
             Maximum = afResult
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -484,7 +484,7 @@ Public Function Maximum(ByVal afData() As Single, ByVal nDaysBack As Integer) As
             Minimum = Minimum(SymbolData.ArrClose, nDaysBack)
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -526,7 +526,7 @@ Public Function Maximum(ByVal afData() As Single, ByVal nDaysBack As Integer) As
             Minimum = afResult
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -559,7 +559,7 @@ Public Function Average(ByVal nDaysBack As Integer) As Single()
             Average = Average(SymbolData.ArrClose, nDaysBack)
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -591,7 +591,7 @@ Public Function Average(ByVal afData() As Single, ByVal nDaysBack As Integer) As
             Average = MovingAverageSimple(afData, nDaysBack)
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -644,7 +644,7 @@ Public Function Seasonality() As Single()
             Seasonality = afFilterData
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -700,7 +700,7 @@ Public Function COTIndex(ByVal nPeriods As Integer) As Single()
             COTIndex = afFilterData
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -751,7 +751,7 @@ Public Function COTIndex(ByVal nPeriods As Integer) As Single()
             COTNetLongs = afFilterData
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -796,7 +796,7 @@ Public Function Absolute(ByVal afData() As Single) As Single()
             Absolute = afResult
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -840,7 +840,7 @@ Public Function Acosine(ByVal afData() As Single) As Single()
             Acosine = afResult
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -884,7 +884,7 @@ Public Function Asine(ByVal afData() As Single) As Single()
             Asine = afResult
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -928,7 +928,7 @@ Public Function Atangent(ByVal afData() As Single) As Single()
             Atangent = afResult
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -975,7 +975,7 @@ Public Function Atangent2(ByVal afData1() As Single, ByVal afData2() As Single) 
             Atangent2 = afResult
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _
@@ -1019,7 +1019,7 @@ Public Function CoSine(ByVal afData() As Single) As Single()
             CoSine = afResult
 
 
-        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch exError As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _
                                 exError.StackTrace & vbNewLine & vbNewLine & _

@@ -24,7 +24,7 @@ Partial Public Module _modIndicators
         Dim sErrPosition As String = String.Empty
         Try
             Return BollingerBandLower(SymbolData.ArrClose, nPeriods, fDeviations)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             ' The When filter runs before the stack unwinds, so GetExceptionPointers still
             ' describes the failing call. Only exceptions the filter accepts are caught; all
             ' others propagate to the caller. After logging, the function reaches its end without
@@ -61,7 +61,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afDataLower
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -78,7 +78,7 @@ Partial Public Module _modIndicators
         Dim sErrPosition As String = String.Empty
         Try
             Return BollingerBandMiddle(SymbolData.ArrClose, nPeriods, fDeviations)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -106,7 +106,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afDataMiddle
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -123,7 +123,7 @@ Partial Public Module _modIndicators
         Dim sErrPosition As String = String.Empty
         Try
             Return BollingerBandUpper(SymbolData.ArrClose, nPeriods, fDeviations)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -149,7 +149,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afDataUpper
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -170,7 +170,7 @@ Partial Public Module _modIndicators
         Dim sErrPosition As String = String.Empty
         Try
             Return BullPower(SymbolData.ArrHigh, SymbolData.ArrClose, nPeriods)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -198,7 +198,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afDataOut
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -218,7 +218,7 @@ Partial Public Module _modIndicators
         Dim sErrPosition As String = String.Empty
         Try
             Return ChaikinMoneyFlow(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, SymbolData.ArrVolume, nPeriods)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -244,7 +244,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afDataOut
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -263,7 +263,7 @@ Partial Public Module _modIndicators
         Dim sErrPosition As String = String.Empty
         Try
             Return ChaikinOscillator(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, SymbolData.ArrVolume)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -287,7 +287,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afDataOut
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -306,7 +306,7 @@ Partial Public Module _modIndicators
         Dim sErrPosition As String = String.Empty
         Try
             Return ChaikinVolatility(SymbolData.ArrHigh, SymbolData.ArrLow, nPeriods)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -330,7 +330,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afDataOut
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -349,7 +349,7 @@ Partial Public Module _modIndicators
         Dim sErrPosition As String = String.Empty
         Try
             Return ChandeMomentumOscillator(SymbolData.ArrClose, nPeriods)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -376,7 +376,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afDataOut
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -395,7 +395,7 @@ Partial Public Module _modIndicators
         Dim sErrPosition As String = String.Empty
         Try
             Return Choppiness(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -419,7 +419,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afDataOut
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -438,7 +438,7 @@ Partial Public Module _modIndicators
         Dim sErrPosition As String = String.Empty
         Try
             Return CommodityChannelIndex(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -463,7 +463,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afDataOut
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -483,7 +483,7 @@ Partial Public Module _modIndicators
         Dim sErrPosition As String = String.Empty
         Try
             Return CommoditySelectionIndex(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, fCommission)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -528,7 +528,7 @@ Partial Public Module _modIndicators
             oSymbol.Dispose()
 
             Return afDataOut
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function
@@ -548,7 +548,7 @@ Partial Public Module _modIndicators
         Dim sErrPosition As String = String.Empty
         Try
             Return DetrendedPriceOscillator(SymbolData.ArrClose, nPeriods)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sErrPosition)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrPosition, False)
         End Try
     End Function

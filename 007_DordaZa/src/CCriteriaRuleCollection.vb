@@ -25,7 +25,7 @@ Public Class CCriteriaRuleCollection
             Dim sNativeInfo As String = String.Empty
             Try
                 Item = List(index)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 ' Err.Number and Err.Description are read inside the Catch, where the VB Err
                 ' object reflects the exception being handled.
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -41,7 +41,7 @@ Public Class CCriteriaRuleCollection
         Try
             List.Add(value)
             Add = value
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -58,7 +58,7 @@ Public Class CCriteriaRuleCollection
             oNewCriteria.SymbolCount = 0
             List.Add(oNewCriteria)
             AddRule_Blank = oNewCriteria
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -71,7 +71,7 @@ Public Class CCriteriaRuleCollection
             oNewCriteria.CriteriaRuleType = enuCriteriaRuleType.enuFundamentalFormula
             List.Add(oNewCriteria)
             AddRule_FundamentalFormula = oNewCriteria
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -84,7 +84,7 @@ Public Class CCriteriaRuleCollection
             oNewCriteria.CriteriaRuleType = enuCriteriaRuleType.enuTechnicalFormula
             List.Add(oNewCriteria)
             AddRule_TechnicalFormula = oNewCriteria
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -98,7 +98,7 @@ Public Class CCriteriaRuleCollection
             oNewCriteria = New CCriteriaRule(sFieldShortName, sFieldDisplayName, decUpperValue, True)
             List.Add(oNewCriteria)
             AddRule_UpperRange = oNewCriteria
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -110,7 +110,7 @@ Public Class CCriteriaRuleCollection
             oNewCriteria = New CCriteriaRule(sFieldShortName, sFieldDisplayName, decLowerValue, False)
             List.Add(oNewCriteria)
             AddRule_LowerRange = oNewCriteria
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -124,7 +124,7 @@ Public Class CCriteriaRuleCollection
             oNewCriteria = New CCriteriaRule(sFieldShortName, sFieldDisplayName, decUpperValue, decLowerValue)
             List.Add(oNewCriteria)
             AddRule_Range = oNewCriteria
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -134,7 +134,7 @@ Public Class CCriteriaRuleCollection
             ' IndexOf returns -1 when the rule is absent. Matching uses Equals, which is reference
             ' identity unless CCriteriaRule overrides it.
             IndexOf = List.IndexOf(oCriteriaRule)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -143,7 +143,7 @@ Public Class CCriteriaRuleCollection
         Try
             ' The index may range from 0 to Count. Count appends at the end.
             List.Insert(index, oCriteriaRule)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -160,7 +160,7 @@ Public Class CCriteriaRuleCollection
                 Remove = False
                 Exit Function
             End Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -168,7 +168,7 @@ Public Class CCriteriaRuleCollection
         Dim sNativeInfo As String = String.Empty
         Try
             Contains = List.Contains(oCriteriaRule)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function

@@ -67,7 +67,7 @@ Public Class CLSNSData
         Try
 
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
 
@@ -82,7 +82,7 @@ Public Class CLSNSData
 
             mbInitialized = False
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
 
@@ -97,7 +97,7 @@ Public Class CLSNSData
                 VendorName = "OmniData"
 
 
-            Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStackInfo)
+            Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
                 LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
             End Try
 
@@ -388,7 +388,7 @@ Public Class CLSNSData
             ' Setup must run before the cache refresh, which relies on the globals it loads.
             InitializeInternal()
             RefreshCache(nSymbolType, True)
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             ' Only exceptions the filter accepts are logged and swallowed here; any others
             ' propagate to the caller.
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)

@@ -78,7 +78,7 @@ Public Class COmniScans
             ' below leaves it False, so the SQL getters keep returning empty strings.
             mbInitialized = True
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Sub
@@ -91,7 +91,7 @@ Public Class COmniScans
 
             TerminateOmniScans()
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Sub
@@ -143,7 +143,7 @@ Public Class COmniScans
                 mfrmStatus.Terminate()
                 mfrmStatus = Nothing
             End Try
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -154,7 +154,7 @@ Public Class COmniScans
         Try
             Return DateTime.Now
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -165,7 +165,7 @@ Public Class COmniScans
         Try
             Return goFundamentalScans.GetFields(atFields)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -178,7 +178,7 @@ Public Class COmniScans
             If Not mbInitialized Then Return ""
             Return goSymbolListManager.GetScanListsAnalyzedSQL(dbProfile)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -191,7 +191,7 @@ Public Class COmniScans
             If Not mbInitialized Then Return ""
             Return goSymbolListManager.GetStaticListsAnalyzedSQL()
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -204,7 +204,7 @@ Public Class COmniScans
             If Not mbInitialized Then Return ""
             Return goSymbolListManager.GetCustomGroupsAnalyzedSQL()
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -216,7 +216,7 @@ Public Class COmniScans
             If Not mbInitialized Then Return ""
             Return goSymbolListManager.GetPositionsListsAnalyzedSQL()
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -250,7 +250,7 @@ Public Class COmniScans
                 Return goSymbolListManager.Folders
             End If
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -261,7 +261,7 @@ Public Class COmniScans
         Try
             Return goSymbolListManager.GetLists(bAnalyzeOnly, sBasedOn)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -281,7 +281,7 @@ Public Class COmniScans
             oFolder.CopyTo(oAnalyzedFolder, bAnalyzedOnly)
 
             Return oAnalyzedFolder
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -302,7 +302,7 @@ Public Class COmniScans
             oList.CopyTo(oAnalyzedList, bAnalyzedOnly)
 
             Return oAnalyzedList
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -318,7 +318,7 @@ Public Class COmniScans
 
             ' Unlike GetList, this returns what FindListByID found without copying it.
             Return oList
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -333,7 +333,7 @@ Public Class COmniScans
             If oList Is Nothing Then Return False
 
             Return oList.GetSymbols(atSymbols, nNumSymbols)
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -345,7 +345,7 @@ Public Class COmniScans
             If goFundamentalScans Is Nothing Then Return 0
 
             Return goFundamentalScans.GetSubGroups(anSubGroupIDs, anSubGroupNames)
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -357,7 +357,7 @@ Public Class COmniScans
             If goFundamentalScans Is Nothing Then Return 0
 
             Return goFundamentalScans.GetGroups(anGroupIDs, anGroupNames)
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -369,7 +369,7 @@ Public Class COmniScans
             If goFundamentalScans Is Nothing Then Return 0
 
             Return goFundamentalScans.GetSectors(anSectorIDs, anSectorNames)
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -384,7 +384,7 @@ Public Class COmniScans
             If oFolder Is Nothing Then Return False
 
             Return oFolder.IsAnalyzed
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -400,7 +400,7 @@ Public Class COmniScans
 
             ' Or evaluates both sides. A list counts as analyzed when it or any child is analyzed.
             Return oList.IsAnalyzed Or oList.IsAnyChildAnalyzed
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -411,7 +411,7 @@ Public Class COmniScans
 
             Try
                 Return mbInitialized
-            Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+            Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
                 LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
             End Try
         End Get
@@ -423,7 +423,7 @@ Public Class COmniScans
 
             Try
                 Return gbOmniScanEntitled
-            Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+            Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
                 LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
             End Try
         End Get
@@ -438,7 +438,7 @@ Public Class COmniScans
                 ' this class.
                 If goDBCD Is Nothing Then Return New DateTime(1900, 1, 1)
                 Return goDBCD.LastOmniScanEntitledDate(gsCountry, gnSymbolType)
-            Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+            Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
                 LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
             End Try
         End Get
@@ -450,7 +450,7 @@ Public Class COmniScans
         Try
             If goDBCD Is Nothing Then Return New DateTime(1900, 1, 1)
             Return goDBCD.LastUpdatedDate(sCountry, nSymbolType)
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -467,7 +467,7 @@ Public Class COmniScans
                 If oDB Is Nothing Then Return False
 
                 Return IsInstalled(oDB)
-            Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+            Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
                 LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
             End Try
         End Get
@@ -505,7 +505,7 @@ Public Class COmniScans
             If Not oDB.IsEntitledForOmniScan(modGeneral.GetOmniScanProductName()) Then Return enuOmniScanStatus.enuNotEntitled
 
             Return enuOmniScanStatus.enuOK
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -553,7 +553,7 @@ Public Class COmniScans
 
             Try
                 Return mbIsCorrupted
-            Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+            Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
                 LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
             End Try
         End Get
@@ -564,7 +564,7 @@ Public Class COmniScans
 
         Try
             Return goDBCD.GetSymbolsDatabaseName(sCountry, nSymbolType)
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -628,7 +628,7 @@ Public Class COmniScans
 
             Return nIndex
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -647,7 +647,7 @@ Public Class COmniScans
             If Not oDB.GetSymbolInfo(sSymbol, tInfo) Then Return ""
 
             Return GetComponentFilter(tInfo.tSymbol)
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -657,7 +657,7 @@ Public Class COmniScans
 
         Try
             Return modNSDataStorage.TypeSymbol.SymbolClassEnum(sClass)
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -667,7 +667,7 @@ Public Class COmniScans
 
         Try
             Return (modNSDataStorage.TypeSymbol.SymbolClassEnum(sClass) And enuSymbolClass.enuGroup) <> 0
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -682,7 +682,7 @@ Public Class COmniScans
             If Not goDBCD.GetSymbolInfo(sCountry, sSymbol, tInfo) Then Return False
 
             Return (tInfo.tSymbol.nClass And enuSymbolClass.enuGroup) <> 0
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -735,7 +735,7 @@ Public Class COmniScans
             If goOneHistoryFile Is Nothing Then Return #1/1/1900#
 
             Return goOneHistoryFile.EndDate()
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -752,7 +752,7 @@ Public Class COmniScans
             ' exists.
             If goOneHistoryFile Is Nothing Then Exit Sub
             goOneHistoryFile.MaxNumBars = nNumBars
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Sub
@@ -765,7 +765,7 @@ Public Class COmniScans
             goOneHistoryFile.Unload()
             ' Forces a collection right after Unload so the released bars are reclaimed now.
             ForceGC()
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Sub
@@ -795,7 +795,7 @@ Public Class COmniScans
             'Dynamic parametric list
             bStaticList = False
             Return oList.SQLTextActive
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -823,7 +823,7 @@ Public Class COmniScans
                 oForm.Close()
                 oForm.Dispose()
             End Try
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -838,7 +838,7 @@ Public Class COmniScans
             ' no data.
             If Not GetAlignedArrays(oChildDP, oParentDP, afChildClose, afParentClose) Then Return 0
             Return GroupCorrelation(afChildClose, afParentClose)
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -851,7 +851,7 @@ Public Class COmniScans
         Try
             If Not GetAlignedArrays(oChildDP, oParentDP, afChildClose, afParentClose) Then Return 0
             Return GroupBeta(afChildClose, afParentClose)
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -864,7 +864,7 @@ Public Class COmniScans
         Try
             If Not GetAlignedArrays(oChildDP, oParentDP, afChildClose, afParentClose) Then Return 0
             Return GroupRelativeStrength(afChildClose, afParentClose)
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -877,7 +877,7 @@ Public Class COmniScans
             InitializeDataGlobals(False)
             tNSSymbol.FromOTSymbol(tSymbol)
             Return goDBCD.GetFieldDouble(tNSSymbol, sField, dValue)
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -1003,7 +1003,7 @@ Public Class COmniScans
             If goSymbolListManager Is Nothing Then Return False
             Return goSymbolListManager.AnalyzeList(oSymbolList, bForce, sErrors)
 
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -1062,7 +1062,7 @@ Public Class COmniScans
                 eResult = Windows.Forms.DialogResult.OK
             End If
             Return eResult = Windows.Forms.DialogResult.OK
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Function
@@ -1078,7 +1078,7 @@ Public Class COmniScans
             mfrmGTSettings.Close()
             mfrmGTSettings.Dispose()
             mfrmGTSettings = Nothing
-        Catch exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEnvironmentInfo)
+        Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
         End Try
     End Sub

@@ -61,7 +61,7 @@ Partial Public Class CSymbolListManager
             Else
                 Return False
             End If
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -93,7 +93,7 @@ Partial Public Class CSymbolListManager
             strSQL = String.Format("DELETE FROM {0} WHERE [FolderID] < 0", msSQLSymbolFolderTable)
 
             Return UpdateDBWithListInfo(strSQL, enuListType.enuSystemList)
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -102,7 +102,7 @@ Partial Public Class CSymbolListManager
         Dim sNativeInfo As String = String.Empty
         Try
             Return DeleteList(oSymbolList, False)
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -159,7 +159,7 @@ Partial Public Class CSymbolListManager
             End If
 
             Return False
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -173,7 +173,7 @@ Partial Public Class CSymbolListManager
             ' with no prompt and no change to the in-memory folders.
             strSQL = String.Format("DELETE FROM {0} WHERE [ListID] < 0", msSQLSymbolListTable)
             DeleteCustomLists = UpdateDBWithListInfo(strSQL, enuListType.enuSystemList)
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -195,7 +195,7 @@ Partial Public Class CSymbolListManager
 
             UpdateAllAnalyzedList()
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -242,7 +242,7 @@ Partial Public Class CSymbolListManager
             Next oSymbolList
 
             UpdateAllAnalyzedList()
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -277,7 +277,7 @@ Partial Public Class CSymbolListManager
 
             Return False
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -325,7 +325,7 @@ Partial Public Class CSymbolListManager
 
             Return False
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -346,7 +346,7 @@ Partial Public Class CSymbolListManager
             oSymbolLists = Nothing
 
             Return bSuccess
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -377,7 +377,7 @@ Partial Public Class CSymbolListManager
             oFolder = Nothing
 
             Return bSuccess
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -389,7 +389,7 @@ Partial Public Class CSymbolListManager
             oSymbolList = ImportSymbolList(oFolder)
 
             Return oSymbolList
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -423,7 +423,7 @@ Partial Public Class CSymbolListManager
                 Next oSymbolList
             Next oSymbolListFolder
             Return oSymbolLists
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -441,7 +441,7 @@ Partial Public Class CSymbolListManager
             Else
                 AddStartList = False
             End If
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -454,7 +454,7 @@ Partial Public Class CSymbolListManager
             ' The list's script is regenerated after every start list change, and its result
             ' becomes the return value.
             AddStartList = UpdateOmniScript(oSymbolList)
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -471,7 +471,7 @@ Partial Public Class CSymbolListManager
             Else
                 DeleteStartList = False
             End If
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -487,7 +487,7 @@ Partial Public Class CSymbolListManager
                 DeleteStartList = False
             End If
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -496,7 +496,7 @@ Partial Public Class CSymbolListManager
         Dim sNativeInfo As String = String.Empty
         Try
             AddBlankRule = oSymbolList.CriteriaRules.AddRule_Blank
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -506,7 +506,7 @@ Partial Public Class CSymbolListManager
         Try
             oSymbolList.CriteriaRules.Add(oCriteriaRule)
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function

@@ -46,7 +46,7 @@ Partial Public Class CSymbolListManager
             End If
          End If
          Return False
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -67,7 +67,7 @@ Partial Public Class CSymbolListManager
             Return UpdateOmniScript(oSymbolList)
          End If
          Return False
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -87,7 +87,7 @@ Partial Public Class CSymbolListManager
             Return UpdateOmniScript(oSymbolList)
          End If
          Return False
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -107,7 +107,7 @@ Partial Public Class CSymbolListManager
             .CriteriaRuleType = enuRuleType
          End With
          Return oCriteriaRule
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -127,7 +127,7 @@ Partial Public Class CSymbolListManager
             enuRuleType, sRuleText)
          End If
          Return Nothing
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -150,7 +150,7 @@ Partial Public Class CSymbolListManager
             Return UpdateRule_Range(oSymbolList.CriteriaRules(nRuleIndex), enuRuleType, sFieldShortName, sFieldDisplayName, decLowerValue, decUpperValue)
          End If
          Return Nothing
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -207,7 +207,7 @@ Partial Public Class CSymbolListManager
             End Select
          End With
          Return oCriteriaRule
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -236,7 +236,7 @@ Partial Public Class CSymbolListManager
             Next
          End If
          Return False
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -261,7 +261,7 @@ Partial Public Class CSymbolListManager
             Next
          End If
          Return False
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -277,7 +277,7 @@ Partial Public Class CSymbolListManager
             End If
          Next
          Return Nothing
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -291,7 +291,7 @@ Partial Public Class CSymbolListManager
             End If
          Next
          Return Nothing
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -326,7 +326,7 @@ Partial Public Class CSymbolListManager
             Next
          Next
          Return Nothing
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -351,7 +351,7 @@ Partial Public Class CSymbolListManager
             Next
          Next
          Return Nothing
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -375,7 +375,7 @@ Partial Public Class CSymbolListManager
             Next
          Next
          Return Nothing
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -412,7 +412,7 @@ Partial Public Class CSymbolListManager
             sActualName = String.Format(sFormat, sDefaultName, lInc)
          Loop
          Return sActualName
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -440,7 +440,7 @@ Partial Public Class CSymbolListManager
             Next
          Next
          Return False
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -465,7 +465,7 @@ Partial Public Class CSymbolListManager
             sActualName = String.Format("{0} ({1})", sDefaultFolderName, lInc)
          Loop
          Return sActualName
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -482,7 +482,7 @@ Partial Public Class CSymbolListManager
             End If
          Next
          Return False
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function
@@ -507,7 +507,7 @@ Partial Public Class CSymbolListManager
             End If
          Next
          Return False
-      Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative_Error)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative_Error)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative_Error, False)
       End Try
    End Function

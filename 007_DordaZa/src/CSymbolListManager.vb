@@ -80,7 +80,7 @@ Partial Public Class CSymbolListManager
                 End If
 
                 Return moSymbolListFolders
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                   "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
             End Try
@@ -98,7 +98,7 @@ Partial Public Class CSymbolListManager
 
                 Return mbIsInitialized
 
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                   "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
             End Try
@@ -119,7 +119,7 @@ Partial Public Class CSymbolListManager
 
                 Return moDBSystemLists
 
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                   "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
             End Try
@@ -138,7 +138,7 @@ Partial Public Class CSymbolListManager
 
                 Return goDBProfileLists
 
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                   "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
             End Try
@@ -160,7 +160,7 @@ Partial Public Class CSymbolListManager
 
                 Return moDAOSystemLists
 
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                   "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
             End Try
@@ -243,7 +243,7 @@ Partial Public Class CSymbolListManager
             mbIsInitialized = True
             Return True
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
@@ -261,7 +261,7 @@ Partial Public Class CSymbolListManager
                 RemoveHandler goBatchDownload.ReOpenDatabaseObjects, AddressOf OpenDatabaseObjects
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
@@ -294,7 +294,7 @@ Partial Public Class CSymbolListManager
 
             Return True
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
@@ -307,7 +307,7 @@ Partial Public Class CSymbolListManager
 
             CloseProfileDatabase()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
@@ -331,7 +331,7 @@ Partial Public Class CSymbolListManager
 
             CloseProfileDatabase()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
@@ -351,7 +351,7 @@ Partial Public Class CSymbolListManager
                 OpenProfileDatabase()
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
@@ -386,7 +386,7 @@ Partial Public Class CSymbolListManager
 
             Return DAOTableExists(OTUtility2008.modMain.goGlobals.gdbProfile, "Lists")
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
@@ -419,7 +419,7 @@ Partial Public Class CSymbolListManager
 
             Return oFolder
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
@@ -440,7 +440,7 @@ Partial Public Class CSymbolListManager
 
             Return oFolder
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
@@ -490,7 +490,7 @@ Partial Public Class CSymbolListManager
 
             Return True
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
@@ -568,7 +568,7 @@ Partial Public Class CSymbolListManager
                 ReDim Preserve atSymbols(nNumSymbols - 1)
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try

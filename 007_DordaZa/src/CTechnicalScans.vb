@@ -30,7 +30,7 @@ Public Class CTechnicalScans
 
                 IsInitialized = mbInitialized
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMSG)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMSG)
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMSG, False)
             End Try
@@ -78,7 +78,7 @@ Public Class CTechnicalScans
 
             mbInitialized = True
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMSG)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMSG)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMSG, False)
         End Try
@@ -95,7 +95,7 @@ Public Class CTechnicalScans
 
             modDataGlobal.goOneHistoryFile.Terminate()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMSG)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMSG)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMSG, False)
         End Try
@@ -162,7 +162,7 @@ Public Class CTechnicalScans
             ' Generate indicators for the requested symbol with the loaded history.
             Evaluate = oFormula.Evaluate(CType(moDP, CNSDPBase), goIndiLib)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMSG)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMSG)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMSG, False)
         End Try
@@ -181,7 +181,7 @@ Public Class CTechnicalScans
             ' Nothing.
             goIDE.Compile(enuVBACompileProject.VBAProjectOTFormula, sListName, False, False, True, False, Date.MinValue, sCompileErrors)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMSG)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMSG)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMSG, False)
         End Try
@@ -219,7 +219,7 @@ Public Class CTechnicalScans
             ' Stays False unless the file was written and closed.
             SaveFormulaToVBAPath = True
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMSG)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMSG)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMSG, False)
         End Try
@@ -243,7 +243,7 @@ Public Class CTechnicalScans
                 File.Delete(oFiles(nIndex).FullName)
             Next
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMSG)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMSG)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMSG, False)
         End Try
@@ -272,7 +272,7 @@ Public Class CTechnicalScans
                 End Try
             Next
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sMSG)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMSG)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMSG, False)
         End Try

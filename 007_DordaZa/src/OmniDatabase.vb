@@ -491,7 +491,7 @@ Public Structure TypeOmniField
         Else : ret = False
         End If
         Return ret
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
 

@@ -14,7 +14,7 @@ Partial Public Class ctlOmniScans
       Try
         Return mbIsInitialized
 
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
 
@@ -30,7 +30,7 @@ Partial Public Class ctlOmniScans
         Try
           Return ctlNSTreeview
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
           LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
       End Get
@@ -172,7 +172,7 @@ Partial Public Class ctlOmniScans
 
       Next oFolder
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
 
@@ -452,7 +452,7 @@ ExitProc:
             goSymbolListManager.SaveAnalyzedLists()
             ctlNSTreeview.RefreshSymbolCount(False)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -593,7 +593,7 @@ ExitProc:
       ' The node must already belong to a TreeView. A new Font is created on every call.
       nodCurrent.NodeFont = New Drawing.Font(nodCurrent.TreeView.Font, _
                                              Drawing.FontStyle.Regular)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
 
@@ -613,7 +613,7 @@ ExitProc:
         End If
       Next
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
 

@@ -105,9 +105,9 @@ Partial Public Class ctlOmniScans
             ' Pass the current rule to the Library
             CriteriaRuleUpdated(oCriteriaRule)
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             ' FilterNativeException runs inside the When filter, before the stack unwinds, because
-            ' Marshal.GetExceptionPointers only returns data there. It fills sErrors for the log,
+            ' IntPtr.Zero only returns data there. It fills sErrors for the log,
             ' and when it returns False the exception is not caught here. The same pattern is used
             ' in every handler below.
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
@@ -124,7 +124,7 @@ Partial Public Class ctlOmniScans
             mnuLibrary.MenuItems.Clear()
             mnuLibrary.MenuItems.AddRange(GetLibraryMenuItems())
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
     End Sub
@@ -149,7 +149,7 @@ Partial Public Class ctlOmniScans
                 End If
             Next
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
 
@@ -167,7 +167,7 @@ Partial Public Class ctlOmniScans
             pnlTreeViewControls.Width = CInt(IIf(pnlListDefinition.Width < 312, pnlTreeViewControls.Width - (312 - pnlListDefinition.Width), pnlTreeViewControls.Width))
             pnlListDefinition.Width = Math.Max(pnlListDefinition.Width, 312)
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
 
@@ -184,7 +184,7 @@ Partial Public Class ctlOmniScans
             lvCriteriaRules.Columns(1).Width = 80
             lvCriteriaRules.Columns(2).Width = 50
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
 
@@ -206,7 +206,7 @@ Partial Public Class ctlOmniScans
             grpStartLists.Height = CInt(IIf(grpCriteriaRules.Height < 150, grpStartLists.Height - (150 - grpCriteriaRules.Height), grpStartLists.Height))
             grpCriteriaRules.Height = Math.Max(150, grpCriteriaRules.Height)
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
 
@@ -219,7 +219,7 @@ Partial Public Class ctlOmniScans
 
             grpStartLists.Height = Math.Max(100, grpStartLists.Height)
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
 
@@ -249,7 +249,7 @@ Partial Public Class ctlOmniScans
 
             End If
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
     End Sub
@@ -278,7 +278,7 @@ Partial Public Class ctlOmniScans
 
             End If
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
 
@@ -296,7 +296,7 @@ Partial Public Class ctlOmniScans
                 OnDeleteCriteriaRule()
             End If
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
 
@@ -314,7 +314,7 @@ Partial Public Class ctlOmniScans
                 OnMoveCriteriaRuleUp()
             End If
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
 
@@ -332,7 +332,7 @@ Partial Public Class ctlOmniScans
                 OnMoveCriteriaRuleDown()
             End If
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
 
@@ -347,7 +347,7 @@ Partial Public Class ctlOmniScans
             ' The flag is cleared only after the rule has been passed on.
             mfrmFundamentalEditor.SuspendUpdateEvent = False
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
     End Sub
@@ -379,7 +379,7 @@ Partial Public Class ctlOmniScans
                 CriteriaRuleUpdated(oCriteriaRule)
             End If
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
     End Sub
@@ -428,7 +428,7 @@ Partial Public Class ctlOmniScans
                 mfrmTechFormulaEditor.Close()
             End If
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
     End Sub
@@ -440,7 +440,7 @@ Partial Public Class ctlOmniScans
 
             mfrmTechFormulaEditor.Close()
 
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
 
@@ -518,7 +518,7 @@ Partial Public Class ctlOmniScans
             End If
             mfrmSaveAsDlg.Close()
             mfrmSaveAsDlg = Nothing
-        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrors)
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
         End Try
     End Sub

@@ -128,7 +128,7 @@ Partial Public Class ctlOmniScans
             'restore cursor
             Cursor.Current = Cursors.Default
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -159,7 +159,7 @@ Partial Public Class ctlOmniScans
                 End If
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -171,7 +171,7 @@ Partial Public Class ctlOmniScans
         Try
             Me.OnDeleteCriteriaRule()
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -183,7 +183,7 @@ Partial Public Class ctlOmniScans
         Try
             Me.OnMoveCriteriaRuleUp()
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -200,7 +200,7 @@ Partial Public Class ctlOmniScans
             Me.OnAddCriteriaRule(enuCriteriaRuleType.enuFundamentalRangeBoth)
             Me.OnEditFundamentalRule(Me.SelectedList.CriteriaRules.Item(Me.SelectedList.CriteriaRules.Count - 1))
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -217,7 +217,7 @@ Partial Public Class ctlOmniScans
             OnAddCriteriaRule(enuCriteriaRuleType.enuTechnicalFormula)
             Me.OnEditTechnicalRule(Me.SelectedList.CriteriaRules.Item(Me.SelectedList.CriteriaRules.Count - 1))
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -229,7 +229,7 @@ Partial Public Class ctlOmniScans
         Try
             Me.OnMoveCriteriaRuleDown()
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -263,7 +263,7 @@ Partial Public Class ctlOmniScans
             oMenuItem = CType(sender, System.Windows.Forms.MenuItem)
             NSMsgBox("Rule '" & oMenuItem.Text & "' was clicked.", MsgBoxStyle.Information, "Rule Library")
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -279,7 +279,7 @@ Partial Public Class ctlOmniScans
         Try
             Me.OpenCriteriaLibrary()
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -308,7 +308,7 @@ Partial Public Class ctlOmniScans
             menuItem = mnuAddCriteriaRule.MenuItems.Add("Criteria Library")
             menuItem.MenuItems.AddRange(GetLibraryMenuItems())
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -379,7 +379,7 @@ Partial Public Class ctlOmniScans
             mnuAddStartList.Text = TL("Add List")
             mnuDeleteStartList.Text = Convert.ToString(IIf(bMultiSelected, TL("Delete Lists"), TL("Delete List")))
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -396,7 +396,7 @@ Partial Public Class ctlOmniScans
                 NSMsgBox("You must have a List selected before performing this action.", MsgBoxStyle.Exclamation, "OmniScan")
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -413,7 +413,7 @@ Partial Public Class ctlOmniScans
                 NSMsgBox("You must have a List selected before performing this action.", MsgBoxStyle.Exclamation, "OmniScan")
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -482,7 +482,7 @@ Partial Public Class ctlOmniScans
             frm.Dispose()
             System.Windows.Forms.Cursor.Current = Cursors.Default
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, False)
         End Try
     End Sub
@@ -555,7 +555,7 @@ Partial Public Class ctlOmniScans
 
             System.Windows.Forms.Cursor.Current = Cursors.Default
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, False)
         End Try
     End Sub
@@ -592,7 +592,7 @@ Partial Public Class ctlOmniScans
         Try
             Me.OnDeleteStartList()
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -604,7 +604,7 @@ Partial Public Class ctlOmniScans
         Try
             Me.OnDeleteStartList()
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -619,7 +619,7 @@ Partial Public Class ctlOmniScans
             Me.lvStartLists.Columns.Item(0).Width = Me.lvStartLists.Width - 70
             Me.lvStartLists.Columns.Item(1).Width = 50
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try
@@ -638,7 +638,7 @@ Partial Public Class ctlOmniScans
                 Me.OnAddScanList(sender, e)
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
             'BZ 7063 - just log and continue
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, True)
         End Try

@@ -57,7 +57,7 @@ Partial Public Class ctlOmniScans
                 Call OnAddNewList(oFolderTreeNode, enuListType.enuCustomList)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
 
@@ -82,7 +82,7 @@ Partial Public Class ctlOmniScans
                 Call OnAddNewList(oFolderTreeNode, enuListType.enuStaticSymbolList)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -107,7 +107,7 @@ Partial Public Class ctlOmniScans
                 OnAddNewList(oFolderTreeNode, enuListType.enuCustomGroup)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
 
@@ -210,7 +210,7 @@ Partial Public Class ctlOmniScans
 
             IsProcessing = False
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Sub
@@ -224,7 +224,7 @@ Partial Public Class ctlOmniScans
                 Call CloneList()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -327,7 +327,7 @@ Partial Public Class ctlOmniScans
                 Call DeleteList()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -371,7 +371,7 @@ Partial Public Class ctlOmniScans
                 Call RenameList()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -386,7 +386,7 @@ Partial Public Class ctlOmniScans
         Try
             NSMsgBox(SSMSG_NotImplemented, MsgBoxStyle.Information, SSTTL_OmniScan)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -401,7 +401,7 @@ Partial Public Class ctlOmniScans
         Try
             NSMsgBox(SSMSG_NotImplemented, MsgBoxStyle.Information, SSTTL_OmniScan)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -449,7 +449,7 @@ Partial Public Class ctlOmniScans
                 Call AddNewFolder()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -492,7 +492,7 @@ Partial Public Class ctlOmniScans
                 Call DeleteFolder()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -535,7 +535,7 @@ Partial Public Class ctlOmniScans
                 Call RenameFolder()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -598,7 +598,7 @@ Partial Public Class ctlOmniScans
             End If
             IsProcessing = False
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
 
@@ -619,7 +619,7 @@ Partial Public Class ctlOmniScans
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -647,7 +647,7 @@ Partial Public Class ctlOmniScans
 
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -668,7 +668,7 @@ Partial Public Class ctlOmniScans
                 NSMsgBox(SSMSG_Backup_Complete, MsgBoxStyle.Information, SSTTL_OmniScan_Backup)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -766,7 +766,7 @@ Partial Public Class ctlOmniScans
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
             Call goMouse.Done()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub
@@ -787,7 +787,7 @@ Partial Public Class ctlOmniScans
                 e.CancelEdit = Not Me.SelectedList.IsEditable
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub

@@ -83,7 +83,7 @@ Partial Public Class ctlOmniScans
       ' Label editing is switched off only after an edit ends normally or is cancelled; failed
       ' renames return before this line.
       moTreeView.LabelEdit = False
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       ' Only exceptions the native filter accepts are logged here; any other exception propagates
       ' to the caller.
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
@@ -117,7 +117,7 @@ Partial Public Class ctlOmniScans
           mbSuspendTreeViewMouseMove = True
         End If
       End If
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
     End Try
   End Sub
@@ -134,7 +134,7 @@ Partial Public Class ctlOmniScans
           OnRenameFolder(Nothing, Nothing)
         End If
       End If
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
     End Try
   End Sub
@@ -146,7 +146,7 @@ Partial Public Class ctlOmniScans
       ' Setting Width inside Resize raises Resize again. Max makes that second pass a no-op once
       ' the width is at least 288.
       pnlTreeViewControls.Width = System.Math.Max(pnlTreeViewControls.Width, 288)
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
     End Try
   End Sub
@@ -184,7 +184,7 @@ Partial Public Class ctlOmniScans
       ' and reported.
       goSymbolListManager.UpdateAnalyzed(oNodeSymbolList.SymbolList, oNodeSymbolList.Checked)
       RaiseEvent ListCheckStateChanged(oNodeSymbolList.SymbolList.ListID, oNodeSymbolList.Checked)
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
     End Try
   End Sub
@@ -195,7 +195,7 @@ Partial Public Class ctlOmniScans
     Try
       SetListMenuProperties(Me.SelectedList)
 
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
     End Try
   End Sub
@@ -206,7 +206,7 @@ Partial Public Class ctlOmniScans
     Try
       SetFolderMenuProperties(Me.SelectedFolder)
 
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
     End Try
   End Sub
@@ -246,7 +246,7 @@ Partial Public Class ctlOmniScans
         ' The designer's new-folder item is re-added after Clear, so it always ends the submenu.
         mnuList_MoveList.MenuItems.Add(Me.mnuList_MoveToNew)
       End If
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
     End Try
 
@@ -278,7 +278,7 @@ Partial Public Class ctlOmniScans
         Next
       End If
       oMenuItem = Nothing
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
     End Try
   End Sub
@@ -328,7 +328,7 @@ Partial Public Class ctlOmniScans
       Else
         moCriteriaLibrary.ShowCriteriaLibrary()
       End If
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
     End Try
   End Sub
@@ -374,7 +374,7 @@ Partial Public Class ctlOmniScans
       Next
       RemoveHandler mnuLibrary.MenuItems.Item(mnuLibrary.MenuItems.Count - 1).Click, AddressOf ctlLibrary_Click
       mnuLibrary.MenuItems.Clear()
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
     End Try
 
@@ -391,7 +391,7 @@ Partial Public Class ctlOmniScans
       ' The menu text is the only key; the rule is looked up by name in the criteria library.
       oNamedFormula = Me.moCriteriaLibrary.GetRuleByName(oMenuItem.Text)
       InsertLibraryRule(oNamedFormula)
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
     End Try
   End Sub
@@ -407,7 +407,7 @@ Partial Public Class ctlOmniScans
       OnAddCriteriaRule(enuCriteriaRuleType.enuBlank)
       CriteriaRuleUpdated(oCriteriaRule)
 
-    Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
+    Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sError)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
     End Try
   End Sub

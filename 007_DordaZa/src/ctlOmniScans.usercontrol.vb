@@ -60,7 +60,7 @@ Partial Public Class ctlOmniScans
 
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFileName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFileName)
             ' Only exceptions the filter accepts are logged here; the rest propagate to the
             ' caller. The filter runs before the stack unwinds, while GetExceptionPointers still
             ' has data.
@@ -90,7 +90,7 @@ Partial Public Class ctlOmniScans
                     OnEditFundamentalRule(oCriteriaRule)
             End Select
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFileName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFileName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFileName, False)
         End Try
 
@@ -141,7 +141,7 @@ Partial Public Class ctlOmniScans
             mfrmTechFormulaEditor.Dispose()
             mfrmTechFormulaEditor = Nothing
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFileName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFileName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFileName, False)
         End Try
 
@@ -173,7 +173,7 @@ Partial Public Class ctlOmniScans
 
             End With
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFileName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFileName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFileName, False)
         End Try
 
@@ -220,7 +220,7 @@ Partial Public Class ctlOmniScans
             Cursor.Current = Cursors.Default
             goMouse.Done()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFileName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFileName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFileName, False)
         End Try
 
@@ -318,7 +318,7 @@ Partial Public Class ctlOmniScans
             Cursor.Current = Cursors.Default
             goMouse.Done()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFileName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFileName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFileName, False)
         End Try
 
@@ -403,7 +403,7 @@ Partial Public Class ctlOmniScans
             Cursor.Current = Cursors.Default
             goMouse.Done()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFileName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFileName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFileName, False)
         End Try
 
@@ -650,7 +650,7 @@ Partial Public Class ctlOmniScans
         Dim sFileName As String = String.Empty
         Try
             RefreshCriteriaRuleDisplay()
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFileName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFileName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFileName, True)
         End Try
     End Sub
@@ -668,7 +668,7 @@ Partial Public Class ctlOmniScans
                     End If
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFileName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFileName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFileName, True)
         End Try
     End Sub
@@ -689,7 +689,7 @@ Partial Public Class ctlOmniScans
                     OnEditCriteriaRule(oCriteriaRule)
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFileName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFileName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFileName, True)
         End Try
     End Sub
@@ -699,7 +699,7 @@ Partial Public Class ctlOmniScans
         Dim sFileName As String = String.Empty
         Try
             EnableCriteriaRuleButtons()
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFileName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFileName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFileName, True)
         End Try
     End Sub

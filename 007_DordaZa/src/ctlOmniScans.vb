@@ -62,7 +62,7 @@ Partial Public Class ctlOmniScans
             Try
                 Return MyBase.Visible
 
-            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
 
             End Try
@@ -124,7 +124,7 @@ Partial Public Class ctlOmniScans
                 ' even if setup throws.
                 Me.Visible = True
             End Try
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
 
         End Try
@@ -140,7 +140,7 @@ Partial Public Class ctlOmniScans
         Dim sMessage As String = String.Empty
         Try
             RaiseEvent ReleaseDatabaseObjects()
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
 
         End Try
@@ -150,7 +150,7 @@ Partial Public Class ctlOmniScans
         Dim sMessage As String = String.Empty
         Try
             RaiseEvent ReOpenDatabaseObjects()
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
 
         End Try
@@ -169,7 +169,7 @@ Partial Public Class ctlOmniScans
             Me.RemoveDatabaseEventHandlers()
             mbIsInitialized = False
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
 
         End Try
@@ -239,7 +239,7 @@ Partial Public Class ctlOmniScans
 
             oIni.Dispose()
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
 
         End Try
@@ -268,7 +268,7 @@ Partial Public Class ctlOmniScans
 
             MyBase.Dispose()
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
 
         End Try
@@ -281,7 +281,7 @@ Partial Public Class ctlOmniScans
         Try
             Call MyBase.SetFocus()
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
 
         End Try
@@ -308,7 +308,7 @@ Partial Public Class ctlOmniScans
             Me.ctlNSTreeview.LoadingTreeview = False
             goFundamentalScans.RaiseFieldsUpdatedEvent()
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
 
         End Try
@@ -338,7 +338,7 @@ Partial Public Class ctlOmniScans
             Me.ctlNSTreeview.LoadingTreeview = False
             goFundamentalScans.RaiseFieldsUpdatedEvent()
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
 
         End Try
@@ -373,7 +373,7 @@ Partial Public Class ctlOmniScans
             ' This is raised whether or not the tree was rebuilt.
             goFundamentalScans.RaiseFieldsUpdatedEvent()
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
         End Try
 
@@ -387,7 +387,7 @@ Partial Public Class ctlOmniScans
                 Me.ctlNSTreeview.RefreshSymbolCount(False)
             End If
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
 
         End Try
@@ -410,7 +410,7 @@ Partial Public Class ctlOmniScans
                 End If
             End If
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
 
         End Try

@@ -65,7 +65,7 @@ Public Class frmGroupTraderSettings
             Me.chkFastPlotting.Checked = tSettings.bFastPlotting
             Me.chkRunStrategiesOnGroupSymbols.Checked = tSettings.bRunStrategiesOnGroupSymbols
 
-           Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+           Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
     End Sub
@@ -108,7 +108,7 @@ Public Class frmGroupTraderSettings
             tSettings.bFastPlotting = chkFastPlotting.Checked
             tSettings.bRunStrategiesOnGroupSymbols = chkRunStrategiesOnGroupSymbols.Checked
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
     End Sub
@@ -122,7 +122,7 @@ Public Class frmGroupTraderSettings
             ' Marking the key handled stops the character from reaching the box.
             e.Handled = Not (IsKeyPressValid(e.KeyChar))
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
         End Try
     End Sub
@@ -135,7 +135,7 @@ Public Class frmGroupTraderSettings
 
             e.Handled = Not (IsKeyPressValid(e.KeyChar))
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
         End Try
     End Sub
@@ -148,7 +148,7 @@ Public Class frmGroupTraderSettings
 
             e.Handled = Not (IsKeyPressValid(e.KeyChar))
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
         End Try
     End Sub
@@ -178,7 +178,7 @@ Public Class frmGroupTraderSettings
             oIni.SaveFormPosition(Me, Me.Name)
             oIni.Dispose()
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
         End Try
     End Sub

@@ -99,7 +99,7 @@ Public Module modDataGlobal
       ' Set last, so a call that fails partway is redone in full next time.
       mbInitialized = True
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       ' Only exceptions for which FilterNativeException returns True are caught and logged here,
       ' and its native details in sError are added to the log. Others propagate to the caller.
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
@@ -129,7 +129,7 @@ Public Module modDataGlobal
 
       mbInitialized = False
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -212,7 +212,7 @@ Public Module modDataGlobal
 
       Return True
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -235,7 +235,7 @@ Public Module modDataGlobal
 
       mbOmniScansInitialized = False
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -265,7 +265,7 @@ Public Module modDataGlobal
         LoadAllDataFiles("US", nSymbolType)
       End If
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -289,7 +289,7 @@ Public Module modDataGlobal
         ForceGC()
       End If
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -308,7 +308,7 @@ Public Module modDataGlobal
       moListCachedTypes.Clear()
       ForceGC()
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -345,7 +345,7 @@ Public Module modDataGlobal
         End If
       End If
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -481,7 +481,7 @@ Public Module modDataGlobal
 
       End If
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -547,7 +547,7 @@ Public Module modDataGlobal
         End If
       Next
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -671,7 +671,7 @@ Public Module modDataGlobal
         End If
       Next
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -747,7 +747,7 @@ Public Module modDataGlobal
 
       DeleteCachedData(tSymbol, Date.MinValue, Date.Today)
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -810,7 +810,7 @@ Public Module modDataGlobal
         End If
       Next
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -905,7 +905,7 @@ Public Module modDataGlobal
       End If
 
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -939,7 +939,7 @@ Public Module modDataGlobal
 
       Return dValue
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -971,7 +971,7 @@ Public Module modDataGlobal
       goDBUpdates.DeleteHistory(tSymbol, dDeleteAfterDate, Date.Today)
       goDBCD.DeleteHistory(tSymbol, dDeleteAfterDate, Date.Today)
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1008,7 +1008,7 @@ Public Module modDataGlobal
         ApplySplitsFilesToCorrectionsFiles(oCache.SplitFiles, oCache.CacheCorrectionFiles)
       End If
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1249,7 +1249,7 @@ Public Module modDataGlobal
 
       Return nNumBars > 0
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1328,7 +1328,7 @@ Public Module modDataGlobal
 
       Return nNumBars > 0
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1432,7 +1432,7 @@ Public Module modDataGlobal
 
       Return nNumBars > 0
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1495,7 +1495,7 @@ Public Module modDataGlobal
 
       Return nNumBars > 0
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1627,7 +1627,7 @@ Public Module modDataGlobal
         End If
       Next
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1672,7 +1672,7 @@ Public Module modDataGlobal
         End If
       Next
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1784,7 +1784,7 @@ Public Module modDataGlobal
         End If
       Next
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1808,7 +1808,7 @@ Public Module modDataGlobal
       ApplyCorrections(tSymbol, bCacheCorr, dMinDate, atBars, nNumBars)
       ConvertBarsToArrays(atBars, nNumBars, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt)
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1839,7 +1839,7 @@ Public Module modDataGlobal
 
       Return True
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1905,7 +1905,7 @@ Public Module modDataGlobal
         End If
       Next
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1965,7 +1965,7 @@ Public Module modDataGlobal
         oListFiles.Remove(aremove(i))
       Next
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -1995,7 +1995,7 @@ Public Module modDataGlobal
 
       ApplySplitsToCorrectionsData = bReturnVal
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -2034,7 +2034,7 @@ Public Module modDataGlobal
 
       Return bIsModified
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try
@@ -2120,7 +2120,7 @@ Public Module modDataGlobal
 
       CombineBars = nNumBars > 0
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 
     End Try

@@ -32,7 +32,7 @@ Module modGeneral
             NSMsgBox = gctlOmniScans.MsgBox(sMessage, nStyle, sTitle)
 
             Exit Function
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             ' Runs only when the When filter returns True. Otherwise the exception propagates to
             ' the caller, and when caught here the function returns its type's default value.
             LogError(excep, _
@@ -57,7 +57,7 @@ Module modGeneral
             GetNirvanaIniFile = oUtl.GetDirectoryCommonApplicationData & "\NIRVANA.INI"
 
             Exit Function
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -78,7 +78,7 @@ Module modGeneral
             GetOmniDataPath = LoadStringFromIni(GetNirvanaIniFile(), "OmniData", "Path", GetDefaultOmniDataPath)
 
             Exit Function
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -97,7 +97,7 @@ Module modGeneral
             SaveStringToIni(GetNirvanaIniFile(), "OmniData", "Path", sPath)
 
             Exit Sub
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -134,7 +134,7 @@ Module modGeneral
             LoadStringFromIni = Trim(CString(sBuffer))
 
             Exit Function
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -153,7 +153,7 @@ Module modGeneral
             WPPS(sSection, sItem, sValue, sPath)
 
             Exit Sub
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -172,7 +172,7 @@ Module modGeneral
             LoadIntFromIni = GPPI(sSection, sItem, nDefault, sPath)
 
             Exit Function
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -193,7 +193,7 @@ Module modGeneral
             WPPS(sSection, sItem, OTUtility2008.NumericToUS(nValue), sPath)
 
             Exit Sub
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -231,7 +231,7 @@ Module modGeneral
             CString = sz
 
             Exit Function
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -258,7 +258,7 @@ Module modGeneral
             If bData Then InitializeDataGlobals(bMaintenance)
 
             Exit Sub
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -281,7 +281,7 @@ Module modGeneral
             TerminateDataGlobals()
 
             Exit Sub
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -317,7 +317,7 @@ Module modGeneral
             End If
 
             Exit Sub
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -340,7 +340,7 @@ Module modGeneral
             gsComputerId = GetComputerID()
 
             Exit Sub
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -367,7 +367,7 @@ Module modGeneral
             mnTranslation = 0
 
             Exit Sub
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -398,7 +398,7 @@ Module modGeneral
             End If
 
             Exit Function
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -416,7 +416,7 @@ Module modGeneral
             NirvanaSymbol = sSymbol
 
             Exit Function
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -469,7 +469,7 @@ Module modGeneral
             End Try
 
             Exit Function
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -514,7 +514,7 @@ Module modGeneral
             Return ""
 
             Exit Function
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -533,7 +533,7 @@ Module modGeneral
             Return mnConnectionHandle
 
             Exit Function
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _
@@ -561,7 +561,7 @@ Module modGeneral
             GetOmniScanProductName = sProductName
 
             Exit Function
-        Catch excep As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(excep, _
                      Err.Number, _
                      Err.Description, _

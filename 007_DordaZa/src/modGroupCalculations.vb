@@ -64,7 +64,7 @@ Public Module modGroupCalculations
                 Else
                     Return CompareDates(dDate, DirectCast(obj, Date))
                 End If
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
@@ -118,7 +118,7 @@ Public Module modGroupCalculations
                 Else
                     Return CompareDates(dDate, DirectCast(obj, Date))
                 End If
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
@@ -538,7 +538,7 @@ Public Module modGroupCalculations
         Dim sNativeInfo As String = String.Empty
         Try
             Return Correlation(afChildData, afParentData, 250, 14, 5)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -606,7 +606,7 @@ Public Module modGroupCalculations
             indi = Nothing
             Return dCorrelation
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -622,7 +622,7 @@ Public Module modGroupCalculations
 
             Return GroupBeta(afChildData, afParentData, 21)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -682,7 +682,7 @@ Public Module modGroupCalculations
 
             Return nBeta
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -698,7 +698,7 @@ Public Module modGroupCalculations
 
             Return GroupRelativeStrength(afChildData, afParentData, 7)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -725,7 +725,7 @@ Public Module modGroupCalculations
 
             Return nRS
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -784,7 +784,7 @@ Public Module modGroupCalculations
 
             Return True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 

@@ -44,7 +44,7 @@ Public Module modNSDataStorage
                 ' File records are ordered by file date to the second. Name, size and the
                 ' other fields are ignored.
                 Return CompareDates(dFileDate, info.dFileDate)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -65,7 +65,7 @@ Public Module modNSDataStorage
                 nVersion = oBin.ReadInt16
                 nPriceType = CType(oBin.ReadInt16, enuPriceType)
                 tSymbol.FromBinary(oBin)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -80,7 +80,7 @@ Public Module modNSDataStorage
                 oBin.Write(CShort(nVersion))
                 oBin.Write(CShort(nPriceType))
                 tSymbol.ToBinary(oBin)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -103,7 +103,7 @@ Public Module modNSDataStorage
                 ' Fields are joined with ";" in the order symbol, country, exchange, type, the
                 ' same fields CompareTo uses for ordering.
                 Return sSymbol & ";" & sCountry & ";" & sExchange & ";" & nType
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -115,7 +115,7 @@ Public Module modNSDataStorage
                 ' give "USSC03IBM". An exchange name with no code makes ExchangeNameToCode
                 ' throw.
                 Return sCountry & ExchangeNameToCode(sExchange) & Format(CInt(nType), "00") & sSymbol
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -132,7 +132,7 @@ Public Module modNSDataStorage
                 ' The type is stored as a single byte, so enuSymbolType values must fit in 0
                 ' to 255.
                 nType = CType(oBin.ReadByte, enuSymbolType)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -145,7 +145,7 @@ Public Module modNSDataStorage
                 StringToBinary(sCountry, oBin)
                 StringToBinary(sExchange, oBin)
                 oBin.Write(CByte(nType))
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -156,7 +156,7 @@ Public Module modNSDataStorage
                 ' One length byte per string plus one byte per character plus the type byte.
                 ' Example: "IBM", "Intl Bus", "US", "NYSE" gives 4 + 3 + 8 + 2 + 4 + 1 = 22.
                 Size = 4 * Len(CByte(0)) + sSymbol.Length + sName.Length + sCountry.Length + sExchange.Length + Len(CByte(nType))
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -166,7 +166,7 @@ Public Module modNSDataStorage
             Try
                 Return sSymbol & ";" & sCountry & ";" & sExchange & ";" & nType
 
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -182,7 +182,7 @@ Public Module modNSDataStorage
                 tOTSymbol.sName = sName
 
                 Return tOTSymbol
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
@@ -196,7 +196,7 @@ Public Module modNSDataStorage
                 sExchange = tOTSymbol.sExchange
                 nType = tOTSymbol.nSymbolType
                 sName = tOTSymbol.sName
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
@@ -209,7 +209,7 @@ Public Module modNSDataStorage
                 ' integer value.
                 Return String.Format("[Symbol]='{0}' AND [Country]='{1}' AND [Exchange]='{2}' AND [Type]={3}", _
                  SQLFixup(sSymbol), SQLFixup(sCountry), SQLFixup(sExchange), CInt(nType))
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -238,7 +238,7 @@ Public Module modNSDataStorage
                         Throw New CNSException(enuNSError.enuInvalidArgument, "Invalid symbol type character")
                 End Select
 
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
@@ -266,7 +266,7 @@ Public Module modNSDataStorage
                         Throw New CNSException(enuNSError.enuInvalidArgument, "Invalid symbol type enumeration value")
                 End Select
 
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
@@ -305,7 +305,7 @@ Public Module modNSDataStorage
                         Throw New CNSException(enuNSError.enuInvalidArgument, "Unknown exchange code: " & sExchangeCode)
                 End Select
 
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
@@ -348,7 +348,7 @@ Public Module modNSDataStorage
                         Throw New CNSException(enuNSError.enuInvalidArgument, "Unknown exchange name: " & sExchangeName)
                 End Select
 
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
@@ -368,7 +368,7 @@ Public Module modNSDataStorage
                 End If
 
                 Return nClass
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -394,7 +394,7 @@ Public Module modNSDataStorage
 
                 Return 0
 
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -424,7 +424,7 @@ Public Module modNSDataStorage
                 Else
                     Return tSymbol.sSymbol.CompareTo(CStr(obj))
                 End If
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -439,7 +439,7 @@ Public Module modNSDataStorage
             Try
                 Me.dDate = Date.FromOADate(oBin.ReadDouble)
                 tQuote.FromBinary(oBin, nPriceType)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -449,7 +449,7 @@ Public Module modNSDataStorage
             Try
                 oBin.Write(dDate.ToOADate)
                 tQuote.ToBinary(oBin, nPriceType)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -460,7 +460,7 @@ Public Module modNSDataStorage
                 ' 8 bytes for the OLE date plus the quote: 28 bytes for OHLC, 12 for
                 ' close-only.
                 Return CInt(Len(CDbl(0.0))) + TypeQuote.Size(nPriceType)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -469,7 +469,7 @@ Public Module modNSDataStorage
             Dim sNativeInfo As String = String.Empty
             Try
                 Return String.Format("{0},{1}", dDate, tQuote.ToString)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
@@ -487,7 +487,7 @@ Public Module modNSDataStorage
                 'must be explicit
                 Return Me.tQuote.CompareTo(tBar.tQuote)
 
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -504,7 +504,7 @@ Public Module modNSDataStorage
                 Else
                     Return CompareDates(Me.dDate, CType(obj, Date))
                 End If
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -525,7 +525,7 @@ Public Module modNSDataStorage
                 Me.fLow = fLow
                 Me.fClose = fClose
                 Me.fVolume = fVolume
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -560,7 +560,7 @@ Public Module modNSDataStorage
                 If Me.CheckHighLowPrices(tCorrectedQuote, nPrice, bCorrected) = False Then Return enuPriceError.enuHighLow
 
                 Return enuPriceError.enuNone
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -619,7 +619,7 @@ Public Module modNSDataStorage
 
                 Return (nPrice <> enuPriceMask.enuNone)
 
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -682,7 +682,7 @@ Public Module modNSDataStorage
                 End If
 
                 Return True
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -711,7 +711,7 @@ Public Module modNSDataStorage
                 End If
 
                 Return True
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -746,7 +746,7 @@ Public Module modNSDataStorage
             Dim sNativeInfo As String = String.Empty
             Try
                 Return (fOpen = 0 And fHigh = 0 And fLow = 0 And fClose = 0 And fVolume = 0)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -773,7 +773,7 @@ Public Module modNSDataStorage
                     Case Else
                         Throw New ApplicationException("Invalid price type value: " & CInt(nPriceType))
                 End Select
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -795,7 +795,7 @@ Public Module modNSDataStorage
                     Case Else
                         Throw New ApplicationException("Invalid price type value: " & CInt(nPriceType))
                 End Select
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -812,7 +812,7 @@ Public Module modNSDataStorage
                     Case Else
                         Throw New ApplicationException("Invalid price type value: " & CInt(nPriceType))
                 End Select
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -840,7 +840,7 @@ Public Module modNSDataStorage
                 If nRet <> 0 Then Return nRet
 
                 Return 0
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -872,7 +872,7 @@ Public Module modNSDataStorage
 
                 Return 0
 
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -881,7 +881,7 @@ Public Module modNSDataStorage
             Dim sNativeInfo As String = String.Empty
             Try
                 Return String.Format("O={0},H={1},L={2},C={3},V={4}", Format(fOpen, "G"), Format(fHigh, "G"), Format(fLow, "G"), Format(fClose, "G"), Format(fVolume, "G"))
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -906,7 +906,7 @@ Public Module modNSDataStorage
                 oSymbolQuote.dDatePosted = Me.dDatePosted
 
                 Return oSymbolQuote
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -915,7 +915,7 @@ Public Module modNSDataStorage
             Dim sNativeInfo As String = String.Empty
             Try
                 tQuote.SetQuote(fOpen, fHigh, fLow, fClose, fVolume)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -941,7 +941,7 @@ Public Module modNSDataStorage
                         dDatePosted = INVALID_DATE
                     End If
                 End If
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -959,7 +959,7 @@ Public Module modNSDataStorage
                     End If
                     oBin.Write(dDatePosted.ToOADate)
                 End If
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -969,7 +969,7 @@ Public Module modNSDataStorage
             Try
                 Size = tSymbol.Size + TypeQuote.Size(nPriceType)
                 If bTimeStamps Then Size += VB.Len(CDbl(0.0))
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -978,7 +978,7 @@ Public Module modNSDataStorage
             Dim sNativeInfo As String = String.Empty
             Try
                 Return String.Format("{0},{1},{2}", tSymbol.sSymbol, dDatePosted, tQuote.ToString)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -990,7 +990,7 @@ Public Module modNSDataStorage
                 ' symbol.
                 oDst.dDatePosted = Me.dDatePosted
                 oDst.tQuote = Me.tQuote
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1007,7 +1007,7 @@ Public Module modNSDataStorage
                 Else
                     Return tSymbol.sSymbol.CompareTo(CStr(obj))
                 End If
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1034,7 +1034,7 @@ Public Module modNSDataStorage
                         dDatePosted = INVALID_DATE
                     End If
                 End If
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1044,7 +1044,7 @@ Public Module modNSDataStorage
             Try
                 tBar.ToBinary(oBin, nPriceType)
                 If bTimeStamps Then oBin.Write(dDatePosted.ToOADate)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1054,7 +1054,7 @@ Public Module modNSDataStorage
             Try
                 Size = TypeBar.Size(nPriceType)
                 If bTimeStamps Then Size += VB.Len(CDbl(0.0))
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1074,7 +1074,7 @@ Public Module modNSDataStorage
 
                 Return 0
 
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1083,7 +1083,7 @@ Public Module modNSDataStorage
             Dim sNativeInfo As String = String.Empty
             Try
                 Return String.Format("{0},{1}", dDatePosted, tBar.ToString)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1123,7 +1123,7 @@ Public Module modNSDataStorage
                 If nNumCorrections > 1 Then Array.Sort(atCorrections, 0, nNumCorrections)
 
                 Return True
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1136,7 +1136,7 @@ Public Module modNSDataStorage
                 tCorrection.dDatePosted = dDatePosted
                 tCorrection.tBar = tBar
                 Return Add(tCorrection)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1154,7 +1154,7 @@ Public Module modNSDataStorage
                 Next
 
                 Return bAdd
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1186,7 +1186,7 @@ Public Module modNSDataStorage
                     atCorrections = Nothing
                 End If
                 Return True
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1208,7 +1208,7 @@ Public Module modNSDataStorage
                 tCorrection.tBar.tQuote.fClose = fClose
                 tCorrection.tBar.tQuote.fVolume = fVolume
                 Return Me.Remove(tCorrection)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1227,7 +1227,7 @@ Public Module modNSDataStorage
                 Next
 
                 Return bDeleted
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1246,7 +1246,7 @@ Public Module modNSDataStorage
                 For nIdx = 0 To nNumCorrections - 1
                     atCorrections(nIdx).FromBinary(oBin, nPriceType, bTimeStamps)
                 Next
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1269,7 +1269,7 @@ Public Module modNSDataStorage
                     End If
                     atCorrections(nIdx).ToBinary(oBin, nPriceType, bTimeStamps)
                 Next
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1278,7 +1278,7 @@ Public Module modNSDataStorage
             Dim sNativeInfo As String = String.Empty
             Try
                 Size = tSymbol.Size + CInt(VB.Len(CInt(0))) + nNumCorrections * TypeCorrection.Size(nPriceType, bTimeStamps)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1297,7 +1297,7 @@ Public Module modNSDataStorage
                     If nIdx < nNumCorrections - 1 Then sData &= ControlChars.CrLf
                 Next
                 Return sData
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1310,7 +1310,7 @@ Public Module modNSDataStorage
                 ReDim oDst.atCorrections(nNumCorrections - 1)
                 atCorrections.CopyTo(oDst.atCorrections, 0)
                 oDst.nNumCorrections = Me.nNumCorrections
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1325,7 +1325,7 @@ Public Module modNSDataStorage
                 Else
                     Return tSymbol.sSymbol.CompareTo(CStr(obj))
                 End If
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1341,7 +1341,7 @@ Public Module modNSDataStorage
             Try
                 Me.dDate = dDate
                 Me.fRatio = fRatio
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1366,7 +1366,7 @@ Public Module modNSDataStorage
                         dDatePosted = INVALID_DATE
                     End If
                 End If
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1382,7 +1382,7 @@ Public Module modNSDataStorage
                     End If
                     oBin.Write(dDatePosted.ToOADate)
                 End If
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1394,7 +1394,7 @@ Public Module modNSDataStorage
                 ' time.
                 If bTimeStamps Then Return Len(New Date) + Len(CSng(0.0)) + Len(CDbl(0.0))
                 Return Len(New Date) + Len(CSng(0.0))                           'date plus ratio
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1418,7 +1418,7 @@ Public Module modNSDataStorage
                     nRet = CompareDates(Me.dDate, CType(obj, Date))
                 End If
                 Return nRet
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1428,7 +1428,7 @@ Public Module modNSDataStorage
             Try
                 ' Order is posted time, split date in short form, then ratio.
                 Return String.Format("{0},{1},{2}", dDatePosted, dDate.ToShortDateString, fRatio)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1460,7 +1460,7 @@ Public Module modNSDataStorage
                 nNumSplits += 1
                 If nNumSplits > 1 Then Array.Sort(atSplits, 0, nNumSplits)
                 Return True
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1474,7 +1474,7 @@ Public Module modNSDataStorage
                 tSplit.dDate = dDate
                 tSplit.fRatio = fRatio
                 Return Me.Add(tSplit)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1491,7 +1491,7 @@ Public Module modNSDataStorage
                     bAdd = bAdd Or Me.Add(atSplits(nIdx))
                 Next
                 Return bAdd
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1524,7 +1524,7 @@ Public Module modNSDataStorage
                     atSplits = Nothing
                 End If
                 Return True
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1538,7 +1538,7 @@ Public Module modNSDataStorage
                 tSplit.dDate = dDate
                 tSplit.fRatio = fRatio
                 Return Me.Remove(tSplit)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1553,7 +1553,7 @@ Public Module modNSDataStorage
                     bDeleted = bDeleted Or Me.Remove(atSplit(nIdx))
                 Next
                 Return bDeleted
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1569,7 +1569,7 @@ Public Module modNSDataStorage
                 For nIdx = 0 To nNumSplits - 1
                     atSplits(nIdx).FromBinary(oBin, bTimeStamps)
                 Next
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1584,7 +1584,7 @@ Public Module modNSDataStorage
                 For nIdx = 0 To nNumSplits - 1
                     atSplits(nIdx).ToBinary(oBin, bTimeStamps)
                 Next
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1602,7 +1602,7 @@ Public Module modNSDataStorage
                     sSplits &= ControlChars.CrLf & VB.Chr(9) & atSplits(nIdx).ToString
                 Next
                 Return sSplits
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1613,7 +1613,7 @@ Public Module modNSDataStorage
                 ReDim oDst.atSplits(nNumSplits - 1)
                 atSplits.CopyTo(oDst.atSplits, 0)
                 oDst.nNumSplits = Me.nNumSplits
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1628,7 +1628,7 @@ Public Module modNSDataStorage
                 Else
                     Return tSymbol.sSymbol.CompareTo(CStr(obj))
                 End If
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1647,7 +1647,7 @@ Public Module modNSDataStorage
                 nPriceType = CType(oBin.ReadInt16, enuPriceType)
                 nNumQuotes = oBin.ReadInt32
                 bTimeStamps = (oBin.ReadByte <> 0)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1661,7 +1661,7 @@ Public Module modNSDataStorage
                 ' CByte(True) is 255 in Visual Basic. The reader treats any nonzero byte as
                 ' True.
                 oBin.Write(CByte(bTimeStamps))
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1672,7 +1672,7 @@ Public Module modNSDataStorage
                 ' 2 + 2 + 4 + 1 = 9 bytes, in the order version, price type, count, timestamp
                 ' flag.
                 Return 2 * Len(CShort(0)) + Len(CInt(0)) + Len(CByte(0))
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1691,7 +1691,7 @@ Public Module modNSDataStorage
                 nPriceType = CType(oBin.ReadInt16, enuPriceType)
                 nNumCorrections = oBin.ReadInt32
                 bTimeStamps = (oBin.ReadByte <> 0)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1703,7 +1703,7 @@ Public Module modNSDataStorage
                 oBin.Write(CShort(nPriceType))
                 oBin.Write(nNumCorrections)
                 oBin.Write(CByte(bTimeStamps))
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1713,7 +1713,7 @@ Public Module modNSDataStorage
             Try
                 ' The same 9-byte layout as the quotes header.
                 Return 2 * VB.Len(CShort(0)) + VB.Len(CInt(0)) + VB.Len(CByte(0))
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1730,7 +1730,7 @@ Public Module modNSDataStorage
                 nVersion = oBin.ReadInt16
                 nNumSplits = oBin.ReadInt32
                 bTimeStamps = (oBin.ReadByte <> 0)
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1741,7 +1741,7 @@ Public Module modNSDataStorage
                 oBin.Write(nVersion)
                 oBin.Write(nNumSplits)
                 oBin.Write(CByte(bTimeStamps))
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Sub
@@ -1751,7 +1751,7 @@ Public Module modNSDataStorage
             Try
                 ' 2 + 4 + 1 = 7 bytes. Splits carry no price type.
                 Return VB.Len(CShort(0)) + VB.Len(CInt(0)) + VB.Len(CByte(0))
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1778,7 +1778,7 @@ Public Module modNSDataStorage
                 If nRet <> 0 Then Return nRet
 
                 Return 0
-            Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Function
@@ -1892,7 +1892,7 @@ Public Module modNSDataStorage
                 Case Else
                     Throw New Exception("Invalid symbol type.")
             End Select
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1918,7 +1918,7 @@ Public Module modNSDataStorage
                 Case Else
                     Throw New Exception("Invalid symbol type.")
             End Select
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1940,7 +1940,7 @@ Public Module modNSDataStorage
                 Case Else
                     Throw New Exception("Invalid symbol type.")
             End Select
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1973,7 +1973,7 @@ Public Module modNSDataStorage
                     If InStr(sList, "GROUP", CompareMethod.Text) > 0 Then Return enuSymbolType.enuStockGroup
                     Throw New Exception("Invalid symbol type.")
             End Select
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1988,7 +1988,7 @@ Public Module modNSDataStorage
                 Case Else
                     Return nType
             End Select
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2032,7 +2032,7 @@ Public Module modNSDataStorage
                 Case Else
                     Throw New ApplicationException("Invalid file type: " & CInt(nFileType))
             End Select
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2074,7 +2074,7 @@ Public Module modNSDataStorage
                 Case Else
                     Throw New ApplicationException("Invalid file type: " & sFileType)
             End Select
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2088,7 +2088,7 @@ Public Module modNSDataStorage
             ' writer must use the same encoding.
             oBin.Write(CByte(sString.Length))
             oBin.Write(sString.ToCharArray())
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -2100,7 +2100,7 @@ Public Module modNSDataStorage
             ' an empty string.
             Dim nLength As Byte = oBin.ReadByte
             Return New String(oBin.ReadChars(nLength))
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2115,7 +2115,7 @@ Public Module modNSDataStorage
                 Case Else
                     Return enuPriceType.enuOHLC
             End Select
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2153,7 +2153,7 @@ Public Module modNSDataStorage
                 ' Bars carry no open interest, so that column is always zero.
                 afOpenInt(nIdx) = 0     'No open interest
             Next
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -2181,7 +2181,7 @@ Public Module modNSDataStorage
                 atBars(nIdx).tQuote.fClose = afClose(nIdx)
                 atBars(nIdx).tQuote.fVolume = afVolume(nIdx)
             Next
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -2190,7 +2190,7 @@ Public Module modNSDataStorage
         Dim sNativeInfo As String = String.Empty
         Try
             Log(sSource & ": " & sFormat, aoArg)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -2199,7 +2199,7 @@ Public Module modNSDataStorage
         Dim sNativeInfo As String = String.Empty
         Try
             LogException(e, True)
-        Catch e2 As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e2 As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e2, Err.Number, Err.Description, e2.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -2208,7 +2208,7 @@ Public Module modNSDataStorage
         Dim sNativeInfo As String = String.Empty
         Try
             TraceInfo(sSource & ": " & sFormat, aoArg)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -2217,7 +2217,7 @@ Public Module modNSDataStorage
         Dim sNativeInfo As String = String.Empty
         Try
             TraceWarning(sSource & ": " & sFormat, aoArg)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -2243,7 +2243,7 @@ Public Module modNSDataStorage
             End If
 
             Return nIdx
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2262,7 +2262,7 @@ Public Module modNSDataStorage
             End If
 
             Return nIdx
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2276,7 +2276,7 @@ Public Module modNSDataStorage
             dDate1 = New Date(dDate1.Year, dDate1.Month, dDate1.Day, dDate1.Hour, dDate1.Minute, dDate1.Second)
             dDate2 = New Date(dDate2.Year, dDate2.Month, dDate2.Day, dDate2.Hour, dDate2.Minute, dDate2.Second)
             Return dDate1.CompareTo(dDate2)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2297,7 +2297,7 @@ Public Module modNSDataStorage
             Next
 
             Return True
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2313,7 +2313,7 @@ Public Module modNSDataStorage
                 If colAddTo.Contains(oSymbolQuote.tSymbol.sSymbol) Then colAddTo.Remove(oSymbolQuote.tSymbol.sSymbol)
                 colAddTo.Add(oSymbolQuote.tSymbol.sSymbol, oSymbolQuote)
             Next
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -2341,7 +2341,7 @@ Public Module modNSDataStorage
             Next
 
             Return True
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2357,7 +2357,7 @@ Public Module modNSDataStorage
                 If colAddTo.Contains(oSymbolCorrection.tSymbol.sSymbol) Then colAddTo.Remove(oSymbolCorrection.tSymbol.sSymbol)
                 colAddTo.Add(oSymbolCorrection.tSymbol.sSymbol, oSymbolCorrection)
             Next
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -2377,7 +2377,7 @@ Public Module modNSDataStorage
             Next
 
             Return fSum / nNumRecs
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2393,7 +2393,7 @@ Public Module modNSDataStorage
             Loop
 
             Return dDate
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2405,7 +2405,7 @@ Public Module modNSDataStorage
             ' "MG" in any case followed by text IsNumeric accepts. The sector, group and
             ' subgroup tests differ only in the exact total length: 3, 4 or 5 characters.
             Return (sSymbol.Substring(0, 2).ToUpper = "MG" AndAlso IsNumeric(sSymbol.Substring(2)))
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2417,7 +2417,7 @@ Public Module modNSDataStorage
             ' IsNumeric also accepts a sign or decimal point, so a character other than a
             ' digit can pass.
             Return (sSymbol.Substring(0, 2).ToUpper = "MG" AndAlso IsNumeric(sSymbol.Substring(2)))
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2427,7 +2427,7 @@ Public Module modNSDataStorage
         Try
             If sSymbol.Length <> 4 Then Return False
             Return (sSymbol.Substring(0, 2).ToUpper = "MG" AndAlso IsNumeric(sSymbol.Substring(2)))
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2437,7 +2437,7 @@ Public Module modNSDataStorage
         Try
             If sSymbol.Length <> 5 Then Return False
             Return (sSymbol.Substring(0, 2).ToUpper = "MG" AndAlso IsNumeric(sSymbol.Substring(2)))
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2490,7 +2490,7 @@ Public Module modNSDataStorage
             atDBUpdatesBars = Nothing
 
             Return (nNumBars > 0)
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2500,7 +2500,7 @@ Public Module modNSDataStorage
         Try
             ' A leading "/" or a trailing ".CC", in any case, marks a continuous contract.
             Return (sSymbol.StartsWith("/") OrElse sSymbol.ToUpper.EndsWith(".CC"))
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2510,7 +2510,7 @@ Public Module modNSDataStorage
         Try
             ' The ".." suffix counts only when the type is already continuous contract.
             Return (tSymbol.nType = enuSymbolType.enuContinuousContract AndAlso tSymbol.sSymbol.ToUpper.EndsWith(".."))
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2526,7 +2526,7 @@ Public Module modNSDataStorage
             Else
                 Throw New CNSException(enuNSError.enuInvalidArgument, "Invalid continuous contract")
             End If
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -2553,7 +2553,7 @@ Public Module modNSDataStorage
             Else
                 Return False
             End If
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function

@@ -14,7 +14,7 @@ Public Structure tPC
 
         Try
             lKey = tPC.Key(Periodicity, Compression)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -47,7 +47,7 @@ Public Structure tPC
             ' String hashes can differ between 32-bit and 64-bit runtimes, so stored keys may not
             ' match elsewhere.
             lKey = (sKey.GetHashCode)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 

@@ -31,7 +31,7 @@ Public Class AlertObject
 
                 IsTrendLineAlert = moAlert.Trendline
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
             End Try
@@ -49,7 +49,7 @@ Public Class AlertObject
                 ' signals.
                 IsNewSignalAlert = (moAlert.RTField = AlbeTix.enumRealTimeField.enuNewBuySellSignal) OrElse (moAlert.RTField = AlbeTix.enumRealTimeField.enuSupportResistance)
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
             End Try
@@ -69,7 +69,7 @@ Public Class AlertObject
                 ' can make this True.
                 IsRegularAlert = (Not IsTrendLineAlert) And (Not IsNewSignalAlert)
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
             End Try
@@ -89,7 +89,7 @@ Public Class AlertObject
                 oPeriod = New OTUtility2008.CPeriod(moAlert.Periodicity, moAlert.Compression)
                 TimeFrame = oPeriod.Description
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
             End Try
@@ -107,7 +107,7 @@ Public Class AlertObject
                 ' HitValue with a tolerance rather than with =.
                 LimitValue = moAlert.Limit
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
             End Try
@@ -123,7 +123,7 @@ Public Class AlertObject
 
                 HitValue = moAlert.RTValueHit
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
             End Try
@@ -141,7 +141,7 @@ Public Class AlertObject
                 ' one is True unless a getter fails, and then both return False.
                 IsUpperLimit = Not moAlert.DirectionBelow
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
             End Try
@@ -157,7 +157,7 @@ Public Class AlertObject
 
                 IsLowerLimit = moAlert.DirectionBelow
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
             End Try
@@ -173,7 +173,7 @@ Public Class AlertObject
 
                 DateCreated = moAlert.DateCreated
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
             End Try
@@ -189,7 +189,7 @@ Public Class AlertObject
 
                 DateHit = moAlert.DateHit
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
             End Try

@@ -180,7 +180,7 @@ Public Class Broker
             mdelCloseTradeplan = delClosePosition
 
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             ' Visual Basic sets Err.Number and Err.Description from the caught exception on entry
             ' to the Catch. Only exceptions that FilterNativeException accepts reach this handler;
             ' the rest propagate to the caller.
@@ -218,7 +218,7 @@ Public Class Broker
             mdelCloseTradeplan = Nothing
 
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Sub
@@ -261,7 +261,7 @@ Public Class Broker
                 Return sNames
             End If
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             ' When the filter accepts an exception, it is logged and the function ends without a
             ' Return, so it yields Nothing rather than the empty array below. Exceptions the
             ' filter rejects propagate to the calling script. The same fall-through applies to
@@ -308,7 +308,7 @@ Public Class Broker
 
             Return bReturn
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -346,7 +346,7 @@ Public Class Broker
 
             Return bReturn
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -372,7 +372,7 @@ Public Class Broker
 
                 Return CType(goUserControl.Invoke(mdelBrokerName), String)
                 '**********************************************************************
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
             End Try 'Error
         End Get
@@ -398,7 +398,7 @@ Public Class Broker
 
                 Return CType(goUserControl.Invoke(mdelAccountName), String)
                 '**********************************************************************
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
             End Try 'Error
         End Get
@@ -416,7 +416,7 @@ Public Class Broker
             Return AddAccount(sAccount, dCash, 0.01, True, 50.0)
 
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
 
@@ -516,7 +516,7 @@ Public Class Broker
 
             Return bReturn
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -555,7 +555,7 @@ Public Class Broker
 
             Return bReturn
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -587,7 +587,7 @@ Public Class Broker
             Return CBool(goUserControl.Invoke(mdelResetAccount, sAccount))
 
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -621,7 +621,7 @@ Public Class Broker
                 ' CDbl turns a Nothing result from Invoke into 0.
                 Return CDbl(goUserControl.Invoke(mdelMargin))
                 '**********************************************************************
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
             End Try 'Error
         End Get
@@ -648,7 +648,7 @@ Public Class Broker
 
                 Return CDbl(goUserControl.Invoke(mdelTheoreticalBuyingPower))
                 '**********************************************************************
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
             End Try 'Error
         End Get
@@ -673,7 +673,7 @@ Public Class Broker
 
                 Return CDbl(goUserControl.Invoke(mdelBuyingPower))
                 '**********************************************************************
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
             End Try 'Error
         End Get
@@ -700,7 +700,7 @@ Public Class Broker
 
                 Return CType(goUserControl.Invoke(mdelEquity), Double)
                 '**********************************************************************
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
             End Try 'Error
         End Get
@@ -725,7 +725,7 @@ Public Class Broker
 
                 Return CType(goUserControl.Invoke(mdelCash), Double)
                 '**********************************************************************
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
             End Try 'Error
         End Get
@@ -755,7 +755,7 @@ Public Class Broker
                 dReturn = dTotal
 
                 '**********************************************************************
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
             End Try 'Error
 
@@ -787,7 +787,7 @@ Public Class Broker
                 dReturn = dTotal
 
                 '**********************************************************************
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
             End Try 'Error
 
@@ -818,7 +818,7 @@ Public Class Broker
             goUserControl.Invoke(mdelDisplayBroker)
 
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Sub
@@ -878,7 +878,7 @@ Public Class Broker
             '**********************************************************************
             Return oReturn
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             ' After a logged exception this returns Nothing, whereas the not-started path returns
             ' an empty collection. A caller looping over the result can meet either.
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
@@ -919,7 +919,7 @@ Public Class Broker
             '**********************************************************************
             Return oReturn
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -956,7 +956,7 @@ Public Class Broker
             '**********************************************************************
             Return oReturn
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -993,7 +993,7 @@ Public Class Broker
             '**********************************************************************
             Return oReturn
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1031,7 +1031,7 @@ Public Class Broker
             '**********************************************************************
             Return oReturn
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1068,7 +1068,7 @@ Public Class Broker
             End If
             Return True
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1104,7 +1104,7 @@ Public Class Broker
             End If
             Return True
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1135,7 +1135,7 @@ Public Class Broker
             End If
             Return True
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1169,7 +1169,7 @@ Public Class Broker
             End If
             Return True
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1199,7 +1199,7 @@ Public Class Broker
             End If
             Return True
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1233,7 +1233,7 @@ Public Class Broker
             End If
             Return True
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1264,7 +1264,7 @@ Public Class Broker
             End If
             Return True
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1298,7 +1298,7 @@ Public Class Broker
             End If
             Return True
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1328,7 +1328,7 @@ Public Class Broker
 
             Return False
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1357,7 +1357,7 @@ Public Class Broker
 
             Return False
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1380,7 +1380,7 @@ Public Class Broker
             Return CBool(goUserControl.Invoke(mdelCloseTradeplan, oTradeplan.Symbol.ToUpper))
 
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1406,7 +1406,7 @@ Public Class Broker
             Return CBool(goUserControl.Invoke(mdelCloseTradeplan, New Object() {Nothing}))
 
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function
@@ -1424,7 +1424,7 @@ Public Class Broker
             '**********************************************************************
             Return mdelTradeplanState.Invoke(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression)
             '**********************************************************************
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrorDescription)
         End Try 'Error
     End Function

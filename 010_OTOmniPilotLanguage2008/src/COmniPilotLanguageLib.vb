@@ -12,7 +12,7 @@ Public Class COmniPilotLanguageLib
         ' uncaught.
         Try
             Call InitError(sPath, sLogFileName)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             ' Entering the Catch fills Err from ex, so the number and description match it.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeException, False)
         End Try
@@ -25,7 +25,7 @@ Public Class COmniPilotLanguageLib
         Dim sNativeException As String = String.Empty
         Try
             _ErrorOccurred = ErrorOccurred()
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeException, False)
         End Try
     End Function
@@ -34,7 +34,7 @@ Public Class COmniPilotLanguageLib
         Dim sNativeException As String = String.Empty
         Try
             AddFilterException(sExceptionTypeName)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeException, False)
         End Try
     End Sub
@@ -43,7 +43,7 @@ Public Class COmniPilotLanguageLib
         Dim sNativeException As String = String.Empty
         Try
             AddFilterException(sExceptionTypeName, nErrorNr)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeException, False)
         End Try
     End Sub

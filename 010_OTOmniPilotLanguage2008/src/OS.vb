@@ -37,7 +37,7 @@ Public Class OS
             ' return False.
             Return True
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -60,7 +60,7 @@ Public Class OS
 
             Return SetDate(dDate)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -82,7 +82,7 @@ Public Class OS
             End If
             Return True
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -104,7 +104,7 @@ Public Class OS
 
             Return SetTime(dTime)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -124,7 +124,7 @@ Public Class OS
                 goWalkForward.ReloadAllData()
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
 

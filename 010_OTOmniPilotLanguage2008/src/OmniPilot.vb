@@ -115,7 +115,7 @@ Public Class OmniPilot
 			mdelSubscribeOnPosition = delSubscribeOnPosition
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			' Logging happens only when FilterNativeException returns True. Otherwise the
 			' exception leaves this method.
@@ -149,7 +149,7 @@ Public Class OmniPilot
 			mdelSubscribeOnPosition = Nothing
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -198,7 +198,7 @@ Public Class OmniPilot
 			mdelSubscribeOnEvery(True, dTimeSpan, delCallback)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			' LogError runs only when FilterNativeException returns True. Any other exception
 			' propagates to the calling script.
@@ -238,7 +238,7 @@ Public Class OmniPilot
 			mdelSubscribeOnEvery(False, dTimeSpan, delCallback)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -295,7 +295,7 @@ Public Class OmniPilot
 			mdelSubscribeOnTime(True, dTime, delCallback)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -339,7 +339,7 @@ Public Class OmniPilot
 			mdelSubscribeOnTime(False, dTime, delCallback)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -371,7 +371,7 @@ Public Class OmniPilot
 			mdelSubscribeOnTime(True, dTime, delCallback)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -399,7 +399,7 @@ Public Class OmniPilot
 			mdelSubscribeOnTime(False, dTime, delCallback)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -433,7 +433,7 @@ Public Class OmniPilot
 			mdelSubscribeOnNewSignal(True, delCallback)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -461,7 +461,7 @@ Public Class OmniPilot
 			mdelSubscribeOnNewSignal(False, delCallback)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -497,7 +497,7 @@ Public Class OmniPilot
 			mdelSubscribeOnOrder(True, delCallback, _enumOrderEventType._OrderExecuted)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -525,7 +525,7 @@ Public Class OmniPilot
 			mdelSubscribeOnOrder(False, delCallback, _enumOrderEventType._OrderExecuted)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -555,7 +555,7 @@ Public Class OmniPilot
 			mdelSubscribeOnOrder(True, delCallback, _enumOrderEventType._OrderSubmitted)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -583,7 +583,7 @@ Public Class OmniPilot
 			mdelSubscribeOnOrder(False, delCallback, _enumOrderEventType._OrderSubmitted)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -612,7 +612,7 @@ Public Class OmniPilot
 			mdelSubscribeOnAlert(True, delCallback)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -640,7 +640,7 @@ Public Class OmniPilot
 			mdelSubscribeOnAlert(False, delCallback)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -674,7 +674,7 @@ Public Class OmniPilot
 			mdelSubscribeOnBroker(True, delCallback, _enumBrokerEventType._BrokerConnected)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -702,7 +702,7 @@ Public Class OmniPilot
 			mdelSubscribeOnBroker(False, delCallback, _enumBrokerEventType._BrokerConnected)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -731,7 +731,7 @@ Public Class OmniPilot
 			mdelSubscribeOnBroker(True, delCallback, _enumBrokerEventType._BrokerDisconnected)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -759,7 +759,7 @@ Public Class OmniPilot
 			mdelSubscribeOnBroker(False, delCallback, _enumBrokerEventType._BrokerDisconnected)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -791,7 +791,7 @@ Public Class OmniPilot
 			mdelSubscribeOnPosition(True, delCallback, _enumPositionEventType._PositionAdded)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -820,7 +820,7 @@ Public Class OmniPilot
 			mdelSubscribeOnPosition(False, delCallback, _enumPositionEventType._PositionAdded)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -851,7 +851,7 @@ Public Class OmniPilot
 			mdelSubscribeOnPosition(True, delCallback, _enumPositionEventType._PositionRemoved)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 
@@ -880,7 +880,7 @@ Public Class OmniPilot
 			mdelSubscribeOnPosition(False, delCallback, _enumPositionEventType._PositionRemoved)
 
 		Catch ex As Exception When _
-		modOTError.FilterNativeException(Marshal.GetExceptionPointers, strNativeErrorInfo)
+		modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfo)
 
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeErrorInfo, False)
 

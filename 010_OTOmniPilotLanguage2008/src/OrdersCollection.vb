@@ -42,7 +42,7 @@ Implements IEnumerable
 
                 Return mcolOrders.Count()
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
                 ' Only exceptions the native filter accepts are caught and logged here. The getter
                 ' then falls through and returns 0, while all other exceptions propagate to the
                 ' caller.
@@ -66,7 +66,7 @@ Implements IEnumerable
                 ' "AAPL;".
                 Return mcolOrders.ContainsKey(Key(sSymbol, sCountry))
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
             End Try
 
@@ -87,7 +87,7 @@ Implements IEnumerable
                     Return mcolOrders.ContainsKey(Key(oSymbol.Symbol, oSymbol.Country))
                 End If
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
             End Try
 
@@ -108,7 +108,7 @@ Implements IEnumerable
                 Return CType(mcolOrders(Key(oSymbol.Symbol, oSymbol.Country)), OrderObject)
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -123,7 +123,7 @@ Implements IEnumerable
             ' returns Nothing.
             Return CType(mcolOrders(Key(sSymbol, sCountry)), OrderObject)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -137,7 +137,7 @@ Implements IEnumerable
             ' invalidates the enumerator.
             Return mcolOrders.Values.GetEnumerator
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
 

@@ -38,12 +38,12 @@ Public Class PositionsCollection : Implements IEnumerable
         Get
             Dim sERROR_PREFIX As String = String.Empty
 
-            ' The filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
+            ' The filter runs before the stack unwinds, so IntPtr.Zero still
             ' describes the throw. If the filter accepts, the error is logged and the getter
             ' falls off the end, returning 0. If it declines, the exception propagates.
             Try
                 Return mcolPositions.Count
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get
@@ -61,7 +61,7 @@ Public Class PositionsCollection : Implements IEnumerable
                 If sCountry Is Nothing Then sCountry = ""
 
                 Return mcolPositions.ContainsKey(Key(sSymbol, sCountry))
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get
@@ -79,7 +79,7 @@ Public Class PositionsCollection : Implements IEnumerable
                 End If
 
                 Return mcolPositions.ContainsKey(Key(oSymbol.Symbol, oSymbol.Country))
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get
@@ -97,7 +97,7 @@ Public Class PositionsCollection : Implements IEnumerable
             ' The non-generic SortedList indexer returns Nothing for an absent key, so an
             ' unknown position yields Nothing, not an exception.
             Return CType(mcolPositions.Item(Key(oSymbol.Symbol, oSymbol.Country)), PositionObject)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
         End Try
     End Function
@@ -108,7 +108,7 @@ Public Class PositionsCollection : Implements IEnumerable
         Try
             ' Nothing arguments join as empty text, and an absent key returns Nothing.
             Return CType(mcolPositions.Item(Key(sSymbol, sCountry)), PositionObject)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
         End Try
     End Function
@@ -120,7 +120,7 @@ Public Class PositionsCollection : Implements IEnumerable
             ' Values arrive in key order. Adding while enumerating makes the enumerator throw.
             ' A logged failure returns Nothing, which For Each cannot iterate.
             Return mcolPositions.Values.GetEnumerator
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
         End Try
     End Function

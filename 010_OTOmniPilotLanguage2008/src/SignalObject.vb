@@ -39,7 +39,7 @@ Public Class SignalObject
             ' still valid. When the filter declines, the exception propagates.
             Try
                 Return msStrategy
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get
@@ -51,7 +51,7 @@ Public Class SignalObject
 
             Try
                 Return msProfile
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get
@@ -63,7 +63,7 @@ Public Class SignalObject
 
             Try
                 Return mnPreviousSignal
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get
@@ -75,7 +75,7 @@ Public Class SignalObject
 
             Try
                 Return mnPreviousAdv
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get
@@ -88,7 +88,7 @@ Public Class SignalObject
 
             Try
                 Return mnCurrentSignal
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get
@@ -100,7 +100,7 @@ Public Class SignalObject
 
             Try
                 Return mnCurrentAdv
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get
@@ -115,7 +115,7 @@ Public Class SignalObject
                 ' such as 40000. The error is then logged and TimeFrame returns Nothing.
                 Dim oPeriod As New CPeriod(mnPeriodicity, CShort(mnCompression))
                 Return oPeriod.DescriptionTL
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get
@@ -131,7 +131,7 @@ Public Class SignalObject
 
             Try
                 Return mnPeriodicity
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get
@@ -145,7 +145,7 @@ Public Class SignalObject
                 ' The enum widens to Integer, so scripts get the same number as _Periodicity
                 ' without needing the enum type.
                 Return mnPeriodicity
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get
@@ -159,7 +159,7 @@ Public Class SignalObject
                 ' The value is returned as a full Integer with no narrowing. It can therefore
                 ' report values that TimeFrame cannot convert to Short.
                 Return mnCompression
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_PREFIX)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sERROR_PREFIX)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_PREFIX, False)
             End Try
         End Get

@@ -52,7 +52,7 @@ Public Class ToDoList
                 Application.DoEvents()
             End While
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -87,7 +87,7 @@ Public Class ToDoList
                 Application.DoEvents()
             End While
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -120,7 +120,7 @@ Public Class ToDoList
                 Application.DoEvents()
             End While
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -153,7 +153,7 @@ Public Class ToDoList
                 Application.DoEvents()
             End While
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -189,7 +189,7 @@ Public Class ToDoList
             End While
 
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -223,7 +223,7 @@ Public Class ToDoList
                 Thread.Sleep(100)
             End While
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -257,7 +257,7 @@ Public Class ToDoList
                 Application.DoEvents()
             End While
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -287,7 +287,7 @@ Public Class ToDoList
                 Application.DoEvents()
             End While
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -346,7 +346,7 @@ Public Class ToDoList
                 Application.DoEvents()
             End While
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeExceptionInfo, False)
         End Try
     End Sub

@@ -55,7 +55,7 @@ Public Class TradeplanObject
                     Return ""
                 End If
                 Return moTradeplan.Symbol
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -72,7 +72,7 @@ Public Class TradeplanObject
                     Return ""
                 End If
                 Return moTradeplan.Country
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -89,7 +89,7 @@ Public Class TradeplanObject
                     Return ""
                 End If
                 Return moTradeplan.Exchange
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -121,7 +121,7 @@ Public Class TradeplanObject
                 ' Sign is dropped so the count is never negative. For example, InitialQuantity
                 ' -100 gives 100. Direction has to be read from IsLong or IsShort.
                 Return Math.Abs(moTradeplan.InitialQuantity)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -140,7 +140,7 @@ Public Class TradeplanObject
                     Return Nothing
                 End If
                 Return moTradeplan.IsLong
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -159,7 +159,7 @@ Public Class TradeplanObject
                 ' Derived by negating IsLong, so after start exactly one of IsLong and IsShort is
                 ' True.
                 Return Not moTradeplan.IsLong
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
 
@@ -179,7 +179,7 @@ Public Class TradeplanObject
                 ' With no steps this line returns nothing, so the getter yields False. A plan with
                 ' no steps reads as not filled.
                 If (moTradeplan.Steps.Length > 0) Then Return moTradeplan.Steps(0).Completed
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -196,7 +196,7 @@ Public Class TradeplanObject
                     Return Nothing
                 End If
                 Return moTradeplan.Completed
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -215,7 +215,7 @@ Public Class TradeplanObject
                     Return #1/1/1970#
                 End If
                 Return moTradeplan.StartDate
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -234,7 +234,7 @@ Public Class TradeplanObject
                 ' Entry date is the completion date of the first step. This indexes Steps(0)
                 ' directly and expects at least one step.
                 Return moTradeplan.Steps(0).CompletedDate
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -253,7 +253,7 @@ Public Class TradeplanObject
                 ' Narrowed to Single, so prices with more significant digits than Single holds are
                 ' rounded.
                 Return CSng(moTradeplan.InitialOrderLevel)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -273,7 +273,7 @@ Public Class TradeplanObject
                 ' Returns the held position object as is. It is not looked up from the trade plan
                 ' on each call.
                 Return moPosition
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -286,7 +286,7 @@ Public Class TradeplanObject
             'Call method
             Try
                 Return moTradeplan.TradePlanBase
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -301,7 +301,7 @@ Public Class TradeplanObject
                 ' Counts conditions of the current step, not the first one. This matches the state
                 ' the level getters read.
                 Return moTradeplan.Steps(moTradeplan.CurrentStep).NumConditions
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -338,7 +338,7 @@ Public Class TradeplanObject
                 Else
                     Return 0.0F
                 End If
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -368,7 +368,7 @@ Public Class TradeplanObject
                 Else
                     Return 0.0F
                 End If
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -404,7 +404,7 @@ Public Class TradeplanObject
                 Else
                     Return 0.0F
                 End If
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -441,7 +441,7 @@ Public Class TradeplanObject
                 Else
                     Return 0.0F
                 End If
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)
             End Try
         End Get
@@ -504,7 +504,7 @@ Public Class TradeplanObject
                       StartDate & ", " & _
                       ""
             Return l_sDump
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), l_sResult)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, l_sResult)
             ' Same filter as the getters. If the exception is accepted, the function returns
             ' Nothing instead of a dump string.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & l_sResult, False)

@@ -45,7 +45,7 @@ Public Class TradeplansCollection
             Try
                 Return mcolTradeplans.Count
 
-            Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack) = True
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
                 ' After logging, the getter falls through and returns 0.
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
@@ -70,7 +70,7 @@ Public Class TradeplansCollection
 
                 Return mcolTradeplans.ContainsKey(Key(sSymbol, sCountry))
 
-            Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack) = True
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
         End Get
@@ -93,7 +93,7 @@ Public Class TradeplansCollection
 
                 Return mcolTradeplans.ContainsKey(Key(oSymbol.Symbol, oSymbol.Country))
 
-            Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack) = True
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
         End Get
@@ -117,7 +117,7 @@ Public Class TradeplansCollection
             ' The non-generic SortedList indexer returns Nothing for a missing key, so an absent
             ' plan yields Nothing rather than an error.
             Return CType(mcolTradeplans(Key(oSymbol.Symbol, oSymbol.Country)), TradeplanObject)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack) = True
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
         End Try
     End Function
@@ -134,7 +134,7 @@ Public Class TradeplansCollection
 
         Try
             Return CType(mcolTradeplans(Key(sSymbol, sCountry)), TradeplanObject)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack) = True
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
         End Try
     End Function
@@ -147,7 +147,7 @@ Public Class TradeplansCollection
             ' Enumerates plans in key order, not insertion order.
             Return mcolTradeplans.Values.GetEnumerator()
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack) = True
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
         End Try
     End Function

@@ -33,7 +33,7 @@ Imports System.Diagnostics
         Dim bIsError As Boolean
         Dim bIsStopped As Boolean
 
-        ' The When filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
+        ' The When filter runs before the stack unwinds, so IntPtr.Zero still
         ' sees the fault; exceptions the filter rejects pass on to the caller.
         Try
 
@@ -62,7 +62,7 @@ Imports System.Diagnostics
             Call _LogActionOP(AlbeTix.modLocalize.TL("_HangOT: OT should now be in a hung state."), _CMisc.enuLogImportance.enuInformation)
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
             ' Inside a Catch, VB sets Err from the caught exception, so Err.Number and
             ' Err.Description match ex.
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
@@ -89,7 +89,7 @@ Imports System.Diagnostics
 
             goSignalWatch.CloseProfile()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
         End Try
@@ -121,7 +121,7 @@ Imports System.Diagnostics
             goSignalWatch.SubscribeAnalyzeNotification(New _CTest, "_CTest")
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
         End Try
@@ -139,7 +139,7 @@ Imports System.Diagnostics
             Try
                 Name = "NSOmniPilotLanguage._CTest"
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
             End Try
@@ -156,7 +156,7 @@ Imports System.Diagnostics
 
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNI)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)
 
         End Try

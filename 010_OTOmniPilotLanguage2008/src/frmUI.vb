@@ -36,7 +36,7 @@ Partial Public Class frmUI
             oControl.Location = New Point(nLeft, nTop)
             oControl.Size = New Size(nWidth, nHeight)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Sub
@@ -55,7 +55,7 @@ Partial Public Class frmUI
 
             Return AddLabel(Me, nLeft, nTop, nWidth, sText)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -81,7 +81,7 @@ Partial Public Class frmUI
             nTop += 22
             AddLabel = oLbl
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -100,7 +100,7 @@ Partial Public Class frmUI
 
             Return AddTextBox(Me, nLeft, nTop, nWidth, sText)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -126,7 +126,7 @@ Partial Public Class frmUI
             nTop += 22
             AddTextBox = oTxt
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -146,7 +146,7 @@ Partial Public Class frmUI
 
             Return AddCheckBox(Me, nLeft, nTop, nWidth, sText, bChecked)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -174,7 +174,7 @@ Partial Public Class frmUI
             nTop += 22
             AddCheckBox = oChk
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -194,7 +194,7 @@ Partial Public Class frmUI
 
             Return AddRadioButton(Me, nLeft, nTop, nWidth, sText, bChecked)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -222,7 +222,7 @@ Partial Public Class frmUI
             nTop += 22
             AddRadioButton = oRadio
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -273,7 +273,7 @@ Partial Public Class frmUI
 
             Return AddHelpButton(Me, nLeft, nTop, nWidth, nHeight, sHelpID)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -300,7 +300,7 @@ Partial Public Class frmUI
             AddHandler oBtn.Click, AddressOf HelpClicked
             AddHelpButton = oBtn
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -320,7 +320,7 @@ Partial Public Class frmUI
 
             Return AddComboBox(Me, nLeft, nTop, nWidth, asList, sText)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -349,7 +349,7 @@ Partial Public Class frmUI
             nTop += 22
             AddComboBox = oCbo
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -369,7 +369,7 @@ Partial Public Class frmUI
 
             Return AddCheckedListBox(Me, nLeft, nTop, nWidth, asList, sText)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -399,7 +399,7 @@ Partial Public Class frmUI
             nTop += oCbo.Height
             AddCheckedListBox = oCbo
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -418,7 +418,7 @@ Partial Public Class frmUI
 
             Return AddDateTimePicker(Me, nLeft, nTop, nWidth, dDate)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -445,7 +445,7 @@ Partial Public Class frmUI
             nTop += 22
             AddDateTimePicker = oDate
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -464,7 +464,7 @@ Partial Public Class frmUI
 
             Return AddTab(Me, nLeft, nTop, nWidth, nHeight)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -488,7 +488,7 @@ Partial Public Class frmUI
             oTab.Size = New System.Drawing.Size(nWidth, nHeight)
             AddTab = oTab
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -508,7 +508,7 @@ Partial Public Class frmUI
             oTabPage.Text = sText
             AddTabPage = oTabPage
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -529,7 +529,7 @@ Partial Public Class frmUI
 
             Return AddLabelTextBox(Me, nLblLeft, nTxtLeft, nTop, nTxtWidth, sLabelText, sTextboxText)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -551,7 +551,7 @@ Partial Public Class frmUI
             AddLabel(oParent, nLblLeft, (nTop), nTxtLeft - nLblLeft - 4, sLabelText)
             AddLabelTextBox = AddTextBox(oParent, nTxtLeft, nTop, nTxtWidth, sTextboxText)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -573,7 +573,7 @@ Partial Public Class frmUI
 
             Return AddLabelComboBox(Me, nLblLeft, nCmbLeft, nTop, nCmbWidth, sLabelText, asList, sText)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -596,7 +596,7 @@ Partial Public Class frmUI
             AddLabel(oParent, nLblLeft, (nTop), nCmbLeft - nLblLeft - 4, sLabelText)
             AddLabelComboBox = AddComboBox(oParent, nCmbLeft, nTop, nCmbWidth, asList, sText)
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
     End Function
@@ -612,7 +612,7 @@ Partial Public Class frmUI
 
             DisplayTopic(Me, AppPath() & "\OmniPilot_Help.chm", CStr(oBtn.Tag))
 
-        Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, True)
         End Try
     End Sub

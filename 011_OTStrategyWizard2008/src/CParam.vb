@@ -36,7 +36,7 @@ Public Class CParam
                Array.Copy(asParam, 1, sDummy, 0, UBound(asParam))
 			FullName = String.Join("\", sDummy)
 
-           Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
            End Try
 		
@@ -64,7 +64,7 @@ Public Class CParam
                    ShortName = ""
                End If
 
-           Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
            End Try
 		
@@ -94,7 +94,7 @@ Public Class CParam
 
                Clone = oTemp
 
-           Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
            End Try
 
@@ -123,7 +123,7 @@ Public Class CParam
                    NumSteps = Fix(0.00001 + (fMax - fMin) / fIncrement)
                End If
 
-           Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
            End Try
 
@@ -150,7 +150,7 @@ Public Class CParam
                nMultiplier = oIni.LoadData(sSection, sItemPrefix & " Multiplier", nMultiplier)
                fValue = oIni.LoadData(sSection, sItemPrefix & " Value", fValue)
 
-           Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
            End Try
 
@@ -176,7 +176,7 @@ Public Class CParam
                oIni.SaveData(sSection, sItemPrefix & " Multiplier", nMultiplier)
                oIni.SaveData(sSection, sItemPrefix & " Value", fValue)
 
-           Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
            End Try
 

@@ -24,7 +24,7 @@ Public Class CStrategyFinderLib
 
                AlbeTix.modOTError.InitError(sPath, sLogFileName)
 
-           Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
            End Try
 
@@ -39,7 +39,7 @@ Public Class CStrategyFinderLib
 
                ErrorOccurred = AlbeTix.modOTError.ErrorOccurred()
 
-           Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
            End Try
 
@@ -61,7 +61,7 @@ Public Class CStrategyFinderLib
                'This method will be used for testing if a bug is resolved or not.
                Err.Raise(IIf(bErrorHasBeenSolved, AlbeTix.enuError.err_Resume_Queue_Processing, AlbeTix.enuErrorNoInternals.ERR_TEST_ERROR_HANDLING_NOT_SOLVED), scSource, "Testing error handling")
 
-           Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
            End Try
 
@@ -77,7 +77,7 @@ Public Class CStrategyFinderLib
 
                AlbeTix.modOTError.AddFilterException(sExceptionTypeName)
 
-           Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
            End Try
 
@@ -97,7 +97,7 @@ Public Class CStrategyFinderLib
 
                AlbeTix.modOTError.AddFilterException(sExceptionTypeName, nErrorNr)
 
-           Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
            End Try
 
@@ -120,7 +120,7 @@ Public Class CStrategyFinderLib
                fsfForm.ShowDialog()
 
 
-           Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
            End Try
 

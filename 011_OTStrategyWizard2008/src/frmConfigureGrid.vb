@@ -19,7 +19,7 @@ Public Class frmConfigureGrid
             Next
 
 
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
         End Try
     End Sub
@@ -35,7 +35,7 @@ Public Class frmConfigureGrid
         Try
             GetValue = clbColumns.CheckedItems.Contains(sName)
 
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCurrentError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
         End Try
     End Function

@@ -814,7 +814,7 @@ Partial Public Class CPaperClient
                 End If
                 goProcess.ProcessMajor = "Done."
             End Try
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 

@@ -97,7 +97,7 @@ Partial Public Class CPaperClient
 
             End If
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             ' This is reached only when FilterNativeException returned True. The filter runs
             ' before the stack unwinds, which is why GetExceptionPointers and sNativeInfo can
             ' be read there. Any other exception propagates to the caller.
@@ -146,7 +146,7 @@ Partial Public Class CPaperClient
 
             End If
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             ' This uses the same filtered logging as every handler in this class.
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
@@ -260,7 +260,7 @@ Partial Public Class CPaperClient
 
             End If
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -287,7 +287,7 @@ Partial Public Class CPaperClient
                 CancelOrder(oOrder.OrderNumber, sError)
             Next
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -339,7 +339,7 @@ Partial Public Class CPaperClient
                 End If
             End If
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -394,7 +394,7 @@ Partial Public Class CPaperClient
 
             End If
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -422,7 +422,7 @@ Partial Public Class CPaperClient
                 CancelOrder(sOrderNumber, sError)
             End If
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -450,7 +450,7 @@ Partial Public Class CPaperClient
                 moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.OrderDeleted, oOrder)
             End If
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -541,7 +541,7 @@ Partial Public Class CPaperClient
             ' Clean Up
             dNewPosition = Nothing
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -658,7 +658,7 @@ Partial Public Class CPaperClient
             ' Clean Up
             dEditPosition = Nothing
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -677,7 +677,7 @@ Partial Public Class CPaperClient
             ' trade client in the event there is one, etc.
             ClosePosition(sAccountName, sSymbol, sCountry, sExchange, nSymbolType, True, sError)
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -699,7 +699,7 @@ Partial Public Class CPaperClient
                 ClosePosition(oPosition.AccountName, oPosition.Symbol, oPosition.Country, oPosition.Exchange, oPosition.SymbolType, False, sError)
             Next
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -717,7 +717,7 @@ Partial Public Class CPaperClient
             ' Close all the positions in this account
             CloseAllPositionsInAccount(sAccountName, sError)
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -734,7 +734,7 @@ Partial Public Class CPaperClient
             ' call, with bHistorical True.
             AddPosition(oPosition, True, True)
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -757,7 +757,7 @@ Partial Public Class CPaperClient
                 End If
             End If
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -803,7 +803,7 @@ Partial Public Class CPaperClient
             ' and is now adding it back in.
             AddPosition(oPosition, True, bHistorical)
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -820,7 +820,7 @@ Partial Public Class CPaperClient
             ' compression.
             moOTUtility.ReplaceChart(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression)
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 
@@ -854,7 +854,7 @@ Partial Public Class CPaperClient
                 End If
             End With
 
-        Catch e As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo) = True
+        Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo) = True
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeInfo, True)
         End Try
 

@@ -281,7 +281,7 @@ Public Class AccountData
                 Me.InitVars()
             End If
 
-        Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+        Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
             ' Reached only when FilterNativeException returned True; any other exception
             ' propagates to the caller. lstrError is appended after the managed stack trace.
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, True)
@@ -612,7 +612,7 @@ Public Class AccountData
                     RaiseEvent AccountsRowChanged(Me, New AccountsRowChangeEvent(CType(e.Row, AccountsRow), e.Action))
                 End If
 
-            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, True)
             End Try
 
@@ -630,7 +630,7 @@ Public Class AccountData
                     RaiseEvent AccountsRowChanging(Me, New AccountsRowChangeEvent(CType(e.Row, AccountsRow), e.Action))
                 End If
 
-            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, True)
             End Try
 
@@ -646,7 +646,7 @@ Public Class AccountData
                     RaiseEvent AccountsRowDeleted(Me, New AccountsRowChangeEvent(CType(e.Row, AccountsRow), e.Action))
                 End If
 
-            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, True)
             End Try
 
@@ -664,7 +664,7 @@ Public Class AccountData
                     RaiseEvent AccountsRowDeleting(Me, New AccountsRowChangeEvent(CType(e.Row, AccountsRow), e.Action))
                 End If
 
-            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, True)
             End Try
 
@@ -945,7 +945,7 @@ Public Class AccountData
                     RaiseEvent TransactionsRowChanged(Me, New TransactionsRowChangeEvent(CType(e.Row, TransactionsRow), e.Action))
                 End If
 
-            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, True)
             End Try
 
@@ -961,7 +961,7 @@ Public Class AccountData
                     RaiseEvent TransactionsRowChanging(Me, New TransactionsRowChangeEvent(CType(e.Row, TransactionsRow), e.Action))
                 End If
 
-            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, True)
             End Try
 
@@ -977,7 +977,7 @@ Public Class AccountData
                     RaiseEvent TransactionsRowDeleted(Me, New TransactionsRowChangeEvent(CType(e.Row, TransactionsRow), e.Action))
                 End If
 
-            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, True)
             End Try
 
@@ -993,7 +993,7 @@ Public Class AccountData
                     RaiseEvent TransactionsRowDeleting(Me, New TransactionsRowChangeEvent(CType(e.Row, TransactionsRow), e.Action))
                 End If
 
-            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+            Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
                 AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, True)
             End Try
 
@@ -1412,7 +1412,7 @@ Public Class AccountData
                 Try
                     Return Me.eventRow
 
-                Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+                Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
                     AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, False)
                 End Try
 
@@ -1427,7 +1427,7 @@ Public Class AccountData
                 Try
                     Return Me.eventAction
 
-                Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+                Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
                     AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, False)
                 End Try
 
@@ -1461,7 +1461,7 @@ Public Class AccountData
                 Try
                     Return Me.eventRow
 
-                Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+                Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
                     AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, False)
                 End Try
 
@@ -1476,7 +1476,7 @@ Public Class AccountData
                 Try
                     Return Me.eventAction
 
-                Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lstrError) = True)
+                Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, lstrError) = True)
                     AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & lstrError, False)
                 End Try
 

@@ -75,7 +75,7 @@ Public Class COrders
             maoOrderData = Nothing
             System.GC.SuppressFinalize(Me)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & _
                 vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -94,7 +94,7 @@ Public Class COrders
 
             SymbolFilterTable = SYMBOLS_FILTER_TABLE
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & _
                vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -119,7 +119,7 @@ Public Class COrders
 
             moSymbolMgr.SetSymbolInfo(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & _
                 vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -140,7 +140,7 @@ Public Class COrders
             mtSettings = tSettings
             InitializeDB(sStrategyName)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & _
                 vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -190,7 +190,7 @@ Public Class COrders
 
             InitializeDB = True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & _
                 vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -212,7 +212,7 @@ Public Class COrders
             oOrderData = ConvertOrders(oDP, aoOrders, tStats, tSettings)
             SaveOrderData(oOrderData)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & _
                 vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -352,7 +352,7 @@ Public Class COrders
             End If
             Return oOrderData
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
@@ -413,7 +413,7 @@ Public Class COrders
             If (maoOrderData.Length <> nCount) Then ReDim Preserve maoOrderData(nCount - 1)
 
             oRSOrder.Close()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & _
                 vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -451,7 +451,7 @@ Public Class COrders
 
             oRSOrder.Close()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -476,7 +476,7 @@ Public Class COrders
 
             maoOrderData(maoOrderData.Length - 1) = tOrderData
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -499,7 +499,7 @@ Public Class COrders
             oOrders.DeleteAllOrders()
             oOrders.Dispose()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -526,7 +526,7 @@ Public Class COrders
                 goDBResults.Execute("DROP TABLE [" & msTableName & "]")
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -558,7 +558,7 @@ Public Class COrders
 
             goDBResults.Execute(sQuery)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -580,7 +580,7 @@ Public Class COrders
 
             moSymbolMgr.DeleteSymbolsNotInFL(sProfileDBPath)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -598,7 +598,7 @@ Public Class COrders
 
             moSymbolMgr.DeleteSymbolsByFilter(sProfilePath, sOmniDataDBPath, sKeepFilter, bStaticList)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -628,7 +628,7 @@ Public Class COrders
             sQuery = "DELETE [" & SQLFixup(sTableName) & "].* FROM [" & SQLFixup(sTableName) & "] LEFT JOIN " & sFilter & " ON [" & sTableName & "].[SymbolIndex]=" & sFilter & ".[SymbolIndex] WHERE " & sFilter & ".[SymbolIndex] IS NULL"
             goDBResults.Execute(sQuery)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -681,7 +681,7 @@ Public Class COrders
                     Next
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -708,7 +708,7 @@ Public Class COrders
 
             If Not TableExists(goDBResults, msTableName) Then CreateOrdersTable(msTableName)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -747,7 +747,7 @@ Public Class COrders
 
             Return aoOrderData
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -782,7 +782,7 @@ Public Class COrders
 
             Return aoOrderData
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -814,7 +814,7 @@ Public Class COrders
 
             Return aoOrderData
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -835,7 +835,7 @@ Public Class COrders
 
                 Return mbBTFilterDisabled
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -858,7 +858,7 @@ Public Class COrders
 
                 Return maoOrderData
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -928,7 +928,7 @@ Public Class COrders
 
             goGlobals.gdbProfile.Execute(sQuery)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -960,7 +960,7 @@ Public Class COrders
 
             Return sFilter
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1038,7 +1038,7 @@ Public Class COrders
             End If
             Return sFilter
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1088,7 +1088,7 @@ Public Class COrders
 
             StandardDeviation = CSng(System.Math.Sqrt(dTotal / (nCount - 1)))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1140,7 +1140,7 @@ Public Class COrders
             dPart2 = (3 * (nCount - 1) ^ 2) / ((nCount - 2) * (nCount - 3))
             Kurtosis = dPart1 - dPart2
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1180,7 +1180,7 @@ Public Class COrders
 
             Return nCount
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1202,7 +1202,7 @@ Public Class COrders
 
             Return moSymbolMgr.GetOrderSymbols(nPeriodicity, nCompression, msTableName, SYMBOLS_FILTER_TABLE)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1226,7 +1226,7 @@ Public Class COrders
             aoOrderData = FilterOrderData(sSymbol, bBackTest, nOrderType, False, 0)
             If Not aoOrderData Is Nothing Then Return aoOrderData.Length
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1257,7 +1257,7 @@ Public Class COrders
                 Return aoOrderData(0).nNumBarsPerYear
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1289,7 +1289,7 @@ Public Class COrders
             End If
             Return nCount
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1321,7 +1321,7 @@ Public Class COrders
 
             Return nCount
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1353,7 +1353,7 @@ Public Class COrders
 
             Return nCount
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1377,7 +1377,7 @@ Public Class COrders
                 Return mtSettings.nLenFT / nNumBarsPerYear
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1414,7 +1414,7 @@ Public Class COrders
             End If
             Return nCount
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1441,7 +1441,7 @@ Public Class COrders
             If (nTrades > 0) Then fHitRate = CSng(nProfitableTrades / nTrades)
             Return fHitRate * 100
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1482,7 +1482,7 @@ Public Class COrders
             If nCount > 0 Then fAverageNet = fTotalNet / nCount
             Return fAverageNet
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1527,7 +1527,7 @@ Public Class COrders
             If oCol.Count > 0 Then fAverageNet = fTotalNet / oCol.Count
             Return fAverageNet
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1568,7 +1568,7 @@ Public Class COrders
             If nCount > 0 Then fAverageNet = fTotalNet / nCount
             Return fAverageNet
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1608,7 +1608,7 @@ Public Class COrders
             If nCount > 0 Then fAverageLength = CSng(nTotalLength / nCount)
             Return fAverageLength
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1657,7 +1657,7 @@ Public Class COrders
             If nBars Then fAverageAPR = fTotalAPR / nBars
             Return fAverageAPR
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1693,7 +1693,7 @@ Public Class COrders
 
             Return MakePercent(fAnnualizedGm)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1727,7 +1727,7 @@ Public Class COrders
 
             Return MakePercent(fAnnualizedGm)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1759,7 +1759,7 @@ Public Class COrders
 
             Return MakePercent(fAnnualizedGm)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1791,7 +1791,7 @@ Public Class COrders
 
             Return MakePercent(fAnnualizedGm)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1816,7 +1816,7 @@ Public Class COrders
 
             Return fBestAlpha
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1841,7 +1841,7 @@ Public Class COrders
 
             Return fBestAlpha
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1887,7 +1887,7 @@ Public Class COrders
 
             Return fAverage
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1923,7 +1923,7 @@ Public Class COrders
             End If
             Return nLongest
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1960,7 +1960,7 @@ Public Class COrders
             End If
             Return nShortest
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1997,7 +1997,7 @@ Public Class COrders
 
             Return nCount
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2033,7 +2033,7 @@ Public Class COrders
             End If
             Return nTotalLength
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2074,7 +2074,7 @@ Public Class COrders
             If nCount > 0 Then fAverage = fTotal / nCount
             Return fAverage
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2112,7 +2112,7 @@ Public Class COrders
 
             Return fHighest
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2151,7 +2151,7 @@ Public Class COrders
 
             Return fLowest
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2195,7 +2195,7 @@ Public Class COrders
 
             Return nMaxConsecutive
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2235,7 +2235,7 @@ Public Class COrders
             If nCount > 0 Then fAverage = fTotal / nCount
             Return fAverage
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2273,7 +2273,7 @@ Public Class COrders
 
             Return fHighest
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2312,7 +2312,7 @@ Public Class COrders
 
             Return fLowest
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2356,7 +2356,7 @@ Public Class COrders
 
             Return nMaxConsecutive
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2396,7 +2396,7 @@ Public Class COrders
             If nCount > 0 Then fAverage = fTotalWDD / nCount
             Return fAverage
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2433,7 +2433,7 @@ Public Class COrders
 
             Return fWorst
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2460,7 +2460,7 @@ Public Class COrders
             If nPeriodLength > 0 Then fPercent = CSng((nTradeLength / nPeriodLength) * 100)
             Return fPercent
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2497,7 +2497,7 @@ Public Class COrders
 
             Return fLargest
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2538,7 +2538,7 @@ Public Class COrders
             If nCount > 0 Then fAverage = fTotal / nCount
             Return fAverage
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2757,7 +2757,7 @@ Public Class COrders
 
             Return fResult
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
             Return Nothing
 
@@ -2793,7 +2793,7 @@ Public Class COrders
 
             Return fLargestInvestment
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2821,7 +2821,7 @@ Public Class COrders
                 Return CalculateProfitPercent(oOrder.aoOrderTradePlan, nSymbolType, dPriceFactor, dMargin, bNet)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2853,7 +2853,7 @@ Public Class COrders
             'Profit percent of trade based on margin rather than stock cost
             Return CalculateProfit(aoOrderTradePlan, nSymbolType, dPriceFactor, bNet, True) / CSng(dMargin)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2880,7 +2880,7 @@ Public Class COrders
             End If
             Return CalculateProfitPercentUnWeighted(oOrder, oOrder.aoOrderTradePlan, nSymbolType, dPriceFactor, bNet)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -2911,7 +2911,7 @@ Public Class COrders
             'Profit percent of trade based on margin rather than stock cost
             Return CalculateProfit(aoOrderTradePlan, nSymbolType, dPriceFactor, bNet, False) / CSng(oOrder.fMargin)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -3392,7 +3392,7 @@ Public Class COrders
 
             Try
                 Me.tBTStats = tStats
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
             End Try
@@ -3498,7 +3498,7 @@ Public Class COrders
 
                 Return oNew
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
             End Try
@@ -3517,7 +3517,7 @@ Public Class COrders
                     If aoOrderTradePlan Is Nothing OrElse aoOrderTradePlan.Length <= 0 Then Return True
                     Return aoOrderTradePlan(0).fQuantity > 0
 
-                Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+                Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                     LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
                 End Try
@@ -3534,7 +3534,7 @@ Public Class COrders
                     If aoOrderTradePlan Is Nothing OrElse aoOrderTradePlan.Length <= 0 Then Return 0.0#
                     Return aoOrderTradePlan(0).fPrice
 
-                Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+                Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                     LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
                 End Try
@@ -3554,7 +3554,7 @@ Public Class COrders
                     If aoOrderTradePlan Is Nothing OrElse aoOrderTradePlan.Length <= 0 Then Return 0.0#
                     Return aoOrderTradePlan(aoOrderTradePlan.Length - 1).fPrice
 
-                Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+                Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                     LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
                 End Try
@@ -3570,7 +3570,7 @@ Public Class COrders
 
                 Return COrders.CalculateProfit(aoOrderTradePlan, nSymbolType, dPriceFactor, False, True)
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
             End Try
@@ -3584,7 +3584,7 @@ Public Class COrders
 
                 Return COrders.CalculateProfit(aoOrderTradePlan, nSymbolType, dPriceFactor, True, True)
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
             End Try
@@ -3598,7 +3598,7 @@ Public Class COrders
 
                 Return COrders.CalculateProfitPercent(aoOrderTradePlan, nSymbolType, dPriceFactor, dMargin, False) * 100.0!
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
             End Try
@@ -3613,7 +3613,7 @@ Public Class COrders
 
                 Return COrders.CalculateProfitPercent(aoOrderTradePlan, nSymbolType, dPriceFactor, dMargin, True) * 100.0!
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -3648,7 +3648,7 @@ Public Class COrders
 
                 Return tProfit.fPctNet
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -3671,7 +3671,7 @@ Public Class COrders
                 If nBarsInTrade = 0 Then nBarsInTrade = 1
                 Return nBarsInTrade
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
             End Try
@@ -3697,7 +3697,7 @@ Public Class COrders
                 Dim fReturnValue As Single = (PctNetProfit(nSymbolType, dPriceFactor) / fExposure) * nNumBarsPerYear
                 Return fReturnValue
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
             End Try
@@ -3733,7 +3733,7 @@ Public Class COrders
                     Exposure = Exposure + Math.Abs(fPosition) * nBarsInTrade
                 Next
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
             End Try
@@ -3755,7 +3755,7 @@ Public Class COrders
                     Comissions += aoOrderTradePlan(i).fCommissions
                 Next
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 
             End Try
@@ -3772,7 +3772,7 @@ Public Class COrders
 
                 Return COrders.LargestInvestment(aoOrderTradePlan, True)
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -3787,7 +3787,7 @@ Public Class COrders
             Try
                 Return COrders.WDD(Me, Me.fHighestHigh, Me.fLowestLow)
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -3803,7 +3803,7 @@ Public Class COrders
 
                 Return COrders.Efficiency(Me, Me.fHighestHigh, Me.fLowestLow)
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -3819,7 +3819,7 @@ Public Class COrders
 
                 Return COrders.UnrealizedGain(Me, Me.fHighestHigh, Me.fLowestLow)
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)

@@ -17,7 +17,7 @@ Public Class CSimulationFixedDollarAmount
             ' PositionUnit reports this value in dollars. If the filter passes an exception, it is
             ' logged and 0 is returned.
             CalculateInvestment = ParameterValue(0)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
         End Try
 		
@@ -29,7 +29,7 @@ Public Class CSimulationFixedDollarAmount
 
             Try
                 PositionUnit = enuPositionUnit.UNIT_DOLLARS
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
             End Try
 			

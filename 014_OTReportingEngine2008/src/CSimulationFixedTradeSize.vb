@@ -14,7 +14,7 @@ Public Class CSimulationFixedTradeSize
 
         Try
             CalculateInvestment = ParameterValue(0)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
         End Try
 		
@@ -28,7 +28,7 @@ Public Class CSimulationFixedTradeSize
                 ' Because of this unit, callers read the value from CalculateInvestment as a
                 ' contract count, not dollars.
                 PositionUnit = enuPositionUnit.UNIT_CONTRACTS
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
             End Try
 			

@@ -24,7 +24,7 @@ Public Class CSimulationNNPercentOfEquity
             ' 1% to 5%, nADV 3000 gives 3%, which is 3000 on equity 100000.
             CalculateInvestment = (oEquityRunDetails.dCurrentEquity / 100) * (ParameterValue(1) + ((oEquityOrder.nADV - ParameterValue(0)) / (ParameterValue(2) - ParameterValue(0)) * (ParameterValue(3) - ParameterValue(1))))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
         End Try
 		
@@ -36,7 +36,7 @@ Public Class CSimulationNNPercentOfEquity
 
             Try
                 PositionUnit = enuPositionUnit.UNIT_DOLLARS
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
             End Try
 			

@@ -23,7 +23,7 @@ Public Class CSimulationNNTradeSize
             ' 5000, 1 to 10 contracts, nADV 2000 gives 1 + CInt(2.25) = 3.
             CalculateInvestment = ParameterValue(1) + CInt((oEquityOrder.nADV - ParameterValue(0)) / (ParameterValue(2) - ParameterValue(0)) * (ParameterValue(3) - ParameterValue(1)))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
         End Try
 		
@@ -35,7 +35,7 @@ Public Class CSimulationNNTradeSize
 
             Try
                 PositionUnit = enuPositionUnit.UNIT_CONTRACTS
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
             End Try
 			

@@ -15,7 +15,7 @@ Public Class CSimulationPercentOfEquity
             ' Parameter 0 is a whole percent: 2 on equity 50000 gives 1000 dollars. Negative
             ' equity gives a negative amount.
             CalculateInvestment = oEquityRunDetails.dCurrentEquity * (ParameterValue(0) / 100)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
         End Try
 		
@@ -27,7 +27,7 @@ Public Class CSimulationPercentOfEquity
 
             Try
                 PositionUnit = enuPositionUnit.UNIT_DOLLARS
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
             End Try
 			

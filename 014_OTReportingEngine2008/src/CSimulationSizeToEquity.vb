@@ -43,7 +43,7 @@ Public Class CSimulationSizeToEquity
                 CalculateInvestment = dblBaseTrade
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
         End Try
 		
@@ -55,7 +55,7 @@ Public Class CSimulationSizeToEquity
 
             Try
                 PositionUnit = enuPositionUnit.UNIT_CONTRACTS
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
             End Try
 			
@@ -71,7 +71,7 @@ Public Class CSimulationSizeToEquity
 
             Try
                 GetIncrementThreshold = mafParamValue(1)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
             End Try
 		End Get
@@ -83,7 +83,7 @@ Public Class CSimulationSizeToEquity
 
             Try
                 GetPositionIncrement = mafParamValue(2)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, False)
             End Try
 		End Get

@@ -226,7 +226,7 @@ Partial Public Class PositionData
 			If (e.Action = Global.System.ComponentModel.CollectionChangeAction.Remove) Then
 				Me.InitVars
 			End If
-		Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+		Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
 			LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, True)
 		End Try
 	End Sub
@@ -628,7 +628,7 @@ Partial Public Class PositionData
 				If (Not (Me.PositionsRowChangedEvent) Is Nothing) Then
 					RaiseEvent PositionsRowChanged(Me, New PositionsRowChangeEvent(CType(e.Row,PositionsRow), e.Action))
 				End If
-			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
 				LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, True)
 			End Try
 		End Sub
@@ -641,7 +641,7 @@ Partial Public Class PositionData
 				If (Not (Me.PositionsRowChangingEvent) Is Nothing) Then
 					RaiseEvent PositionsRowChanging(Me, New PositionsRowChangeEvent(CType(e.Row,PositionsRow), e.Action))
 				End If
-			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
 				LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, True)
 			End Try
 		End Sub
@@ -654,7 +654,7 @@ Partial Public Class PositionData
 				If (Not (Me.PositionsRowDeletedEvent) Is Nothing) Then
 					RaiseEvent PositionsRowDeleted(Me, New PositionsRowChangeEvent(CType(e.Row,PositionsRow), e.Action))
 				End If
-			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
 				LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, True)
 			End Try
 		End Sub
@@ -667,7 +667,7 @@ Partial Public Class PositionData
 				If (Not (Me.PositionsRowDeletingEvent) Is Nothing) Then
 					RaiseEvent PositionsRowDeleting(Me, New PositionsRowChangeEvent(CType(e.Row,PositionsRow), e.Action))
 				End If
-			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
 				LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, True)
 			End Try
 		End Sub
@@ -990,7 +990,7 @@ Partial Public Class PositionData
 				If (Not (Me.TransactionsRowChangedEvent) Is Nothing) Then
 					RaiseEvent TransactionsRowChanged(Me, New TransactionsRowChangeEvent(CType(e.Row,TransactionsRow), e.Action))
 				End If
-			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
 				LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, True)
 			End Try
 		End Sub
@@ -1003,7 +1003,7 @@ Partial Public Class PositionData
 				If (Not (Me.TransactionsRowChangingEvent) Is Nothing) Then
 					RaiseEvent TransactionsRowChanging(Me, New TransactionsRowChangeEvent(CType(e.Row,TransactionsRow), e.Action))
 				End If
-			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
 				LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, True)
 			End Try
 		End Sub
@@ -1016,7 +1016,7 @@ Partial Public Class PositionData
 				If (Not (Me.TransactionsRowDeletedEvent) Is Nothing) Then
 					RaiseEvent TransactionsRowDeleted(Me, New TransactionsRowChangeEvent(CType(e.Row,TransactionsRow), e.Action))
 				End If
-			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
 				LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, True)
 			End Try
 		End Sub
@@ -1029,7 +1029,7 @@ Partial Public Class PositionData
 				If (Not (Me.TransactionsRowDeletingEvent) Is Nothing) Then
 					RaiseEvent TransactionsRowDeleting(Me, New TransactionsRowChangeEvent(CType(e.Row,TransactionsRow), e.Action))
 				End If
-			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+			Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
 				LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, True)
 			End Try
 		End Sub
@@ -1697,7 +1697,7 @@ Partial Public Class PositionData
                 Try
                     Return Me.eventRow
 
-                Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+                Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
                     LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, False)
                 End Try
 
@@ -1712,7 +1712,7 @@ Partial Public Class PositionData
                 Try
                     Return Me.eventAction
 
-                Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+                Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
                     LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, False)
                 End Try
 
@@ -1745,7 +1745,7 @@ Partial Public Class PositionData
 
                 Try
                     Return Me.eventRow
-                Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+                Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
                     LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, False)
                 End Try
 
@@ -1759,7 +1759,7 @@ Partial Public Class PositionData
 
                 Try
                     Return Me.eventAction
-                Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strError)
+                Catch Excep As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strError)
                     LogError(Excep, Err.Number, Err.Description, Excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbcrlf & strError, False)
                 End Try
             End Get

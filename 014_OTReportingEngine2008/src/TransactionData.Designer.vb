@@ -194,7 +194,7 @@ Partial Public Class TransactionData
             If (e.Action = Global.System.ComponentModel.CollectionChangeAction.Remove) Then
                 Me.InitVars
             End If
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strErrorDetail)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strErrorDetail)
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strErrorDetail, True)
         End Try
     End Sub
@@ -544,7 +544,7 @@ Partial Public Class TransactionData
                 If (Not (Me.TransactionsRowChangedEvent) Is Nothing) Then
                     RaiseEvent TransactionsRowChanged(Me, New TransactionsRowChangeEvent(CType(e.Row,TransactionsRow), e.Action))
                 End If
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strErrorDetail)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strErrorDetail)
                 Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strErrorDetail, True)
             End Try
         End Sub
@@ -557,7 +557,7 @@ Partial Public Class TransactionData
                 If (Not (Me.TransactionsRowChangingEvent) Is Nothing) Then
                     RaiseEvent TransactionsRowChanging(Me, New TransactionsRowChangeEvent(CType(e.Row,TransactionsRow), e.Action))
                 End If
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strErrorDetail)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strErrorDetail)
                 Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strErrorDetail, True)
             End Try
         End Sub
@@ -570,7 +570,7 @@ Partial Public Class TransactionData
                 If (Not (Me.TransactionsRowDeletedEvent) Is Nothing) Then
                     RaiseEvent TransactionsRowDeleted(Me, New TransactionsRowChangeEvent(CType(e.Row,TransactionsRow), e.Action))
                 End If
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strErrorDetail)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strErrorDetail)
                 Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strErrorDetail, True)
             End Try
         End Sub
@@ -583,7 +583,7 @@ Partial Public Class TransactionData
                 If (Not (Me.TransactionsRowDeletingEvent) Is Nothing) Then
                     RaiseEvent TransactionsRowDeleting(Me, New TransactionsRowChangeEvent(CType(e.Row,TransactionsRow), e.Action))
                 End If
-            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strErrorDetail)
+            Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strErrorDetail)
                 Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strErrorDetail, True)
             End Try
         End Sub
@@ -1004,7 +1004,7 @@ Partial Public Class TransactionData
                 Dim strErrorDetail As String = String.Empty
                 Try
                     Return Me.eventRow
-                Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strErrorDetail)
+                Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strErrorDetail)
                     Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strErrorDetail, False)
                 End Try
             End Get
@@ -1016,7 +1016,7 @@ Partial Public Class TransactionData
                 Dim strErrorDetail As String = String.Empty
                 Try
                     Return Me.eventAction
-                Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strErrorDetail)
+                Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, strErrorDetail)
                     Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strErrorDetail, False)
                 End Try
             End Get

@@ -67,7 +67,7 @@ Friend Class frmSymbolReport
 			oIni.Dispose()
 			goMouse.Done()
 			
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHiddenError) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHiddenError) = True
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sHiddenError, True)
 		End Try
 	End Sub
@@ -94,7 +94,7 @@ Friend Class frmSymbolReport
 			
 			oIni.Dispose()
 			
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHiddenError) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHiddenError) = True
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sHiddenError, True)
 		End Try
 	End Sub
@@ -126,7 +126,7 @@ Friend Class frmSymbolReport
 			
 			goMouse.Done()
 			
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHiddenError) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHiddenError) = True
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sHiddenError, True)
 		End Try
 	End Sub

@@ -124,7 +124,7 @@ Public Class CAccount
             Dim sStack As String = String.Empty
             Try
                 Return mdOpeningBalance
-            Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+            Catch excep As Exception When FilterNativeException(IntPtr.Zero, sStack)
                 LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
                          "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
             End Try
@@ -239,7 +239,7 @@ Public Class CAccount
             Dim sStack As String = String.Empty
             Try
                 Return mnTaxType
-            Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+            Catch excep As Exception When FilterNativeException(IntPtr.Zero, sStack)
                 LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
                          "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
             End Try
@@ -385,7 +385,7 @@ Public Class CAccount
             Dim sStack As String = String.Empty
             Try
                 Return mbPermedForOptions
-            Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+            Catch excep As Exception When FilterNativeException(IntPtr.Zero, sStack)
                 LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
                          "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
             End Try
@@ -633,7 +633,7 @@ Public Class CAccount
             nDiff = oAccount.Loaded.CompareTo(mbLoaded)
 
             Return nDiff
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
                      "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
@@ -801,7 +801,7 @@ Public Class CAccount
                 .dAmount = dAmount
                 .sMemo = sMemo
             End With
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
                      "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
@@ -826,7 +826,7 @@ Public Class CAccount
             ' An upper bound of Length - 2 drops the last slot, which now holds a duplicate: 4
             ' entries become bounds 0 to 2. A single entry shrinks to a zero-length array.
             ReDim Preserve matTransactions(matTransactions.Length - 2)
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
                      "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try

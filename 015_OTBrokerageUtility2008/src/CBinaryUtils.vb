@@ -30,7 +30,7 @@ Partial Public Class CBinaryUtils
 
             If Not anBytes Is Nothing Then Return anBytes.Length
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             ' The filter runs before the stack unwinds, which is why GetExceptionPointers can
             ' still be read there. Exceptions the filter rejects propagate to the caller instead
             ' of being logged.
@@ -62,7 +62,7 @@ Partial Public Class CBinaryUtils
                 oBin.Close()
             End If
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -86,7 +86,7 @@ Partial Public Class CBinaryUtils
                 oBin.Close()
             End If
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -113,7 +113,7 @@ Partial Public Class CBinaryUtils
                 Return Nothing
             End If
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -171,7 +171,7 @@ Partial Public Class CBinaryUtils
 
             Return oOrder
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -202,7 +202,7 @@ Partial Public Class CBinaryUtils
 
             If Not anBytes Is Nothing Then Return anBytes.Length
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -226,7 +226,7 @@ Partial Public Class CBinaryUtils
                 oBin.Close()
             End If
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -247,7 +247,7 @@ Partial Public Class CBinaryUtils
                 oBin.Close()
             End If
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -275,7 +275,7 @@ Partial Public Class CBinaryUtils
                 Return Nothing
             End If
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -347,7 +347,7 @@ Partial Public Class CBinaryUtils
 
             Return oPosition
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -378,7 +378,7 @@ Partial Public Class CBinaryUtils
 
             If Not anBytes Is Nothing Then Return anBytes.Length
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -404,7 +404,7 @@ Partial Public Class CBinaryUtils
                 oBin.Close()
             End If
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -432,7 +432,7 @@ Partial Public Class CBinaryUtils
                 Return Nothing
             End If
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -527,7 +527,7 @@ Partial Public Class CBinaryUtils
 
             Return oAccount
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -552,7 +552,7 @@ Partial Public Class CBinaryUtils
             ' ReadChars with the same encoding as the writer.
             oBin.Write(CByte(sString.Length))
             oBin.Write(sString.ToCharArray)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -568,7 +568,7 @@ Partial Public Class CBinaryUtils
             ' ReadChars consumes as many bytes as the encoding needs for nLength characters. This
             ' keeps multi-byte characters aligned with the count written by StringToBinary.
             StringFromBinary = New String(oBin.ReadChars(nLength))
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 

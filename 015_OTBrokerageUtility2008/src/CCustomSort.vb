@@ -34,7 +34,7 @@ Public Class CCustomSort
          moSortUp = Nothing
          moSortDown = Nothing
          System.GC.SuppressFinalize(Me)
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
 
@@ -70,7 +70,7 @@ Public Class CCustomSort
             sSort = sSort & "DESC"
          End If
          GetSort = sSort
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
 
@@ -118,7 +118,7 @@ Public Class CCustomSort
                oColumn.HeadingStyle.ForegroundImage = Nothing
             End If
          Next
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
 

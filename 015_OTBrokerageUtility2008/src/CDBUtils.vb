@@ -36,7 +36,7 @@ Public Class CDBUtils
       Try
          OTDBPath = OTUtility2008.modAppUtils.AppPath & "\OT.otd"
 
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
 
@@ -54,7 +54,7 @@ Public Class CDBUtils
       Try
          BrokerageDBPath = OTUtility2008.modAppUtils.AppPath & "\Brokerage\Brokerage.otd"
 
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
 
@@ -73,7 +73,7 @@ Public Class CDBUtils
          ' The profile name is inserted unchanged, so "Default" gives
          ' AppPath\Profiles\Default.otp.
          ProfileDBPath = OTUtility2008.modAppUtils.AppPath & "\Profiles\" & sProfile & ".otp"
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
 
@@ -90,7 +90,7 @@ Public Class CDBUtils
       Try
          INITableName = "INI"
 
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
 
@@ -115,7 +115,7 @@ Public Class CDBUtils
          Next
          TableExists = bFinished
 
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
 
@@ -155,7 +155,7 @@ Public Class CDBUtils
          ' returned reader and the memory stream under it.
          oReader = New System.IO.BinaryReader(oStream)
          ReadBinaryData = oReader
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
 
@@ -191,7 +191,7 @@ Public Class CDBUtils
                 oField.AppendChunk(aBuf)
             End While
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
         End Try
 
@@ -226,7 +226,7 @@ Public Class CDBUtils
 
          oGrid.Splits(0).DisplayColumns(sSortColumnName).DataColumn.SortDirection = nDir
 
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
    End Sub
@@ -250,7 +250,7 @@ Public Class CDBUtils
          ' Kind is Unspecified whatever the input's Kind was.
          dTmp = New DateTime(dDate.Year, dDate.Month, dDate.Day, dDate.Hour, dDate.Minute, dDate.Second)
          CleanDate = dTmp
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
 

@@ -28,7 +28,7 @@ Public Class CFormUtils
 
 		Try
 			SetParentWindow = SetWindowLong(nChildHandle, GWW_HWNDPARENT, nParentHandle)
-		Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+		Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 		End Try
 
@@ -62,7 +62,7 @@ Public Class CFormUtils
 			' Disposed only after the box closes, since the form owns the box.
 			oForm.Dispose()
 			TopMostMessageBox = nResult
-		Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+		Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 		End Try
 	End Function

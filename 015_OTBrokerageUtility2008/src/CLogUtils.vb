@@ -60,7 +60,7 @@ Public Class CLogUtils
             mnFrequency = CType(oINI.LoadData(INI_SECTION_SETTINGS, INI_ITEM_FREQUENCY, enuLogFrequency.enuNormal), enuLogFrequency)
          End If
 
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
    End Sub
@@ -88,7 +88,7 @@ Public Class CLogUtils
             If moLogLock.IsWriterLockHeld Then moLogLock.ReleaseWriterLock()
          End Try
 
-      Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+      Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
       End Try
    End Sub
@@ -146,7 +146,7 @@ Public Class CLogUtils
 			' Windows name tunneling from carrying over the old file's creation time.
 			oFileInfoSrc.CreationTime = Now
 
-		Catch ex As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+		Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sError)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
 		End Try
 	End Sub

@@ -114,7 +114,7 @@ Public Class CNotificationManager
             mcolOrderNotificationNotify = Nothing
 
             GC.SuppressFinalize(Me)
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -135,7 +135,7 @@ Public Class CNotificationManager
             If mcolOrderNotify.Contains(sBroker) Then mcolOrderNotify.Remove(sBroker)
             If mcolPositionNotify.Contains(sBroker) Then mcolPositionNotify.Remove(sBroker)
             If mcolOrderNotificationNotify.Contains(sBroker) Then mcolOrderNotificationNotify.Remove(sBroker)
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -168,7 +168,7 @@ Public Class CNotificationManager
                 ' SortedList.Add throws if the handle is already a key in this broker's list.
                 .Add(sHandle, oNotify)
             End With
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -197,7 +197,7 @@ Public Class CNotificationManager
                 ' no subscribers.
                 If oBrokerEventsSink.Contains(sHandle) Then oBrokerEventsSink.Remove(sHandle)
             End If
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -221,7 +221,7 @@ Public Class CNotificationManager
 
                 .Add(sHandle, oNotify)
             End With
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -240,7 +240,7 @@ Public Class CNotificationManager
 
                 If oAccountEventsSink.Contains(sHandle) Then oAccountEventsSink.Remove(sHandle)
             End If
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -264,7 +264,7 @@ Public Class CNotificationManager
 
                 .Add(sHandle, oNotify)
             End With
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -284,7 +284,7 @@ Public Class CNotificationManager
                 If oOrderEventsSink.Contains(sHandle) Then oOrderEventsSink.Remove(sHandle)
             End If
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -308,7 +308,7 @@ Public Class CNotificationManager
 
                 .Add(sHandle, oNotify)
             End With
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -328,7 +328,7 @@ Public Class CNotificationManager
                 If oOrderEventsSink.Contains(sHandle) Then oOrderEventsSink.Remove(sHandle)
             End If
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -352,7 +352,7 @@ Public Class CNotificationManager
 
                 .Add(sHandle, oNotify)
             End With
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -372,7 +372,7 @@ Public Class CNotificationManager
                 If oPositionEventsSink.Contains(sHandle) Then oPositionEventsSink.Remove(sHandle)
             End If
 
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -418,7 +418,7 @@ Public Class CNotificationManager
                         oIBrokerEventsNotify.QuotesOnLogon(sAccountName, bSucceeded)
                 End Select
             Next
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -453,7 +453,7 @@ Public Class CNotificationManager
                         oIAccountEventsNotify.AccountChanged(oAccount)
                 End Select
             Next
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -496,7 +496,7 @@ Public Class CNotificationManager
                         oIOrderEventsNotify.OrderReplaceRejected(oOrder)
                 End Select
             Next
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -531,7 +531,7 @@ Public Class CNotificationManager
                         oIOrderNotificationEventsNotify.OrderNotificationSubmitted(oOrder)
                 End Select
             Next
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try
@@ -568,7 +568,7 @@ Public Class CNotificationManager
                         oIPositionEventsNotify.PositionUpdated(oPosition)
                 End Select
             Next
-        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sETFunctionRecoverySerialization)
+        Catch e As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sETFunctionRecoverySerialization)
             'If we receive a native/unhandled exception at this point we want to log it and do our best to return normally
             AlbeTix.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETFunctionRecoverySerialization, False)
         End Try

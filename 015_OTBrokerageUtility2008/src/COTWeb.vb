@@ -27,7 +27,7 @@ Public Class COTWeb
             ' This runs only after the inner object's Dispose returns, so it is skipped if that
             ' call throws.
             System.GC.SuppressFinalize(Me)
-        Catch exThis As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exThis As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -41,7 +41,7 @@ Public Class COTWeb
             If moOTWeb IsNot Nothing Then
                 moOTWeb.SetTradeType(nCustNum, bAutomatic)
             End If
-        Catch exThis As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exThis As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -55,7 +55,7 @@ Public Class COTWeb
             If moOTWeb IsNot Nothing Then
                 moOTWeb.SetOrderExecution(dOrderDate, nCustNum, sBroker, sAccount)
             End If
-        Catch exThis As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exThis As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -70,7 +70,7 @@ Public Class COTWeb
                 ' Every argument except the customer number is a fixed test value.
                 moOTWeb.SendEMail(nCustNum, "tester@mail.example", "Test", "support@vendor.example", "TestUser", "Hello!", "This is a test message.", True)
             End If
-        Catch exThis As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exThis As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub

@@ -86,9 +86,9 @@ Public Class COrder
 
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             ' Only exceptions that FilterNativeException accepts reach this line. The filter runs
-            ' before the stack unwinds, which is why Marshal.GetExceptionPointers can still read
+            ' before the stack unwinds, which is why IntPtr.Zero can still read
             ' the native exception details.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sError, False)
         End Try
@@ -262,7 +262,7 @@ Public Class COrder
             Return nResult
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             ' After an accepted exception is logged, execution leaves the Try block without a
             ' Return, so the function returns 0, the same value as equal orders.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sError, False)

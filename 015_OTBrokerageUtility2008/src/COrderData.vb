@@ -57,7 +57,7 @@ Public Class COrderData
                moBrokerageDB = Nothing
                GC.SuppressFinalize(Me)
 
-           Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sProc)
+           Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
                ' Reached only when FilterNativeException returns True; otherwise the exception
                ' propagates to the caller. GetExceptionPointers is read inside the filter because
                ' the exception context exists only before the stack unwinds.
@@ -98,7 +98,7 @@ Public Class COrderData
                'Create a unique order number for the given date/route
                sNum = iNextNum & "-" & dDate.Month & dDate.Day & dDate.Year & "-" & sRoute
 
-           Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sProc)
+           Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
                AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, False)
            End Try
 
@@ -143,7 +143,7 @@ Public Class COrderData
                oRS.Close()
                oRS = Nothing
 
-           Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sProc)
+           Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
                AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, False)
            End Try
        End Sub
@@ -178,7 +178,7 @@ Public Class COrderData
                oRS.Close()
                oRS = Nothing
 
-           Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sProc)
+           Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
                AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, False)
            End Try
        End Sub
@@ -212,7 +212,7 @@ Public Class COrderData
                oRS.Close()
                oRS = Nothing
 
-           Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sProc)
+           Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
                AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, False)
            End Try
        End Sub
@@ -248,7 +248,7 @@ Public Class COrderData
                oRS.Close()
                oRS = Nothing
 
-           Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sProc)
+           Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
                AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, False)
            End Try
        End Sub
@@ -276,7 +276,7 @@ Public Class COrderData
                    InsertOpen(oOrder, bConfirmation)
                End If
 
-           Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sProc)
+           Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
                AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, False)
            End Try
        End Sub
@@ -296,7 +296,7 @@ Public Class COrderData
                    UpdateOpen(oOrder, bConfirmation)
                End If
 
-           Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sProc)
+           Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
                AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, False)
            End Try
        End Sub
@@ -320,7 +320,7 @@ Public Class COrderData
                    RemoveOpen(oOrder, bConfirmation)
                End If
 
-           Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sProc)
+           Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
                AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, False)
            End Try
        End Sub
@@ -366,7 +366,7 @@ Public Class COrderData
                    .Execute()
                End With
 
-           Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sProc)
+           Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
                AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, False)
            End Try
        End Sub
@@ -396,7 +396,7 @@ Public Class COrderData
                oQD.Parameters("parBrokerage").Value = msBroker
                oQD.Execute()
 
-           Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sProc)
+           Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
                AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, False)
            End Try
        End Sub
@@ -425,7 +425,7 @@ Public Class COrderData
                oQD.Parameters("parDatePrior").Value = DateFormatToUS(dDatePrior)
                oQD.Execute()
 
-           Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sProc)
+           Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
                AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, False)
            End Try
        End Sub

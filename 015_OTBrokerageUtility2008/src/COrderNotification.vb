@@ -125,7 +125,7 @@ Public Class COrderNotification
 				' Reaching this point means every compared field was equal, so nCompare is 0.
 				CompareTo = nCompare
 			End If
-		Catch oExcept As System.Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oExcept As System.Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 

@@ -34,7 +34,7 @@ Public Class COrderTranslation
                 mcolOrderTranslations.Add(sKey, tBrokerOrder)
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
         End Try
     End Sub
@@ -57,7 +57,7 @@ Public Class COrderTranslation
                 nBrokerTIF = tBrokerOrder.nBrokerTIF
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
         End Try
     End Sub
@@ -68,7 +68,7 @@ Public Class COrderTranslation
         Try
             mcolOrderTranslations.Clear()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
         End Try
     End Sub

@@ -27,7 +27,7 @@ Public Class COrderUtils
 
       Try
         DefaultQuantity = 100
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
       End Try
     End Get
@@ -42,7 +42,7 @@ Public Class COrderUtils
 
       Try
         DefaultATRPeriods = 14
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
       End Try
     End Get
@@ -54,7 +54,7 @@ Public Class COrderUtils
 
       Try
         DefaultQuantityPercent = 100
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
       End Try
     End Get
@@ -69,7 +69,7 @@ Public Class COrderUtils
 
       Try
         DefaultRoute = "Default"
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
       End Try
     End Get
@@ -84,7 +84,7 @@ Public Class COrderUtils
                       nOrderType = enuOrderType.otMarketOnOpen Or _
                       nOrderType = enuOrderType.otMarketTrail Or _
                       nOrderType = enuOrderType.otMarketTTO
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -106,7 +106,7 @@ Public Class COrderUtils
                      nOrderType = enuOrderType.otStopLimit Or _
                      IsDiscretionaryOrder(nOrderType) Or _
                      IsReserveOrder(nOrderType)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -121,7 +121,7 @@ Public Class COrderUtils
                    nOrderType = enuOrderType.otStopTTO Or _
                    nOrderType = enuOrderType.otReserveTTO Or _
                    nOrderType = enuOrderType.otTTO
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -134,7 +134,7 @@ Public Class COrderUtils
       IsStopOrder = nOrderType = enuOrderType.otStopLimit Or _
                 nOrderType = enuOrderType.otStopMarket Or _
                 nOrderType = enuOrderType.otStopTTO
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -146,7 +146,7 @@ Public Class COrderUtils
     Try
       IsDiscretionaryOrder = nOrderType = enuOrderType.otDiscretionaryOrder Or _
                              nOrderType = enuOrderType.otReserveDiscretionary
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -159,7 +159,7 @@ Public Class COrderUtils
       IsReserveOrder = nOrderType = enuOrderType.otReserveOrder Or _
                        nOrderType = enuOrderType.otReserveDiscretionary Or _
                        nOrderType = enuOrderType.otReserveTTO
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -173,7 +173,7 @@ Public Class COrderUtils
 
     Try
       IsTrailingOrder = nOrderType = enuOrderType.otTrailingStop
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -185,7 +185,7 @@ Public Class COrderUtils
     Try
       SupportsTimeTrigger = nOrderType = enuOrderType.otLimitOrder Or _
                             nOrderType = enuOrderType.otMarketOrder
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -203,7 +203,7 @@ Public Class COrderUtils
                      nOrderType = enuOrderType.otStopMarket Or _
                      nOrderType = enuOrderType.otTrailingStop Or _
                      nOrderType = enuOrderType.otStopLimit
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -215,7 +215,7 @@ Public Class COrderUtils
     Try
       IsVirtualDependentAllowed = nOrderType = enuOrderType.otLimitOrder Or _
                                   nOrderType = enuOrderType.otStopMarket
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -236,7 +236,7 @@ Public Class COrderUtils
           Exit Function
         End If
       End If
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -258,7 +258,7 @@ Public Class COrderUtils
         Case Else
           OrderActionToString = ""
       End Select
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -334,7 +334,7 @@ Public Class COrderUtils
         Case Else
           OrderTypeToString = ""
       End Select
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -362,7 +362,7 @@ Public Class COrderUtils
         Case Else
           OrderTIFToString = ""
       End Select
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -438,7 +438,7 @@ Public Class COrderUtils
         Case Else
           OrderAbbreviation = ""
       End Select
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -476,7 +476,7 @@ Public Class COrderUtils
         Case Else
           OrderEventToString = ""
       End Select
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -514,7 +514,7 @@ Public Class COrderUtils
         Case Else
           OffsetDirectionToString = ""
       End Select
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -538,7 +538,7 @@ Public Class COrderUtils
         Case Else
           OffsetUnitToString = ""
       End Select
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -616,7 +616,7 @@ Public Class COrderUtils
       ' gives an offset of 0.03, so the order is replaced. A new stop of 50.004 rounds to 0.00 and
       ' is not.
       ReplaceOrder = CompareDoubles(dOffset, dTickSize, 0.00001) >= 0
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
   End Function
@@ -689,7 +689,7 @@ Public Class COrderUtils
           CType(oCondition, ITradePlanOrder).TrailOffset = COrderUtils.CalculateOffset(oDP, nRec, CType(oCondition, ITradePlanOrder).TrailOffsetDirection, CType(oCondition, ITradePlanOrder).TrailOffsetUnit, CType(oCondition, ITradePlanOrder).ATRPeriods, dOrderLevel, dLevel, oDP.TickSize, bRoundToTick)
 
       End Select
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -768,7 +768,7 @@ Public Class COrderUtils
       End Select
 
       CalculateOffset = dOffset
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description & vbCrLf & CStr(nRec) & vbCrLf & CStr(nDirection), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -814,7 +814,7 @@ Public Class COrderUtils
         Case enuOffsetDirection.otAboveOpen
           CalculateATROffset = (dLevel - dBasis) / dATR
       End Select
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
   End Function
@@ -855,7 +855,7 @@ Public Class COrderUtils
         Case enuOffsetDirection.otAboveOpen
           CalculatePercentOffset = (dLevel - dBasis) / dBasis * 100
       End Select
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -896,7 +896,7 @@ Public Class COrderUtils
         Case enuOffsetDirection.otAboveOpen
           CalculatePointsOffset = dLevel - dBasis
       End Select
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -964,7 +964,7 @@ Public Class COrderUtils
           tOrderDetails.dTrailOffset = COrderUtils.RoundPrice(Math.Abs(oDP.Close(nCalcRec) - dPrice), oDP.TickSize)
         End If
       End With
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -1043,7 +1043,7 @@ Public Class COrderUtils
       Else
         GetPriceFromOffset = dPrice
       End If
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -1063,7 +1063,7 @@ Public Class COrderUtils
         ' quotient outside the Int32 range raises OverflowException.
         RoundPrice = CInt(dLevel / dTickSize) * dTickSize
       End If
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -1086,7 +1086,7 @@ Public Class COrderUtils
       End If
 
       FindRecordByDate = nRec
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description & vbCrLf & CStr(dDate), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -1134,7 +1134,7 @@ Public Class COrderUtils
       Next
 
       GetBaseOrderSupport = oOrderSupport
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -1285,7 +1285,7 @@ Public Class COrderUtils
       End Select
 
       GetFillPrice = dPrice
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 
@@ -1348,7 +1348,7 @@ Public Class COrderUtils
       fFulcrumLevel = fM * (lCalcTBO - lTBO1) + fPrice1
 
       CalculateFulcrumLevel = True
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sExceptionInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
     End Try
 

@@ -54,7 +54,7 @@ Public Class CPositionData
 
             GC.SuppressFinalize(Me)
 
-        Catch exThis As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
+        Catch exThis As Exception When FilterNativeException(IntPtr.Zero, sNative)
 
             LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
 
@@ -112,7 +112,7 @@ Public Class CPositionData
             rsRecords.Close()
             rsRecords = Nothing
 
-        Catch exThis As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
+        Catch exThis As Exception When FilterNativeException(IntPtr.Zero, sNative)
 
             ' The When filter runs before the stack unwinds, so the native exception details can
             ' still be captured. Only exceptions the filter accepts are logged and swallowed; any
@@ -161,7 +161,7 @@ Public Class CPositionData
             rsRecords.Close()
             rsRecords = Nothing
 
-        Catch exThis As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
+        Catch exThis As Exception When FilterNativeException(IntPtr.Zero, sNative)
 
             LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
 
@@ -183,7 +183,7 @@ Public Class CPositionData
                 InsertOpenPosition(oPosition)
             End If
 
-        Catch exThis As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
+        Catch exThis As Exception When FilterNativeException(IntPtr.Zero, sNative)
 
             ' Errors from the insert are logged here and not raised, so the caller sees no
             ' failure.
@@ -207,7 +207,7 @@ Public Class CPositionData
                 UpdateOpenPosition(oPosition)
             End If
 
-        Catch exThis As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
+        Catch exThis As Exception When FilterNativeException(IntPtr.Zero, sNative)
 
             LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
 
@@ -229,7 +229,7 @@ Public Class CPositionData
                 RemoveOpenPosition(oPosition)
             End If
 
-        Catch exThis As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
+        Catch exThis As Exception When FilterNativeException(IntPtr.Zero, sNative)
 
             LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
 
@@ -263,7 +263,7 @@ Public Class CPositionData
             qdDelete.Parameters("parAccountName").Value = sAccountName
             qdDelete.Execute()
 
-        Catch exThis As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
+        Catch exThis As Exception When FilterNativeException(IntPtr.Zero, sNative)
 
             LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
 
@@ -293,7 +293,7 @@ Public Class CPositionData
             qdDelete.Parameters("parBrokerage").Value = msBroker
             qdDelete.Execute()
 
-        Catch exThis As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
+        Catch exThis As Exception When FilterNativeException(IntPtr.Zero, sNative)
 
             LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
 

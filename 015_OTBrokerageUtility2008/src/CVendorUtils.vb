@@ -53,7 +53,7 @@ Public Class CVendorUtils
 
             GC.SuppressFinalize(Me)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrDesc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
         End Try
     End Sub
@@ -123,7 +123,7 @@ Public Class CVendorUtils
                 VendorSymbol = sOTSymbol
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrDesc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
         End Try
     End Function
@@ -180,7 +180,7 @@ Public Class CVendorUtils
                 GalvevanSymbol = sVendorSymbol
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrDesc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
         End Try
     End Function
@@ -197,7 +197,7 @@ Public Class CVendorUtils
             ' already be set. A caught exception returns False.
             ParseForexSymbol = moTranslation.ParseForexSymbol(sGalvevanSymbol, sFirstCurrency, sSecondCurrency, sContributor, sContract)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrDesc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
         End Try
     End Function
@@ -238,7 +238,7 @@ Public Class CVendorUtils
 
             GetForexSpotForwardRateCodes = sl
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrDesc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
         End Try
     End Function
@@ -271,7 +271,7 @@ Public Class CVendorUtils
 
             GetForexContributors = sl
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrDesc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
         End Try
     End Function
@@ -287,7 +287,7 @@ Public Class CVendorUtils
             Try
                 DefaultForexSpotCode = DEFAULT_FOREX_SPOT_CODE
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrDesc)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
             End Try
         End Get
@@ -300,7 +300,7 @@ Public Class CVendorUtils
             Try
                 DefaultForexContributor = DEFAULT_FOREX_CONTRIBUTOR
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrDesc)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
             End Try
         End Get

@@ -104,7 +104,7 @@ Friend Class frmMsgBox
             Catch ex As Exception
                 LogError(ex, Err.Number, Err.Description, True)
             End Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrDesc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, True)
         End Try
 
@@ -131,7 +131,7 @@ Friend Class frmMsgBox
             Catch ex As Exception
                 LogError(ex, Err.Number, Err.Description, True)
             End Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrDesc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, True)
         End Try
 

@@ -19,7 +19,7 @@ Public Module modBrokerageUtility
         Try
             AlbeTix.InitError(sPath, sLogFileName)
 
-        Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sErrDesc)
             AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
         End Try
     End Sub
@@ -31,7 +31,7 @@ Public Module modBrokerageUtility
             ' A caught exception returns False.
             ErrorOccurred = AlbeTix.ErrorOccurred()
 
-        Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sErrDesc)
             AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
         End Try
     End Function
@@ -42,7 +42,7 @@ Public Module modBrokerageUtility
         Try
             AlbeTix.ResetError()
 
-        Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sErrDesc)
             AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
         End Try
     End Sub
@@ -53,7 +53,7 @@ Public Module modBrokerageUtility
         Try
             AlbeTix.AddFilterException(sExceptionTypeName)
 
-        Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sErrDesc)
             AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
         End Try
     End Sub
@@ -64,7 +64,7 @@ Public Module modBrokerageUtility
         Try
             AlbeTix.AddFilterException(sExceptionTypeName, nErrorNr)
 
-        Catch ex As Exception When AlbeTix.FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
+        Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sErrDesc)
             AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrDesc, False)
         End Try
     End Sub

@@ -29,7 +29,7 @@ Imports System.Runtime.InteropServices
 	Public Sub Reset()
 		
 		Dim sNatExData As String = String.Empty
-		' The When filter runs before the stack unwinds, which is why Marshal.GetExceptionPointers
+		' The When filter runs before the stack unwinds, which is why IntPtr.Zero
 		' can still reach the native exception data. Exceptions the filter rejects go on to the
 		' caller.
 		Try
@@ -43,7 +43,7 @@ Imports System.Runtime.InteropServices
 				matPatternInfo(nPower).dDate = #1/1/1970#
 			Next nPower
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNatExData)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatExData)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatExData, False)
 		End Try
 	End Sub
@@ -56,7 +56,7 @@ Imports System.Runtime.InteropServices
 			Try
 				FinalPattern = matPatternInfo(nStrength).sPattern
 				
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNatExData)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatExData)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatExData, False)
 			End Try
 		End Get
@@ -78,7 +78,7 @@ Imports System.Runtime.InteropServices
 			Try
 				FinalShortName = matPatternInfo(nStrength).sShortName
 				
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNatExData)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatExData)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatExData, False)
 			End Try
 		End Get
@@ -99,7 +99,7 @@ Imports System.Runtime.InteropServices
 			Try
 				FinalDirection = matPatternInfo(nStrength).nDirection
 				
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNatExData)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatExData)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatExData, False)
 			End Try
 		End Get
@@ -123,7 +123,7 @@ Imports System.Runtime.InteropServices
 			Try
 				FinalStrength = matPatternInfo(nStrength).nStrength
 				
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNatExData)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatExData)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatExData, False)
 			End Try
 		End Get
@@ -143,7 +143,7 @@ Imports System.Runtime.InteropServices
 			Try
 				FinalDate = matPatternInfo(nStrength).dDate
 				
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNatExData)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatExData)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatExData, False)
 			End Try
 		End Get

@@ -49,7 +49,7 @@ Friend Class ctlAccounts
 
         Try
             RaiseEvent OnAccountAdd()
-        Catch ex As Exception When AlbeTix.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, True)
         End Try
 
@@ -63,7 +63,7 @@ Friend Class ctlAccounts
             ' Edit, delete and import act on the name stored by ChangeAccount, and do nothing
             ' while it is empty. Adding an account needs no current account.
             If msAccountName.Length > 0 Then RaiseEvent OnAccountEdit(msAccountName)
-        Catch ex As Exception When AlbeTix.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, True)
         End Try
 
@@ -75,7 +75,7 @@ Friend Class ctlAccounts
 
         Try
             If msAccountName.Length > 0 Then RaiseEvent OnAccountRemove(msAccountName)
-        Catch ex As Exception When AlbeTix.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, True)
         End Try
 
@@ -87,7 +87,7 @@ Friend Class ctlAccounts
 
         Try
             If msAccountName.Length > 0 Then RaiseEvent OnAccountImport(msAccountName)
-        Catch ex As Exception When AlbeTix.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, True)
         End Try
 

@@ -69,7 +69,7 @@ Friend Class ctlOpenOrders
             cmdEditOrder.Enabled = tdbOpenOrders.SelectedRows.Count <> 0 And Not mbLiveBroker
             cmdCancelOrder.Enabled = tdbOpenOrders.SelectedRows.Count <> 0
 
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             ' Reached only when FilterNativeException returns True. Otherwise the exception goes
             ' on to the caller. A When filter runs before the stack unwinds, so the exception
@@ -98,7 +98,7 @@ Friend Class ctlOpenOrders
                 mnuOrders.Show(tdbOpenOrders, New System.Drawing.Point(e.X, e.Y))
             End If
 
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
             Err.Clear()
@@ -115,7 +115,7 @@ Friend Class ctlOpenOrders
 
             moGridOpenOrders.SelectRow(-1)
 
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
             Err.Clear()
@@ -146,7 +146,7 @@ Friend Class ctlOpenOrders
                 Case enuOrderAction.Unknown : e.CellStyle.BackColor = System.Drawing.Color.Tomato
             End Select
 
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
             Err.Clear()
@@ -187,7 +187,7 @@ Friend Class ctlOpenOrders
                 End If
             End If
 
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
             Err.Clear()
@@ -214,7 +214,7 @@ Friend Class ctlOpenOrders
                 MsgBox(TL("Select an order to cancel."), MsgBoxStyle.Information, TL("Cancel Order"))
             End If
 
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
             Err.Clear()
@@ -232,7 +232,7 @@ Friend Class ctlOpenOrders
             ' msAccountName is Nothing until ChangeAccount has run.
             RaiseEvent OnPlaceOrder(msAccountName)
 
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
             Err.Clear()
@@ -258,7 +258,7 @@ Friend Class ctlOpenOrders
                 MsgBox(TL("Select an order to edit."), MsgBoxStyle.Information, TL("Edit Order"))
             End If
 
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
             Err.Clear()
@@ -275,7 +275,7 @@ Friend Class ctlOpenOrders
 
             RaiseEvent OnCancelAllOrdersByAcct(msAccountName)
 
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
             Err.Clear()
@@ -454,7 +454,7 @@ Friend Class ctlOpenOrders
 
             End If
 
-        Catch excep As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
             Err.Clear()

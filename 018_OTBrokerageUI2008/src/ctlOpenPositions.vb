@@ -86,7 +86,7 @@ Friend Class ctlOpenPositions
                     End With
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOutput)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sOutput)
             ' The When clause runs before the stack unwinds, so the native exception pointers can
             ' still be read. Exceptions for which FilterNativeException returns False are not
             ' caught here and go on to the caller.
@@ -108,7 +108,7 @@ Friend Class ctlOpenPositions
 
                 mnuPositions.Show(tdbOpenPositions, New Point(e.X, e.Y))
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOutput)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sOutput)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOutput, True)
         End Try
     End Sub
@@ -123,7 +123,7 @@ Friend Class ctlOpenPositions
             ' pushed back to all header columns so they match the view's order.
             mdvPositions.Sort = moCustomSort.GetSort(tdbOpenPositions.Splits(0).DisplayColumns(e.ColIndex))
             moCustomSort.SetSort(tdbOpenPositions.Splits(0).DisplayColumns, mdvPositions.Sort)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOutput)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sOutput)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOutput, True)
         End Try
     End Sub
@@ -155,7 +155,7 @@ Friend Class ctlOpenPositions
                     End If
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOutput)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sOutput)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOutput, True)
         End Try
     End Sub
@@ -183,7 +183,7 @@ Friend Class ctlOpenPositions
                     e.CellStyle.ForeColor = Color.Black
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOutput)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sOutput)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOutput, True)
         End Try
     End Sub
@@ -216,7 +216,7 @@ Friend Class ctlOpenPositions
                     e.Value = datValue.Date
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOutput)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sOutput)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOutput, True)
         End Try
     End Sub
@@ -241,7 +241,7 @@ Friend Class ctlOpenPositions
                     e.CellStyle.ForeColor = Color.Black
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOutput)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sOutput)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOutput, True)
         End Try
     End Sub
@@ -254,7 +254,7 @@ Friend Class ctlOpenPositions
             ' + 8 = 99.
             tdbOPTransactions.Height = (tdbOPTransactions.CaptionHeight + tdbOPTransactions.Splits(0).Rows.Count _
                         * (tdbOPTransactions.RowHeight + 2) + tdbOPTransactions.Splits.Item(0).HScrollBar.Height + 8)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOutput)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sOutput)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOutput, True)
         End Try
     End Sub
@@ -263,7 +263,7 @@ Friend Class ctlOpenPositions
         Dim sOutput As String = String.Empty
         Try
             RaiseEvent OnOpenPosition(msAccountName, False)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOutput)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sOutput)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOutput, True)
         End Try
     End Sub
@@ -293,7 +293,7 @@ Friend Class ctlOpenPositions
             Else
                 MsgBox(TL("Select a position to edit."), MsgBoxStyle.Information, TL("Edit Position"))
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOutput)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sOutput)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOutput, True)
         End Try
     End Sub
@@ -323,7 +323,7 @@ Friend Class ctlOpenPositions
             Else
                 MsgBox(TL("Select a position to close."), MsgBoxStyle.Information, TL("Close Position"))
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOutput)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sOutput)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOutput, True)
         End Try
     End Sub
@@ -332,7 +332,7 @@ Friend Class ctlOpenPositions
         Dim sOutput As String = String.Empty
         Try
             RaiseEvent OnCloseAllPositionsByAcct(msAccountName)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOutput)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sOutput)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOutput, True)
         End Try
     End Sub

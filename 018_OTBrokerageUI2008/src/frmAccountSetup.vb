@@ -15,7 +15,7 @@ Public Class frmAccountSetup
                 Me.DialogResult = DialogResult.OK
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strStackTraceAdditional)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strStackTraceAdditional)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strStackTraceAdditional, True)
 
@@ -33,7 +33,7 @@ Public Class frmAccountSetup
 
             Me.Close()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strStackTraceAdditional)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strStackTraceAdditional)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strStackTraceAdditional, True)
 
@@ -50,7 +50,7 @@ Public Class frmAccountSetup
             If (e.KeyCode = Keys.Enter) AndAlso ValidateInput() Then _
                 Me.DialogResult = DialogResult.OK
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strStackTraceAdditional)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strStackTraceAdditional)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strStackTraceAdditional, True)
 
@@ -77,7 +77,7 @@ Public Class frmAccountSetup
             chkIncremental.Enabled = optStocksShare.Checked
             If Not optStocksShare.Checked Then chkIncremental.Checked = False
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strStackTraceAdditional)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strStackTraceAdditional)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strStackTraceAdditional, True)
 
@@ -110,7 +110,7 @@ Public Class frmAccountSetup
                     Char.IsControl(e.KeyChar) Or _
                     Char.IsPunctuation(e.KeyChar)) Then e.Handled = True
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strStackTraceAdditional)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strStackTraceAdditional)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strStackTraceAdditional, True)
 
@@ -243,7 +243,7 @@ Public Class frmAccountSetup
             ' Account".
             Me.Text = TL(CStr(IIf(mbEditing, "Edit", "Add")) & " Account")
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strStackTraceAdditional)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strStackTraceAdditional)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strStackTraceAdditional, False)
 
@@ -343,7 +343,7 @@ Public Class frmAccountSetup
 
             End With
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strStackTraceAdditional)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strStackTraceAdditional)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strStackTraceAdditional, False)
 

@@ -31,7 +31,7 @@ Public Class frmNewPosition
             Me.cmdEdit.Enabled = (Me.tdbHPTransactions.SelectedRows.Count <> 0)
             Me.cmdDelete.Enabled = (Me.tdbHPTransactions.SelectedRows.Count <> 0)
 
-        Catch exc As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStackTrace) = True
+        Catch exc As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace) = True
             ModOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, True)
         End Try
@@ -70,7 +70,7 @@ Public Class frmNewPosition
                     e.Value = CStr(dtTransDate.Date)
                 End If
             End If
-        Catch exc As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStackTrace) = True
+        Catch exc As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace) = True
             ModOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, True)
         End Try
@@ -104,7 +104,7 @@ Public Class frmNewPosition
                 End If
             End If
 
-        Catch exc As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStackTrace) = True
+        Catch exc As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace) = True
             ModOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, True)
         End Try
@@ -122,7 +122,7 @@ Public Class frmNewPosition
 
             ' Close the form.
             Me.Close()
-        Catch exc As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStackTrace) = True
+        Catch exc As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace) = True
             ModOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, True)
         End Try
@@ -146,7 +146,7 @@ Public Class frmNewPosition
                 ' Close the form.
                 Me.Close()
             End If
-        Catch exc As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStackTrace) = True
+        Catch exc As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace) = True
             ModOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, True)
         End Try
@@ -170,7 +170,7 @@ Public Class frmNewPosition
                     Me.Close()
                 End If
             End If
-        Catch exc As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStackTrace) = True
+        Catch exc As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace) = True
             ModOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, True)
         End Try
@@ -212,7 +212,7 @@ Public Class frmNewPosition
                 OrderTransactionsByDate(moPosition)
                 AddTransactions(moPosition)
             End If
-        Catch exc As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStackTrace) = True
+        Catch exc As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace) = True
             ModOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, True)
         End Try
@@ -271,7 +271,7 @@ Public Class frmNewPosition
             Else
                 MsgBox(TL("Select a transaction to edit."), MsgBoxStyle.Information, TL("Edit Transaction"))
             End If
-        Catch exc As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStackTrace) = True
+        Catch exc As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace) = True
             ModOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, True)
         End Try
@@ -307,7 +307,7 @@ Public Class frmNewPosition
                 MsgBox(TL("Select a transaction to delete."), MsgBoxStyle.Information, _
                     TL("Delete Transaction"))
             End If
-        Catch exc As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStackTrace) = True
+        Catch exc As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace) = True
             ModOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, True)
         End Try
@@ -381,7 +381,7 @@ Public Class frmNewPosition
             Else
                 InitializeCountry()
             End If
-        Catch exc As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStackTrace) = True
+        Catch exc As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace) = True
             ModOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, False)
         End Try
@@ -631,7 +631,7 @@ Public Class frmNewPosition
             End If
 
             oPosition.Memo = Me.txtMemo.Text
-        Catch exc As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStackTrace) = True
+        Catch exc As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace) = True
             ModOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, False)
         End Try
@@ -719,7 +719,7 @@ Public Class frmNewPosition
 
             Try
                 mbPaper = bPaper
-            Catch exc As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStackTrace) = True
+            Catch exc As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace) = True
                 ModOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, False)
             End Try

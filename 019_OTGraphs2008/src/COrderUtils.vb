@@ -22,7 +22,7 @@ Public Class COrderUtils
                    nOrderType = IOrder.enuOrderType.ctMarketOnOpen Or _
                    nOrderType = IOrder.enuOrderType.ctMarketTrail Or _
                    nOrderType = IOrder.enuOrderType.ctMarketTTO
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -43,7 +43,7 @@ Public Class COrderUtils
                    nOrderType = IOrder.enuOrderType.ctStopLimit Or _
                    IsDiscretionaryOrder(nOrderType) Or _
                    IsReserveOrder(nOrderType)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -59,7 +59,7 @@ Public Class COrderUtils
                    nOrderType = IOrder.enuOrderType.ctStopTTO Or _
                    nOrderType = IOrder.enuOrderType.ctReserveTTO Or _
                    nOrderType = IOrder.enuOrderType.ctTTO
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -70,7 +70,7 @@ Public Class COrderUtils
             Return nOrderType = IOrder.enuOrderType.ctStopLimit Or _
                    nOrderType = IOrder.enuOrderType.ctStopMarket Or _
                    nOrderType = IOrder.enuOrderType.ctStopTTO
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -81,7 +81,7 @@ Public Class COrderUtils
         Try
             Return nOrderType = IOrder.enuOrderType.ctDiscretionary Or _
                    nOrderType = IOrder.enuOrderType.ctDiscretionaryReserve
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -97,7 +97,7 @@ Public Class COrderUtils
             Return nOrderType = IOrder.enuOrderType.ctReserve Or _
                    nOrderType = IOrder.enuOrderType.ctDiscretionaryReserve Or _
                    nOrderType = IOrder.enuOrderType.ctReserveTTO
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -110,7 +110,7 @@ Public Class COrderUtils
         Dim vException As String = String.Empty
         Try
             Return nOrderType = IOrder.enuOrderType.ctTrailingStop
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -121,7 +121,7 @@ Public Class COrderUtils
         Try
             Return nOrderType = IOrder.enuOrderType.ctLimitOrder Or _
                    nOrderType = IOrder.enuOrderType.ctMarketOrder
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -138,7 +138,7 @@ Public Class COrderUtils
                    nOrderType = IOrder.enuOrderType.ctStopMarket Or _
                    nOrderType = IOrder.enuOrderType.ctTrailingStop Or _
                    nOrderType = IOrder.enuOrderType.ctStopLimit
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -148,7 +148,7 @@ Public Class COrderUtils
         Try
             Return nOrderType = IOrder.enuOrderType.ctLimitOrder Or _
                    nOrderType = IOrder.enuOrderType.ctStopMarket
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -165,7 +165,7 @@ Public Class COrderUtils
                 If IsStopOrder(DirectCast(oCondition, ITradePlanOrder).OrderType) Then Return DirectCast(oCondition, ITradePlanOrder).StopOffsetUnit = IOrder.enuOffsetUnit.ctVirtualLevel
                 If IsLimitOrder(DirectCast(oCondition, ITradePlanOrder).OrderType) Then Return DirectCast(oCondition, ITradePlanOrder).LimitOffsetUnit = IOrder.enuOffsetUnit.ctVirtualLevel
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -188,7 +188,7 @@ Public Class COrderUtils
                 Case Else
                     Return ""
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -261,7 +261,7 @@ Public Class COrderUtils
                 Case Else
                     Return ""
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -287,7 +287,7 @@ Public Class COrderUtils
                 Case Else
                     Return ""
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -361,7 +361,7 @@ Public Class COrderUtils
                 Case Else
                     Return ""
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -396,7 +396,7 @@ Public Class COrderUtils
                 Case Else
                     Return ""
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -432,7 +432,7 @@ Public Class COrderUtils
                 Case Else
                     Return ""
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -453,7 +453,7 @@ Public Class COrderUtils
                 Case Else
                     Return ""
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -463,7 +463,7 @@ Public Class COrderUtils
             Dim vException As String = String.Empty
             Try
                 Return 100.0!
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
             End Try
         End Get
@@ -476,7 +476,7 @@ Public Class COrderUtils
             Dim vException As String = String.Empty
             Try
                 Return 14
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
             End Try
         End Get
@@ -487,7 +487,7 @@ Public Class COrderUtils
             Dim vException As String = String.Empty
             Try
                 Return 100.0!
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
             End Try
         End Get
@@ -498,7 +498,7 @@ Public Class COrderUtils
             Dim vException As String = String.Empty
             Try
                 Return "Default"
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
             End Try
         End Get
@@ -560,7 +560,7 @@ Public Class COrderUtils
             ' The tolerance stops a difference of exactly one tick from failing because of binary
             ' rounding error.
             Return CompareDoubles(dNewValue, dTickSize, 0.00001) >= 0
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -615,7 +615,7 @@ Public Class COrderUtils
                 Case Else
 
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Sub
@@ -681,7 +681,7 @@ Public Class COrderUtils
                     dOffset = dLevel
             End Select
             Return dOffset
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -718,7 +718,7 @@ Public Class COrderUtils
                 Case IOrder.enuOffsetDirection.ctAboveOpen
                     Return (dLevel - dBasis) / dATR
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -756,7 +756,7 @@ Public Class COrderUtils
                 Case IOrder.enuOffsetDirection.ctAboveOpen
                     Return (dLevel - dBasis) / dBasis * 100
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -793,7 +793,7 @@ Public Class COrderUtils
                 Case IOrder.enuOffsetDirection.ctAboveOpen
                     Return dLevel - dBasis
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -850,7 +850,7 @@ Public Class COrderUtils
                     tOrderDetails.dTrailOffset = RoundPrice(Math.Abs(oDP.Close(nCalcRec) - dOffset), oDP.TickSize)
                 End If
             End With
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Sub
@@ -923,7 +923,7 @@ Public Class COrderUtils
             Else
                 Return dPrice
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -942,7 +942,7 @@ Public Class COrderUtils
             ' makes CInt throw an OverflowException. The product is a binary double and may differ
             ' from the decimal tick multiple in its last digits.
             Return CInt(dLevel / dTickSize) * dTickSize
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -960,7 +960,7 @@ Public Class COrderUtils
                 nRec = 0
             End If
             Return nRec
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -968,7 +968,7 @@ Public Class COrderUtils
         Dim vException As String = String.Empty
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -1104,7 +1104,7 @@ Public Class COrderUtils
                     End If
             End Select
             Return dFillPrice
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function
@@ -1141,7 +1141,7 @@ Public Class COrderUtils
             fChangePerPeriod = (fPrice2 - fPrice1) / (lDateTBO2 - lDateTBO1)
             fFulcrumLevel = fChangePerPeriod * (lDateTBO3 - lDateTBO1) + fPrice1
             Return True
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, vException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, vException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vException, False)
         End Try
     End Function

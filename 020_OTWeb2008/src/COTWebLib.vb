@@ -30,7 +30,7 @@ Imports OTWeb2008.OTWebService
             SilentReport = bSilentReport
             modOTError.InitError(sPath, sLogFileName)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
 
@@ -47,7 +47,7 @@ Imports OTWeb2008.OTWebService
         Try
             ErrorOccurred = modOTError.ErrorOccurred()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
 
@@ -63,7 +63,7 @@ Imports OTWeb2008.OTWebService
         Try
             modOTError.AddFilterException(sExceptionTypeName)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
 
@@ -79,7 +79,7 @@ Imports OTWeb2008.OTWebService
         Try
             modOTError.AddFilterException(sExceptionTypeName, nErrorNr)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
 

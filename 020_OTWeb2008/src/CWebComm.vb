@@ -52,7 +52,7 @@ Imports OTWeb2008.OTWebService
             If moOTWebService IsNot Nothing Then moOTWebService.Dispose()
             GC.SuppressFinalize(Me)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
 

@@ -209,7 +209,7 @@ Friend Class frmTBBrokerage
         Dim sNative As String = String.Empty
 
         ' The When filter runs before the stack unwinds. Only then does
-        ' Marshal.GetExceptionPointers describe the live exception, and FilterNativeException
+        ' IntPtr.Zero describe the live exception, and FilterNativeException
         ' fills sNative at that point. An exception the filter rejects is not caught here and
         ' keeps propagating. The other click and selection handlers use the same pattern.
         Try
@@ -220,7 +220,7 @@ Friend Class frmTBBrokerage
             'Do the work
             goToolbarExecute.BrokerageEnterLong()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, _
             sNative)
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -239,7 +239,7 @@ Friend Class frmTBBrokerage
             'Do the work
             goToolbarExecute.BrokerageEnterShort()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, _
             sNative)
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -257,7 +257,7 @@ Friend Class frmTBBrokerage
             'Do the work
             goToolbarExecute.BrokerageClosePosition()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, _
             sNative)
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -275,7 +275,7 @@ Friend Class frmTBBrokerage
             'Do the work
             goToolbarExecute.BrokerageViewNotifications()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, _
             sNative)
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -294,7 +294,7 @@ Friend Class frmTBBrokerage
             'Do the work
             goToolbarExecute.BrokerageViewPortfolio()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, _
             sNative)
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -312,7 +312,7 @@ Friend Class frmTBBrokerage
             'Do the work
             goToolbarExecute.BrokerageViewAlerts()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, _
             sNative)
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
@@ -336,7 +336,7 @@ Friend Class frmTBBrokerage
             cmbBrokers.Tag = sBroker
             moToolBar.UpdateToolTips()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), _
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, _
             sNative)
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)

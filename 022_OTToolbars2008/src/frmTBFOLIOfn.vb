@@ -76,7 +76,7 @@ Partial Friend Class frmTBFOLIOfn
 			goToolbarExecute.FOLIOfnDisplay()
 			' This is skipped when the display call throws.
 			Me.HideFocus()
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 		End Try
 	End Sub
@@ -89,7 +89,7 @@ Partial Friend Class frmTBFOLIOfn
 		Try
 			goToolbarExecute.FOLIOfnDisplay()
 			Me.HideFocus()
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 		End Try
 	End Sub

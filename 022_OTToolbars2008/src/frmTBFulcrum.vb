@@ -87,7 +87,7 @@ Partial Friend Class frmTBFulcrum
 		Try
             goToolbarExecute.DrawCommand(enuDrawCommand.INS_FULCRUM)
 			Me.HideFocus()
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 		End Try
 	End Sub
@@ -97,7 +97,7 @@ Partial Friend Class frmTBFulcrum
 		Try
 			goToolbarExecute.ViewFulcrumList()
 			Me.HideFocus()
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 		End Try
 	End Sub

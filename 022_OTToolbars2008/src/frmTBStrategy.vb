@@ -157,7 +157,7 @@ Friend Class frmTBStrategy
             goToolbarExecute.StrategiesEditStrategy(cmbStrategy.Text)
             HideFocus()
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sError)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                   "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
         End Try
@@ -176,7 +176,7 @@ Friend Class frmTBStrategy
             moToolBar.UpdateToolTips()
             HideFocus()
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sError)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
         End Try

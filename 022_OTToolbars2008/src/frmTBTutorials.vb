@@ -106,7 +106,7 @@ Friend Class frmTBTutorials
             ' Runs whether the tutorials were launched or not.
             HideFocus()
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sError)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
         End Try
@@ -134,7 +134,7 @@ Friend Class frmTBTutorials
 
             HideFocus()
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sError)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, True)
         End Try

@@ -22,7 +22,7 @@ Public Class CFOLIOfnLib
             ' Stored only if AlbeTix.InitError returned without throwing.
             gsINIPath = sINIPath
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
 
@@ -36,7 +36,7 @@ Public Class CFOLIOfnLib
             ' If a filtered exception is caught, the result keeps its default of False.
             ErrorOccurred = AlbeTix.ErrorOccurred
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
 
@@ -49,7 +49,7 @@ Public Class CFOLIOfnLib
         Try
             Call AlbeTix.ResetError()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
 
@@ -63,7 +63,7 @@ Public Class CFOLIOfnLib
             'Let's explicitly raise an error here (for testing purposes)
             Err.Raise(CInt(IIf(bErrorHasBeenSolved, -1, -2)), "CFOLIOfnLib.TestErrorHandling", "Testing error handling")
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
 
@@ -90,7 +90,7 @@ Public Class CFOLIOfnLib
                 goFolioManager = Nothing
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
 
@@ -108,7 +108,7 @@ Public Class CFOLIOfnLib
                 goFolioManager = Nothing
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
 
@@ -121,7 +121,7 @@ Public Class CFOLIOfnLib
         Try
             If goFolioManager IsNot Nothing Then goFolioManager.Hide()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
 
@@ -139,7 +139,7 @@ Public Class CFOLIOfnLib
                 goFolioManager.WindowState = System.Windows.Forms.FormWindowState.Normal
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
 
@@ -158,7 +158,7 @@ Public Class CFOLIOfnLib
                 'Do nothing else...
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
 
@@ -177,7 +177,7 @@ Public Class CFOLIOfnLib
                 SetSecurityPosition = enuOrderTransactions.NoPosition
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Function
@@ -195,7 +195,7 @@ Public Class CFOLIOfnLib
                 'Leave function as is...
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Function
@@ -208,7 +208,7 @@ Public Class CFOLIOfnLib
                 ' return true if goFolioManager is not nothing
                 IsManagerLoaded = (goFolioManager IsNot Nothing)
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
             End Try
 

@@ -18,7 +18,7 @@ Public Class CTesting
 
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
 

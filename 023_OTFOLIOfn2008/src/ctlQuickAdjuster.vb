@@ -48,7 +48,7 @@ Friend Class ctlQuickAdjuster
 
         Try
             cmdUp.Focus()
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sSource)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, True)
         End Try
     End Sub
@@ -62,7 +62,7 @@ Friend Class ctlQuickAdjuster
             ' outside them, and the buttons then only move it back toward the range.
             If mnValue < mnMaxValue Then _
                 mnValue += 1
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sSource)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, True)
         End Try
     End Sub
@@ -74,7 +74,7 @@ Friend Class ctlQuickAdjuster
         Try
             If mnValue > mnMinValue Then _
                 mnValue -= 1
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sSource)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, True)
         End Try
     End Sub
@@ -126,7 +126,7 @@ Friend Class ctlQuickAdjuster
 
             ' Updated only after the event, so handlers can compare old and new values.
             mnPreviousValue = mnValue
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sSource)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, True)
         End Try
     End Sub

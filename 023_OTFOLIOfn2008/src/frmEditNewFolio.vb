@@ -67,7 +67,7 @@ Friend Class frmEditNewFolio
         Try
             ' Puts the caret in the name box so the user can type at once.
             Me.txtFolioName.Select()
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sSource)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, True)
         End Try
     End Sub
@@ -82,7 +82,7 @@ Friend Class frmEditNewFolio
             If ValidateInput Then
                 Me.DialogResult = System.Windows.Forms.DialogResult.OK
             End If
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sSource)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, True)
         End Try
     End Sub
@@ -96,7 +96,7 @@ Friend Class frmEditNewFolio
 
         Try
             Me.Close()
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sSource)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, True)
         End Try
     End Sub
@@ -112,7 +112,7 @@ Friend Class frmEditNewFolio
                     Me.DialogResult = System.Windows.Forms.DialogResult.OK
                 End If
             End If
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sSource)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, True)
         End Try
     End Sub

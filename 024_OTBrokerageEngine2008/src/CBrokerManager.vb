@@ -1349,7 +1349,7 @@ Public Class CBrokerManager
             Dim sNativeFilter As String = String.Empty
             Try
                 Return mnVBAScriptUniqueID
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeFilter)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeFilter)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeFilter, False)
             End Try
@@ -1378,7 +1378,7 @@ Public Class CBrokerManager
         Dim sNativeFilter As String = String.Empty
         Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeFilter)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeFilter)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeFilter, False)
         End Try

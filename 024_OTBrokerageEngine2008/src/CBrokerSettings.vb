@@ -47,7 +47,7 @@ Public Class CBrokerSettings
 
 			GC.SuppressFinalize(Me)
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionStackTrace) = True
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionStackTrace) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeExceptionStackTrace, False)
         End Try
@@ -149,7 +149,7 @@ Public Class CBrokerSettings
 
 
 			Return nCurrentIndex
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionStackTrace) = True
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionStackTrace) = True
 
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeExceptionStackTrace, False)
         End Try

@@ -666,7 +666,7 @@ Public Class COTUtility
 
             Try
                 Return modMain.goSecurity.AuthorizedPRO
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError) = True
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError) = True
                 LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + _
                         "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sError, False)
@@ -684,7 +684,7 @@ Public Class COTUtility
 
             Try
                 Return mnCustNum
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError) = True
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError) = True
                 LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace + vbCrLf + vbCrLf + _
                         "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sError, False)

@@ -108,7 +108,7 @@ Public Class CTesting
 			' Only reached on success. A caught failure leaves the initializing text in place.
 			goProcess.ProcessMajor = ""
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace)
 
 		End Try
@@ -275,7 +275,7 @@ Public Class CTesting
 		Try
 			CType(oPaperClient, CPaperClient).TestPortfolio(bErrorOnFailure, nNumTests, nNumFailed)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)
 
 		End Try

@@ -26,7 +26,7 @@ Public Class CGlobals
 
 				ALL_ANALYZED_LIST_ID = "1"
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -41,7 +41,7 @@ Public Class CGlobals
 
 				STATIC_SYMBOLS_LIST_ID = "0"
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -56,7 +56,7 @@ Public Class CGlobals
 
 				POSITIONS_LIST_ID = "2"
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -76,7 +76,7 @@ Public Class CGlobals
 
 				Mode = mnMode
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -95,7 +95,7 @@ Public Class CGlobals
 
 				LimitBarsDaily = mnLimitBarsDaily
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -116,7 +116,7 @@ Public Class CGlobals
 
 				ChartSpeed = mnChartSpeed
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -140,7 +140,7 @@ Public Class CGlobals
 
 				LabModeBegin = mbLabModeBegin
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -162,7 +162,7 @@ Public Class CGlobals
 
 				GameMarketDate = mdGameMarketDate
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -184,7 +184,7 @@ Public Class CGlobals
 
 				LabMarketDate = mdLabMarketDate
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -204,7 +204,7 @@ Public Class CGlobals
 
 				ConfigDatabasePath = msConfigDatabase
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -227,7 +227,7 @@ Public Class CGlobals
 
 				gdbProfile = mdbProfile
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -247,7 +247,7 @@ Public Class CGlobals
 
 				gdbConfig = mdbConfig
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -267,7 +267,7 @@ Public Class CGlobals
 
 				GroupTrader = mbGroupTrader
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -339,7 +339,7 @@ Public Class CGlobals
 
 				gbExit = mbExit
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -357,7 +357,7 @@ Public Class CGlobals
 
 				LabShowPatterns = mbLabShowPatterns
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -376,7 +376,7 @@ Public Class CGlobals
 
 				LabmodeDump = mbLabmodeDump
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -394,7 +394,7 @@ Public Class CGlobals
 
 				LabModeStartDate = mdLabModeStartDate
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -412,7 +412,7 @@ Public Class CGlobals
 
 				LabModeEndDataDate = mdLabModeEndDataDate
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -430,7 +430,7 @@ Public Class CGlobals
 
 				LabModePatternStats = mbLabModePatternStats
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -448,7 +448,7 @@ Public Class CGlobals
 
 				OmniScans = mbOmniScans
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -466,7 +466,7 @@ Public Class CGlobals
 
 				OnDemand = mbOnDemand
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -484,7 +484,7 @@ Public Class CGlobals
 
 				MainPeriodicity = mnMainPeriodicity
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -502,7 +502,7 @@ Public Class CGlobals
 
 				MainCompression = mnMainCompression
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -520,7 +520,7 @@ Public Class CGlobals
 
 				SymbolDir = msSymbolDir
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -539,7 +539,7 @@ Public Class CGlobals
 
 				gdbSymbols = mdbSymbols
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -558,7 +558,7 @@ Public Class CGlobals
 
 				gcolProfiles = mcolProfiles
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -579,7 +579,7 @@ Public Class CGlobals
 				' directly, so the value is shared by every instance.
 				goMouseVB6 = goMouse
 				
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -597,7 +597,7 @@ Public Class CGlobals
 
 				goIni = moIni
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -618,7 +618,7 @@ Public Class CGlobals
 
 				goIniVB6 = moIni
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -636,7 +636,7 @@ Public Class CGlobals
 
 				TraceData = mbTraceData
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -654,7 +654,7 @@ Public Class CGlobals
 
 				BypassDataFilter = mbBypassDataFilter
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -672,7 +672,7 @@ Public Class CGlobals
 
 				DebugStats = mbDebugStats
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -690,7 +690,7 @@ Public Class CGlobals
 
 				NumRunsSignals = mnNumRunsSignals
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -708,7 +708,7 @@ Public Class CGlobals
 
 				TotalTimeSignals = mdTotalTimeSignals
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -726,7 +726,7 @@ Public Class CGlobals
 
 				NumRunsPatterns = mnNumRunsPatterns
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -744,7 +744,7 @@ Public Class CGlobals
 
 				TotalTimePatterns = mdTotalTimePatterns
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -762,7 +762,7 @@ Public Class CGlobals
 
 				NumUpdatesFL = mnNumUpdatesFL
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -780,7 +780,7 @@ Public Class CGlobals
 
 				TotalTimeUpdateFL = mdTotalTimeUpdateFL
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -798,7 +798,7 @@ Public Class CGlobals
 
 				NumUpdatesPS = mnNumUpdatesPS
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -816,7 +816,7 @@ Public Class CGlobals
 
 				TotalTimeUpdatePS = mdTotalTimeUpdatePS
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -834,7 +834,7 @@ Public Class CGlobals
 
 				NumAnalysis = mnNumAnalysis
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -852,7 +852,7 @@ Public Class CGlobals
 
 				TotalTimeAnalysis = mdTotalTimeAnalysis
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -870,7 +870,7 @@ Public Class CGlobals
 
 				BatchDownload = mbBatchDownload
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -888,7 +888,7 @@ Public Class CGlobals
 
 				GeometryServer = mbGeometryServer
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -906,7 +906,7 @@ Public Class CGlobals
 
 				goLoadSave = moLoadSave
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -924,7 +924,7 @@ Public Class CGlobals
 
 				goLSNSData = moLSNSData
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -942,7 +942,7 @@ Public Class CGlobals
 
 				goLSCSVData = moLSCSVData
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -964,7 +964,7 @@ Public Class CGlobals
 
 				DISPLAY_VER = "2008"
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -979,7 +979,7 @@ Public Class CGlobals
 
 				PRODUCT_MAJOR = "13"
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -994,7 +994,7 @@ Public Class CGlobals
 
 				PRODUCT_DRIVE = "X:"
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1009,7 +1009,7 @@ Public Class CGlobals
 
 				PRODUCT_VERSION_RELEASE = "4"
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1024,7 +1024,7 @@ Public Class CGlobals
 
 				REVISION_LETTER = "E"
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1039,7 +1039,7 @@ Public Class CGlobals
 
 				BUILD_NUMBER = "44"
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1061,7 +1061,7 @@ Public Class CGlobals
 				' changing BUILD_NUMBER alone leaves REVISION unchanged.
 				REVISION = CInt(PRODUCT_VERSION_RELEASE & "044")
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1079,7 +1079,7 @@ Public Class CGlobals
 
 				RELEASE_TYPE = enuReleaseType.enuBeta
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1094,7 +1094,7 @@ Public Class CGlobals
 
 				GraphMode = mnGraphMode
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1112,7 +1112,7 @@ Public Class CGlobals
 
 				ChartTemplate = msChartTemplate
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1132,7 +1132,7 @@ Public Class CGlobals
 				' same value.
 				AutoTesting = gbAutoTesting
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1152,7 +1152,7 @@ Public Class CGlobals
 				' the same value.
 				InternetTimeOut = gnInternetTimeOut
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1174,7 +1174,7 @@ Public Class CGlobals
 
 				Utility = moUtility
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1192,7 +1192,7 @@ Public Class CGlobals
 				' and is not stored here.
 				goBrokerManager = modMain.goBrokerManager
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1213,7 +1213,7 @@ Public Class CGlobals
 				' is not stored here.
 				goAlertManager = modMain.goAlertManager
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1234,7 +1234,7 @@ Public Class CGlobals
 				' is not stored here.
 				goMainWindow = modMain.goMainWindow
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 			End Try
 		End Get
@@ -1289,7 +1289,7 @@ Public Class CGlobals
 				Case Else
 					OT_Now = Now
 			End Select
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
 		End Try
 	End Function
@@ -1315,7 +1315,7 @@ Public Class CGlobals
                 Case Else
                     Return True
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATIVE)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNATIVE)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNATIVE, False)
         End Try
     End Function

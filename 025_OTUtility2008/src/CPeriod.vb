@@ -49,7 +49,7 @@ Imports System.Runtime.InteropServices
                 ' enum changes how periods sort.
                 Compare = oPeriod1.Periodicity - oPeriod2.Periodicity
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Function
@@ -59,7 +59,7 @@ Imports System.Runtime.InteropServices
         Try
             ' Me is always the left operand, so a.CompareTo(b) has the same sign as Compare(a, b).
             CompareTo = Compare(Me, obj)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Function
@@ -84,7 +84,7 @@ Imports System.Runtime.InteropServices
 
         Try
             GetDescription = CPeriod.GetDescription(oPeriod.Periodicity, oPeriod.Compression, nFormat)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Function
@@ -247,7 +247,7 @@ Imports System.Runtime.InteropServices
                 Case Else
                     GetDescription = "UNKNOWN"
             End Select
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Function
@@ -425,7 +425,7 @@ Imports System.Runtime.InteropServices
                             End If
                     End Select
             End Select
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Sub
@@ -438,7 +438,7 @@ Imports System.Runtime.InteropServices
 
         Try
             IsIntradayPeriodicity = If((nPeriodicity = enuPeriodicity.enuPeriodicity_MINUTE) Or (nPeriodicity = enuPeriodicity.enuPeriodicity_TICK), True, False)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Function
@@ -452,7 +452,7 @@ Imports System.Runtime.InteropServices
         Try
             mnPeriodicity = nPeriodicity
             mnCompression = nCompression
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Sub
@@ -462,7 +462,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 AnalyzeStrategies = mbAnalyzeStrategies
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -476,7 +476,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 AnalyzePatterns = mbAnalyzePatterns
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -494,7 +494,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 Analyze = mbAnalyzeStrategies Or mbAnalyzePatterns
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -509,7 +509,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 LastBars = mnLastBars
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -523,7 +523,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 MinRecs = mnMinRecs
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -537,7 +537,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 Periodicity = mnPeriodicity
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -551,7 +551,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 Compression = mnCompression
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -569,7 +569,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 Description = GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuRegular)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -583,7 +583,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 DescriptionTL = GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuRegularTL)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -597,7 +597,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 ShortDescription = GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuShort)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -611,7 +611,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 ShortDescriptionTL = GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuShortTL)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -625,7 +625,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 XShortDescription = GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuXShort)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -639,7 +639,7 @@ Imports System.Runtime.InteropServices
 
             Try
                 XShortDescriptionTL = GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuXShortTL)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
             End Try
         End Get
@@ -656,7 +656,7 @@ Imports System.Runtime.InteropServices
 
         Try
             ToString = ShortDescriptionTL
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Function
@@ -695,7 +695,7 @@ Imports System.Runtime.InteropServices
 
             mnPeriodicity = nPeriodicity
             mnCompression = nCompression
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Sub
@@ -751,7 +751,7 @@ Imports System.Runtime.InteropServices
 
             mnPeriodicity = oPeriodicity
             mnCompression = nCompression
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Sub
@@ -764,7 +764,7 @@ Imports System.Runtime.InteropServices
             ' 1000 or more widens its part and breaks that ordering. Negative values such as -1
             ' format as "-001".
             Key = Format(CInt(mnPeriodicity), "000") & "_" & Format(CInt(mnCompression), "000")
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Function
@@ -777,7 +777,7 @@ Imports System.Runtime.InteropServices
 
         Try
             FieldPrefixVB60 = FieldPrefix(nPeriodicity, nCompression)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Function
@@ -786,7 +786,7 @@ Imports System.Runtime.InteropServices
 
         Try
             FieldPrefix = FieldPrefix(mnPeriodicity, mnCompression)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Function
@@ -819,7 +819,7 @@ Imports System.Runtime.InteropServices
             End Select
 
             FieldPrefix = sReturn
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Function
@@ -831,7 +831,7 @@ Imports System.Runtime.InteropServices
 
         Try
             DeductPrefixVB60 = DeductPrefix(sFieldName, nPeriodicity, nCompression, sCleanFieldName)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Function
@@ -920,7 +920,7 @@ Imports System.Runtime.InteropServices
             End If
 
             DeductPrefix = bOK
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sJunk)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sJunk)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sJunk, False)
         End Try
     End Function

@@ -28,7 +28,7 @@ Public Class CBinaryDataTable
             Try
                 ' Returns the held table itself, so callers' changes affect this instance.
                 DataTable = moDataTable
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
             End Try
         End Get
@@ -76,7 +76,7 @@ Public Class CBinaryDataTable
             Deserialize = CType(oFormatter.Deserialize(oStream), CBinaryDataTable)
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
         End Try
     End Function
@@ -167,7 +167,7 @@ Public Class CBusy
             Dim sNativeET As String = String.Empty
             Try
                 DefaultMousePointer = maMouse(0).nMousePointer
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
             End Try
         End Get
@@ -194,7 +194,7 @@ Public Class CBusy
             If mfrmMouseForm IsNot Nothing Then
                 mfrmMouseForm.MousePointer = enuMousePointers.omDefault
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
         End Try
     End Sub
@@ -213,7 +213,7 @@ Public Class CBusy
             End If
             UpdateMouse()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
         End Try
     End Sub
@@ -226,7 +226,7 @@ Public Class CBusy
 
             HourGlass()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
         End Try
     End Sub
@@ -241,7 +241,7 @@ Public Class CBusy
                 ' only HourGlass.
                 IsBusy = mnIndex > 0
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
             End Try
         End Get
@@ -261,7 +261,7 @@ Public Class CBusy
                 UpdateMouse()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
         End Try
     End Sub
@@ -275,7 +275,7 @@ Public Class CBusy
 
                 Pointer = maMouse(mnIndex).nMousePointer
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
             End Try
         End Get
@@ -297,7 +297,7 @@ Public Class CBusy
 
                 MouseIcon = maMouse(mnIndex).icMouseIcon
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
             End Try
         End Get
@@ -321,7 +321,7 @@ Public Class CBusy
 
                 Dragging = mbDragging
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
             End Try
         End Get
@@ -358,7 +358,7 @@ Public Class CBusy
 
                 DropSupported = mbDropSupported
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
             End Try
         End Get
@@ -388,7 +388,7 @@ Public Class CBusy
 
                 MouseForm = mfrmMouseForm
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
             End Try
         End Get
@@ -408,7 +408,7 @@ Public Class CBusy
 
             mcolCBObjects.Add(sKey, oMouseCB)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
         End Try
     End Sub
@@ -425,7 +425,7 @@ Public Class CBusy
                 Exit Sub
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
         End Try
     End Sub
@@ -439,7 +439,7 @@ Public Class CBusy
 
                 UIProcessStatus = moProcess
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
             End Try
         End Get
@@ -457,7 +457,7 @@ Public Class CBusy
 
                 If moProcess IsNot Nothing Then ProcessMajor = moProcess.ProcessMajor
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
             End Try
         End Get
@@ -495,7 +495,7 @@ Public Class CBusy
                 ' Returns 0 when no status target is set.
                 If moProcess IsNot Nothing Then ProcessMajorPercent = moProcess.ProcessPercent
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeET)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeET)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeET, False)
             End Try
         End Get

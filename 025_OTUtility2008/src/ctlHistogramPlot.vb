@@ -63,7 +63,7 @@ Public Class ctlHistogramPlot
             End If
             mbInitializing = False
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sSource)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, False)
         End Try
     End Sub
@@ -97,7 +97,7 @@ Public Class ctlHistogramPlot
             End If
             mbInitializing = False
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sSource)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, False)
         End Try
     End Sub
@@ -113,7 +113,7 @@ Public Class ctlHistogramPlot
                 CurvePlot(e.Graphics)
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sSource)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, True)
         End Try
     End Sub

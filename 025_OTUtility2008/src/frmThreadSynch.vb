@@ -15,7 +15,7 @@ Public Class frmThreadSynch
             Me.Hide()
             Me.Opacity = 100.0#
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         

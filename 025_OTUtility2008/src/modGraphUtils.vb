@@ -53,7 +53,7 @@ Public Module modGraphUtils
 
                 Exit Function
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -82,7 +82,7 @@ Public Module modGraphUtils
                 ' When the box test fails, the result is never assigned and stays False.
                 Exit Function
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -119,7 +119,7 @@ Public Module modGraphUtils
 
                 Exit Function
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -156,7 +156,7 @@ Public Module modGraphUtils
 
                 Exit Sub
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Sub
@@ -189,7 +189,7 @@ Public Module modGraphUtils
                 PointInsideTriangle = False
                 Exit Function
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -220,7 +220,7 @@ Public Module modGraphUtils
             abyVal(lIndex - 1) = 0
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Sub
@@ -248,7 +248,7 @@ Public Module modGraphUtils
 
             ByteArrayToString = sResult
             Exit Function
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -269,7 +269,7 @@ Public Module modGraphUtils
                 PointInRect = tyP.dX > tyR1.dX And tyP.dX < tyR2.dX And tyP.dY > tyR1.dY And tyP.dY < tyR2.dY
                 Exit Function
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -285,7 +285,7 @@ Public Module modGraphUtils
             DisTypePoints = Math.Sqrt(Math.Abs(System.Math.Pow(p2.dX - p1.dX, 2) + System.Math.Pow(p2.dY - p1.dY, 2)))
 
             Exit Function
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -326,7 +326,7 @@ Public Module modGraphUtils
                 IntersectLineLine = False
                 Exit Function
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -359,7 +359,7 @@ Public Module modGraphUtils
                 IntersectRayRay = False
                 Exit Function
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -392,7 +392,7 @@ Public Module modGraphUtils
                 IntersectRayLine = False
                 Exit Function
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -498,7 +498,7 @@ Public Module modGraphUtils
 
             IntersectLineRect = True
             Exit Function
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -541,7 +541,7 @@ Public Module modGraphUtils
             HighLightColor = &HFF000000 + lB * &H10000 + lG * &H100 + lR
 
             Exit Function
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function

@@ -160,7 +160,7 @@ Public Module modSignals
             Next
             
             Return anSigFull
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             ' The exception is caught only when FilterNativeException returns True, otherwise it
             ' propagates. When it is caught, this function returns Nothing.
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
@@ -181,7 +181,7 @@ Public Module modSignals
             Next
             
             Return anSigFull
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -210,7 +210,7 @@ Public Module modSignals
                 End If
             Next
             nNumSig = nSig
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Sub
@@ -247,7 +247,7 @@ Public Module modSignals
                 anRec = Nothing
             End If
             Return nNumSig
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -267,7 +267,7 @@ Public Module modSignals
             Else
                 Return enuSigSign.enuNone
             End If
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -289,7 +289,7 @@ Public Module modSignals
                     Return True
                 End If
             End If
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -309,7 +309,7 @@ Public Module modSignals
             Else
                 Return enuSigSign.enuNone
             End If
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -328,7 +328,7 @@ Public Module modSignals
             Else
                 Return enuSigSign.enuNone
             End If
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -351,7 +351,7 @@ Public Module modSignals
             Else
                 SignalEnum = CType(0, enuSignals)
             End If
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -372,7 +372,7 @@ Public Module modSignals
             Else
                 OrderSignal = CType(0, enuSignals)
             End If
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -399,7 +399,7 @@ Public Module modSignals
             Next nRec
             ' -1 means no signal within the tolerance, or an exit was met first.
             Return -1
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -429,7 +429,7 @@ Public Module modSignals
             Next nRecStop
             
             Return 0
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -467,7 +467,7 @@ Public Module modSignals
             End If
             
             Return nHalf
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -504,7 +504,7 @@ Public Module modSignals
                 Case SIG_EXIT_ENDOFDATA: Return TL("In Trade")
                 Case Else: Return TL("EXIT-" & lSig)
             End Select
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -523,7 +523,7 @@ Public Module modSignals
                 Case SIG_ORDER_CANCELED:    Return TL("Cancelled")
                 Case Else:                  Return TL("Unknown:" & lSig)
             End Select
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -544,7 +544,7 @@ Public Module modSignals
                 Case SIG_ORDER_ENDOFDATA:       Return TL("End-of-data")
                 Case Else:                      Return TL("Unknown:" & lSig)
             End Select
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -561,7 +561,7 @@ Public Module modSignals
             For nParamNum = 0 To nNumParams - 1
                 System.Diagnostics.Trace.WriteLine(asNames(nParamNum) & "=" & afValues(nParamNum))
             Next nParamNum
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Sub
@@ -579,7 +579,7 @@ Public Module modSignals
             anArrayRecord = oSignals.ArrRecordNumbers
             For nSigNum = 0 To oSignals.NumberOfSignals - 1
             Next nSigNum
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Sub
@@ -626,7 +626,7 @@ Public Module modSignals
                     End If
                 Next nTrack
             End If
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Sub
@@ -662,7 +662,7 @@ Public Module modSignals
             ' Each part keeps its trailing comma; "N/A" is returned only when no part matched.
             If sName.Length = 0 Then sName = "N/A"
             Return sName
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -683,7 +683,7 @@ Public Module modSignals
             Else
                 Return nSignal
             End If
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -704,7 +704,7 @@ Public Module modSignals
                 ' CShort throw.
                 SignalLongToShort = CShort(lSig)
             End If
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -789,7 +789,7 @@ Public Module modSignals
             End Select
             
             SigName = sName
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -834,7 +834,7 @@ Public Module modSignals
             End If
             
             Return nMaskedSignal
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -883,7 +883,7 @@ Public Module modSignals
             End If
 
             Return nMaskedSignal
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -935,7 +935,7 @@ Public Module modSignals
                 eSignal = SignalEnum(lSignal)
             End If
             Return eSignal
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -960,7 +960,7 @@ Public Module modSignals
             End If
             
             Return 0
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Function
@@ -983,7 +983,7 @@ Public Module modSignals
                 PrintLine(oLog, Format(nRow, "000") & ": " & Hex(anSig(nRow)))
             Next
             FileClose(oLog)
-        Catch Er As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNATFilter)
+        Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)
             Call LogError(Er, Err.Number, Err.Description, Er.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATFilter, False)
         End Try
     End Sub

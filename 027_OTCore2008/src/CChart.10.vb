@@ -31,7 +31,7 @@ Public Function RemoveTemplatePlot( _
 100:    moTemplate.RemovePlot(oPlot, bRemoved)
 102:    RemoveTemplatePlot = bRemoved
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 104:        modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -58,7 +58,7 @@ Public Function RemoveTemplatePlot( _
                 End If
             End With
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -161,7 +161,7 @@ Public Function RemoveTemplatePlot( _
             ' sign.
             fYPixel = System.Math.Abs(fY2 - fY1) / 1000
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -179,7 +179,7 @@ Public Function RemoveTemplatePlot( _
             If moTemplate Is Nothing Then Exit Sub
             mbShowEntryDelays = moTemplate.ShowEntryDelays
             mbShowExitDelays = moTemplate.ShowExitDelays
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -378,7 +378,7 @@ Public Function RemoveTemplatePlot( _
             End If
             oSymbol.Dispose()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 

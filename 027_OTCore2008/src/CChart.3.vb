@@ -314,7 +314,7 @@ Partial Public Class CChart
             Next
 
             Return bGraphSelected
-        Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDetails))
+        Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sErrorDetails))
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrorDetails, True)
         End Try
 
@@ -377,7 +377,7 @@ Partial Public Class CChart
             Next
 
             Return bGraphSelected
-        Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDetails))
+        Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sErrorDetails))
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrorDetails, True)
         End Try
     End Function
@@ -501,7 +501,7 @@ Partial Public Class CChart
 
             msPatterName = sPatterName
             msPatternKey = sPatternKey
-        Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDetails))
+        Catch ex As Exception When (AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sErrorDetails))
             Call AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrorDetails, False)
         End Try
     End Sub

@@ -212,7 +212,7 @@ Partial Public Class CChart
                 ' wide with an offset of 10 gives -20.
                 lOffsetTBO = -1 * mnAdjustDateOffsetPixels * (mlNumRec / matScales(0).tDevScale.fWidth)
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sSource)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
         End Try
 
@@ -242,7 +242,7 @@ Partial Public Class CChart
             End If
 
             Call SetDirty(sPROC)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sSource)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
         End Try
     End Sub
@@ -279,7 +279,7 @@ Partial Public Class CChart
             Call ReLoadGraphs()
             Call SetDirty(sPROC)
             GraphMode = enuPCDGraphMode.enuPCDModeDaily  'Default to daily
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sSource)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
         End Try
     End Sub
@@ -298,7 +298,7 @@ Partial Public Class CChart
             moRTData = Nothing
             moPicture = Nothing
             moActiveGraph = Nothing
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sSource)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
         End Try
     End Sub
@@ -352,7 +352,7 @@ Partial Public Class CChart
 
         Try
             moTemplate.Opaqueness = fOpaqueness
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sSource)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
         End Try
     End Sub
@@ -362,7 +362,7 @@ Partial Public Class CChart
 
         Try
             moDP.UpdateCOTData(oComdty)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sSource)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
         End Try
     End Sub

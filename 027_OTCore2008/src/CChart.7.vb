@@ -122,7 +122,7 @@ Partial Public Class CChart
                     DeleteAllGraphsInArea(CType(x, AlbeTix.enuPCDChartZone))
                 End If
             Next
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             ' The When filter runs before the stack unwinds, which is why the native exception
             ' pointers can still be read into sNativeInfo. Exceptions for which the filter returns
             ' False propagate to the caller.
@@ -149,7 +149,7 @@ Partial Public Class CChart
             oGraph.Initialize(Me, Me, moDP)
             GraphDeActivate()
             GraphActivate(oGraph)
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub

@@ -98,7 +98,7 @@ Partial Public Class CChart
 
             Return oSystemPlot
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             ' Reached only when FilterNativeException returns True for this exception; otherwise
             ' it propagates to the caller. After logging, the function returns Nothing.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -181,7 +181,7 @@ Partial Public Class CChart
 
             Return oSystemPlot
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -313,7 +313,7 @@ Partial Public Class CChart
                 If sBlock <> "" Then Exit For
             Next lIndex1
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -343,7 +343,7 @@ Partial Public Class CChart
                 End If
             Next lSignal
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -461,7 +461,7 @@ Partial Public Class CChart
                 oSymbol.Dispose()
             End If
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -487,7 +487,7 @@ Partial Public Class CChart
                 End If
             Next lSignal
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -551,7 +551,7 @@ Partial Public Class CChart
                 EditActiveGraph = moActiveGraph.DoSettings(moPicture.hWnd)
             End If
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -607,7 +607,7 @@ Partial Public Class CChart
 
             End If
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -652,7 +652,7 @@ Partial Public Class CChart
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 

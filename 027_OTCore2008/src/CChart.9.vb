@@ -43,7 +43,7 @@ Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTA
                 PlotPlotObject(oPlot)
             Next oPlot
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -218,7 +218,7 @@ Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTA
             'not found
             FindSystemPlot = Nothing
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -782,7 +782,7 @@ Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTA
                 ProcessAddPlotWhenGraphExists = False
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -815,7 +815,7 @@ Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTA
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 

@@ -202,7 +202,7 @@ Partial Public Class CChartTemplate
          ElseIf CheckDllName(sProgId, "TradabilityIndex", "TradabilityIndex2008") Then
             Exit Sub
          End If
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeExceptionInfo)   ' ex filter
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)   ' ex filter
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeExceptionInfo, False)
       End Try
@@ -230,7 +230,7 @@ Partial Public Class CChartTemplate
             sProgId = sProgId.Replace(sTemp, sNameSpace)
             Return True
          End If
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeExceptionInfo)    ' ex filter
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)    ' ex filter
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeExceptionInfo, False)
       End Try
@@ -572,7 +572,7 @@ Partial Public Class CChartTemplate
          ' This hands back the template's own array, not a copy, so writes to it change the stored
          ' stats without setting mbDirty.
          anRTStats = manRTStats
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeExceptionInfo)    ' ex filter
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)    ' ex filter
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeExceptionInfo, False)
       End Try
@@ -596,7 +596,7 @@ Partial Public Class CChartTemplate
          ' The caller's array object is kept, so later changes the caller makes to it alter the
          ' template directly.
          manRTStats = anRTStats
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeExceptionInfo)    ' ex filter
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)    ' ex filter
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeExceptionInfo, False)
       End Try
@@ -606,7 +606,7 @@ Partial Public Class CChartTemplate
       Dim sNativeExceptionInfo As String = String.Empty
       Try
          CopyPlots(mcolPlots, False, colPlots)
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeExceptionInfo)    ' ex filter
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)    ' ex filter
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
                "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeExceptionInfo, False)
       End Try
@@ -657,7 +657,7 @@ Partial Public Class CChartTemplate
          nChartZone = -1
          GetNextAvailableChartZone = ""
 
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeExceptionInfo)    ' ex filter
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)    ' ex filter
          ' After a caught exception the function returns Nothing, and nChartZone holds the last
          ' zone tried.
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _

@@ -119,7 +119,7 @@ Public Class CHotStrategyFinder
             End If
             frmSettings.Dispose()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             ' Only exceptions for which FilterNativeException returns True reach this handler; any
             ' other propagates to the caller.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & Constants.vbNewLine & _
@@ -135,7 +135,7 @@ Public Class CHotStrategyFinder
         Dim sError As String = String.Empty
         Try
             RunAnalysis()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & Constants.vbNewLine & _
                 Constants.vbNewLine & "NATIVE EXCEPTION INFO/STACK:" _
                 & Constants.vbNewLine & sError, True)
@@ -150,7 +150,7 @@ Public Class CHotStrategyFinder
         Try
             moProgress.Dispose()
             moProgress = Nothing
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & Constants.vbNewLine & _
                     Constants.vbNewLine & "NATIVE EXCEPTION INFO/STACK:" _
                     & Constants.vbNewLine & sError, True)
@@ -246,7 +246,7 @@ Public Class CHotStrategyFinder
             nStrategyFinderHandle = moStrategyFinderUI.Handle
             Return True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                 & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sError, False)
         End Try
@@ -291,7 +291,7 @@ Public Class CHotStrategyFinder
             SaveResults(tNewResults)
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                 & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sError, False)
         End Try
@@ -302,7 +302,7 @@ Public Class CHotStrategyFinder
         Dim sError As String = String.Empty
         Try
             moStrategyFinderUI.Location = New System.Drawing.Point(nX, nY)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                 & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sError, False)
         End Try
@@ -311,7 +311,7 @@ Public Class CHotStrategyFinder
         Dim sError As String = String.Empty
         Try
             moStrategyFinderUI.Size = New System.Drawing.Size(nWidth, nHeight)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                 & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sError, False)
         End Try
@@ -320,7 +320,7 @@ Public Class CHotStrategyFinder
         Dim sError As String = String.Empty
         Try
             moStrategyFinderUI.InvalidatePicBox()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                 & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sError, False)
         End Try
@@ -340,7 +340,7 @@ Public Class CHotStrategyFinder
             mnAnalysisProgress = nSymbol / nNumSymbols * 100
             UpdateProgress()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                 & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sError, False)
         End Try
@@ -352,7 +352,7 @@ Public Class CHotStrategyFinder
             Dim sError As String = String.Empty
             Try
                 Return STRATEGY_FINDER_PROFILE_NAME
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                     & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sError, False)
             End Try

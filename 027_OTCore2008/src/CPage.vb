@@ -77,7 +77,7 @@ Public Class CPage
             ' Rebuilding after the closes leaves only chart forms that are still open and visible.
             UpdateChartInformation()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Sub
@@ -94,7 +94,7 @@ Public Class CPage
 
                 Return mnNumCharts
 
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
             End Try
         End Get
@@ -140,7 +140,7 @@ Public Class CPage
 
                 Return matCharts(nIndex).fChart
 
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
             End Try
         End Get
@@ -202,7 +202,7 @@ Public Class CPage
                     rdo.MoveNext()
                 Loop  'end do while loop
             End If    'end of if
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Sub
@@ -217,7 +217,7 @@ Public Class CPage
 
                 Return mbShown
 
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
             End Try
         End Get
@@ -309,7 +309,7 @@ Public Class CPage
                     goProcess.ProcessIsDone = True
                 End If
             End Try
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Sub
@@ -342,7 +342,7 @@ Public Class CPage
                 End If
             Next nChart
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Sub
@@ -353,7 +353,7 @@ Public Class CPage
     Public Sub PrintPage(ByVal nPage As Integer, ByVal nTotalPages As Integer, ByVal dPrintDate As Date)
         Dim sNativeError As String = String.Empty
         Try
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Sub
@@ -368,7 +368,7 @@ Public Class CPage
 
                 Return msTabCaption
 
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
             End Try
         End Get
@@ -426,7 +426,7 @@ Public Class CPage
                 End If
             Next nChart
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Function
@@ -507,7 +507,7 @@ Public Class CPage
             rdo.Close()
             rdo = Nothing
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Sub
@@ -557,7 +557,7 @@ Public Class CPage
                 End If
             Next frm
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Sub
@@ -705,7 +705,7 @@ Public Class CPage
             SetDBFieldDescription(t.Fields("height"), "Position of the chart: height")
             SetDBFieldDescription(t.Fields("windowstate"), "Window state: minimized, normal, maximized")
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
     End Sub

@@ -55,7 +55,7 @@ Public Class CPlotTemplateCollectionCore
                     Return Nothing
             End Select
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             ' Only exceptions the filter accepts are caught here. The function then ends without a
             ' Return and yields Nothing. Other exceptions reach the caller.
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
@@ -78,7 +78,7 @@ Public Class CPlotTemplateCollectionCore
 
             Exit Sub
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
     End Sub
@@ -103,7 +103,7 @@ Public Class CPlotTemplateCollectionCore
 
             Exit Sub
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
     End Sub
@@ -118,7 +118,7 @@ Public Class CPlotTemplateCollectionCore
 
             Exit Sub
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
 
@@ -134,7 +134,7 @@ Public Class CPlotTemplateCollectionCore
 
             Exit Sub
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
 
@@ -166,7 +166,7 @@ Public Class CPlotTemplateCollectionCore
 
             Exit Sub
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
     End Sub
@@ -183,7 +183,7 @@ Public Class CPlotTemplateCollectionCore
 
             Exit Sub
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
 
@@ -200,7 +200,7 @@ Public Class CPlotTemplateCollectionCore
 
                 Return MyBase.Item(nInteger)
 
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
                 LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
             End Try
         End Get
@@ -215,7 +215,7 @@ Public Class CPlotTemplateCollectionCore
 
                 Return MyBase.Item(sKey)
 
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
                 LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
             End Try
         End Get
@@ -229,7 +229,7 @@ Public Class CPlotTemplateCollectionCore
 
                 Return MyBase.Count
 
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
                 LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
             End Try
         End Get

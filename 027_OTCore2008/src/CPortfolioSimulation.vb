@@ -41,7 +41,7 @@ Public Class CPortfolioSimulation
             ' handle.
             Return moFrm.Handle
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
     End Function
@@ -56,7 +56,7 @@ Public Class CPortfolioSimulation
 
             Return RunAnalysisEx(sIniPath, sProfileName, oDPManager, oSignalWatch, aoChart, anSettings, aoStats)
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
     End Function
@@ -139,7 +139,7 @@ Public Class CPortfolioSimulation
 
             Return oEq.SimulationMethods.Count
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
     End Function
@@ -166,7 +166,7 @@ Public Class CPortfolioSimulation
 
             moFrm = Nothing
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
     End Sub
@@ -185,7 +185,7 @@ Public Class CPortfolioSimulation
 
             GetActiveChartTemplate = moFrm.GetActiveChartTemplate
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
     End Function
@@ -204,7 +204,7 @@ Public Class CPortfolioSimulation
 
             moFrm.Location = New System.Drawing.Point(nX, nY)
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
     End Sub
@@ -217,7 +217,7 @@ Public Class CPortfolioSimulation
 
             moFrm.Size = New System.Drawing.Size(nWidth, nHeight)
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
     End Sub
@@ -230,7 +230,7 @@ Public Class CPortfolioSimulation
 
             moFrm.InvalidatePicBox()
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
     End Sub
@@ -243,7 +243,7 @@ Public Class CPortfolioSimulation
 
             moFrm.DisplayOpenTrades(dDate)
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sErr) = True
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sErr) = True
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try
     End Sub

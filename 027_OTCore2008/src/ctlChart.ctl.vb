@@ -236,7 +236,7 @@ Partial Public Class ctlChart
             Dim sNativeInfo As String = String.Empty
             Try
                 Chart = moChart
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -247,7 +247,7 @@ Partial Public Class ctlChart
             Dim sNativeInfo As String = String.Empty
             Try
                 Symbol = msSymbol
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -258,7 +258,7 @@ Partial Public Class ctlChart
             Dim sNativeInfo As String = String.Empty
             Try
                 Country = msCountry
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -269,7 +269,7 @@ Partial Public Class ctlChart
             Dim sNativeInfo As String = String.Empty
             Try
                 Exchange = msExchange
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -280,7 +280,7 @@ Partial Public Class ctlChart
             Dim sNativeInfo As String = String.Empty
             Try
                 SymbolType = mnSymbolType
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -295,7 +295,7 @@ Partial Public Class ctlChart
                 Else
                     SymbolName = moSymbol.Name
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -312,7 +312,7 @@ Partial Public Class ctlChart
 
                     TP = oTP
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -323,7 +323,7 @@ Partial Public Class ctlChart
             Dim sNativeInfo As String = String.Empty
             Try
                 AnalysisObject = moAnalysis
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -334,7 +334,7 @@ Partial Public Class ctlChart
             Dim sNativeInfo As String = String.Empty
             Try
                 oSID = SID
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -345,7 +345,7 @@ Partial Public Class ctlChart
             Dim sNativeInfo As String = String.Empty
             Try
                 SymbolObject = moSymbol
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -362,7 +362,7 @@ Partial Public Class ctlChart
             Dim sNativeInfo As String = String.Empty
             Try
                 Periodicity = mnPeriodicity
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -373,7 +373,7 @@ Partial Public Class ctlChart
             Dim sNativeInfo As String = String.Empty
             Try
                 Compression = mnCompression
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -388,7 +388,7 @@ Partial Public Class ctlChart
                 Else
                     NumBars = moDP.NumRec
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -473,7 +473,7 @@ Partial Public Class ctlChart
 
                     FirstDate = goGlobals.OT_Now
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -487,7 +487,7 @@ Partial Public Class ctlChart
                 oTP = TP
                 If (oTP Is Nothing) Then oTP = goTradePeriodMgr.DefaultTP(mnPeriodicity, mnCompression)
                 FirstDateOffset = oTP.ConvertDateToTBO(FirstDate)
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -498,7 +498,7 @@ Partial Public Class ctlChart
             Dim sNativeInfo As String = String.Empty
             Try
                 LeftDate = mdLeftDate
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -513,7 +513,7 @@ Partial Public Class ctlChart
                 Else
                     FirstBarDate = moChart.FirstBarDate
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -528,7 +528,7 @@ Partial Public Class ctlChart
                 Else
                     LastBarDate = moChart.LastBarDate
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -577,7 +577,7 @@ Partial Public Class ctlChart
         Dim sNativeInfo As String = String.Empty
         Try
             Call SID.RemoveDeletedRCGraph()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -628,7 +628,7 @@ Partial Public Class ctlChart
                 moGraphMgr.GraphMode = enuPCDGraphMode.enuPointerMode
                 goToolBars.TB.DrawingSwitchtoPointer()
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -636,7 +636,7 @@ Partial Public Class ctlChart
     Private Sub moChart_RightClick(ByVal nMenu As AlbeTix.INSChartMenuEvents.enuChartRightClick, ByVal fX As Single, ByVal fY As Single) Handles moChart.RightClick
         Dim sNativeInfo As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -663,7 +663,7 @@ Partial Public Class ctlChart
             If bRefresh = True Then
                 oSID.Refresh()
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -672,7 +672,7 @@ Partial Public Class ctlChart
         Dim sNativeInfo As String = String.Empty
         Try
             RaiseEvent WindowStateChange(nWindowState)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -681,7 +681,7 @@ Partial Public Class ctlChart
         Dim sNativeInfo As String = String.Empty
         Try
             RaiseEvent CloseChart()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -695,7 +695,7 @@ Partial Public Class ctlChart
 
             SyncPCDandSID(moChart, SID)
             SID.Refresh()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -704,7 +704,7 @@ Partial Public Class ctlChart
         Dim sNativeInfo As String = String.Empty
         Try
             Call SyncSIDScale(True, moChart.NumRec)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -737,7 +737,7 @@ Partial Public Class ctlChart
             RightDate = goOTProcessCallback.ChartDate
 
             NumBarsDisplayed = goOTProcessCallback.ChartDays
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -745,7 +745,7 @@ Partial Public Class ctlChart
     Public Sub moChartMenu_Click(ByVal sParentId As String, ByVal sItemId As String) Handles moChartMenu.Click
         Dim sNativeInfo As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -754,7 +754,7 @@ Partial Public Class ctlChart
     Private Sub moChartPopup_Click(ByVal sParentId As String, ByVal sItemId As String) Handles moChartPopup.Click
         Dim sNativeInfo As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -766,7 +766,7 @@ Partial Public Class ctlChart
                 SID.Refresh()
                 mbSIDDirty = False
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -780,7 +780,7 @@ Partial Public Class ctlChart
             Call SID.UpdateCrossHairs(bVisible And bRedrawCrosshairsoPCD, lX)
             moGDI.GraphicsObject.Dispose()
             moGDI.GraphicsObject = Nothing
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -789,7 +789,7 @@ Partial Public Class ctlChart
         Dim sNativeInfo As String = String.Empty
         Try
             Call CType(moGDI, IOTGraphManager).DoubleClick(mfMouseX, mfMouseY)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -804,7 +804,7 @@ Partial Public Class ctlChart
             mfMouseX = e.X
             mfMouseY = e.Y
             CType(moGDI, IOTGraphManager).MouseDown(nButton, nMods, e.X, e.Y)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -819,7 +819,7 @@ Partial Public Class ctlChart
             mfMouseX = e.X
             mfMouseY = e.Y
             CType(moGDI, IOTGraphManager).MouseMove(nButton, nMods, e.X, e.Y)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -834,7 +834,7 @@ Partial Public Class ctlChart
             mfMouseX = e.X
             mfMouseY = e.Y
             CType(moGDI, IOTGraphManager).MouseUp(nButton, nMods, e.X, e.Y)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -846,7 +846,7 @@ Partial Public Class ctlChart
             moGDI.GraphicsObject = e.Graphics
             moGDI.Render()
             moGDI.GraphicsObject = Nothing
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -866,7 +866,7 @@ Partial Public Class ctlChart
 
                 moGDI.Render()
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -883,7 +883,7 @@ Partial Public Class ctlChart
                 If moChart.DateOffsetPixelToTBO <> 0 Then Call SyncSIDScale(False, moChart.NumRec)
 
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -896,7 +896,7 @@ Partial Public Class ctlChart
             If CheckKeyDown(e.KeyCode, nMods) = False AndAlso CType(moGDI, IOTGraphManager).KeyDown(CType(e.KeyCode, Short), nMods) = False Then
                 goOTProcessCallback.frmFocusListCheckKeyDown(e.KeyCode, nMods)
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -916,7 +916,7 @@ Partial Public Class ctlChart
                 mbMouseCaptured = True
 
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -934,7 +934,7 @@ Partial Public Class ctlChart
 
                 Call ctlChart_Resize(Me, New System.EventArgs)
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -957,7 +957,7 @@ Partial Public Class ctlChart
                 goGlobals.goIni.SaveData(INI_SECT_CHARTS, INI_ITEM_SID_LINES, mfMouse_Y)
 
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -991,7 +991,7 @@ Partial Public Class ctlChart
             End If
             picPCD.Location = New System.Drawing.Point(0, 0)
             picPCD.Size = New System.Drawing.Size(Me.Width, lHeight)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -1014,7 +1014,7 @@ Partial Public Class ctlChart
             '   *** NOTE:  Only the best strategy can add systems and filters
             oVoteBlock = goVote
             oVoteBlock.ClickVote(modUtility.TIIf(nButton = MouseButtons.Left, 1, 0), modUtility.TIIf(nShift = Keys.Shift, 1, 0), goVote.BestStrategy, "", moDP, oSignals, oSym, mnPeriodicity, mnCompression, nRec, "")
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -1035,7 +1035,7 @@ Partial Public Class ctlChart
             Else
                 Call ClickFilter(sStrategy, sVote, sName, sUniqueID, nButton, nShift, mnPeriodicity, mnCompression)
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -1056,7 +1056,7 @@ Partial Public Class ctlChart
             Else
                 Call ClickSystem(sStrategy, sBlock, sName, sUniqueID, nButton, nShift, mnPeriodicity, mnCompression)
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -1077,7 +1077,7 @@ Partial Public Class ctlChart
             oSignals = moAnalysis.SignalsPC(sName, mnPeriodicity, mnCompression)
 
             CType(goVote, INSStrategyBlock).ClickVote(modUtility.TIIf(nButton = MouseButtons.Left, 1, 0), modUtility.TIIf(nShift = Keys.Shift, 1, 0), sName, "", moDP, oSignals, oSym, mnPeriodicity, mnCompression, nRec, "")
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -1103,7 +1103,7 @@ Partial Public Class ctlChart
             oSignals = moAnalysis.SignalsPC(sStrategy, mnPeriodicity, mnCompression)
             oStrategy = goVote
             oStrategy.ClickVote(modUtility.TIIf(nButton = MouseButtons.Left, 1, 0), modUtility.TIIf(nShift = Keys.Shift, 1, 0), sStrategy, sName, moDP, oSignals, oSym, mnPeriodicity, mnCompression, nRec, "")
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -1113,7 +1113,7 @@ Partial Public Class ctlChart
         Try
             SyncPCDandSID(moChart, SID)
             If moChart.Dirty = True And mbPrinting = False Then moGDI.Render()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -1122,7 +1122,7 @@ Partial Public Class ctlChart
         Dim sNativeInfo As String = String.Empty
         Try
             SyncPCDandSID(moChart, SID)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -1281,7 +1281,7 @@ Partial Public Class ctlChart
             End With
 
             mbPureSymbolSet = True
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1292,7 +1292,7 @@ Partial Public Class ctlChart
         Try
             MyBase.Refresh()
             Call moGDI.Render()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1308,7 +1308,7 @@ Partial Public Class ctlChart
             End If
 
             Call ctlChart_Resize(Me, New System.EventArgs)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1317,7 +1317,7 @@ Partial Public Class ctlChart
         Dim sNativeInfo As String = String.Empty
         Try
             Call Me.Focus()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1405,7 +1405,7 @@ Partial Public Class ctlChart
                 End If
 
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1439,7 +1439,7 @@ Partial Public Class ctlChart
 
             RightDateEx(dDateRight, False)
             NumBarsDisplayed = nNumBars
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1542,7 +1542,7 @@ Partial Public Class ctlChart
             SID.Refresh()
 
             SyncPCDandSID(moChart, SID)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1588,7 +1588,7 @@ Partial Public Class ctlChart
                 oSID.LeftMargin = oChart.LeftMargin * oChart.OnePixelSizeX
                 oSID.RightMargin = oChart.RightMargin * oChart.OnePixelSizeX
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1601,7 +1601,7 @@ Partial Public Class ctlChart
             Call EndPlot()
             Call StartPlot(True, True)
             Call UpdateSignalPlots()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1748,7 +1748,7 @@ Partial Public Class ctlChart
                 Case Else
                     CheckKeyDown = False
             End Select
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1779,7 +1779,7 @@ Partial Public Class ctlChart
 
             ' Launch editor to edit the template
             modMain.goChartTemplateMgr.EditTemplate(oChart.Template, AppPath & "\" & "OT" & ".otd", CChartTemplateMgr.enuTemplateCategory.enuDefault, goGlobals.Mode)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1801,7 +1801,7 @@ Partial Public Class ctlChart
         Dim sNativeInfo As String = String.Empty
         Try
             moChart.WindowState = nWindowState
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1809,7 +1809,7 @@ Partial Public Class ctlChart
     Public Sub PrintChart(ByVal bDisplayUI As Boolean)
         Dim sNativeInfo As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1820,7 +1820,7 @@ Partial Public Class ctlChart
             oChart = moChart
             oGDI = moGDI
             oSID = SID
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1897,7 +1897,7 @@ Partial Public Class ctlChart
             msSymbol = ""
             msCountry = ""
             msExchange = ""
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub

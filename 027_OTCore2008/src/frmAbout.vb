@@ -55,7 +55,7 @@ Imports AlbeTix.modLocalize
             ' The form is disposed here, so callers must not reuse the instance after Display
             ' returns.
             Me.Dispose()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Sub

@@ -27,7 +27,7 @@ Friend Class frmCDKeys
         Try
             ' The flag changes only on a click, so it stays False if the box is never touched.
             mbDoNotAskAgain = chkAsk.Checked
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True)
         End Try
     End Sub

@@ -47,7 +47,7 @@ Public Class frmChart
             ' iREo test will fail if form scale changes. Regardles of bug 1369
             ShowMinMaxButton(goGlobals.Mode <> enuMode.CECIS)
 
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                     "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sThisProcedure, True)
@@ -84,7 +84,7 @@ Public Class frmChart
             ' iREo test will fail if form scale changes. Regardles of bug 1369
             ShowMinMaxButton(goGlobals.Mode <> enuMode.CECIS)
 
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                     "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sThisProcedure, True)
@@ -107,7 +107,7 @@ Public Class frmChart
             gmdiMain.ChartHasFocus = False
 
 
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, True)
@@ -125,7 +125,7 @@ Public Class frmChart
             ' Key code and modifier flags are passed as plain integers. The modifiers value can
             ' combine several keys.
             goOTProcessCallback.frmFocusListCheckKeyDown(CInt(e.KeyCode), CInt(e.Modifiers))
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                     "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sThisProcedure, True)
@@ -169,7 +169,7 @@ Public Class frmChart
             End If
 
 
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                     "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sThisProcedure, True)
@@ -196,7 +196,7 @@ Public Class frmChart
             End If
 
 
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                     "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sThisProcedure, True)
@@ -220,7 +220,7 @@ Public Class frmChart
 
             goOTProcessCallback.SetupChartControls() 'TFS #26889
 
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                     "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sThisProcedure, True)
@@ -280,7 +280,7 @@ Public Class frmChart
 
             Me.Show()
 
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -306,7 +306,7 @@ Public Class frmChart
             Try
 
                 Return mbRaiseActivateEvent
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -334,7 +334,7 @@ Public Class frmChart
                 ' propagates.
                 Return mctlChart.RightDate
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -357,7 +357,7 @@ Public Class frmChart
 
                 Return mctlChart.LastBarDate
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -377,7 +377,7 @@ Public Class frmChart
                 ' SymbolObject setter tests against 60.
                 Return mctlChart.NumBarsDisplayed
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -398,7 +398,7 @@ Public Class frmChart
             Try
                 Return mctlChart.Periodicity
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -413,7 +413,7 @@ Public Class frmChart
 
             Try
                 Return mctlChart.Compression
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -431,7 +431,7 @@ Public Class frmChart
             Try
                 Return mctlChart.NumBars
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -449,7 +449,7 @@ Public Class frmChart
             Try
                 Return mctlChart.FirstDateOffset
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -466,7 +466,7 @@ Public Class frmChart
             Try
                 Return mctlChart.Chart
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -485,7 +485,7 @@ Public Class frmChart
             Try
                 Return mctlChart
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -504,7 +504,7 @@ Public Class frmChart
             Try
                 Return mctlChart.oSID
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -523,7 +523,7 @@ Public Class frmChart
             Try
                 Return mctlChart.Symbol
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -542,7 +542,7 @@ Public Class frmChart
             Try
                 Return mctlChart.Country
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -561,7 +561,7 @@ Public Class frmChart
             Try
                 Return mctlChart.Exchange
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -580,7 +580,7 @@ Public Class frmChart
             Try
                 Return mctlChart.SymbolType
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -598,7 +598,7 @@ Public Class frmChart
             Try
                 Return mctlChart.SymbolObject
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -663,7 +663,7 @@ Public Class frmChart
 
                 Return lNumBars
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -680,7 +680,7 @@ Public Class frmChart
             Try
                 Return mctlChart.TP
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProcedure, False)
@@ -696,7 +696,7 @@ Public Class frmChart
             mctlChart.PeriodicityCompression(nPeriodicity, nCompression)
 
 
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                     "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sThisProcedure, False)
@@ -710,7 +710,7 @@ Public Class frmChart
         Try
             ' The flag passed to the control is False only in openQCharts mode.
             mctlChart.PrintChart(goGlobals.Mode <> enuMode.openQCharts)
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                     "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sThisProcedure, False)
@@ -730,7 +730,7 @@ Public Class frmChart
             ' Chart controls are set up again after the reload, the same call made when the form
             ' unloads.
             goOTProcessCallback.SetupChartControls() 'TFS #26889
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sThisProcedure)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sThisProcedure)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                     "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sThisProcedure, False)

@@ -259,7 +259,7 @@ Partial Friend Class frmChartOptions
 
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
 		End Try
 
@@ -310,7 +310,7 @@ Partial Friend Class frmChartOptions
 
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
 		End Try
 
@@ -325,7 +325,7 @@ Partial Friend Class frmChartOptions
 			' Any chart style change rewrites every general-tab field, not just the style.
 			UpdateGeneralTab()
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
 		End Try
 
@@ -341,7 +341,7 @@ Partial Friend Class frmChartOptions
 			' One handler serves all five checkboxes, since UpdateGeneralTab reads them all.
 			UpdateGeneralTab()
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
 		End Try
 
@@ -437,7 +437,7 @@ Partial Friend Class frmChartOptions
 			' The offset is applied to the chart but not saved here.
 			If moTemplate.Dirty Then moTemplate.Refresh()
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
 		End Try
 
@@ -640,7 +640,7 @@ Partial Friend Class frmChartOptions
 				chkDefaultTemplate.Enabled = False
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
 		End Try
 
@@ -654,7 +654,7 @@ Partial Friend Class frmChartOptions
 
 			UpdateColorsTab()
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
 		End Try
 
@@ -722,7 +722,7 @@ Partial Friend Class frmChartOptions
 				SaveColorDialogCustomColors()
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
 		End Try
 

@@ -95,7 +95,7 @@ Partial Friend Class frmChartOptions
                 moGridPanes.SelectRow(nRow + 1)
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             ' sProgID is logged after the managed stack trace under the native exception heading.
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
@@ -152,7 +152,7 @@ Partial Friend Class frmChartOptions
 
             EditPlot(tdbIndicators, mdtIndicators, TL("Indicator"))
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -205,7 +205,7 @@ Partial Friend Class frmChartOptions
             tdbIndicators.Focus()
             Call SetupGridRow(tdbIndicators, moGridIndicators)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -233,7 +233,7 @@ Partial Friend Class frmChartOptions
             tdbIndicators.Focus()
             Call SetupGridRow(tdbIndicators, moGridIndicators)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -261,7 +261,7 @@ Partial Friend Class frmChartOptions
             ' column.
             ProcessBeforeColEdit(enuPlotType.ptIndicator, e.ColIndex, tdbIndicators, moGridIndicators, cmdEditIndicator, cmdDuplicateIndicator)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -276,7 +276,7 @@ Partial Friend Class frmChartOptions
 
         Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -293,7 +293,7 @@ Partial Friend Class frmChartOptions
 
             ProcessKeyUp(enuPlotType.ptIndicator, e, tdbIndicators, moGridIndicators, cmdEditIndicator, cmdDuplicateIndicator)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -358,7 +358,7 @@ Partial Friend Class frmChartOptions
             cmdEditIndicator.Enabled = CBool(tdbIndicators.Columns("Enabled").CellValue(nRow))
             cmdDuplicateIndicator.Enabled = cmdEditIndicator.Enabled
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -410,7 +410,7 @@ Partial Friend Class frmChartOptions
 
             EditPlot(tdbSystems, mdtSystems, TL("System"))
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -444,7 +444,7 @@ Partial Friend Class frmChartOptions
 
             SetupGridRow(tdbSystems, moGridSystems)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -494,7 +494,7 @@ Partial Friend Class frmChartOptions
             tdbSystems.Focus()
             SetupGridRow(tdbSystems, moGridSystems)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -518,7 +518,7 @@ Partial Friend Class frmChartOptions
 
             ProcessBeforeColEdit(enuPlotType.ptSystem, e.ColIndex, tdbSystems, moGridSystems, cmdEditSystem, cmdDuplicateSystem)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -533,7 +533,7 @@ Partial Friend Class frmChartOptions
 
         Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -598,7 +598,7 @@ Partial Friend Class frmChartOptions
                 otdbGrid.Col = 1
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -614,7 +614,7 @@ Partial Friend Class frmChartOptions
         Try
             ProcessKeyUp(enuPlotType.ptSystem, e, tdbSystems, moGridSystems, cmdEditSystem, cmdDuplicateSystem)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 
@@ -643,7 +643,7 @@ Partial Friend Class frmChartOptions
             cmdEditSystem.Enabled = CBool(tdbSystems.Columns("Enabled").CellValue(nRow))
             cmdDuplicateSystem.Enabled = cmdEditSystem.Enabled
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProgID)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProgID)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProgID, True)
         End Try
 

@@ -191,7 +191,7 @@ Partial Friend Class frmChartOptions
             UpdateStatisticsTab()
 
             Exit Sub
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCorrective) = True
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sCorrective) = True
             'Check for .NET stack overflow:
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sCorrective, True)
 
@@ -532,7 +532,7 @@ Partial Friend Class frmChartOptions
             muiMoveDownColorChartRule.Enabled = cmdPaneMoveDownRule.Enabled
 
             Exit Sub
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCorrective) = True
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sCorrective) = True
             'Check for .NET stack overflow:
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sCorrective, True)
 
@@ -555,7 +555,7 @@ Partial Friend Class frmChartOptions
             AddEditRule(nRow, bAdd, "")
             Exit Sub
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCorrective) = True
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sCorrective) = True
             'Check for .NET stack overflow:
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sCorrective, True)
 
@@ -581,7 +581,7 @@ Partial Friend Class frmChartOptions
             End If
 
             Exit Sub
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCorrective) = True
+        Catch exc As Exception When FilterNativeException(IntPtr.Zero, sCorrective) = True
             'Check for .NET stack overflow:
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sCorrective, True)
 

@@ -42,7 +42,7 @@ Partial Friend Class frmChartOptions
             'Refresh selection
             moGridPanes_SelectionChanged()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 
@@ -79,7 +79,7 @@ Partial Friend Class frmChartOptions
             Next oRow
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 
@@ -114,7 +114,7 @@ Partial Friend Class frmChartOptions
             Next oRow
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 
@@ -146,7 +146,7 @@ Partial Friend Class frmChartOptions
                 End If
             Next oRow
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 
@@ -201,7 +201,7 @@ Partial Friend Class frmChartOptions
                 End If
             Next oRow
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 
@@ -255,7 +255,7 @@ Partial Friend Class frmChartOptions
             End While
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, _
                    ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 
@@ -285,7 +285,7 @@ Partial Friend Class frmChartOptions
             moTemplate.ColorChart.DeleteColorChartRule(ePane, sArea, nPriority)
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 
@@ -407,7 +407,7 @@ Partial Friend Class frmChartOptions
             ' This stops the grid from painting over the cell after this handler has drawn it.
             e.Handled = True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
         End Try
     End Sub
@@ -430,7 +430,7 @@ Partial Friend Class frmChartOptions
             frmCrit.Dispose()
             RemoveHandler frmCrit.InsertButtonClick, AddressOf InsertLibraryRuleClick
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, _
                ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 
@@ -480,7 +480,7 @@ Partial Friend Class frmChartOptions
             RemoveHandler mnuLibrary.MenuItems.Item(mnuLibrary.MenuItems.Count - 1).Click, AddressOf ctlLibrary_Click
             mnuLibrary.MenuItems.Clear()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, _
                    ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 
@@ -501,7 +501,7 @@ Partial Friend Class frmChartOptions
             oMenu = DirectCast(sender, MenuItem)
             InsertLibraryRule(oMenu.Text)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, _
                   ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 
@@ -516,7 +516,7 @@ Partial Friend Class frmChartOptions
         Try
             InsertLibraryRule(e.NamedFormula.FormulaName)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, _
                  ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 

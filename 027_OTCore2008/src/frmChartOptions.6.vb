@@ -91,7 +91,7 @@ Partial Friend Class frmChartOptions
         Dim sNativeError As String = String.Empty
         Try
             EditStop()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
     End Sub
@@ -146,7 +146,7 @@ Partial Friend Class frmChartOptions
         Dim sNativeError As String = String.Empty
         Try
             UpdateTradesTab()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
     End Sub
@@ -607,7 +607,7 @@ Partial Friend Class frmChartOptions
         Dim sNativeError As String = String.Empty
         Try
             EditStop()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
     End Sub
@@ -617,7 +617,7 @@ Partial Friend Class frmChartOptions
         Dim sNativeError As String = String.Empty
         Try
             cmdEditStop.Enabled = (moTemplate.ShowStops AndAlso tdbStops.SelectedRows.Count = 1)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
     End Sub

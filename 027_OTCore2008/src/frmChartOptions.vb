@@ -37,7 +37,7 @@ Partial Friend Class frmChartOptions
             End If
             cmbTemplates.TreeView.ShowLines = False
 
-        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMessage)
+        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             ' The exception filter fills sMessage with the native exception details before this
             ' handler runs.
             AlbeTix.modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sMessage, True)
@@ -258,7 +258,7 @@ Partial Friend Class frmChartOptions
                 Exit Sub
             End If
             oIni.Dispose()
-        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMessage)
+        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             AlbeTix.modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & _
                                      vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sMessage, True)
         End Try
@@ -296,7 +296,7 @@ Partial Friend Class frmChartOptions
             ' template again.
             moTemplate = Nothing
             oIni.Dispose()
-        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMessage)
+        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             AlbeTix.modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & _
                                      vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sMessage, True)
         End Try
@@ -337,7 +337,7 @@ Partial Friend Class frmChartOptions
             LoadFormDataChartOptions(oTemplate, oIni)
             InitTab()
             oIni.Dispose()
-        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMessage)
+        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             AlbeTix.modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & _
                                      vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sMessage, True)
         End Try
@@ -352,7 +352,7 @@ Partial Friend Class frmChartOptions
             Dim oTemplateDir As CDirectoryTree = oNode.Tag
             ' Directory nodes can't be selected, so only templates reach AfterSelect.
             If oTemplateDir.IsDirectory Then bCancel = True
-        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMessage)
+        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             AlbeTix.modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & _
                                                vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sMessage, True)
         End Try
@@ -363,7 +363,7 @@ Partial Friend Class frmChartOptions
         Dim sMessage As String = String.Empty
         Try
             InitTab()
-        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMessage)
+        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             AlbeTix.modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & _
                                            vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sMessage, True)
         End Try

@@ -55,7 +55,7 @@ Imports OTUtility2008.modMain
             bVote = chkVote.Checked
 
             GetPeriod = True
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCaption)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sCaption)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCaption, False)
         End Try
     End Function
@@ -74,7 +74,7 @@ Imports OTUtility2008.modMain
             ' controls.
             DialogResult = System.Windows.Forms.DialogResult.OK
             Me.Hide()
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCaption)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sCaption)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCaption, True)
         End Try
     End Sub
@@ -89,7 +89,7 @@ Imports OTUtility2008.modMain
             If optDaily.Checked = False Then Exit Sub
 
             UpdateUI(AlbeTix.enuPeriodicity.Day)
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCaption)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sCaption)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCaption, True)
         End Try
     End Sub
@@ -102,7 +102,7 @@ Imports OTUtility2008.modMain
             If optWeekly.Checked = False Then Exit Sub
 
             UpdateUI(AlbeTix.enuPeriodicity.Week)
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCaption)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sCaption)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCaption, True)
         End Try
     End Sub
@@ -115,7 +115,7 @@ Imports OTUtility2008.modMain
             If optMinute.Checked = False Then Exit Sub
 
             UpdateUI(AlbeTix.enuPeriodicity.Minute)
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCaption)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sCaption)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCaption, True)
         End Try
     End Sub

@@ -72,7 +72,7 @@ Partial Public Class frmPlottableSettings
             ' False.
             ShowForm = (eResult = System.Windows.Forms.DialogResult.OK)
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sEX)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sEX)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sEX, False)
 
         End Try
@@ -128,7 +128,7 @@ Partial Public Class frmPlottableSettings
             mbCancel = True
             Me.Close()
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sEX)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sEX)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sEX, True)
 
         End Try
@@ -145,7 +145,7 @@ Partial Public Class frmPlottableSettings
             ctlPlottableSettings.RestoreDefaultValues(Nothing)
             RecalcPlot(mbRecalcAll)
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sEX)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sEX)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sEX, True)
 
         End Try
@@ -191,7 +191,7 @@ Partial Public Class frmPlottableSettings
                 Call ReverseChanges()
             End If
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sEX)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sEX)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sEX, True)
 
         End Try
@@ -218,7 +218,7 @@ Partial Public Class frmPlottableSettings
             RecalcPlot(mbRecalcAll)
             mbChanges = True
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sEX)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sEX)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sEX, True)
 
         End Try
@@ -235,7 +235,7 @@ Partial Public Class frmPlottableSettings
             RecalcPlot(mbRecalcAll)
             mbChanges = True
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sEX)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sEX)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sEX, True)
 
         End Try
@@ -252,7 +252,7 @@ Partial Public Class frmPlottableSettings
             RecalcPlot(mbRecalcAll)
             mbChanges = True
 
-        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sEX)
+        Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sEX)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sEX, True)
 
         End Try

@@ -115,7 +115,7 @@ Partial Friend Class frmPortfolioSimulation
                 moEquity.Dispose()
                 moEquity = Nothing
             End If
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -126,7 +126,7 @@ Partial Friend Class frmPortfolioSimulation
 
         Try
             DisplayEditSettings()
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -160,7 +160,7 @@ Partial Friend Class frmPortfolioSimulation
                 mbCommandExecuting = False
                 EnableButtons(True)
             End Try
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -205,7 +205,7 @@ Partial Friend Class frmPortfolioSimulation
                 DisplayStatistics(nTab)
             End If
 
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -229,7 +229,7 @@ Partial Friend Class frmPortfolioSimulation
             If Not OTUtility2008.CGrid.ValidateGridData(e, mdtSimulationParameters.Columns(sColumn).DataType, tdbGrid.Columns(e.ColIndex).Text) Then
                 tdbGrid.Columns(e.ColIndex).Text = CStr(e.OldValue)
             End If
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -243,7 +243,7 @@ Partial Friend Class frmPortfolioSimulation
             If (SplitRight.Panel1.Width + SplitRight.Panel2.Width) > SplitRight.Width AndAlso Me.Width - SplitRight.Width - 200 > 0 Then
                 SplitLeft.SplitterDistance = Me.Width - SplitRight.Width - 200
             End If
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -272,7 +272,7 @@ Partial Friend Class frmPortfolioSimulation
                 DisplayStatistics(GetSelectedMethod(tdbSummary.SelectedRows(0)))
 
             End If
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
     End Sub
@@ -288,7 +288,7 @@ Partial Friend Class frmPortfolioSimulation
 
         Try
             ViewTrades(False)
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -370,7 +370,7 @@ Partial Friend Class frmPortfolioSimulation
 
         Try
             ViewStatistics(False)
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -434,7 +434,7 @@ Partial Friend Class frmPortfolioSimulation
         Try
             CType(maoChart(ActiveMethod()), AlbeTix.INSChart).AutoScale = False
             InvalidatePicBox()
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -446,7 +446,7 @@ Partial Friend Class frmPortfolioSimulation
         Try
             CType(maoChart(ActiveMethod()), AlbeTix.INSChart).AutoScale = True
             InvalidatePicBox()
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -461,7 +461,7 @@ Partial Friend Class frmPortfolioSimulation
             SwitchChartTemplate(opItem.Text)
             ' Saving right away keeps the chosen template in the INI.
             SaveUI()
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -564,7 +564,7 @@ Partial Friend Class frmPortfolioSimulation
                     oPicBox.Invalidate()
                 End If
             End Try
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -701,7 +701,7 @@ Partial Friend Class frmPortfolioSimulation
             'Dispose variables
             oPaint.Dispose()
             oFont.Dispose()
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -739,7 +739,7 @@ Partial Friend Class frmPortfolioSimulation
             Finally
                 bNoReenter = False
             End Try
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -762,7 +762,7 @@ Partial Friend Class frmPortfolioSimulation
             oGraph.Move(0, 0, picBox.Width - 1, picBox.Height - 1)
 
             picBox.Invalidate()
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -791,7 +791,7 @@ Partial Friend Class frmPortfolioSimulation
 
             nGraph = CInt(CType(sender, PictureBox).Tag)
             CType(maoGDI(nGraph), AlbeTix.IOTGraphManager).MouseDown(nButton, nKeys, e.X, e.Y)
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -816,7 +816,7 @@ Partial Friend Class frmPortfolioSimulation
 
             nGraph = CInt(CType(sender, PictureBox).Tag)
             CType(maoGDI(nGraph), AlbeTix.IOTGraphManager).MouseMove(nButton, nKeys, e.X, e.Y)
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -841,7 +841,7 @@ Partial Friend Class frmPortfolioSimulation
 
             nGraph = CInt(CType(sender, PictureBox).Tag)
             CType(maoGDI(nGraph), AlbeTix.IOTGraphManager).MouseUp(nButton, nKeys, e.X, e.Y)
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -857,7 +857,7 @@ Partial Friend Class frmPortfolioSimulation
             If Not AlbeTix.modMain.goMouse Is Nothing AndAlso Not AlbeTix.modMain.goMouse.Dragging Then
                 AlbeTix.modMain.goMouse.DefaultMousePointer = AlbeTix.enuMousePointers.enuArrow
             End If
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -877,7 +877,7 @@ Partial Friend Class frmPortfolioSimulation
             ' All charts are marked dirty and repainted, not only the clicked one. The draw
             ' objects all share moSettings.
             RepaintAllCharts("frmPortfolioSimulation.picDoubleClickHandler: " & nGraph.ToString)
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -902,7 +902,7 @@ Partial Friend Class frmPortfolioSimulation
             bPass = CBool(tdbSummary.Columns("Passed").CellValue(nRow))
 
             If Not bPass Then e.CellStyle.ForeColor = Color.DarkGray
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -925,7 +925,7 @@ Partial Friend Class frmPortfolioSimulation
             If Not OTUtility2008.CGrid.ValidateGridData(e, mdtSimulationParameters.Columns(sColumn).DataType, tdbGrid.Columns(e.ColIndex).Text) Then
                 tdbGrid.Columns(e.ColIndex).Text = CStr(e.OldValue)
             End If
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -938,7 +938,7 @@ Partial Friend Class frmPortfolioSimulation
             Dim oMethod As AlbeTix.CSimulationMethodBase
             oMethod = moEquity.SimulationMethods(ActiveMethod())
             oMethod.EditAdvancedSettings()
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -1745,7 +1745,7 @@ Partial Friend Class frmPortfolioSimulation
             SaveStatisticsGridColumns(oIni)
             oIni.Dispose()
             oIni = Nothing
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -1822,7 +1822,7 @@ Partial Friend Class frmPortfolioSimulation
 
         Try
             Clipboard.SetDataObject(ctlStatistics.ToString(","))
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub
@@ -1833,7 +1833,7 @@ Partial Friend Class frmPortfolioSimulation
 
         Try
             Clipboard.SetDataObject(ctlParameters.ToString(","))
-        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
     End Sub

@@ -74,7 +74,7 @@ Public Class frmProfileCopy
             ' position.
             goGlobals.goIni.SaveFormPosition(Me)
             DisplayForm = bApproved
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Function
@@ -96,7 +96,7 @@ Public Class frmProfileCopy
                 Me.lblDescription.Text = ""
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, True)
         End Try
     End Sub
@@ -114,7 +114,7 @@ Public Class frmProfileCopy
             ' Setting DialogResult closes the modal dialog.
             Me.DialogResult = Windows.Forms.DialogResult.OK
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, True)
         End Try
     End Sub
@@ -128,7 +128,7 @@ Public Class frmProfileCopy
 
             Me.DialogResult = Windows.Forms.DialogResult.OK
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, True)
         End Try
     End Sub
@@ -145,7 +145,7 @@ Public Class frmProfileCopy
                 e.Handled = True
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, True)
         End Try
     End Sub

@@ -22,7 +22,7 @@ Friend Class frmSplash
         Try
             ' Moves the splash 100 pixels above its start position.
             Me.Top = Me.Top - 100
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 

@@ -30,12 +30,12 @@ Partial Public Class mdiMain
             Dim strNativeExceptionInfo As String = String.Empty
             Dim bReturnValue As Boolean
 
-            ' The When filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
+            ' The When filter runs before the stack unwinds, so IntPtr.Zero still
             ' refers to this exception. If FilterNativeException returns False, the exception is
             ' not caught here and propagates to the caller.
             Try
                 bReturnValue = Me.mnuViewFL.Checked
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
 
@@ -52,7 +52,7 @@ Partial Public Class mdiMain
 
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
         End Try
 
@@ -65,7 +65,7 @@ Partial Public Class mdiMain
 
             Try
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
 

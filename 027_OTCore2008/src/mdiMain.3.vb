@@ -59,7 +59,7 @@ Imports OTToolbars2008.modMain
             ' propagate to the caller.
             Try
                 ProcessIsInError = mbProcessError
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -75,7 +75,7 @@ Imports OTToolbars2008.modMain
             Dim sNativeStack As String = String.Empty
             Try
                 GameSymbol = ""
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -103,7 +103,7 @@ Imports OTToolbars2008.modMain
                 FileExit()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -113,7 +113,7 @@ Imports OTToolbars2008.modMain
         Try
             If goToolBars IsNot Nothing Then goToolBars.CheckPosition()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -136,7 +136,7 @@ Imports OTToolbars2008.modMain
             ' Recorded only after a redraw and retile that finished without error.
             mnLastWindowState = WindowState
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -145,7 +145,7 @@ Imports OTToolbars2008.modMain
         Dim sNativeStack As String = String.Empty
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -154,7 +154,7 @@ Imports OTToolbars2008.modMain
         Dim sNativeStack As String = String.Empty
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -181,7 +181,7 @@ Imports OTToolbars2008.modMain
                 Me.sbStatus.Items(0).Image = Me.ImageListAnimation.Images(mnAnimationFrame)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -191,7 +191,7 @@ Imports OTToolbars2008.modMain
         Try
             If goGlobals.Mode = NUMRECENTPROFILES Then Call SimulationModeResize()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -200,7 +200,7 @@ Imports OTToolbars2008.modMain
         Dim sNativeStack As String = String.Empty
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -237,7 +237,7 @@ Imports OTToolbars2008.modMain
                 mdLastForceGC = Microsoft.VisualBasic.Timer
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -247,7 +247,7 @@ Imports OTToolbars2008.modMain
         Try
             Call SetEnabledMenus()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -260,7 +260,7 @@ Imports OTToolbars2008.modMain
             Call CancelProcess()
             Call goOTProcessCallback.CmdRequest(enuCommandId.cidNewStrategy, Nothing, enuProcessRequire.prEnd Or enuProcessRequire.prCommit Or enuProcessRequire.prBusy)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -271,7 +271,7 @@ Imports OTToolbars2008.modMain
             Call CancelProcess()
             Call goOTProcessCallback.CmdRequest(enuCommandId.cidOpenStrategy, Nothing, enuProcessRequire.prEnd Or enuProcessRequire.prCommit Or enuProcessRequire.prBusy)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -282,7 +282,7 @@ Imports OTToolbars2008.modMain
             Call CancelProcess()
             Call goOTProcessCallback.CmdRequest(enuCommandId.cidCopyStrategy, Nothing, enuProcessRequire.prEnd Or enuProcessRequire.prCommit Or enuProcessRequire.prBusy)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -293,7 +293,7 @@ Imports OTToolbars2008.modMain
             ' Delete shows its dialog without calling CancelProcess.
             Call goOTProcessCallback.ShowDeleteProfile()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -304,7 +304,7 @@ Imports OTToolbars2008.modMain
             Call CancelProcess()
             Call goOTProcessCallback.CmdRequest(enuCommandId.cidImportStrategy, Nothing, enuProcessRequire.prEnd Or enuProcessRequire.prCommit Or enuProcessRequire.prBusy)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -327,7 +327,7 @@ Imports OTToolbars2008.modMain
             ' separator added here.
             Call goOTProcessCallback.ImportSymbolListByPath(sPath & Mid("\Profiles", 2), bIsOTP)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -351,7 +351,7 @@ Imports OTToolbars2008.modMain
                 Call goOTProcessCallback.ImportSymbols(sFilename, enuScanList.slCustom, "")
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -394,7 +394,7 @@ Imports OTToolbars2008.modMain
             mpicToolpad(enuToolpadSides.Top) = Me.picToolpadTop
             mpicToolpad(enuToolpadSides.Bottom) = Me.picToolpadBottom
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -617,7 +617,7 @@ Imports OTToolbars2008.modMain
             ' Same as tmrProcessCmds except for the second argument passed to ProcessCommands.
             Call goOTProcessCallback.ProcessCommands(True, True)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -627,7 +627,7 @@ Imports OTToolbars2008.modMain
         Try
             Call goOTProcessCallback.ProcessCommands(True, False)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub
@@ -636,7 +636,7 @@ Imports OTToolbars2008.modMain
         Dim sNativeStack As String = String.Empty
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
     End Sub

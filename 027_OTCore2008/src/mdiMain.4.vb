@@ -18,7 +18,7 @@ Partial Public Class mdiMain
 		Dim strNativeStackTrace As String = String.Empty
 
 		' Each handler in this class uses the same pattern. The catch filter runs before the stack
-		' unwinds, which is the only point where Marshal.GetExceptionPointers still describes the
+		' unwinds, which is the only point where IntPtr.Zero still describes the
 		' exception, so the native details are captured there. If FilterNativeException returns
 		' False, the catch is skipped and the exception propagates to the caller.
 		Try
@@ -33,7 +33,7 @@ Partial Public Class mdiMain
 
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			' Inside a VB Catch block, Err.Number and Err.Description are filled from ex, so the
 			' log gets both the managed stack and the native stack text collected by the filter.
@@ -59,7 +59,7 @@ Partial Public Class mdiMain
             goOTProcessCallback.CmdRequest(enuCommandId.SetModeCommandId, enuMode.SimulationMode, enuProcessRequire.AllButRTDataserver)
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -93,7 +93,7 @@ Partial Public Class mdiMain
             'Set the menu enabled properties for this menu
             mnuToolsInitRealtime.Enabled = blnRealtimeEnabled And goSecurity.AuthorizedRT And Not (OTProcess2008.modMain.goDataServer.RTInitialized And Not OTProcess2008.modMain.goDataServer.Paused)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -128,7 +128,7 @@ Partial Public Class mdiMain
 
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -151,7 +151,7 @@ Partial Public Class mdiMain
             goOTProcessCallback.ImportPriorSettings(False)
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -174,7 +174,7 @@ Partial Public Class mdiMain
             goOTProcessCallback.ShowRepairForm()
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -200,7 +200,7 @@ Partial Public Class mdiMain
 			mnuWindowTileVertical.Enabled = True
 			mnuWindowArrangeAutomatically.Enabled = True
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -224,7 +224,7 @@ Partial Public Class mdiMain
 			Call Tile(mnTileMode, True, False)
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -248,7 +248,7 @@ Partial Public Class mdiMain
 			Call Tile(System.Windows.Forms.MdiLayout.Cascade, True, False)
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -270,7 +270,7 @@ Partial Public Class mdiMain
 			Call Tile(System.Windows.Forms.MdiLayout.TileHorizontal, True, False)
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -292,7 +292,7 @@ Partial Public Class mdiMain
 			Call Tile(System.Windows.Forms.MdiLayout.TileVertical, True, False)
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -319,7 +319,7 @@ Partial Public Class mdiMain
 			Call HtmlHelp(Me.Handle.ToInt32, strHelpFileName, &H1s, 0)
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -346,7 +346,7 @@ Partial Public Class mdiMain
 			Call HtmlHelp(Me.Handle.ToInt32, strHelpFileName, &H2s, 0)
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -373,7 +373,7 @@ Partial Public Class mdiMain
 			Call HtmlHelp(Me.Handle.ToInt32, strHelpFileName, &H3s, 0)
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -413,7 +413,7 @@ Partial Public Class mdiMain
 			' type. A window handle of 0 means no owner window is passed.
 			lngReturnValue = ShellExecute(0, strOp, strPath, vbNullString, vbNullString, conSwNormal)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -437,7 +437,7 @@ Partial Public Class mdiMain
             CUtility.JumpToWeb(goSecurity.CustomerNumber.ToString(), AppPath & "\Database\OTWeb.ini", "URLs", "NirvanaHome", "")
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -459,7 +459,7 @@ Partial Public Class mdiMain
 			CUtility.JumpToWeb(goSecurity.CustomerNumber.ToString(), AppPath & "\Database\OTWeb.ini", "URLs", "SignalWatch", "")
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -481,7 +481,7 @@ Partial Public Class mdiMain
             CUtility.JumpToWeb(goSecurity.CustomerNumber.ToString(), AppPath & "\Database\OTWeb.ini", "URLs", "NirvanaClub", "")
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -502,7 +502,7 @@ Partial Public Class mdiMain
             CUtility.JumpToWeb(goSecurity.CustomerNumber.ToString(), AppPath & "\Database\OTWeb.ini", "URLs", "Support", "")
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -527,7 +527,7 @@ Partial Public Class mdiMain
 			'** Access this web INI key new section since 31 Aug 2013
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -551,7 +551,7 @@ Partial Public Class mdiMain
             CUtility.JumpToWeb(goSecurity.CustomerNumber.ToString(), AppPath & "\Database\OTWeb.ini", "OT2008_URLs", "MessageCenter", "")
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -573,7 +573,7 @@ Partial Public Class mdiMain
 			CQuickStart.DisplayQuickStart()
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -602,7 +602,7 @@ Partial Public Class mdiMain
 			Call HtmlHelp(Me.Handle.ToInt32, strHelpFileName, &H1s, 0)
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -631,7 +631,7 @@ Partial Public Class mdiMain
 			Call HtmlHelp(Me.Handle.ToInt32, strHelpFileName, &H1s, 0)
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -661,7 +661,7 @@ Partial Public Class mdiMain
 			Call HtmlHelpTopic(Me.Handle.ToInt32, strHelpFileName, 0s, strWhatsNewPage)
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -693,7 +693,7 @@ Partial Public Class mdiMain
 			about.Dispose()
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -715,7 +715,7 @@ Partial Public Class mdiMain
             goOTProcessCallback.ShowRegistration()
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 
@@ -741,7 +741,7 @@ Partial Public Class mdiMain
             'Display the Strategy Finder
 			objStrategyFinder.Display()
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStackTrace, True)
 

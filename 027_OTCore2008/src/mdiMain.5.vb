@@ -34,7 +34,7 @@ Imports OTReportingEngine2008
             Call CancelProcess()
             goDataServer.Enabled = False
             goOTProcessCallback.CmdRequest(enuCommandId.PROC_SHUTDOWN, Nothing, enuProcessRequire.PROCESS_APPMESSAGE)
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             ' The When filter runs before the stack unwinds, which is why the native exception
             ' pointers are read there. If FilterNativeException returns False, the exception is
             ' not caught here and travels on to the caller. Every handler below uses the same
@@ -84,7 +84,7 @@ Imports OTReportingEngine2008
 
             Me.Hide()
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
     End Sub
@@ -98,7 +98,7 @@ Imports OTReportingEngine2008
             If goGlobals.Mode <> enuMode.MODE_SERVER Then
                 goGlobals.goIni.SaveFormPosition(Me)
             End If
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
     End Sub
@@ -111,7 +111,7 @@ Imports OTReportingEngine2008
             ' Unlike SaveFormPosition there is no mode check here, so restore also runs in server
             ' mode. The point and size passed are (0, 0) and 800 by 600.
             goGlobals.goIni.RestoreFormPosition(Me, New Point(0, 0), New Size(800, 600))
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
     End Sub
@@ -132,7 +132,7 @@ Imports OTReportingEngine2008
             oSignalWatch = CreateObject("OT2008.CCTRLSignalWatch")
 
             goPatternTool.LoadPatternManager(oForm, oSignalWatch)
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
         End Try
     End Sub
@@ -162,7 +162,7 @@ Imports OTReportingEngine2008
             sText = sText & goProfile.ChangedBackTest & ": " & vbTab & "BT settings" & vbNewLine
             ' MsgBox is modal, so this handler returns only after the box is closed.
             MsgBox(sText)
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
         End Try
 
@@ -175,7 +175,7 @@ Imports OTReportingEngine2008
         Try
             goVotingEngineLib.ForceGC()
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
         End Try
     End Sub
@@ -193,7 +193,7 @@ Imports OTReportingEngine2008
             If e.Button = Windows.Forms.MouseButtons.Right Then
                 goToolBars.ShowToolbarsForm()
             End If
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -254,7 +254,7 @@ Imports OTReportingEngine2008
             ' processing.
             Call UpdateStatusBar(True)
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -329,7 +329,7 @@ Imports OTReportingEngine2008
             ' And obviously update the new statusbar.
             Call UpdateStatusBar(True)
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -356,7 +356,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -392,7 +392,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -424,7 +424,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -456,7 +456,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -489,7 +489,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -521,7 +521,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -553,7 +553,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -585,7 +585,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -619,7 +619,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -654,7 +654,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -686,7 +686,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -719,7 +719,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -752,7 +752,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -784,7 +784,7 @@ Imports OTReportingEngine2008
             ' Remove references to Panel.      
             moPanel = Nothing
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
 
         End Try
@@ -802,7 +802,7 @@ Imports OTReportingEngine2008
             Try
                 ChartHasFocus = mbChartHasFocus
 
-            Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+            Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
 
             End Try
@@ -850,7 +850,7 @@ Imports OTReportingEngine2008
                 aoToolPads(eAlign) = oPad
             Next eAlign
 
-        Catch ex As System.Exception When FilterNativeException(GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
 
         End Try

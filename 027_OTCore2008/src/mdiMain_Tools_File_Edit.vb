@@ -91,7 +91,7 @@ Partial Public Class mdiMain
 
             '******** End   of ImportData code **************
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             ' Reached only when FilterNativeException returns True. It runs inside the When
             ' filter, before the stack unwinds, so GetExceptionPointers still describes the
             ' faulting frame, and sNativeExceptionInfoStack is read here as the filter left it.
@@ -145,7 +145,7 @@ Partial Public Class mdiMain
             Finally
                 mnuFilePrintCharts.Enabled = True
             End Try
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -157,7 +157,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goOTProcessCallback.CmdRequest(enuCommandId.cmdReportPrint, Nothing, 14)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -171,7 +171,7 @@ Partial Public Class mdiMain
             ' Logged before FileExit, so the request is recorded even when FileExit throws.
             Log("mdiMain.mnuFileExit_Click")
             FileExit()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -187,7 +187,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             SetEnabledMenus()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -199,7 +199,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goOTProcessCallback.CmdRequest(enuCommandId.cmdEdDataSettings, Nothing, 1)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -211,7 +211,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goToolbarExecute.PatternsEdit()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -230,7 +230,7 @@ Partial Public Class mdiMain
             ' The True argument is what sets this apart from View > To-Do List, which sends the
             ' same command with False.
             goOTProcessCallback.CmdRequest(enuCommandId.cmdEditStrategy, True, 15)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -242,7 +242,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goIDE.ShowIDE()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -259,7 +259,7 @@ Partial Public Class mdiMain
                 goOTProcessCallback.ViewDataPeriod()
                 Redraw()
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -281,7 +281,7 @@ Partial Public Class mdiMain
             ' Stored under a literal key rather than an INI_ITEM_ constant, so code that reads it
             ' must use the same spelling.
             goGlobals.goIni.SaveData(INI_SECT_OPTIONS, "CountrySymbolsDB", goTradePeriodMgr.SymbolsDBCountry)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -293,7 +293,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goTradePeriodMgr.DoHolidaySettings()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -305,7 +305,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goOTProcessCallback.ManageTemplates()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -317,7 +317,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goOTProcessCallback.CmdRequest(enuCommandId.cmdEdBrokerage, Nothing, 1)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -329,7 +329,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goOTProcessCallback.EditTradeplans()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -341,7 +341,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             SetEnabledMenus()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -353,7 +353,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goToolbarExecute.ViewFocuslist()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -366,7 +366,7 @@ Partial Public Class mdiMain
         Try
             ' Same command as Edit > Strategy, but with False and without the repaint steps first.
             goOTProcessCallback.CmdRequest(enuCommandId.cmdEditStrategy, False, 15)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -378,7 +378,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goToolbarExecute.ViewChartOptions()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -397,7 +397,7 @@ Partial Public Class mdiMain
             goGlobals.goIni.SaveData(INI_SECT_OPTIONS, "ModeBar", goToolBars.ModeBarVis)
             ' Retile runs last, so the layout is computed with the new mode bar visibility.
             Retile(False, True)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -409,7 +409,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goToolbarExecute.BrokerageViewPortfolio()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -421,7 +421,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goToolbarExecute.BrokerageViewAlerts()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -433,7 +433,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             goToolBars.TB.ShowToolbarsForm()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -445,7 +445,7 @@ Partial Public Class mdiMain
         Dim sNativeExceptionInfoStack As String = String.Empty
         Try
             SetEnabledMenus()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -462,7 +462,7 @@ Partial Public Class mdiMain
         Try
             CancelProcess()
             goOTProcessCallback.CmdRequest(enuCommandId.cmdMeasureMode, enuMode.modeREAL, 67)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -475,7 +475,7 @@ Partial Public Class mdiMain
         Try
             CancelProcess()
             goOTProcessCallback.CmdRequest(enuCommandId.cmdMeasureMode, enuMode.modeREMOTE, 67)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -488,7 +488,7 @@ Partial Public Class mdiMain
         Try
             CancelProcess()
             goOTProcessCallback.CmdRequest(enuCommandId.cmdMeasureMode, enuMode.modeGAME, 67)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
@@ -501,7 +501,7 @@ Partial Public Class mdiMain
         Try
             CancelProcess()
             goOTProcessCallback.CmdRequest(enuCommandId.cmdMeasureMode, enuMode.modeLAB, 67)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths

@@ -195,7 +195,7 @@ Friend Class CFulcrumManager
             ' editing began in AddFulcrum or EditFulcrum.
             oGraph.SetProperties(227, False)
             moOTUtility.RefreshChart(oFulcrum.Symbol, oFulcrum.Country, oFulcrum.Exchange, oFulcrum.SymbolType)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
     End Sub
@@ -227,7 +227,7 @@ Friend Class CFulcrumManager
                     moOTUtility.RefreshChart(oFulcrum.Symbol, oFulcrum.Country, oFulcrum.Exchange, oFulcrum.SymbolType)
                 End If
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
     End Sub
@@ -291,7 +291,7 @@ Friend Class CFulcrumManager
             End If
 
             moOTUtility.RefreshChart(oFulcrumEdit.Symbol, oFulcrumEdit.Country, oFulcrumEdit.Exchange, oFulcrumEdit.SymbolType)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
     End Sub
@@ -353,7 +353,7 @@ Friend Class CFulcrumManager
             If nOrderAction <> AlbeTix.IOrder.enuOrderAction.Undefined Then
                 nValidationError = frmEditFulcrum.enuFulcrumValidationError.enuFireOnSubmit
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
     End Sub
@@ -393,7 +393,7 @@ Friend Class CFulcrumManager
 
                 moOTUtility.RefreshChart(oFulcrum.Symbol, oFulcrum.Country, oFulcrum.Exchange, oFulcrum.SymbolType)
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
     End Sub
@@ -403,7 +403,7 @@ Friend Class CFulcrumManager
 
         Try
             DeleteFulcrum(nFulcrumID)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
     End Sub
@@ -428,7 +428,7 @@ Friend Class CFulcrumManager
             For Each nFulcrumID In colFulcrumIDs
                 DeleteFulcrum(nFulcrumID)
             Next
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
     End Sub
@@ -449,7 +449,7 @@ Friend Class CFulcrumManager
 
                 If Not oDP Is Nothing Then EditFulcrum(nFulcrumID, oSymbol, oDP, moOTUtility.ProfileName)
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
     End Sub
@@ -459,7 +459,7 @@ Friend Class CFulcrumManager
 
         Try
             moOTUtility.ReplaceChart(e.sSymbol, e.sCountry, e.sExchange, e.nSymbolType, e.nPeriodicity, e.nCompression)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
     End Sub

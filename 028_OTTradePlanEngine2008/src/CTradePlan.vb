@@ -24,7 +24,7 @@ Public Class CTradePlan
            Dim sStack As String = String.Empty
            Try
                Return Nothing
-           Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+           Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
                Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
            End Try
        End Function

@@ -269,7 +269,7 @@ Partial Public Class CTradePlanManager
            ' failure oClone keeps whatever value it came in with.
            Try
                oClone = oSourcePlan.Clone(mcolAllStops, moOTUtility)
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -290,7 +290,7 @@ Partial Public Class CTradePlanManager
                    msDefaultTemplate = sDefault
                End If
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -318,7 +318,7 @@ Partial Public Class CTradePlanManager
                TranslatePlan(sEditTemplate.ShortPlan)
                moTemplateManager.EditTemplate(sEditTemplate, True, bLoadSuccess)
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -341,7 +341,7 @@ Partial Public Class CTradePlanManager
                    moTradePlanSetup.RemoveTemplate(sTemplate)
                End If
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -352,7 +352,7 @@ Partial Public Class CTradePlanManager
            Try
                TranslatePlan(oTradePlan)
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -374,7 +374,7 @@ Partial Public Class CTradePlanManager
                moTemplateManager.Shutdown()
                moTemplateManager = Nothing
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -411,7 +411,7 @@ Partial Public Class CTradePlanManager
                End If
 
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -438,7 +438,7 @@ Partial Public Class CTradePlanManager
                    End If
                End If
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -460,7 +460,7 @@ Partial Public Class CTradePlanManager
                TranslatePlan(oTradePlan.ShortPlan)
                moTemplateEditor.EditTemplate(oTradePlan, 0, 0, True, False, nEntryType, oTradePlan.CopyLongPlan(mcolAllStops, moOTUtility), moTemplateEditor.IsDialog)
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -488,7 +488,7 @@ Partial Public Class CTradePlanManager
                TemplateNames(asTemplates)
                moTemplateEditor.UpdateTemplateList(asTemplates)
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -498,7 +498,7 @@ Partial Public Class CTradePlanManager
            Dim sStackTrace As String = String.Empty
            Try
                oClone = oSourcePlan.Clone(mcolAllStops, moOTUtility)
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -513,7 +513,7 @@ Partial Public Class CTradePlanManager
            Try
                oStop = moOTUtility.CreateStop(CStr(mcolAllStops(sName)))
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -531,7 +531,7 @@ Partial Public Class CTradePlanManager
            Try
                ValidateTradePlan(oTradePlan, oOrderSupport, bRequireBrokerStop And Not mbOverrideBrokerStopRequirement, False, nError, sError)
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -552,7 +552,7 @@ Partial Public Class CTradePlanManager
                End If
                moOTUtility.RefreshChart(oTradePlan.Symbol, oTradePlan.Country, oTradePlan.Exchange, oTradePlan.SymbolType)
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -586,7 +586,7 @@ Partial Public Class CTradePlanManager
 
                End If
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -600,7 +600,7 @@ Partial Public Class CTradePlanManager
                moTradePlanEditor.GetValues(oTradePlan)
                moOTUtility.RefreshChart(oTradePlan.Symbol, oTradePlan.Country, oTradePlan.Exchange, oTradePlan.SymbolType)
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try
@@ -616,7 +616,7 @@ Partial Public Class CTradePlanManager
            Try
                oStop = moOTUtility.CreateStop(CStr(mcolAllStops(sName)))
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
                Err.Clear()
            End Try

@@ -19,7 +19,7 @@ Partial Public Class CTradePlanManager
 
         Try
             Call ValidateTradePlan(oTradePlan, oOrderSupport, bRequireBrokerStop, True, nError, sError)
-        Catch exGen As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exGen As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(exGen, Err.Number, Err.Description, exGen.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, True)
         End Try
 
@@ -32,7 +32,7 @@ Partial Public Class CTradePlanManager
             Call moTradePlanSetup.GetValues(oTradePlan)
             Call StartTradePlan(oTradePlan)
 
-        Catch exGen As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exGen As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(exGen, Err.Number, Err.Description, exGen.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, True)
 
         End Try
@@ -44,7 +44,7 @@ Partial Public Class CTradePlanManager
         Try
             Call moOTUtility.RefreshChart(moTradePlanSetup.Symbol, moTradePlanSetup.Country, moTradePlanSetup.Exchange, moTradePlanSetup.SymbolType)
 
-        Catch exGen As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exGen As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(exGen, Err.Number, Err.Description, exGen.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, True)
 
         End Try
@@ -88,7 +88,7 @@ Partial Public Class CTradePlanManager
 
             modMain.goMouse.Done()
 
-        Catch exGen As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exGen As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(exGen, Err.Number, Err.Description, exGen.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, True)
 
         End Try
@@ -102,7 +102,7 @@ Partial Public Class CTradePlanManager
             bApplied = False
             Call DoPositionCheck(oTradePlan, dDataEndDate, bApplied)
 
-        Catch exGen As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exGen As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(exGen, Err.Number, Err.Description, exGen.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, True)
 
         End Try
@@ -114,7 +114,7 @@ Partial Public Class CTradePlanManager
         Try
             oClone = oSourcePlan.Clone(mcolAllStops, moOTUtility)
 
-        Catch exGen As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exGen As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(exGen, Err.Number, Err.Description, exGen.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, True)
 
         End Try
@@ -139,7 +139,7 @@ Partial Public Class CTradePlanManager
             moTradePlanSetup = Nothing
             Call moOTUtility.RefreshChart(sSymbol, sCountry, sExchange, nSymbolType)
 
-        Catch exGen As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exGen As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(exGen, Err.Number, Err.Description, exGen.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, True)
 
         End Try
@@ -171,7 +171,7 @@ Partial Public Class CTradePlanManager
             Call TemplateNames(colTemplates)
             Call moTradePlanSetup.UpdateTemplateList(colTemplates)
 
-        Catch exGen As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exGen As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(exGen, Err.Number, Err.Description, exGen.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, True)
 
         End Try
@@ -206,7 +206,7 @@ Partial Public Class CTradePlanManager
             moTradePlanRemote = Nothing
             Call moOTUtility.RefreshChart(oPlan.Symbol, oPlan.Country, oPlan.Exchange, oPlan.SymbolType)
 
-        Catch exGen As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exGen As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(exGen, Err.Number, Err.Description, exGen.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, True)
 
         End Try
@@ -249,7 +249,7 @@ Partial Public Class CTradePlanManager
 
             modMain.goMouse.Done()
 
-        Catch exGen As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exGen As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(exGen, Err.Number, Err.Description, exGen.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, True)
 
         End Try
@@ -359,7 +359,7 @@ Public ReadOnly Property Name As String Implements AlbeTix.IOTDataNotifyTicks.Na
 
         Try
             sName = moClient.Name & "-TradePlanManager"
-        Catch exGen As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exGen As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(exGen, Err.Number, Err.Description, exGen.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
 
         End Try
@@ -408,7 +408,7 @@ Public Sub NotifyTrades(ByVal oRTData As IOTRTData, ByRef afTicks() As Single, B
             End If
         End If
 
-    Catch exGen As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+    Catch exGen As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
         Call modOTError.LogError(exGen, Err.Number, Err.Description, exGen.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
 
     End Try

@@ -102,7 +102,7 @@ Public Class CTradePlanTemplate
 				End If
 			End If
 
-		Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+		Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 			modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sCallStack, False)
 		End Try
 

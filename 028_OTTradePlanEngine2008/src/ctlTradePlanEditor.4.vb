@@ -120,7 +120,7 @@ Partial Public Class ctlTradePlanEditor
 			fraVirtuals.Width = CInt(Me.Width * 0.5) - 2
 			fraOrders.Left = fraVirtuals.Left + fraVirtuals.Width + 4
 			fraOrders.Width = fraVirtuals.Width
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 	End Sub
@@ -136,7 +136,7 @@ Partial Public Class ctlTradePlanEditor
 			If oPanel.DisplayRectangle.Height = oPanel.Size.Height - 2 Then
 				oPanel.Width = oPanel.Width
 			End If
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 	End Sub
@@ -171,7 +171,7 @@ Partial Public Class ctlTradePlanEditor
 
 			If oFrame Is fraOrderParams Then fraVirtualTiedOptions.Width = fraOrderParams.Width - 8
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 	End Sub
@@ -200,7 +200,7 @@ Partial Public Class ctlTradePlanEditor
 			ElseIf iCondition > -1 Then
 				SelectedConditionChanged(iStep, iCondition, bNext)
 			End If
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 
@@ -251,7 +251,7 @@ Partial Public Class ctlTradePlanEditor
 
 			End Select
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 
@@ -280,7 +280,7 @@ Partial Public Class ctlTradePlanEditor
 				e.CellStyle.BackColor = STEPCOLOR
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 	End Sub
@@ -314,7 +314,7 @@ Partial Public Class ctlTradePlanEditor
 				End If
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 	End Sub
@@ -352,7 +352,7 @@ Partial Public Class ctlTradePlanEditor
 
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 	End Sub
@@ -401,7 +401,7 @@ Partial Public Class ctlTradePlanEditor
 				e.Column.DataColumn.Value = 0
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 
@@ -433,7 +433,7 @@ Partial Public Class ctlTradePlanEditor
 			GetCurrentSelections(iCurStep, iCurCond, bCurNext)
 			DisplayTradePlan(moTradePlan, moOrderSupport.DefaultRoute, iCurStep, iCurCond)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 	End Sub
@@ -446,7 +446,7 @@ Partial Public Class ctlTradePlanEditor
 		Try
 			' The file is opened from the application folder. Show command 1 is SW_SHOWNORMAL.
 			CUtility.ShellExecute(0, Nothing, AppPath & VIRTUAL_NOTICE_FILE, Nothing, Nothing, 1)
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 	End Sub
@@ -503,7 +503,7 @@ Partial Public Class ctlTradePlanEditor
 				mbInit = False
 			End Try
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 
@@ -559,7 +559,7 @@ Partial Public Class ctlTradePlanEditor
 				End If
 			Next
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 	End Sub
@@ -595,7 +595,7 @@ Partial Public Class ctlTradePlanEditor
 				e.Cancel = True
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNatStack, True)
 		End Try
 

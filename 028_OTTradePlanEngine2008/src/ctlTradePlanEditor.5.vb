@@ -25,7 +25,7 @@ Partial Public Class ctlTradePlanEditor
                 ' user leaving the row. Edits to other columns wait for the usual row update.
                 Me.tdbVirtuals.UpdateData()
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             ' FilterNativeException runs in the When clause, before the stack unwinds, so the
             ' exception pointers are still valid and sNativeInfo is filled before it is logged. If
             ' the filter returns False, the exception is not caught here.
@@ -86,7 +86,7 @@ Partial Public Class ctlTradePlanEditor
             'repaint
             ConditionDataChanged(True)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try
@@ -105,7 +105,7 @@ Partial Public Class ctlTradePlanEditor
                 tdbStopParams.Columns(e.ColIndex).Text = CStr(e.OldValue)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try
@@ -116,7 +116,7 @@ Partial Public Class ctlTradePlanEditor
         Dim sNativeInfo As String = String.Empty
         Try
             UpdateStopData()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
 
@@ -151,7 +151,7 @@ Partial Public Class ctlTradePlanEditor
             sParams(6) = sParameterName
             mdelAddParam.Invoke(sParams, enuFieldType.NumericField, False, 0, 0, 0)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try
@@ -166,7 +166,7 @@ Partial Public Class ctlTradePlanEditor
         Try
             UpdateStopData()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try
@@ -189,7 +189,7 @@ Partial Public Class ctlTradePlanEditor
 
         Try
             UpdateStopData()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
 
@@ -252,7 +252,7 @@ Partial Public Class ctlTradePlanEditor
                 End With
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try
@@ -274,7 +274,7 @@ Partial Public Class ctlTradePlanEditor
             oUpdate.VBARule = e.Document.TextContent.Trim
             mdvStopOptions(0)("VBARule") = oUpdate.VBARule
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
 
@@ -286,7 +286,7 @@ Partial Public Class ctlTradePlanEditor
         Try
             ApplyVBA()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
 
@@ -342,7 +342,7 @@ Partial Public Class ctlTradePlanEditor
                 mbInit = False
             End Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
 
@@ -398,7 +398,7 @@ Partial Public Class ctlTradePlanEditor
 
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try
@@ -434,7 +434,7 @@ Partial Public Class ctlTradePlanEditor
                 ' refused.
                 e.Cancel = True
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try
@@ -450,7 +450,7 @@ Partial Public Class ctlTradePlanEditor
                 ' as in the virtuals grid.
                 Me.tdbOrders.UpdateData()
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
 
@@ -546,7 +546,7 @@ Partial Public Class ctlTradePlanEditor
             'repaint
             ConditionDataChanged(True)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try
@@ -565,7 +565,7 @@ Partial Public Class ctlTradePlanEditor
             Else
                 Me.optOrderActionBuy.BackColor = Nothing
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try
@@ -583,7 +583,7 @@ Partial Public Class ctlTradePlanEditor
             Else
                 Me.optOrderActionSell.BackColor = Nothing
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try
@@ -597,7 +597,7 @@ Partial Public Class ctlTradePlanEditor
             'just call the update function
             UpdateOrderData()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try
@@ -612,7 +612,7 @@ Partial Public Class ctlTradePlanEditor
             'just call the update function
             UpdateOrderData()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try
@@ -643,7 +643,7 @@ Partial Public Class ctlTradePlanEditor
             ' Focus is kept on the text box being typed in.
             txtObject.Focus()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
 
         End Try

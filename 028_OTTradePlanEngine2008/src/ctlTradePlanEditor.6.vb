@@ -85,7 +85,7 @@ Partial Public Class ctlTradePlanEditor
             AddStrategyWizardOrderParam("StopQuantity")
 
         Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException( _
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sEx)
+                IntPtr.Zero, sEx)
 
             ' The When filter runs before the stack unwinds, so GetExceptionPointers still sees
             ' this exception and sEx can collect its native details; exceptions the filter rejects
@@ -109,7 +109,7 @@ Partial Public Class ctlTradePlanEditor
             AddStrategyWizardOrderParam("LimitQuantity")
 
         Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException( _
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sEx)
+                IntPtr.Zero, sEx)
 
             AlbeTix.modOTError.LogError(ex, _
                     Err.Number, _
@@ -130,7 +130,7 @@ Partial Public Class ctlTradePlanEditor
             AddStrategyWizardOrderParam("TrailQuantity")
 
         Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException( _
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sEx)
+                IntPtr.Zero, sEx)
 
             AlbeTix.modOTError.LogError(ex, _
                     Err.Number, _
@@ -153,7 +153,7 @@ Partial Public Class ctlTradePlanEditor
             AddStrategyWizardOrderParam("TimeLimit")
 
         Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException( _
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sEx)
+                IntPtr.Zero, sEx)
 
             AlbeTix.modOTError.LogError(ex, _
                     Err.Number, _
@@ -174,7 +174,7 @@ Partial Public Class ctlTradePlanEditor
             AddStrategyWizardOrderParam("ATRPeriods")
 
         Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException( _
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sEx)
+                IntPtr.Zero, sEx)
 
             AlbeTix.modOTError.LogError(ex, _
                     Err.Number, _
@@ -234,7 +234,7 @@ Partial Public Class ctlTradePlanEditor
             End If
 
         Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException( _
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sEx)
+                IntPtr.Zero, sEx)
 
             AlbeTix.modOTError.LogError(ex, _
                     Err.Number, _
@@ -258,7 +258,7 @@ Partial Public Class ctlTradePlanEditor
             UpdateOrderData()
 
         Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException( _
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sEx)
+                IntPtr.Zero, sEx)
 
             AlbeTix.modOTError.LogError(ex, _
                     Err.Number, _
@@ -282,7 +282,7 @@ Partial Public Class ctlTradePlanEditor
             UpdateOrderData()
 
         Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException( _
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sEx)
+                IntPtr.Zero, sEx)
 
             AlbeTix.modOTError.LogError(ex, _
                     Err.Number, _
@@ -303,7 +303,7 @@ Partial Public Class ctlTradePlanEditor
             UpdateOrderData()
 
         Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException( _
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sEx)
+                IntPtr.Zero, sEx)
 
             AlbeTix.modOTError.LogError(ex, _
                     Err.Number, _

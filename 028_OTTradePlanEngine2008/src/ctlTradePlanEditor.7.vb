@@ -655,7 +655,7 @@ Partial Public Class ctlTradePlanEditor
             'Add the step
             AddTradeStep(nStep)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMessage)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMessage)
             'Log the error
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMessage, True)
@@ -694,7 +694,7 @@ Partial Public Class ctlTradePlanEditor
             'Remove the currently selected step
             RemoveTradeStep(nStep)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMessage)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMessage)
             'Log the error
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMessage, True)
@@ -739,7 +739,7 @@ Partial Public Class ctlTradePlanEditor
             'Display the trade plan
             DisplayTradePlan(moTradePlan, moOrderSupport.DefaultRoute, nStep, nCondition)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMessage)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMessage)
             'Log the error
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMessage, True)
@@ -820,7 +820,7 @@ Partial Public Class ctlTradePlanEditor
             ' Runs after DisplayTradePlan has selected the new condition, because it works on the
             ' current selection.
             ConditionDataChanged(True)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMessage)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMessage)
             'Log the error
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMessage, True)
@@ -873,7 +873,7 @@ Partial Public Class ctlTradePlanEditor
             Else
                 MsgBox(TL("Please select the condition you want to remove from the plan view before trying to remove a condition."), MsgBoxStyle.Information, TL("No Condition Selected"))
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMessage)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMessage)
             'Log the error
             LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMessage, True)

@@ -379,7 +379,7 @@ Partial Public Class ctlTradePlanEditor
             oBuilder.ShowDialog()
             oBuilder = Nothing
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeException, True)
         End Try
 
@@ -401,7 +401,7 @@ Partial Public Class ctlTradePlanEditor
 
             ApplyVBA()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeException, True)
         End Try
 
@@ -418,7 +418,7 @@ Partial Public Class ctlTradePlanEditor
             ' through it.
             TerminateFormulaBuilder(CType(sender, OTVBA2008.frmFormulaBuilder))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeException, True)
         End Try
 
@@ -440,7 +440,7 @@ Partial Public Class ctlTradePlanEditor
 
             TerminateFormulaBuilder(CType(sender, OTVBA2008.frmFormulaBuilder))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeException, True)
         End Try
 

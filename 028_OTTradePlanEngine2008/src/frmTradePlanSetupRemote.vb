@@ -67,7 +67,7 @@ Partial Friend Class frmTradePlanSetupRemote
                                     mnActiveChartTop + (mnActiveChartHeight \ 2) - (Me.Height \ 2))
 
             SetParentWindow(mnActiveChartHandle, Me.Handle.ToInt32)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeDebugStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeDebugStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeDebugStack, True)
         End Try
 
@@ -84,7 +84,7 @@ Partial Friend Class frmTradePlanSetupRemote
             ' Handlers need DialogResult to tell them apart.
             RaiseEvent OnSessionClosed(mbRequireBrokerStop)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeDebugStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeDebugStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeDebugStack, True)
         End Try
 
@@ -102,7 +102,7 @@ Partial Friend Class frmTradePlanSetupRemote
             ' SelectedIndex is -1 and indexing Items throws.
             RaiseEvent OnTemplateLoad(CStr(lstTemplates.Items(lstTemplates.SelectedIndex)), msProfile, moTradePlan.IsLong)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeDebugStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeDebugStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeDebugStack, True)
         End Try
 
@@ -118,7 +118,7 @@ Partial Friend Class frmTradePlanSetupRemote
             Me.DialogResult = Windows.Forms.DialogResult.Cancel
             Me.Close()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeDebugStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeDebugStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeDebugStack, True)
         End Try
 
@@ -136,7 +136,7 @@ Partial Friend Class frmTradePlanSetupRemote
                 Me.Close()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeDebugStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeDebugStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeDebugStack, True)
         End Try
 

@@ -43,7 +43,7 @@ Public Module modTradePlanEngine
             ' caller.
             modOTError.InitError(sPath, sLogFileName)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             ' The managed stack and the native stack go into one entry, separated by a blank line
             ' and a header.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -57,7 +57,7 @@ Public Module modTradePlanEngine
         ' If the call throws and the filter catches it, nothing is assigned, so the function
         ' returns False, the Boolean default.
         Try : ErrorOccurred = modOTError.ErrorOccurred()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
 
@@ -67,7 +67,7 @@ Public Module modTradePlanEngine
         Dim sNativeStack$ = String.Empty
 
         Try : modOTError.ResetError()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
 
@@ -77,7 +77,7 @@ Public Module modTradePlanEngine
         Dim sNativeStack$ = String.Empty
 
         Try : modOTError.AddFilterException(sExceptionTypeName)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
 
@@ -87,7 +87,7 @@ Public Module modTradePlanEngine
         Dim sNativeStack$ = String.Empty
 
         Try : modOTError.AddFilterException(sExceptionTypeName, nErrorNr)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
 

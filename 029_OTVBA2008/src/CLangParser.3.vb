@@ -724,7 +724,7 @@ Partial Friend Class CLangParser
 
 			Return Nothing
 		
-		Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCode)
+		Catch ex As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sCode)
 			AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCode, True)
 		End Try
 		

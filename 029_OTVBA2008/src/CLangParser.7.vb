@@ -961,7 +961,7 @@ Partial Class CLangParser
 
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), _
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, _
              sNativeInfo)
             ' Only exceptions accepted by FilterNativeException are caught here, and the others
             ' propagate. After logging, the function returns Nothing.

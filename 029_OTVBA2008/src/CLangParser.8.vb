@@ -129,7 +129,7 @@ Partial Friend Class CLangParser
 
             Return sExp
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
         End Try
 
@@ -436,7 +436,7 @@ Partial Friend Class CLangParser
             moAloneVars.Add(sVar, sNewVar)
             Return sNewVar
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
         End Try
     End Function

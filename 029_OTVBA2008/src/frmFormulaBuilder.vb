@@ -51,7 +51,7 @@ Public Class frmFormulaBuilder
             Dim sNativeInfo As String = String.Empty
             Try
                 Return cmdApply.Enabled
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 ' When an exception is logged here, the getter ends without a Return and yields
                 ' False.
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -68,7 +68,7 @@ Public Class frmFormulaBuilder
             Dim sNativeInfo As String = String.Empty
             Try
                 LongCondition = mbLongCondition
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -83,7 +83,7 @@ Public Class frmFormulaBuilder
             Dim sNativeInfo As String = String.Empty
             Try
                 FormulaText = txtTechnicalFormulaIDE.Text
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -102,7 +102,7 @@ Public Class frmFormulaBuilder
             Dim sNativeInfo As String = String.Empty
             Try
                 Description = msDescription
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -118,7 +118,7 @@ Public Class frmFormulaBuilder
             Dim sNativeInfo As String = String.Empty
             Try
                 ShowSaveToLibraryButton = cmdSaveToLibrary.Visible
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -134,7 +134,7 @@ Public Class frmFormulaBuilder
             Dim sNativeInfo As String = String.Empty
             Try
                 ShowSymbolButton = cmdSymbol.Visible
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -153,7 +153,7 @@ Public Class frmFormulaBuilder
             Dim sNativeInfo As String = String.Empty
             Try
                 IsDirty = mbIsDirty
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -168,7 +168,7 @@ Public Class frmFormulaBuilder
             Dim sNativeInfo As String = String.Empty
             Try
                 Symbol = msSymbol
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -183,7 +183,7 @@ Public Class frmFormulaBuilder
             Dim sNativeInfo As String = String.Empty
             Try
                 SkipMessageOnClose = mbCloseNoMessage
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -202,7 +202,7 @@ Public Class frmFormulaBuilder
         Try
             ' The user type defaults to RegularUser.
             Me.Initialize(sFormTitle, sFormulaText, bShowSaveToLibraryButton, Editor.Enums.UserType.RegularUser)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -211,7 +211,7 @@ Public Class frmFormulaBuilder
         Dim sNativeInfo As String = String.Empty
         Try
             Me.Initialize(sFormTitle, Editor.Enums.UserType.RegularUser)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -225,7 +225,7 @@ Public Class frmFormulaBuilder
             ' FormulaText is set before the core overload runs. That overload clears mbIsDirty at
             ' its end, so loading the text never leaves the form dirty.
             Me.Initialize(sFormTitle, enuUserType)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -268,7 +268,7 @@ Public Class frmFormulaBuilder
 
             'Dispose
             oIni.Dispose()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -303,7 +303,7 @@ Public Class frmFormulaBuilder
 
             'Change the accept button
             Me.AcceptButton = cmdSaveAs
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -333,7 +333,7 @@ Public Class frmFormulaBuilder
 
             'Change the accept button
             Me.AcceptButton = cmdOK
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -384,7 +384,7 @@ Public Class frmFormulaBuilder
                 'Workaround.
                 .SetAutoScrollMargin(CInt(.Width / 2), CInt(.Height / 2))
             End With
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -399,7 +399,7 @@ Public Class frmFormulaBuilder
             'set size and position of the technical formula editor (used in some methods for resizing)
             txtIDEControl.Location = lblSizeGuide.Location
             txtIDEControl.Size = lblSizeGuide.Size
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -441,7 +441,7 @@ Public Class frmFormulaBuilder
         Dim sNativeInfo As String = String.Empty
         Try
             Me.ctlBuildingBlocks.AddBuildingBlocks(colFormulaBuildingBlocks)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -455,7 +455,7 @@ Public Class frmFormulaBuilder
             ' TranslateForm does not touch these captions, so translation never changes what gets
             ' inserted.
             Me.InsertBuildingBlock(oButton.Text)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -521,7 +521,7 @@ Public Class frmFormulaBuilder
                 ' applied, so clearing an applied formula can itself be applied.
                 cmdApply.Enabled = msAppliedFormulaText.Length > 0
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -530,7 +530,7 @@ Public Class frmFormulaBuilder
         Dim sNativeInfo As String = String.Empty
         Try
             txtTechnicalFormulaIDE.Focus()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -573,7 +573,7 @@ Public Class frmFormulaBuilder
             ' This runs on every close that is not cancelled, including closes where the prompt
             ' was skipped.
             SaveSettings()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -591,7 +591,7 @@ Public Class frmFormulaBuilder
                 Me.SelectNextControl(Me.ActiveControl, True, True, False, True)
 
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -607,7 +607,7 @@ Public Class frmFormulaBuilder
             ' The designer gives cmdOK a DialogResult of OK, so this click also closes a modal
             ' form. Because the baseline already matches, the close prompt does not appear.
             RaiseEvent OKButtonClick(Me, New FormulaBuilderEventArgs(Me.FormulaText, Me.Description, Me.IsDirty, Me.Symbol))
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -619,7 +619,7 @@ Public Class frmFormulaBuilder
             ' The baseline moves to the applied text after the handlers run, so closing without
             ' further edits does not prompt.
             msAppliedFormulaText = Me.FormulaText
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -636,7 +636,7 @@ Public Class frmFormulaBuilder
             RaiseEvent CancelButtonClick(Me, New FormulaBuilderEventArgs(Me.FormulaText, Me.Description, Me.IsDirty, Me.Symbol))
 
             Me.Hide()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -652,7 +652,7 @@ Public Class frmFormulaBuilder
                 Exit Sub
             End If
             RaiseEvent SaveToLibraryClick(Me, New FormulaBuilderEventArgs(Me.FormulaText, Me.Description, Me.IsDirty, Me.Symbol))
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -663,7 +663,7 @@ Public Class frmFormulaBuilder
             ' Keeps the field in step with typing so every event args carries the current
             ' description.
             Me.Description = txtDescription.Text
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -687,7 +687,7 @@ Public Class frmFormulaBuilder
             Else
                 RaiseEvent SaveButtonClick(Me, New FormulaBuilderEventArgs(Me.FormulaText, Me.Description, Me.IsDirty, Me.Symbol))
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -706,7 +706,7 @@ Public Class frmFormulaBuilder
         Dim sNativeInfo As String = String.Empty
         Try
             Me.IsDirty = True
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -720,7 +720,7 @@ Public Class frmFormulaBuilder
         Dim sNativeInfo As String = String.Empty
         Try
             Me.InsertBuildingBlock(ctlBuildingBlocks.InsertText)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -729,7 +729,7 @@ Public Class frmFormulaBuilder
         Dim sNativeInfo As String = String.Empty
         Try
             Me.InsertBuildingBlock(ctlBuildingBlocks.InsertText)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -742,7 +742,7 @@ Public Class frmFormulaBuilder
             ' Option changes reach the building blocks at once, so the next insert already uses
             ' them.
             Me.ctlBuildingBlocks.InsertLongNames = chkLongNames.Checked
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -751,7 +751,7 @@ Public Class frmFormulaBuilder
         Dim sNativeInfo As String = String.Empty
         Try
             Me.ctlBuildingBlocks.InsertParameters = chkInsertParams.Checked
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -760,7 +760,7 @@ Public Class frmFormulaBuilder
         Dim sNativeInfo As String = String.Empty
         Try
             Me.ctlBuildingBlocks.InsertCodeOnly = chkCodeOnly.Checked
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -782,7 +782,7 @@ Public Class frmFormulaBuilder
             ' The dialog is closed and disposed whatever its result.
             frmSymbolsInput.Close()
             frmSymbolsInput.Dispose()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -791,7 +791,7 @@ Public Class frmFormulaBuilder
         Dim sNativeInfo As String = String.Empty
         Try
             Me.CheckForCodeOnly()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub

@@ -53,7 +53,7 @@ Partial Public Class frmIDE
             moTextEditorControl.Show()
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
 
@@ -70,7 +70,7 @@ Partial Public Class frmIDE
 
                 Return moTextEditorControl
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
 
@@ -92,7 +92,7 @@ Partial Public Class frmIDE
             ' appending.
             txtDebug.Text = msDebugMsg.ToString()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
 
@@ -112,7 +112,7 @@ Partial Public Class frmIDE
 
             SaveAndCompile(False)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
         
@@ -135,7 +135,7 @@ Partial Public Class frmIDE
 
             SaveAndCompile(False)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
         
@@ -221,7 +221,7 @@ Partial Public Class frmIDE
 
             End Select
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
 
@@ -241,7 +241,7 @@ Partial Public Class frmIDE
             mnuFileSave.Enabled = bFileOpen
             mnuFileSaveAs.Enabled = bFileOpen
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
         
@@ -260,7 +260,7 @@ Partial Public Class frmIDE
             mnuPopupSave.Enabled = bFileOpen
             mnuPopupSaveAs.Enabled = bFileOpen
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
         
@@ -284,7 +284,7 @@ Partial Public Class frmIDE
             SaveUI()
             Hide()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
 
@@ -299,7 +299,7 @@ Partial Public Class frmIDE
 
             SaveCode(False)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
 
@@ -314,7 +314,7 @@ Partial Public Class frmIDE
 
             SaveAndCompile(True)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
 
@@ -349,7 +349,7 @@ Partial Public Class frmIDE
 
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
 
@@ -366,7 +366,7 @@ Partial Public Class frmIDE
             SaveCode(False)
             CreateNewFile(enumVBAScriptType.Indicator)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
 
@@ -382,7 +382,7 @@ Partial Public Class frmIDE
             SaveCode(False)
             CreateNewFile(enumVBAScriptType.Graph)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
 
@@ -399,7 +399,7 @@ Partial Public Class frmIDE
 
             CreateNewFile(enumVBAScriptType.StopRule)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
 
@@ -416,7 +416,7 @@ Partial Public Class frmIDE
 
             CreateNewFile(enumVBAScriptType.Measurement)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
 
@@ -591,7 +591,7 @@ Partial Public Class frmIDE
 
             ' Do NOT create a new file in the tree view.
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
         End Try
 

@@ -70,9 +70,9 @@ Partial Public Class frmIDE
 
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             ' The When filter runs before the stack unwinds, which is why
-            ' Marshal.GetExceptionPointers is called there and not inside the Catch block.
+            ' IntPtr.Zero is called there and not inside the Catch block.
             ' Exceptions for which FilterNativeException returns False are not caught here and
             ' propagate to the caller. Every handler in this form uses the same pattern.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
@@ -94,7 +94,7 @@ Partial Public Class frmIDE
             ' Prints the editor text as it stands, including unsaved edits.
             oPrintText.Print(sPrintHeader, "", moTextEditorControl.Text)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -139,7 +139,7 @@ Partial Public Class frmIDE
             mnuEditPaste.Enabled = bEnable AndAlso bCanPaste
             mnuEditDelete.Enabled = bEnable AndAlso bHasSelectedText
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -153,7 +153,7 @@ Partial Public Class frmIDE
 
             moTextEditorControl.Undo()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -167,7 +167,7 @@ Partial Public Class frmIDE
 
             moTextEditorControl.Redo()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -182,7 +182,7 @@ Partial Public Class frmIDE
 
             moTextEditorControl.CutText()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -196,7 +196,7 @@ Partial Public Class frmIDE
 
             moTextEditorControl.CopyText()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -210,7 +210,7 @@ Partial Public Class frmIDE
 
             moTextEditorControl.PasteText()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -224,7 +224,7 @@ Partial Public Class frmIDE
 
             moTextEditorControl.Delete()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -238,7 +238,7 @@ Partial Public Class frmIDE
 
             moTextEditorControl.AddCommentBlock()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -252,7 +252,7 @@ Partial Public Class frmIDE
 
             moTextEditorControl.RemoveCommentBlock()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -266,7 +266,7 @@ Partial Public Class frmIDE
 
             moTextEditorControl.IncreaseLineIndent()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -280,7 +280,7 @@ Partial Public Class frmIDE
 
             moTextEditorControl.DecreaseLineIndent()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -295,7 +295,7 @@ Partial Public Class frmIDE
 
             moTextEditorControl.SelectAll()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -348,7 +348,7 @@ Partial Public Class frmIDE
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -384,7 +384,7 @@ Partial Public Class frmIDE
 
             goMouse.Done()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -399,7 +399,7 @@ Partial Public Class frmIDE
             ' Compile All goes through SaveAndCompile instead of raising Compile directly.
             SaveAndCompile(True)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -417,7 +417,7 @@ Partial Public Class frmIDE
             ' path.
             CHTMLHelp.DisplayContents(Me, AppPath() & "\OmniTrader_Professional_Help.chm")
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -431,7 +431,7 @@ Partial Public Class frmIDE
 
             CHTMLHelp.DisplayIndex(Me, AppPath() & "\OmniTrader_Professional_Help.chm")
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -445,7 +445,7 @@ Partial Public Class frmIDE
 
             CHTMLHelp.DisplaySearch(Me, AppPath() & "\OmniTrader_Professional_Help.chm")
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -473,7 +473,7 @@ Partial Public Class frmIDE
             ' Display the code
             DisplaySelection(e.Node)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -494,7 +494,7 @@ Partial Public Class frmIDE
                 mnuPopup.Show(TreeView1, New Point(e.X, e.Y))
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -568,7 +568,7 @@ Partial Public Class frmIDE
             ' Both error boxes share one parser for the double-clicked line.
             ProcessErrorLine(txtBuild)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 
@@ -582,7 +582,7 @@ Partial Public Class frmIDE
 
             ProcessErrorLine(txtRuntimeErrors)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
         End Try
 

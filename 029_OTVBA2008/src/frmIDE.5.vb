@@ -38,7 +38,7 @@ Partial Public Class frmIDE
 
             InsertBuildingBlock(ctlFormulaBuildingBlocks1.InsertText)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
             Err.Clear()
         End Try
@@ -52,7 +52,7 @@ Partial Public Class frmIDE
 
             InsertBuildingBlock(ctlFormulaBuildingBlocks1.InsertText)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
             Err.Clear()
         End Try
@@ -72,7 +72,7 @@ Partial Public Class frmIDE
 
             ctlFormulaBuildingBlocks1.CheckColumnSettings()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
             Err.Clear()
         End Try
@@ -86,7 +86,7 @@ Partial Public Class frmIDE
 
             ctlFormulaBuildingBlocks1.InsertParameters = chkInsertParams.Checked
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
             Err.Clear()
         End Try
@@ -100,7 +100,7 @@ Partial Public Class frmIDE
 
             ctlFormulaBuildingBlocks1.InsertLongNames = chkInsertLongNames.Checked
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
             Err.Clear()
         End Try
@@ -114,7 +114,7 @@ Partial Public Class frmIDE
 
             ctlFormulaBuildingBlocks1.InsertCodeOnly = chkInsertCodeOnly.Checked
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
             Err.Clear()
         End Try
@@ -339,7 +339,7 @@ Partial Public Class frmIDE
                 SetSelectNode(msSelectedNode)
             End If
             ini.Dispose()
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
             Err.Clear()
         End Try

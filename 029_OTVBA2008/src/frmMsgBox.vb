@@ -124,7 +124,7 @@ Partial Friend Class frmMsgBox
             Catch ex2 As Exception
                 LogError(ex2, Err.Number, Err.Description, True)
             End Try
-        Catch exNative As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exNative As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exNative, Err.Number, Err.Description, exNative.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -151,7 +151,7 @@ Partial Friend Class frmMsgBox
             Catch ex2 As Exception
                 LogError(ex2, Err.Number, Err.Description, True)
             End Try
-        Catch exNative As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exNative As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exNative, Err.Number, Err.Description, exNative.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub

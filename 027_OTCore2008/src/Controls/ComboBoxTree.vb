@@ -279,7 +279,7 @@ Friend Class ComboBoxTree
             If p_DropDownWidth <= 0 Then
                 ComboBox.TreeView.Width = Width
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
 
@@ -292,7 +292,7 @@ Friend Class ComboBoxTree
             ' An exception thrown by a DropDown handler is logged here if the filter accepts it,
             ' rather than reaching the inner combo.
             RaiseEvent DropDown(Me)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
 
@@ -305,7 +305,7 @@ Friend Class ComboBoxTree
             ' The tree is moved onto the parent because this control is only as tall as the combo,
             ' and a child tree would be clipped to that height.
             ComboBox.TreeView.Parent = Parent
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
 
@@ -316,7 +316,7 @@ Friend Class ComboBoxTree
 
         Try
             RaiseEvent AfterSelect(Me)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
 
@@ -330,7 +330,7 @@ Friend Class ComboBoxTree
             ' combo's BeforeSelect. If a handler throws, Cancel keeps whatever value it had
             ' before.
             RaiseEvent BeforeSelect(Me, Node, Cancel)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
 
@@ -341,7 +341,7 @@ Friend Class ComboBoxTree
 
         Try
             RaiseEvent CloseUp(Me)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
 
@@ -363,7 +363,7 @@ Friend Class ComboBoxTree
 
         Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
 
@@ -374,7 +374,7 @@ Friend Class ComboBoxTree
 
         Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
 
@@ -385,7 +385,7 @@ Friend Class ComboBoxTree
 
         Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
 

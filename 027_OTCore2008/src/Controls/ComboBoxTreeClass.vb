@@ -132,7 +132,7 @@ Friend Class ComboBoxTreeClass
             ' Exit gracefully
             Exit Sub
             ' Local error handler
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sWork)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             ' sWork carries whatever native exception detail the filter wrote while it ran, and it
             ' is appended to the managed stack trace.
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
@@ -178,7 +178,7 @@ Friend Class ComboBoxTreeClass
             ' Exit gracefully
             Exit Sub
             ' Local error handler
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sWork)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
         End Try
     End Sub
@@ -203,7 +203,7 @@ Friend Class ComboBoxTreeClass
             ' Exit gracefully
             Exit Sub
             ' Local error handler
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sWork)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
         End Try
     End Sub
@@ -224,7 +224,7 @@ Friend Class ComboBoxTreeClass
             ' Exit gracefully
             Exit Sub
             ' Local error handler
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sWork)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
         End Try
     End Sub
@@ -252,7 +252,7 @@ Friend Class ComboBoxTreeClass
             ' Exit gracefully
             Exit Sub
             ' Local error handler
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sWork)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
         End Try
     End Sub
@@ -281,7 +281,7 @@ Friend Class ComboBoxTreeClass
             ' Exit gracefully
             Exit Sub
             ' Local error handler
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sWork)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
         End Try
     End Sub
@@ -309,7 +309,7 @@ Friend Class ComboBoxTreeClass
             ' Exit gracefully
             Exit Sub
             ' Local error handler
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sWork)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
         End Try
     End Sub
@@ -480,7 +480,7 @@ Friend Class ComboBoxTreeClass
                 MyBase.OnDrawItem(e)
             End Try
             ' Local error handler
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sWork)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
         End Try
     End Sub
@@ -495,7 +495,7 @@ Friend Class ComboBoxTreeClass
         Try
             ' Stops the dropdown from reopening if the dropdown button is clicked
             If Not DroppedDown Then DroppedDown = True
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sWork)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
         End Try
     End Sub
@@ -538,7 +538,7 @@ Friend Class ComboBoxTreeClass
                     DroppedDown = True
                 End If
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sWork)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
         End Try
     End Sub
@@ -560,7 +560,7 @@ Friend Class ComboBoxTreeClass
                 FindForm.Focus()
                 Focus()
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sWork)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
         End Try
     End Sub

@@ -58,7 +58,7 @@ Namespace Controls
 				' Cancel is passed ByRef, so a handler that sets it to True cancels the tree's
 				' selection.
 				RaiseEvent BeforeSelect(e.Node, e.Cancel)
-			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeStackTrace, True)
 			End Try
 		End Sub
@@ -78,7 +78,7 @@ Namespace Controls
 					DroppedDown = False
 				End If
 				RaiseEvent AfterSelect()
-			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeStackTrace, True)
 			End Try
 		End Sub
@@ -217,7 +217,7 @@ Namespace Controls
 					MyBase.OnDrawItem(e)
 				End Try
 				
-			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeStackTrace, True)
 			End Try
 		End Sub
@@ -232,7 +232,7 @@ Namespace Controls
 					DroppedDown = True
 				End If
 				
-			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeStackTrace, True)
 			End Try
 		End Sub
@@ -267,7 +267,7 @@ Namespace Controls
 						DroppedDown = True
 					End If
 				End If
-			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeStackTrace, True)
 			End Try
 		End Sub
@@ -283,7 +283,7 @@ Namespace Controls
 					FindForm.Focus()
 					Focus()
 				End If
-			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeStackTrace, True)
 			End Try
 		End Sub
@@ -296,7 +296,7 @@ Namespace Controls
 				If Not Focused Then
 					DroppedDown = False
 				End If
-			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeStackTrace, True)
 			End Try
 		End Sub
@@ -310,7 +310,7 @@ Namespace Controls
 					FindForm.Focus()
 					Focus()
 				End If
-			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeStackTrace, True)
 			End Try
 		End Sub
@@ -325,7 +325,7 @@ Namespace Controls
 					FindForm.Focus()
 					Focus()
 				End If
-			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeStackTrace, True)
 			End Try
 		End Sub
@@ -341,7 +341,7 @@ Namespace Controls
 					FocusOnVisibleChanged = True
 					DroppedDown = False
 				End If
-			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeStackTrace, True)
 			End Try
 		End Sub
@@ -356,7 +356,7 @@ Namespace Controls
 						DroppedDown = False
 					End If
 				End If
-			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeStackTrace, True)
 			End Try
 		End Sub
