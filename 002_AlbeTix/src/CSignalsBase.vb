@@ -37,5 +37,7 @@ Public MustInherit Class CSignalsBase
 	Public MustOverride Function GetNextTradeEx(ByVal nStartRec As Integer, ByRef nEntryRec As Integer, ByRef nExitRec As Integer, ByRef nNextEntryRec As Integer, ByRef nLastExitRec As Integer, ByRef fEntryValue As Single, ByRef bLong As Boolean) As Boolean Implements IOTSignals.GetNextTradeEx
 	
 	Public MustOverride Sub Reset() Implements IOTSignals.Reset
+
+	Public MustOverride ReadOnly Property LastSignal() As enuSignals Implements IOTSignals.LastSignal
 	
 End Class

@@ -15,6 +15,13 @@ Imports System.Data.OleDb
 Public MustInherit Class CStrategyBlockBase
     Implements INSStrategyBlock
     Implements IOTVBAScriptNotify
+    Implements IDisposable
+
+    ''' <summary>
+    ''' The base holds nothing to release; blocks that hold resources override this.
+    ''' </summary>
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
+    End Sub
 
     ''' <summary>
     ''' Receives the parameter array after AddStrategyFinderParameters has written this block's

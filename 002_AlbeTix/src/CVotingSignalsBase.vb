@@ -168,6 +168,14 @@ Public MustInherit Class CVotingSignalsBase
         INSVotingSignals_VotedSignalsSource = VotedSignalsSource(nPeriodicity, nCompression, asSource)
     End Function
 
+    Private Property INSVotingSignals_TickCount(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer Implements INSVotingSignals.TickCount
+        Get
+            Return TickCount(nPeriodicity, nCompression)
+        End Get
+        Set(ByVal Value As Integer)
+            TickCount(nPeriodicity, nCompression) = Value
+        End Set
+    End Property
 #End Region
 
     ''' <summary>

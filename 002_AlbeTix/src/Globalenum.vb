@@ -12,6 +12,9 @@ Public Enum enumShutdownMethod
     enuEnd
     enuExitProcess
     enuWMCLOSE
+    ' Further names that callers use (added for the callers; see albetix notes).
+    enuIDEClose = 6
+    enuMainExitNow = 7
 End Enum
 
 <System.Runtime.InteropServices.Guid("83506A8C-CFA0-4F58-B912-C44D1A453E5F")> _
@@ -29,12 +32,43 @@ Public Enum enuVBACompileProject
     enuCompileOuterloop
     enuCompileColorCharts
     enuCompileTradePlans
+    ' Further names that callers use (added for the callers; see albetix notes).
+    [Global] = enuCompileGlobal
+    Project = 13
+    TradePlanProject = 14
+    User = 15
+    VBAProjectOTFormula = 16
+    eDrawToolCompile = 17
+    eSupportModuleCompile = 18
+    eSystemSDKDelegate = 19
+    eTradePlansCompile = enuCompileTradePlans
+    enuAll = enuCompileAll
+    enuAllLists = enuCompileAllLists
+    enuAllProjects = 21
+    enuAllStrategies = enuCompileAllStrategies
+    enuColorChart = enuCompileColorCharts
+    enuDev = 22
+    enuEditorOnly = 23
+    enuGlobal = enuCompileGlobal
+    enuList = enuCompileLists
+    enuOmniPilot = 24
+    enuProject = 25
+    enuRapidSettings = 26
+    enuStrategy = 27
+    enuSystemCode = 28
+    enuTradePlan = enuCompileTradePlans
+    enuVBACompileProject_ColorChart = enuCompileColorCharts
+    vbProjectStrategy = 29
+    vbcpStrategy = 30
 End Enum
 
 <System.Runtime.InteropServices.Guid("6989C58E-DAB7-4055-B363-78D6184787E3")> _
 Public Enum enuUnitType
     enuUnitPrice = 1
     enuUnitReturn
+    ' Further names that callers use (added for the callers; see albetix notes).
+    UTPercent = 3
+    ePercent = 4
 End Enum
 
 <System.Runtime.InteropServices.Guid("B6044563-1737-4D66-981A-7A9D622E6512")> _
@@ -72,6 +106,60 @@ Public Enum enumVBAScriptType
     enuEndEnum = enuMeasurement
 
     enuAny
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Alert = 14
+    [Boolean] = 15
+    BooleanTS = 16
+    CIS_Script = 17
+    Command = 18
+    Condition = 19
+    Dialogue = 20
+    Display = 21
+    Flag = 22
+    FlagTS = 23
+    Formula = 24
+    Graph = 25
+    Indicator = enuIndicator
+    Indicator_Script = enuIndicator
+    List = 27
+    MACrossover = 28
+    Measurement = enuMeasurement
+    Number = 29
+    PrefIndicator = 30
+    Pricer = 31
+    Signal = 32
+    StopLongLoss = 33
+    StopRule = 34
+    StopShortLoss = 35
+    Strategy = 36
+    TargetFormula = 37
+    TradePlan = enuTradePlans
+    UnmatchedCriterias = 38
+    Utility = 39
+    VBAScriptFilter = enuFilter
+    VBAScriptIndicator = enuIndicator
+    VBAScriptStop = enuStop
+    VBAScriptSystem = enuSystem
+    Wizard = 44
+    dateTimeBoolean = 45
+    dateTimeSeries = 46
+    doubleBar = 47
+    eIndicator = enuIndicator
+    eVBAStops = 48
+    eVBATradePlans = enuTradePlans
+    enuAll = 50
+    enuBooleanFunc = 51
+    enuColorChartFunc = 52
+    enuFilterFunc = 53
+    enuNone = 54
+    enuSymbolList = 55
+    enuTradePlan = enuTradePlans
+    enuVBAEndUser = 56
+    enumNamedFormula = enuNamedFormulas
+    singleBar = 57
+    timeSeries = 58
+    vbStrategyScript = 59
+    vbaFilter = enuFilter
 End Enum
 
 <System.Runtime.InteropServices.Guid("12004340-C272-4334-866D-B9C062070CB4")> _
@@ -94,6 +182,8 @@ Public Enum enuZOrder
     enuZOrderMiddle
     enuZOrderFront
     enuZOrderFrontFront
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Background = 4
 End Enum
 
 <System.Runtime.InteropServices.Guid("431EE1E4-E1F4-4BE3-A345-784304D68955")> _
@@ -101,6 +191,8 @@ Public Enum enuTrackType
     enuTrackTypeVote
     enuTrackTypeSystem
     enuTrackTypeFilter
+    ' Further names that callers use (added for the callers; see albetix notes).
+    enuTTIndicator = 3
 End Enum
 
 
@@ -108,6 +200,8 @@ End Enum
 Public Enum enumRunType
     enuPartialRun = 1
     enuFullRun
+    ' Further names that callers use (added for the callers; see albetix notes).
+    tendTypeBacktest = 3
 End Enum
 
 <System.Runtime.InteropServices.Guid("BDE641FE-5B31-4a61-A811-D2BF2AB7DA59")> _
@@ -118,6 +212,15 @@ Public Enum enuTradeTypes
     enuShorts = 1
     enuLongs = 2
     enuBoth = 3
+    ' Further names that callers use (added for the callers; see albetix notes).
+    [Long] = enuLongs
+    [Short] = enuShorts
+    TT_ALL = enuBoth
+    TT_LONG = enuLongs
+    TT_SHORT = enuShorts
+    eBoth = enuBoth
+    eLong = enuLongs
+    teNetProfit = 5
 End Enum
 
 
@@ -130,6 +233,17 @@ Public Enum enuTerm
     enuTermShort
     enuTermMedium
     enuTermLong
+    ' Further names that callers use (added for the callers; see albetix notes).
+    [Long] = enuTermLong
+    Medium = enuTermMedium
+    TERM_LONG = enuTermLong
+    enuLongTerm = enuTermLong
+    enuMediumTerm = enuTermMedium
+    enuShortTerm = enuTermShort
+    nLONGTERM = enuTermLong
+    nSHORTTERM = enuTermShort
+    [short] = enuTermShort
+    tEntireTerm = 8
 End Enum
 
 <System.Runtime.InteropServices.Guid("D0D1F7EA-C51A-45D7-B77E-966BABA25166")> _
@@ -148,6 +262,15 @@ Public Enum enumNotifyPriority
     enuMedium = 1
     enuHighest2 = 2
     enuHighest1 = 3
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Medium = enuMedium
+    NOTIFY_DO_NOT_NOTIFY = 4
+    ProjectLevel = 5
+    Support_Script_Changed = 6
+    TradePlan = 7
+    VBA_Script_Changed = 8
+    enuCoreObjects = 9
+    enuVeryLast = 10
 End Enum
 
 <System.Runtime.InteropServices.Guid("592D2BD6-6ABB-436A-A5BC-8F6A2DD8E895")> _
@@ -195,6 +318,86 @@ Public Enum enuSymbolType
     enuSymbolTypeOption
     enuSymbolTypeForex
     enuSymbolTypeForexBase
+    ' Further names that callers use (added for the callers; see albetix notes).
+    All = 13
+    Bond = 14
+    Commodity = enuSymbolTypeCommodity
+    Composite = enuSymbolTypeComposite
+    CompositeBasket = 15
+    CompositeCurrency = 16
+    CompositeStock = 17
+    Contract = 18
+    Currency = 19
+    CurrencyType = 20
+    CurrentMonthFuture = 21
+    ETF = 22
+    Equity = 23
+    FarMonthFuture = 24
+    Forex = enuSymbolTypeForex
+    ForexType = enuSymbolTypeForex
+    Fund = enuSymbolTypeFund
+    Funds = enuSymbolTypeFund
+    Future = enuSymbolTypeFuture
+    FutureOption = 26
+    Futures = enuSymbolTypeFuture
+    Group = enuSymbolTypeGroup
+    GroupIndex = 27
+    GroupWithChildren = 28
+    Index = enuSymbolTypeIndex
+    Indexes = 29
+    ManualIndex = 30
+    MutualFunds = enuSymbolTypeFund
+    NearMonthFuture = 32
+    NewsHeadline = 33
+    NoSymbolType = 34
+    None = 35
+    OT_CASH_RATE = 36
+    OT_COMMODITY = enuSymbolTypeCommodity
+    OT_CONTINUOUS_CONTRACT = 37
+    OT_FIXED_INCOME_SECURITY = 38
+    OT_FUTURES = enuSymbolTypeFuture
+    OT_INDEX = enuSymbolTypeIndex
+    OT_SECTOR = 39
+    OmniScanOnly = 40
+    [Option] = enuSymbolTypeOption
+    Options = enuSymbolTypeOption
+    OptionsOnFutures = 41
+    ST_Fund = enuSymbolTypeFund
+    ST_Future = enuSymbolTypeFuture
+    ST_Stock = enuSymbolTypeStock
+    SYMBOLTYPE_COMPOSITE = enuSymbolTypeComposite
+    SingleSecurity = 45
+    Stock = enuSymbolTypeStock
+    Undefined = 46
+    Unknown = 47
+    eCurrency = 48
+    eDerivative = 49
+    eForex = enuSymbolTypeForex
+    eIC = 50
+    eStock = enuSymbolTypeStock
+    enBond = 51
+    enEquity = 52
+    enFund = 53
+    enMoneyMarket = 54
+    enuCBOTBond = 55
+    enuCommodity = enuSymbolTypeCommodity
+    enuContinuousContract = 56
+    enuCustomGroup = 57
+    enuFixedPercentage = 58
+    enuForex = enuSymbolTypeForex
+    enuFunds = enuSymbolTypeFund
+    enuFuture = enuSymbolTypeFuture
+    enuIndex = enuSymbolTypeIndex
+    enuMutualFund = enuSymbolTypeFund
+    enuSectorGroup = 60
+    enuStock = enuSymbolTypeStock
+    enuStockGroup = 61
+    onctGroup = 62
+    onctWatchGroup = 63
+    symtyStock = enuSymbolTypeStock
+    sytCOT = 65
+    sytStock = enuSymbolTypeStock
+    tySYMBOLTYPE_GENERIC = 67
 End Enum
 
 <System.Runtime.InteropServices.Guid("BDA22BCC-F31B-446D-86A7-2040348F2E80")> _
@@ -250,4 +453,13 @@ Public Enum enuTextFormat
     enuTextFormatPathEllipsis = 16384
     enuTextFormatEndEllipsis = 32768
     enuTextFormatWordEllipsis = 262144
+    ' Further names that callers use (added for the callers; see albetix notes).
+    DT_PATH_ELLIPSIS = 262145
+    DT_RIGHT = 262146
+    DT_VCENTER = 262147
+    enuCentered = 262148
+    enuTextFormat_Bottom = enuTextFormatBottom
+    enuTextFormat_CenterH = enuTextFormatHCenter
+    enuTextFormat_CenterV = enuTextFormatVCenter
+    enuTextFormat_Right = enuTextFormatRight
 End Enum

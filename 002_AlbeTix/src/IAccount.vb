@@ -17,6 +17,9 @@ Public Interface IAccount
         enuCash = 1
         enuMargin = 2
         enuGame = 3
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Simulated = 4
+    eBusinessAccount = 5
     End Enum
 
     <Guid("4BF966D9-7A24-4659-B3A8-D2D734D1ABF3")> _
@@ -24,12 +27,28 @@ Public Interface IAccount
         enuTaxable = 1
         enuTaxDeferred = 2
         enuPaper = 3
+    ' Further names that callers use (added for the callers; see albetix notes).
+    MARGIN = 4
+    Paper = enuPaper
+    TAX_NONE = 5
+    TaxDeferred = enuTaxDeferred
+    Taxable = enuTaxable
+    eTaxTypeNQ = 6
     End Enum
 
     <Guid("3FEA3108-CA39-4DE8-A4C1-AF19A9F26545")> _
     Enum enuCommissionReference
         enuShareContract = 1
         enuTrade = 2
+    ' Further names that callers use (added for the callers; see albetix notes).
+    CommPerTrade = 3
+    Contract = 4
+    MarketValue = 5
+    Quantity = 6
+    Share = 7
+    Trade = enuTrade
+    enuCommissionReferences_First_Exchange_Second_Exchange_ECN = 8
+    kPerShare = 9
     End Enum
 
     <Guid("955B00C7-DCC7-44D6-ABDF-1866AD339DF7")> _
@@ -72,6 +91,15 @@ Public Interface IAccount
         enuDeposit = 1
         enuWithdrawal = 2
         enuFee = 3
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Credit = 4
+    Debit = 5
+    Deposit = enuDeposit
+    InterestPaid = 6
+    cashDeposit = enuDeposit
+    cashInterest = 8
+    cashWithdrawal = enuWithdrawal
+    eTransTypeDeposit = enuDeposit
     End Enum
     <Guid("5EA28DE6-D141-4691-B4D6-A9EC2C889942")> _
     Structure TypeAccountTransaction

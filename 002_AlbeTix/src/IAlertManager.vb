@@ -35,6 +35,9 @@ Public Interface IAlertManager
         ALERT_rtPrevClose = 5
         ALERT_rtTradeSize = 10
         ALERT_rtVolume = 8
+        ' Names callers use (their enumRealTimeField).
+        enuNewBuySellSignal = ALERT_NewSignal
+        enuSupportResistance = 20
     End Enum
 
 #Region " Regular Alerts "

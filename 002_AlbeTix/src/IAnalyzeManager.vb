@@ -17,6 +17,23 @@ Public Interface IAnalyze
     ''' The signal is per periodicity and compression pair, not per symbol alone.
     ''' </summary>
     Function CurrentSignal(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer
+    ' Members the implementers in the tree hold (aligned with them).
+    ReadOnly Property Signals(ByVal sStrategy As String) As SortedList
+    ReadOnly Property SignalsPC(ByVal sStrategy As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSVotingSignals
+    ReadOnly Property MinPeriodicity() As enuPeriodicity
+    ReadOnly Property MinCompression() As Short
+    ReadOnly Property BacktestEndDate() As DateTime
+    ReadOnly Property ForwardTestStart(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As DateTime
+    ReadOnly Property ForwardTestEnd(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As DateTime
+    Sub AddReference(ByVal oNotify As IOTAnalyzeNotify)
+    Sub FreeReference(ByVal oNotify As IOTAnalyzeNotify)
+    ReadOnly Property ReferenceCount() As Integer
+    Function DataObjectExists() As Boolean
+    Sub GetDataObject()
+    Function ReleaseDataObject() As Boolean
+    Sub RunAnalysisAsNeeded(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+    Sub NotifyClients()
+    Sub NotifyClientsPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
 End Interface
 
 <System.Runtime.InteropServices.Guid("3290523D-A22A-4F04-9E66-3AE2E896AC10")> _

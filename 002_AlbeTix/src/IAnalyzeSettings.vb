@@ -11,6 +11,14 @@ Public Enum enuAnalyzedStrategies
     enuNone = 0
     enuAll = 1
     enuSpecified = 2
+    ' Further names that callers use (added for the callers; see albetix notes).
+    AllStrategies = enuAll
+    NoStrategies = enuNone
+    STRATSB_ACTIVEONLY = 5
+    SelectedStrategies = enuSpecified
+    _AllStrategies = enuAll
+    _NoStrategies = enuNone
+    _SpecifiedStrategies = enuSpecified
 End Enum
 
 <Guid("E1E07A0B-610D-4B9F-A2E0-CDFDB45C9322")>

@@ -14,6 +14,13 @@ Public Interface IFulcrum
         enuFired = 3
         enuInTrade = 4
         enuExpired = 5
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Active = enuActive
+    Armed = enuArmed
+    CancelPending = 6
+    Completed = 7
+    Fired = enuFired
+    Pending = 8
     End Enum
 
     ''' <summary>
@@ -25,12 +32,16 @@ Public Interface IFulcrum
     Enum enuFulcrumArmedRule
         enuLastTradeCrossesLevel = 0
         enuBarClosesThruLevel
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Close = 2
     End Enum
 
     <System.Runtime.InteropServices.Guid("15BFC97F-C3CE-46f5-B076-BA1F5D128A5F")> _
     Enum enuFulcrumTradeRule
         enuLastTradeCrossesLevel = 0
         enuBarClosesThruLevel
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Close = 2
     End Enum
 
     ''' <summary>
@@ -41,6 +52,13 @@ Public Interface IFulcrum
         enuLong = 0
         enuShort
         enuBoth
+    ' Further names that callers use (added for the callers; see albetix notes).
+    BreakAbove = 3
+    BreakBelow = 4
+    BreakBoth = 5
+    ftcAbove = 6
+    ftcBelow = 7
+    ftcBoth = 8
     End Enum
 
 #End Region

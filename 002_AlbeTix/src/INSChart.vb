@@ -29,4 +29,10 @@ Public Interface INSChart
 
     ReadOnly Property ChartHandle() As Integer
 
+    ' Members the implementers in the tree hold (aligned with them).
+    Function AddPlottable(ByVal oPlottable As INSPlottable, ByVal sProgID As String, ByVal bSetDefaults As Boolean, ByVal nChartZone As enuPCDChartZone, ByVal bDraw As Boolean) As IOTSystemPlotEx
+    Function AddPlottable2(ByVal oPlottable As INSPlottable, ByVal sProgID As String, ByVal nSubProgID As Integer, ByVal bSetDefaults As Boolean, ByVal nChartZone As enuPCDChartZone, ByVal bDraw As Boolean) As IOTSystemPlotEx
+    Function PlotSystem(ByVal sStrategy As String, ByVal sBlock As String, ByVal sSystemName As String, ByVal sUniqueID As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean
+    Function PlotFilter(ByVal sStrategy As String, ByVal sBlock As String, ByVal sFilterName As String, ByVal sUniqueID As String, ByVal sFilterCaption As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean
+    Sub SetGraphAlert()
 End Interface

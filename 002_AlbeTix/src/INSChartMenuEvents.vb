@@ -18,6 +18,15 @@ Public Interface INSChartMenuEvents
         enuChartRightClickAutoScale
         enuChevronRightClick
         enuStopsRightClick
+    ' Further names that callers use (added for the callers; see albetix notes).
+    enuMain = enuChartRightClickMain
+    enuPalette = 8
+    enuPane = 9
+    enuScale = 10
+    enuTemplate = enuChartRightClickTemplates
+    enuXAxis = 11
+    enuYAxis = 12
+    enuZone = 13
     End Enum
 
     Sub RightClick(ByVal nMenu As enuChartRightClick, ByVal fX As Single, ByVal fY As Single)

@@ -39,4 +39,14 @@ Public Interface INSDP
     ReadOnly Property ArrOpenInt() As Single()
     ReadOnly Property OpenInt(ByVal lRec As Integer) As Single
 
+    ReadOnly Property Symbol() As String
+    ReadOnly Property Country() As String
+    ReadOnly Property Exchange() As String
+    ReadOnly Property SymbolType() As enuSymbolType
+    ReadOnly Property Periodicity() As enuPeriodicity
+    ReadOnly Property Compression() As Short
+    ReadOnly Property NumRec() As Integer
+    ReadOnly Property Open(ByVal lRec As Integer) As Single
+    ReadOnly Property TickSize() As Double
+
 End Interface

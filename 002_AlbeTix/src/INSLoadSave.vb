@@ -14,21 +14,21 @@ Public Interface INSLoadSave
     ReadOnly Property [ReadOnly]() As Boolean
     ReadOnly Property DirectoryBased() As Boolean
     ''' <summary>
-    ''' As the default property, it can be read as obj(type, fuzzy) without naming IsInstalled.
+    ''' As the default property, it can be read as obj(type, fuzzy) without naming IsDatabaseInstalled.
     ''' </summary>
-    Default ReadOnly Property IsInstalled(ByVal nSymbolType As enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean
+    Default ReadOnly Property IsDatabaseInstalled(ByVal nSymbolType As enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean
 
     Function VendorSymbol(ByVal sOTSymbol As String, ByVal sCountry As String, ByVal sOTExchange As String, ByVal nSymbolType As enuSymbolType) As String
 
     Function ValidPath(ByVal sPath As String) As Boolean
-    ReadOnly Property FullPath(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String
+    ReadOnly Property DataPath(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String
     ''' <summary>
     ''' LoadData returns an Integer, not a Boolean. The seven series and dLastUpdated are ByRef, so
     ''' the implementation can size and fill the caller's arrays.
     ''' </summary>
     Function LoadData(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nProfileMode As enuProfileMode, ByVal lMaxNumRec As Integer, ByVal dMarketDate As System.DateTime, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef adDate() As System.DateTime, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByRef dLastUpdated As System.DateTime) As Integer
     ''' <summary>
-    ''' nCompression is a Short here and in FullPath and LoadData, so values beyond the Short range
+    ''' nCompression is a Short here and in DataPath and LoadData, so values beyond the Short range
     ''' cannot be passed.
     ''' </summary>
     Function SaveData(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sName As String, ByVal sPath As String, ByVal nProfileMode As enuProfileMode, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal bAppend As Boolean, ByVal lNumRec As Integer, ByRef adDate() As System.DateTime, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByVal nBarsSaved As Integer) As Integer

@@ -3,6 +3,10 @@ Option Explicit On
 <System.Runtime.InteropServices.Guid("43C466A0-9DE6-420B-9A15-44539ECDAA64")> _
 Public Interface INSPlottable
     ReadOnly Property LibraryID() As Integer
+    ReadOnly Property Name() As String
+    ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Property LineColor(ByVal nIndex As Integer) As Integer
+    ReadOnly Property LineColorDefault(ByVal nIndex As Integer) As Integer
     ReadOnly Property Proprietary() As Boolean
     Property Enabled() As Boolean
     ' Information on the object for general display purposes

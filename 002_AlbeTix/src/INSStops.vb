@@ -29,6 +29,12 @@ Public Interface INSStops
 		enuClose = 1
 		enuEntry = 2
 		enuOpen = 3
+    ' Further names that callers use (added for the callers; see albetix notes).
+    DefinedByClient = 4
+    TP_ENTRYCALC_CLOSE = 5
+    TP_ENTRYCALC_ENTRY = 6
+    TP_ENTRYCALC_HIGHLOW = 7
+    TP_ENTRYCALC_NEXTOPEN = 8
 	End Enum
 	ReadOnly Property StopLossType() As Boolean
 	''' <summary>

@@ -126,6 +126,8 @@ Public Interface INSVotingSignals
 	''' NumChildSignals is settable, unlike the Has flags above it.
 	''' </summary>
 	Property NumChildSignals() As Integer
+	ReadOnly Property ChildSignals(ByVal nIndex As Integer) As INSVotingSignals
+	Property TickCount(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer
 
 	Function GetSignals(ByVal sUniqueId As String) As INSVotingSignals
 	Function GetStrategySignals(ByVal sUniqueId As String) As INSVotingSignals

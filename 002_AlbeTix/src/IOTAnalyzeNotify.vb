@@ -15,6 +15,12 @@ Public Interface IOTAnalyzeNotify
 		enuAnalysis_SeizePtrUsage = 0
 		enuAnalysis_PtrChanged = 1
 		enuAnalysis_StatusChanged = 2
+    ' Further names that callers use (added for the callers; see albetix notes).
+    eAll = 3
+    eBacktestOutOfDate = 4
+    enuClear = 5
+    enuComplete = 6
+    enuResolution = 7
 	End Enum
 	Sub NotifyVote(ByVal oAnalysis As IAnalyze, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
 	Sub NotifyChange(ByVal oAnalysis As IAnalyze, ByVal nMessage As IOTAnalyzeNotify.enuAnalysisChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)

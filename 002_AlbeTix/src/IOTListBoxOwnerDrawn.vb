@@ -13,6 +13,10 @@ Public Interface IOTListBoxOwnerDrawn
         enuLine = 1
         enuEmpty = 2
         enuEmptyHalf = 3
+    ' Further names that callers use (added for the callers; see albetix notes).
+    eHR = 4
+    eHRTop = 5
+    eNone = 6
     End Enum
     Sub Clear()
     Sub BeginUpdate()

@@ -130,4 +130,6 @@ Imports System.Runtime.InteropServices
    ReadOnly Property API() As Boolean 'OTAPI_ACTIVE
    ReadOnly Property OnePixelSizeX() As Single
    ReadOnly Property OnePixelSizeY() As Single
+    ' Members the implementers in the tree hold (aligned with them).
+    Property Color(ByVal nPaletteIndex As enuPCDPalette) As Integer
 End Interface

@@ -27,4 +27,8 @@ Imports System.Runtime.InteropServices
    ''' Takes seconds, the same unit that IOTRealTimeClient.OnTimeSinceLastUpdate receives.
    ''' </summary>
    Sub RTTimeSinceLastUpdate(ByVal nNumSecond As Integer)
+    ' Members the implementers in the tree hold (aligned with them).
+    Sub FileExit()
+    Event StatusSet(ByVal strInfo As String, ByVal strRefId As String)
+    Sub SetProcessStatus(ByVal entry As String, ByVal strRefId As String)
 End Interface

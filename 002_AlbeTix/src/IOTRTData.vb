@@ -5,6 +5,7 @@ Imports System.Runtime.InteropServices
 ''' of this type cannot be used in a Using block.
 ''' </summary>
 <Guid("ECBB538A-AB0E-462E-979B-88D8CCF9A701")> Public Interface IOTRTData
+   Inherits IOTPrimitive
    Function GetRTFieldDate(ByVal nField As enuField) As Date
    Function GetRTFieldString(ByVal nField As enuField) As String
    Function GetRTFieldDouble(ByVal nField As enuField) As Double
@@ -39,4 +40,22 @@ Imports System.Runtime.InteropServices
    ReadOnly Property DP(ByVal nPeriodidicty As enuPeriodicity, ByVal nCompression As Short) As IOTDP
    ReadOnly Property TradePeriodPC(ByVal nPeriodidicty As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC
    ReadOnly Property ReferenceCount() As Integer
+   ' Members callers use (CRTData holds them).
+   ReadOnly Property DPObject(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As IOTDP
+   ReadOnly Property TP(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC
+   Function MustNotifyPriorBarCompletion(ByVal nIndex As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean
+   Sub SetPriorBarCompletionStats(ByVal nIndex As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+    ' Members the implementers in the tree hold (aligned with them).
+    Property BaseSymbol() As String
+    ReadOnly Property IsGroupSymbol() As Boolean
+    ReadOnly Property IsGroupSymbolClass() As Boolean
+    Property Handle() As Integer
+    Function AddFieldInterest(ByVal lFieldInterest As enuField) As Integer
+    Sub RemoveFieldInterest(ByVal lHandle As Integer)
+    Sub UpdateFieldInterest(ByVal lHandle As Integer, ByVal lFieldInterest As enuField)
+    Sub StartRT(ByVal bRequestData As Boolean)
+    Sub RequestMissingData(ByVal bForce As Boolean)
+    Sub RequestIntradayDataPCSpecific(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+    Sub UpdateSymbolPriceData(ByVal oSymbol As INSSymbol)
+    Function CheckTimeOut() As Boolean
 End Interface

@@ -1,6 +1,7 @@
 Imports System.Runtime.InteropServices
 
 <Guid("5BA1D732-5823-4FF5-8F04-7732360A35A2")> Public Interface IOTSignals
+   ReadOnly Property LastSignal() As enuSignals
    Sub AddSignal(ByVal nSignal As enuSignals, ByVal lRec As Integer)
    Sub AddSignalToPlot(ByVal nSignal As enuSignals, ByVal lRec As Integer, ByVal fPlotAtValue As Single, ByVal nZone As enuPCDChartZone)
    Sub Reset()

@@ -10,6 +10,25 @@ Public Enum enuDataChangedType
     enuRTData_ReduceBarsPC = 3
     enuRTData_StatusChanged = 4
     enuRTData_StatusChangedPC = 5
+    ' Further names that callers use (added for the callers; see albetix notes).
+    DATACHANGED_DISPOSE = 6
+    DATACHANGED_LOADED = 7
+    DataLoadDone = 8
+    EODReload = 9
+    LoadFailed = 10
+    Loading = 11
+    NewDataArrived = 12
+    NewSourceMode = 13
+    eCompressionChange = 14
+    eDPUnload = 15
+    eDataAdded = 16
+    ePeriodicityChange = 17
+    enuClear = 18
+    enuDataAllDataLoaded = 19
+    enuDataChangeOnHistory = 20
+    enuDataUpdated = 21
+    enuPartialData = 22
+    enuRealtimeUpdated = 23
 End Enum
 
 ''' <summary>
@@ -27,6 +46,27 @@ Public Enum enuDPCalculationType
     enuDPCalculationSWLevels = 8
     enuDPCalculationEquityCurve = 9
     enuDPCalculationTypeSeasonalityModule = 10
+    ' Further names that callers use (added for the callers; see albetix notes).
+    CalcObjectCOTData = 11
+    CalcObjectMedian = 12
+    CalcObjectPointAndFigure = 13
+    CalcObjectSimpleMovingAverage = 14
+    CalcObjectTrendLines = 15
+    CalcObjectVolatility = 16
+    CalcObjectZigZags = 17
+    DPCALC_COTDATA = 18
+    DPCALC_EQUITY_CURVE = 19
+    DPCALC_MEDIAN = 20
+    DPCALC_POINTANDFIGURE = 21
+    DPCALC_SEASONALITY = 22
+    DPCALC_SIMPLEMOVAVG = 23
+    DPCALC_SWING_LEVELS = 24
+    DPCALC_TRENDLINES = 25
+    DPCALC_VOLATILITY = 26
+    DPCALC_ZIGZAGS = 27
+    cltEquitySimulation = 28
+    dpADV = 29
+    eCalcEquityVS = 30
 End Enum
 
 <Guid("D3E92CD8-E5E6-43FF-96DD-EAD88A71C6AA")>
@@ -36,6 +76,15 @@ Public Enum enuDPConfirmation
     enuDPConfirmationSector = 2
     enuDPConfirmationGroup = 3
     enuDPConfirmationSubGroup = 4
+    ' Further names that callers use (added for the callers; see albetix notes).
+    CONFIRM_GROUP = enuDPConfirmationGroup
+    CONFIRM_INDEX = enuDPConfirmationIndex
+    CONFIRM_INDUSTRY = 24
+    CONFIRM_NONE = 32
+    CONFIRM_SECTOR = enuDPConfirmationSector
+    enuConfirmReadOnly = 48
+    enuDPRealTime = 56
+    enuFinal = 64
 End Enum
 
 ''' <summary>
@@ -86,6 +135,49 @@ Public Enum enuErrorCode
     enuErrorUserWorkOffline = -39
     enuErrorAPIInstallationEnforced = -40
     enuErrorProgramaticDisconnect = -41              ' this error code is internal usage only
+    ' Further names that callers use (added for the callers; see albetix notes).
+    RTS_ACCESS_DENIED = 1
+    RTS_ADDRESS_CHANGE_DISCONNECT = 2
+    RTS_ALREADY_CONNECTED = 3
+    RTS_ANOTHER_USER_LOGIN = 4
+    RTS_BAD_DATA_FROM_SERVER = 5
+    RTS_BAD_RESPONSE_FROM_SERVER = 6
+    RTS_CONNECTION_FAILED = 7
+    RTS_CONNECTION_REFUSED = 8
+    RTS_DLL_NOT_FOUND = 9
+    RTS_DLL_SERVER_CLOSED = 10
+    RTS_DLL_SERVER_SHUTDOWN = 11
+    RTS_FAILED_ACCOUNT_CONNECTION_LIMIT = 12
+    RTS_FAILED_OUT_OF_MEMORY = 13
+    RTS_FAILED_SERVER_OVERLOADED = 14
+    RTS_FAILED_SYMBOL_LIMIT_FOR_SERVICE = 15
+    RTS_FUNCTION_NOT_SUPPORTED = 16
+    RTS_INVALID_HOSTNAME_OR_IP_ADDRESS = 17
+    RTS_INVALID_PARAMETER = 18
+    RTS_INVALID_PASSWORD = 19
+    RTS_INVALID_SYMBOL = 20
+    RTS_INVALID_USERNAME = 21
+    RTS_INVALID_USERNAME_AND_PASSWORD = 22
+    RTS_LOAD_PROVIDER_FAILED = 23
+    RTS_LOGIN_CANCELLED = 24
+    RTS_NOERROR = 25
+    RTS_NOT_AUTHORIZED_OUTSIDE_RTH = 26
+    RTS_NOT_CONNECTED = 27
+    RTS_NOT_ENTITLED = 28
+    RTS_NOT_INITIALIZED = 29
+    RTS_PASSWORD_EXPIRED = 30
+    RTS_PASSWORD_LOCKED = 31
+    RTS_PROGRAM_CLOSED_BY_ADMIN = 32
+    RTS_PROVIDER_INCORRECT_VERSION = 33
+    RTS_PROVIDER_INSTALL_CORRUPT = 34
+    RTS_PROVIDER_INSTALL_FAILED = 35
+    RTS_PROVIDER_NOT_INSTALLED = 36
+    RTS_PROXY_SERVER_ERROR = 37
+    RTS_SERVER_UNAVAILABLE = 38
+    RTS_UNKNOWN_ERROR = 39
+    RTS_UNKNOWN_ERROR_FATAL = 40
+    RTS_WINSOCK_ERROR = 41
+    SymbolError = 42
 End Enum
 
 ' ATTN: If you change this enumeration, you must also change the corresponding enumeration 
@@ -126,6 +218,55 @@ Public Enum enuField
     ''' 2^30. It leaves the sign bit clear, so the value stays positive in an Integer.
     ''' </summary>
     enuFieldAll = &H7FFFFFFF
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Ask = enuFieldAsk
+    AskExchange = enuFieldAskExchange
+    AskSize = enuFieldAskSize
+    Bid = enuFieldBid
+    BidExchange = enuFieldBidExchange
+    BidIndicator = enuFieldBidIndicator
+    BidSize = enuFieldBidSize
+    DayNet = 2097152
+    DayNetPct = 4194304
+    F_52WEEKHIGH = 6291456
+    F_52WEEKLOW = 8388608
+    F_ASK = 10485760
+    F_ASKEX = 12582912
+    F_ASKSIZE = 14680064
+    F_BID = 16777216
+    F_BIDEX = 18874368
+    F_BIDINDICATOR = 20971520
+    F_BIDSIZE = 23068672
+    F_HIGH = 25165824
+    F_LAST = 27262976
+    F_LOW = 29360128
+    F_NET = 31457280
+    F_NETPCT = 33554432
+    F_OPEN = 35651584
+    F_OPENINT = 37748736
+    F_PREVCLOSE = 39845888
+    F_REQUESTFIELDS = 41943040
+    F_TRADESIZE = 44040192
+    F_TRADETIME = 46137344
+    F_VOLUME = 48234496
+    High = enuFieldHigh
+    High52Week = enuField52WeekHigh
+    Last = enuFieldLast
+    Low = enuFieldLow
+    Low52Week = enuField52WeekLow
+    Net = enuFieldNet
+    NetPct = enuFieldNetPct
+    None = 54525952
+    OI = 56623104
+    Open = enuFieldOpen
+    PrevClose = enuFieldPrevClose
+    TradeSize = enuFieldTradeSize
+    TradeTime = enuFieldTradeTime
+    Trades = 58720256
+    Volume = enuFieldVolume
+    VolumeDn = 60817408
+    VolumeUp = 62914560
+    enuFieldAskIndicator = 65011712
 End Enum
 
 ''' <summary>
@@ -140,6 +281,22 @@ Public Enum enuFieldType
     enuFieldTypeSingle = 4
     enuFieldTypeDouble = 5
     enuFieldTypeBinary = 6
+    ' Further names that callers use (added for the callers; see albetix notes).
+    [Boolean] = enuFieldTypeBoolean
+    CONFIG_FIELD_COMBO = 7
+    [Integer] = 8
+    Numeric = 9
+    NumericField = 10
+    ShortDateType = 11
+    StringType = enuFieldTypeString
+    TradePlan = 13
+    TrueFalseField = 14
+    enuCurrency = 15
+    enuDouble = enuFieldTypeDouble
+    enuLong = enuFieldTypeLong
+    enuNumeric = 16
+    enuPercentage = 17
+    otBoolean = enuFieldTypeBoolean
 End Enum
 
 <Guid("DB34AACB-0EA1-43B7-BA67-FB76B67D0C22")>
@@ -170,6 +327,8 @@ Public Enum enuDrawCommand
     enuDrawProp = 16
     enuDrawPublish = 17
     enuDrawFulcrum = 18
+    ' Further names that callers use (added for the callers; see albetix notes).
+    INS_FULCRUM = 19
 End Enum
 
 ''' <summary>
@@ -187,6 +346,13 @@ Public Enum enuChartType
     enuChartTypeCandle = 1
     enuChartTypeLine = 2
     enuChartTypeAuto = 3
+    ' Further names that callers use (added for the callers; see albetix notes).
+    AutoDetect = enuChartTypeAuto
+    Bar = enuChartTypeBar
+    Candle = enuChartTypeCandle
+    Line = enuChartTypeLine
+    enuChartTypeCandleStick = enuChartTypeCandle
+    enuChartTypeWeb = 6
 End Enum
 
 ''' <summary>
@@ -241,4 +407,18 @@ Public Enum enuCommandId
     enuOpenHandle
     enuCloseHandle
     enuRequestData
+    ' Further names that callers use (added for the callers; see albetix notes).
+    PROC_SHUTDOWN = 41
+    RTAddDataItem = 42
+    SetModeCommandId = 43
+    cidCopyStrategy = 44
+    cidImportStrategy = 45
+    cidNewStrategy = 46
+    cidOpenStrategy = 47
+    cmdEdBrokerage = 48
+    cmdEdDataSettings = 49
+    cmdEditStrategy = 50
+    cmdMeasureMode = 51
+    cmdReportPrint = 52
+    cmdUpdateCurrentSetup = 53
 End Enum

@@ -15,6 +15,16 @@ Public Interface IOTUtility
     Inherits AlbeTix.IBrokerEventsNotify, AlbeTix.IOrderEventsNotify, AlbeTix.IPositionEventsNotify, AlbeTix.IOrderNotificationEventsNotify, AlbeTix.IAlertNotify, AlbeTix.IFulcrumNotify, IDisposable
 
 #Region "Enums"
+    ''' <summary>
+    ''' What a symbol's position stands at, as the portfolio view marks it.
+    ''' </summary>
+    Enum enuPositionValue
+        Flat = 0
+        [Long] = 1
+        [Short] = 2
+        RecommendedBuy = 3
+        RecommendedSell = 4
+    End Enum
     <Guid("3F8CE459-0E56-4606-AA74-E807BF68FC35")> _
     Enum enuSDKCollectionType
         ''' <summary>
@@ -23,6 +33,16 @@ Public Interface IOTUtility
         enuIndicators = 1
         enuStops
         enuSystems
+    ' Further names that callers use (added for the callers; see albetix notes).
+    SDKCollectionStops = enuStops
+    StopBases = 5
+    StopProfiles = 6
+    StopSDK = 7
+    Stops = enuStops
+    StrategiesAndScreens = 8
+    cStops = 9
+    eStops = enuStops
+    sdkStops = enuStops
     End Enum
 #End Region
 

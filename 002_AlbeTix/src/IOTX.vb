@@ -59,6 +59,56 @@ Public Enum enuChartField
     ''' a field is appended.
     ''' </summary>
     enuChartFieldLastField = enuChartFieldType
+    ' Further names that callers use (added for the callers; see albetix notes).
+    CF_52WKHI = 24
+    CF_52WKLO = 25
+    CF_ASK = 26
+    CF_ASKEX = 27
+    CF_ASKSIZE = 28
+    CF_BID = 29
+    CF_BIDEX = 30
+    CF_BIDIND = 31
+    CF_BIDSIZE = 32
+    CF_CLOSE = 33
+    CF_COUNTRY = 34
+    CF_EXCHANGE = 35
+    CF_HIGH = 36
+    CF_LOW = 37
+    CF_NET = 38
+    CF_NETPCT = 39
+    CF_OI = 40
+    CF_OPEN = 41
+    CF_PREVCLOSE = 42
+    CF_SYMBOL = 43
+    CF_SYMTYPE = 44
+    CF_TRADESIZE = 45
+    CF_TRADETIME = 46
+    CF_VOL = 47
+    eAskMarketMaker = 48
+    eAskPrice = 49
+    eAskSize = enuChartFieldAskSize
+    eBidIndicator = enuChartFieldBidIndicator
+    eBidMarketMaker = 50
+    eBidPrice = 51
+    eBidSize = enuChartFieldBidSize
+    eClose = 52
+    eClose52 = 53
+    eCountry = enuChartFieldCountry
+    eHigh = enuChartFieldHigh
+    eHigh52 = 54
+    eLastTradeSize = 55
+    eLastTradeTime = 56
+    eLow = enuChartFieldLow
+    eLow52 = 57
+    eMarketCenter = 58
+    eNetChange = 59
+    eNetPctChg = 60
+    eNone = enuChartFieldNone
+    eOpen = enuChartFieldOpen
+    eOpenInterest = 61
+    eSecurityType = 62
+    eSymbol = enuChartFieldSymbol
+    eVolume = enuChartFieldVolume
 End Enum
 
 <Guid("B06001AC-8566-47cd-9ED2-A5774045C7DF")>
@@ -67,6 +117,16 @@ Public Enum enuChartSpeed
     enuVoteLineOnly = 2
     enuCacheSignals = 3
     enuFocusListSignalOnly = 4
+    ' Further names that callers use (added for the callers; see albetix notes).
+    AnalyzeEntireChart = enuAnalyzeEntireChart
+    CacheAllSignals = 8
+    FocusListSignalOnly = enuFocusListSignalOnly
+    SaveAnalysis = 16
+    VoteLineOnly = enuVoteLineOnly
+    enuAllInFocus = 24
+    enuFullChartCreation = 32
+    enuNormal = 40
+    enuSimpleCharting = 48
 End Enum
 
 <Guid("7293D329-0B7C-43E9-B321-09B4767190DE")>
@@ -81,6 +141,16 @@ Public Enum enuChartColorScheme
     ''' This aliases BlackWhite, 6. Repoint it if a scheme is added after it.
     ''' </summary>
     enuChartColorLast = enuChartColorSchemeBlackWhite
+    ' Further names that callers use (added for the callers; see albetix notes).
+    BlackAndWhite = 7
+    BlackWhite = enuChartColorSchemeBlackWhite
+    ClassicOT = 8
+    Custom = enuChartColorSchemeCustom
+    Gray = 9
+    Grey = enuChartColorSchemeGrey
+    Normal = enuChartColorSchemeNormal
+    Reversed = enuChartColorSchemeReversed
+    enuTraditional = 10
 End Enum
 
 <Guid("63B2503D-C827-4464-8D93-78D1FD875C5F")>

@@ -10,6 +10,11 @@ Public Enum enuAITrain
     enuAITrainNone = 0
     enuAITrainResumeTraining = 1
     enuAITrainFull = 2
+    ' Further names that callers use (added for the callers; see albetix notes).
+    CanTrain = 3
+    DontTrain = enuAITrainNone
+    kData = 5
+    kNo = 6
 End Enum
 
 <Guid("5842509F-965C-46E0-A695-C81B1144BCF0")>

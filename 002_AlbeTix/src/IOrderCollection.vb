@@ -51,4 +51,6 @@ Public Interface IOrderCollection
     ReadOnly Property NumOrdersByAccount(ByVal sAccountName As String) As Integer
 #End Region
 
+    ' Members the implementers in the tree hold (aligned with them).
+    Property Item(ByVal sOrderNumber As String) As IOrder
 End Interface

@@ -36,4 +36,6 @@ Public Interface IOrderHistoryList
     ReadOnly Property NumOrders() As Integer
 #End Region
 
+    ' Members the implementers in the tree hold (aligned with them).
+    Property Item(ByVal nIndex As Integer) As IOrder
 End Interface

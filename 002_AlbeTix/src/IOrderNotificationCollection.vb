@@ -26,4 +26,6 @@ Public Interface IOrderNotificationCollection
     ReadOnly Property Notifications() As AlbeTix.IOrderNotification()
 
     ReadOnly Property NumNotifications() As Integer
+    ' Members the implementers in the tree hold (aligned with them).
+    Property Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal dDate As Date) As IOrderNotification
 End Interface

@@ -40,4 +40,7 @@ Public Interface IPositionCollection
     ReadOnly Property Positions() As IPosition()
     ReadOnly Property NumPositions() As Integer
     ReadOnly Property NumPositionsByAccount(ByVal sAccountName As String) As Integer
+    ' Members the implementers in the tree hold (aligned with them).
+    Property Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As IPosition
+    ReadOnly Property PositionCount(ByVal sAccountName As String) As Integer
 End Interface

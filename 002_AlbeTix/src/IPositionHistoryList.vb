@@ -19,4 +19,6 @@ Public Interface IPositionHistoryList
     Default Property Position(ByVal nIndex As Integer) As IPosition
     ReadOnly Property Positions() As IPosition()
     ReadOnly Property NumPositions() As Integer
+    ' Members the implementers in the tree hold (aligned with them).
+    Property Item(ByVal nIndex As Integer) As IPosition
 End Interface

@@ -34,6 +34,71 @@ Public Interface ITradeCondition
         enuVirtual
         enuOrder
         enuBoth
+    ' Further names that callers use (added for the callers; see albetix notes).
+    CONDITION_ENTER_LONG = 4
+    CONDITION_ENTER_SHORT = 5
+    CONDITION_NONE = 6
+    CONDITION_VIRTUAL = enuVirtual
+    ConditionBoth = enuBoth
+    ConditionNone = 9
+    ConditionOrder = enuOrder
+    ConditionStop = 11
+    ConditionSwitch = 12
+    ConditionThreeButton = 13
+    ConditionTrigger = 14
+    DataCompare = 15
+    DepBreak_Adjustable = 16
+    Dep_Adjustable_Trigger = 17
+    Dependent = 18
+    Enter = 19
+    Entry = 20
+    [Exit] = 21
+    Independent = 22
+    None = 23
+    NotSet = 24
+    OCOOrder = 25
+    Order = enuOrder
+    ReverseSignal = 26
+    STOP_CONDITION = 27
+    SingleOrder = 28
+    [Stop] = 29
+    StopOrder = 30
+    TIME_STOP_CONDITION = 31
+    Timed = 32
+    VirtualCond = 33
+    VirtualOrder = 34
+    VirtualStop = 35
+    Volume = 36
+    Warning = 37
+    cStopSatisfied = 38
+    cSubmitBracket = 39
+    cSubmitOrder = 40
+    cUnknown = 41
+    cnOpenOrder = 42
+    cnOrderFilled = 43
+    ctConditionOrder = enuOrder
+    ctEndTradePlan = 45
+    ctEntry = 46
+    ctNone = 47
+    ctOrder = enuOrder
+    ctOrderAndStop = 48
+    ctOrderSatisfied = 49
+    ctOrderSatisfiedStopCriteriaMet = 50
+    ctPositionClosed = 51
+    ctStop = 52
+    ctStopCriteriaMet = 53
+    eOrder = enuOrder
+    eStopOrder = 54
+    eVirtualStop = 55
+    enuCTFulcrum = 56
+    noCondition = 57
+    otImmediateOrder = 58
+    otIndicatorBreak = 59
+    otStopLevelBreached = 60
+    otTradePlanOrder = 61
+    price = 62
+    rule = 63
+    virtual = enuVirtual
     End Enum
 
     <System.Runtime.InteropServices.Guid("2B8DFFB4-70AA-47C8-8209-BD45B5479848")> _
@@ -47,6 +112,27 @@ Public Interface ITradeCondition
         enuIndicator
         enuSystem
         enuVBA
+    ' Further names that callers use (added for the callers; see albetix notes).
+    ConditionStop = 4
+    None = enuNone
+    Standard = 5
+    StandardVirtual = 6
+    [Stop] = enuStop
+    StopLoss = 7
+    VBALogic = 8
+    VIRTUALTYPE_RULE = 9
+    VIRTUALTYPE_STOP = enuStop
+    VIRTUAL_STOP = enuStop
+    VirtualTypeNone = enuNone
+    cVirtMarket = 11
+    eHybrid = 12
+    eVBAScript = enuVBA
+    otVirtualOff = 14
+    otVirtualVBA = enuVBA
+    virtualVBA = enuVBA
+    vtNone = enuNone
+    vtStop = enuStop
+    vtVBA = enuVBA
     End Enum
 
 #End Region

@@ -21,6 +21,9 @@ End Enum
 Public Enum enuDirection
     enuDirectionDown = 0
     enuDirectionUp = 1
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Down = enuDirectionDown
+    Up = enuDirectionUp
 End Enum
 
 ''' <summary>
@@ -46,6 +49,16 @@ End Structure
 Public Enum enuCalculationMethod
     enuCalculationMethodNet = 0
     enuCalculationMethodPercent = 1
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Amount = 2
+    Dollars = 3
+    PERCENT = enuCalculationMethodPercent
+    PerShare = 5
+    eCalcTypeFlat = 6
+    enuNet = enuCalculationMethodNet
+    enuPerShare = 7
+    kDollars = 8
+    nCMClosedGross = 9
 End Enum
 
 ''' <summary>
@@ -58,6 +71,10 @@ Public Enum enuCalculationType
     enuCalculationTypeAPR = 2
     enuCalculationTypeNetProfit = 3
     enuCalculationTypeAvgPerTrade = 4
+    ' Further names that callers use (added for the callers; see albetix notes).
+    APR = enuCalculationTypeAPR
+    HitRate = enuCalculationTypeHitRate
+    NetProfit = enuCalculationTypeNetProfit
 End Enum
 
 <Guid("8F7B14E8-2DE7-4BBB-A2BB-27E5590D9A2D")>

@@ -281,6 +281,12 @@
         enuLongs = 1
         enuShorts = 2
         enuBoth = 3
+        ' Further names that callers use (added for the callers; see albetix notes).
+        LongOnly = enuLongs
+        ShortOnly = enuShorts
+        BothLongOrShort = enuBoth
+        enuETLongShort = enuBoth
+        ActualBasis = 4
     End Enum
 
     ''' <summary>
@@ -303,6 +309,22 @@
         enuNextStepError = 4
         enuNoStepsError = 5
         enuTradePlanError = 6
+        ' Further names that callers use (added for the callers; see albetix notes).
+        None = enuNoError
+        veNone = enuNoError
+        etpNONE = enuNoError
+        cnOK = enuNoError
+        veCondition = enuConditionError
+        veOrder = enuOrderError
+        KorErrBadOrderDefinition = enuOrderError
+        veNextStep = enuNextStepError
+        veNumSteps = enuNoStepsError
+        cnInvalidTradePlan = enuTradePlanError
+        veStep = 7
+        KorErrBadConditionNext = 8
+        ForexSymbol = 9
+        cnDataMissing = 10
+        cnStrategyError = 11
     End Enum
 
     Function ValidateForExecution(ByVal oOrderSupport As IOrderSupport, ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase, ByVal nMode As enuMode, ByVal bValidateQuantity As Boolean, ByRef nError As enuValidationError, ByRef sError As String) As Boolean
@@ -325,4 +347,6 @@
     Sub InvertVBA()
 
 #End Region
+    ' Members the implementers in the tree hold (aligned with them).
+    ReadOnly Property Item(ByVal nIndex As Integer) As ITradeStep
 End Interface

@@ -742,4 +742,6 @@ Public Interface ITradePlanManager
     ''' </summary>
     ReadOnly Property FulcrumManager() As IFulcrumManager
 
+    ' Members the implementers in the tree hold (aligned with them).
+    ReadOnly Property Plot(ByVal sChartID As String) As CGraphBase
 End Interface

@@ -8,7 +8,7 @@ Option Explicit On
 ''' needed. Friend keeps them inside this assembly. VB substitutes a Const value into each use at
 ''' compile time, so a use picks up a changed value only when its own assembly is rebuilt.
 ''' </summary>
-Module modGUIDs
+Public Module modGUIDs
 	
 	''' <summary>
 	''' This identifies the assembly as a whole and is separate from every type identity below.

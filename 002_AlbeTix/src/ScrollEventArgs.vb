@@ -13,3 +13,20 @@ End Enum
 ''' Scrollbar event handlers must match this signature and receive a ScrollbarEventArgs.
 ''' </summary>
 Public Delegate Sub ScrollbarEventHandler(ByVal sender As Object, ByVal e As ScrollbarEventArgs)
+
+''' <summary>
+''' What a scrollbar event hands its handler: the direction and the old and new positions.
+''' </summary>
+Public Class ScrollbarEventArgs
+    Inherits EventArgs
+
+    Public ReadOnly Direction As ScrollDirection
+    Public ReadOnly OldValue As Integer
+    Public ReadOnly Value As Integer
+
+    Public Sub New(ByVal nDirection As ScrollDirection, ByVal nOldValue As Integer, ByVal nValue As Integer)
+        Direction = nDirection
+        OldValue = nOldValue
+        Value = nValue
+    End Sub
+End Class

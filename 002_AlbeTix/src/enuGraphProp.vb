@@ -8,4 +8,10 @@ Public Enum enuGraphProp
     enuGraphPropDataCompression = -9997
     enuGraphType = -9996
     enuGraphActive = -9995
+    ' Names of the portfolio-simulation graphs (callers' enuGraphProperties).
+    enuMapPeriodicity = enuGraphPropDataPeriod
+    enuMapCompression = enuGraphPropDataCompression
+    enuCAT1 = -9994
+    ' Further names that callers use (added for the callers; see albetix notes).
+    ChartZone = enuGraphPropChartZone
 End Enum

@@ -6,4 +6,9 @@ Public Enum enuGroupVotingMethod
     enuMajority = 1
     enuAll
     enuPercentage
+    ' Further names that callers use (added for the callers; see albetix notes).
+    ALL = enuAll
+    MAJORITY = enuMajority
+    METHOD_CORR_OVER_PERCENT = 4
+    PERCENT = enuPercentage
 End Enum

@@ -5,4 +5,9 @@ Public Enum enuLineFlags As Int16
     ''' </summary>
     B = 2 Or 16 Or 4
     BF = 2 Or 32 Or 4
+    ' Further names that callers use (added for the callers; see albetix notes).
+    enuLineData = 39
+    enuLineInvisible = 40
+    enuLinePriceScale = 41
+    enuLineUnScaled = 42
 End Enum

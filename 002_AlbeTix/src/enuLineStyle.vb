@@ -8,4 +8,8 @@ Public Enum enuLineStyle
     enuLineStyleDot = 2
     enuLineStyleDashDot = 3
     enuLineStyleDashDotDot = 4
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Solid = enuLineStyleSolid
+    eSolid = enuLineStyleSolid
+    enuStyleSolid = enuLineStyleSolid
 End Enum

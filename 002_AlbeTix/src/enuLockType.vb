@@ -9,4 +9,7 @@ Public Enum enuLockType
     enuLockSymbolSubGroup
     enuLockSymbolIndex
     enuLockSymbolSymbol
+    ' Further names that callers use (added for the callers; see albetix notes).
+    eNone = 6
+    enuLockSymbol = enuLockSymbolSymbol
 End Enum

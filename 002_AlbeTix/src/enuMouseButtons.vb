@@ -6,4 +6,10 @@ Public Enum enuMouseButtons
     enuLeftButton = &H1
     enuRightButton = &H2
     enuMiddleButton = &H4
+    ' Further names that callers use (added for the callers; see albetix notes).
+    enuLeft = enuLeftButton
+    enuLeftButtonMask = enuLeftButton
+    leftButton = enuLeftButton
+    mbRightButton = enuRightButton
+    rightButton = enuRightButton
 End Enum

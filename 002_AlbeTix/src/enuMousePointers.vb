@@ -21,4 +21,9 @@ Public Enum enuMousePointers
     enuSizePointer = 5
     enuSizeWE = 9
     enuUpArrow = 10
+    ' Further names that callers use (added for the callers; see albetix notes).
+    HourGlass = enuHourGlass
+    omCopy = 100
+    omCustom = 101
+    omDefault = 102
 End Enum

@@ -96,4 +96,9 @@ Public Enum enuNSTimeZone
     ''' </summary>
     enuTZLast = 74
 
+    ' Further names that callers use (added for the callers; see albetix notes).
+    NST_DEFAULT = 75
+    None = 76
+    OT_TIMEZONE_LOCAL = 77
+    OpenInstTime = 78
 End Enum

@@ -9,4 +9,6 @@ Public Enum enuOrderTransactions
     enuOrderTransactionsCover
     enuOrderTransactionsNone
     enuOrderTransactionsInLong
+    ' Further names that callers use (added for the callers; see albetix notes).
+    NoPosition = 7
 End Enum

@@ -58,4 +58,39 @@ Public Enum enuPCDChartZone
     enuChartZoneFibMT
     enuChartZoneFibLT
     enuChartZoneChevron
+    ' Further names that callers use (added for the callers; see albetix notes).
+    AutoSelectZone = 53
+    ChartZone = 54
+    ChartZone1 = 55
+    Null = 56
+    PatternStops = 57
+    Price = 58
+    ePCDChartBottom = 59
+    ePCDChartTop = 60
+    enuChartPrice = 61
+    enuChartVolume = 62
+    enuChartZone_CandleStick = 63
+    enuChartZone_ORS_PPS = 64
+    enuChartZone_PlusDI_MinusDI = 65
+    enuChartZone_Unknown = 66
+    enuChartZone_Volume = 67
+    enuMainChart = 68
+    enuPCDCharZoneMinPricePixels = 69
+    enuPCDChartPrice = 70
+    enuPCDChartSystem = 71
+    enuPCDChartSystemEnd = 72
+    enuPCDChartZoneChevronArea = 73
+    enuPCDChartZoneDeHilite = 74
+    enuPCDChartZoneFullPlotPriceScale = 75
+    enuPCDChartZoneMaxChevronScalePixels = 76
+    enuPCDChartZoneMinVolumeaPixels = 77
+    enuPCDChartZonePrice = 78
+    enuPCDChartZonePriceScale = enuChartZonePriceScale
+    enuPCDChartZoneTitle = 80
+    enuPCDChartZoneTitlePure = 81
+    enuPCDChartZoneVolume = 82
+    enuPCDChartZoneVolumeScale = enuChartZoneVolumeScale
+    enuPCDP8 = 84
+    enuPCDZoneOsc1 = 85
+    enuPCDZoneOsc6 = 86
 End Enum

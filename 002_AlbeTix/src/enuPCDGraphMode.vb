@@ -20,4 +20,8 @@ Public Enum enuPCDGraphMode
     enuGraphModeRewardRisk
     enuGraphModeDelete
     enuGraphModeFulcrum
+    ' Further names that callers use (added for the callers; see albetix notes).
+    enuPCDModeDaily = 16
+    enuPointerMode = 17
+    enuTrendlineDelete = 18
 End Enum

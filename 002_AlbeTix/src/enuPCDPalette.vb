@@ -35,4 +35,14 @@ Public Enum enuPCDPalette
     enuPalSysConfirmEntry
     enuPalSysConfirmExit
     enuPalSysBlue
+    ' Further names that callers use (added for the callers; see albetix notes).
+    ePPCDPAL_AXISLINES = 31
+    ePPCDPAL_BAR = 32
+    ePPCDPAL_CANDLE = 33
+    ePPCDPAL_DOTSINGLE = 34
+    ePPCDPAL_FILL = 35
+    ePPCDPAL_GRIDLINES = 36
+    ePPCDPAL_LINE1 = 37
+    ePPCDPAL_LINE2 = 38
+    ePPCDPAL_TEXT = 39
 End Enum

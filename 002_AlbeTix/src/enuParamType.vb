@@ -10,4 +10,14 @@ Public Enum enuParamType
     enuParamTypeEnum
     enuParamTypePeriod
     enuParamTypePlot
+    ' Further names that callers use (added for the callers; see albetix notes).
+    OTParamType_Label = 7
+    OTParamType_String = enuParamTypeString
+    OptionList = 8
+    PARAMETER_STRING = 9
+    Values = 10
+    dtString = 11
+    eBoolean = enuParamTypeBoolean
+    eDouble = 12
+    eInteger = enuParamTypeInteger
 End Enum

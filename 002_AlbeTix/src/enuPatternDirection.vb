@@ -10,4 +10,8 @@ Public Enum enuPatternDirection
     enuShortRecent = -5
     enuShortDistant = -6
     enuNone = -7
+    ' Further names that callers use (added for the callers; see albetix notes).
+    NoDirection = enuNone
+    PATDIR_NONE = enuNone
+    _None = enuNone
 End Enum

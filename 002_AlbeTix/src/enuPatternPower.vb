@@ -10,4 +10,11 @@ Public Enum enuPatternPower
     enuPatternPower3
     enuPatternPower4
     enuPatternPower5
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Low = 6
+    PAT_5POINT = 7
+    PAT_NONE = enuPatternPowerOff
+    PowerDT = 9
+    PowerPotentialC = 10
+    _None = enuPatternPowerOff
 End Enum

@@ -6,4 +6,9 @@ Public Enum enuPivotPointType
     enuPeak = 0
     enuValley
     enuAny
+    ' Further names that callers use (added for the callers; see albetix notes).
+    R1 = 3
+    S1 = 4
+    ePivotHigh = enuPeak
+    ePivotLow = enuValley
 End Enum

@@ -23,4 +23,7 @@ Public Enum enuPortSimCompareField
     enuBTNumDaysInTrade
     enuStrategy
     enuEnd = enuStrategy
+    ' Further names that callers use (added for the callers; see albetix notes).
+    eAlgoValue = 17
+    eNone = enuNone
 End Enum

@@ -5,4 +5,7 @@ Public Enum enuPositionUnit
     ''' </summary>
     enuDollars = 0
     enuShares
+    ' Further names that callers use (added for the callers; see albetix notes).
+    UNIT_CONTRACTS = enuShares
+    UNIT_DOLLARS = enuDollars
 End Enum

@@ -5,4 +5,6 @@ Public Enum enuPriceScalePosition
     ''' </summary>
     enuPriceScaleRight = 0
     enuPriceScaleLeft
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Left = enuPriceScaleLeft
 End Enum

@@ -7,4 +7,8 @@ Public Enum enuPriceUnit
     enuPriceUnitATR = 1
     enuPriceUnitPercent = 2
     enuPriceUnitPoints = 3
+    ' Further names that callers use (added for the callers; see albetix notes).
+    ATR = enuPriceUnitATR
+    Points = enuPriceUnitPoints
+    RO = 4
 End Enum

@@ -15,4 +15,14 @@ Public Enum enuProcessRequire
     EmptyCallstack = &H40 ' the form will be loaded only if it the callstack is not empty --> to be used typical for decision forms that should be modal
     NoUserInteraction = &H80 ' the form will be loaded only if no form will be auto loaded. Forms with this option will be skipped if any other form with the same methodhandle is auto loaded.
     AlwaysRunThroughTheQueue = &H100 ' the formobject is set not active, so it will be loaded in the queuing mechanism (it can cause much delay in opening the form!)
+    ' Further names that callers use (added for the callers; see albetix notes).
+    AllButRTDataserver = 512
+    AlwaysSuspended = 1024
+    BUSINESS_LAYER = 1536
+    PERSISTENCE_LAYER = 2048
+    PROCESS_APPMESSAGE = 2560
+    enuDataAndSignals = 3072
+    prBusy = 3584
+    prCommit = 4096
+    prEnd = 4608
 End Enum

@@ -7,4 +7,21 @@ Public Enum enuProfileMode
     enuEOD = 0
     enuRT
     enuTest
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Backtesting = enuTest
+    Client = 4
+    EndOfDay = enuEOD
+    Optimization = 6
+    PROFMODE_EOD = enuEOD
+    PROFMODE_RT = enuRT
+    PROFMODE_TEST = enuTest
+    PaperTrading = 10
+    RELEASE = 11
+    RealTime = enuRT
+    RealtimeMode = enuRT
+    Simulation = 14
+    Trading = 15
+    enuRealTime = enuRT
+    otBack100Days = 17
+    enuProfileModeWork = 18
 End Enum

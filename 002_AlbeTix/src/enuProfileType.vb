@@ -7,4 +7,9 @@ Public Enum enuProfileType
     enuStocks = 0
     enuFutures
     enuFunds
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Futures = enuFutures
+    PROFTYPE_FUND = enuFunds
+    PROFTYPE_FUTURE = enuFutures
+    PROFTYPE_STOCK = enuStocks
 End Enum

@@ -6,4 +6,6 @@ Public Enum enuRTStartup
     enuAlways = 0
     enuRTProfile
     enuManual
+    ' Further names that callers use (added for the callers; see albetix notes).
+    StartupRTFromMenu = 3
 End Enum

@@ -6,4 +6,9 @@ Public Enum enuRecalcChart
     enuRecalcChartSystemPlot = 1
     enuRecalcChartRefresh
     enuRecalcChartAll
+    ' Further names that callers use (added for the callers; see albetix notes).
+    OTRecalcDisplaySettings = 4
+    OTRecalcSeries = 5
+    enuRecalcAll = enuRecalcChartAll
+    enuRecalcPlotOnly = 7
 End Enum

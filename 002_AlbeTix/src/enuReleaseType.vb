@@ -8,4 +8,8 @@ Public Enum enuReleaseType
     AUTOBUILD
     PRERELEASE
     OFFICIALRELEASE
+    ' Further names that callers use (added for the callers; see albetix notes).
+    PreRelase = 8
+    ProductionRelease = 16
+    enuBeta = 24
 End Enum

@@ -24,4 +24,16 @@ Public Enum enuReportTypes
     enuPortfolioEquity
     enuTradeReport
     enuTradesStatsReport
+    ' Further names that callers use (added for the callers; see albetix notes).
+    AccountReport = 20
+    ClosedPositionsReport = 21
+    ClosedPositionsReportScheduleD = 22
+    OpenOrdersReport = 23
+    OpenPositionsReport = 24
+    REPORT_VOTELINE_REPORT = 25
+    REPORT_VOTELINE_SUMMARY = 26
+    TransactionReport = 27
+    eDetailPerformance = 28
+    eEquityPerformance = 29
+    eSummaryPerformance = 30
 End Enum

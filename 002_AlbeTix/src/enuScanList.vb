@@ -8,4 +8,11 @@ Public Enum enuScanList
     enuScanListMySymbols
     enuScanListSpecific
     enuScanListFocusList
+    ' Further names that callers use (added for the callers; see albetix notes).
+    eActiveList = 8
+    eAllAlerts = 16
+    eAllPositions = 24
+    eFocusList = enuScanListFocusList
+    eScanList = 32
+    slCustom = 40
 End Enum

@@ -7,4 +7,6 @@ Public Enum enuService
     ''' enuServiceAll is &amp;HFFFF, so it also sets bits that no service here uses.
     ''' </summary>
     enuServiceAll = &HFFFF
+    ' Further names that callers use (added for the callers; see albetix notes).
+    RTS_DEFAULT_SERVICE = 8
 End Enum

@@ -7,4 +7,10 @@ Public Enum enuSimulationPeriod
     enuForwardTest
     enuBoth
     enuDateRange
+    ' Further names that callers use (added for the callers; see albetix notes).
+    BOTH = enuBoth
+    BackTest = enuBackTest
+    ForwardTest = enuForwardTest
+    SPIBACKTEST = enuBackTest
+    SPIFORWARDTEST = enuForwardTest
 End Enum

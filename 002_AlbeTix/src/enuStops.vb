@@ -26,4 +26,6 @@ Public Enum enuStops
     ''' </summary>
     enuStopEndOfData = &H1F0
 
+    ' Further names that callers use (added for the callers; see albetix notes).
+    None = 497
 End Enum

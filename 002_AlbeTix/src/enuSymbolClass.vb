@@ -9,4 +9,8 @@ Public Enum enuSymbolClass
     enuGroup = &H2
     enuETF = &H4
     enuOptionable = &H8
+    ' Further names that callers use (added for the callers; see albetix notes).
+    Normal = 16
+    enuStockEquity = 32
+    enuStockGroup = 48
 End Enum

@@ -15,4 +15,8 @@ Public Enum enuSymbolCommand
     enuSymbolAnalyzeForceBT = &H100
     enuSymbolAnalyzeAsNeeded = &H200
     enuSymbolCacheData = &H400
+    ' Further names that callers use (added for the callers; see albetix notes).
+    enuAllocateResources = 2048
+    enuAnalyze = enuSymbolAnalyze
+    enuForceFLUpdate = 6144
 End Enum

@@ -13,4 +13,10 @@ Public Enum enuSymbolTestPriority
     enuPriorityBulkChartNoPendingSignal
     enuPriorityBulkNewSignal
     enuPriorityBulk
+    ' Further names that callers use (added for the callers; see albetix notes).
+    ANALYZING = 10
+    Closed = 11
+    Immediate = 12
+    UserCommand = 13
+    enuNormalPriority = 14
 End Enum

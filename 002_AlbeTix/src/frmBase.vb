@@ -33,7 +33,7 @@ Public Class frmBase
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
-    Private Sub frmBase_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmBase_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim sNativeInfo As String = String.Empty
         Try
             If Not DesignMode And goMouse IsNot Nothing Then
@@ -61,7 +61,7 @@ Public Class frmBase
     ''' Dispose also calls this with Nothing arguments, so it can run twice for one form. The
     ''' mbAddNotify check makes RemoveNotify happen only once.
     ''' </summary>
-    Private Sub frmBase_Closed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub frmBase_Closed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Dim sNativeInfo As String = String.Empty
         Try
             If mbAddNotify AndAlso Not DesignMode AndAlso goMouse IsNot Nothing Then

@@ -577,6 +577,7 @@ Friend Class CTokenize
                         Return True
                     Else
                         enuPrevStatement = enuVBStatements.enuUnknown
+                        bElseFound = False
                     End If
 
                 Case enuVBStatements.enuIfElse

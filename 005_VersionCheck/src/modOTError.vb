@@ -662,7 +662,7 @@ Public Module modOTError
             ' both are written.
             sMessage = String.Format( _
                        "{0} Error {1}: {2}." + vbCrLf + "Occured in routine - {3} .{4}" + vbCrLf + vbCrLf + "Process Sequence (" + msProductName + "): " + vbCrLf + "-----------------" + vbCrLf + "{5}" + vbCrLf + "CurrentThreadId: Managed={6}, Non-managed={7}" + vbCrLf, _
-                       Now.ToString, nError, sErrorDescription, sModule, sRoutine, sCallStack, sThreadID, GetCurrentThreadId)
+                       Now.ToString, nError, sErrorDescription, sModule, sRoutine, sCallStack, sThreadID, AppDomain.GetCurrentThreadId)
             moLogFile.WriteLine(sMessage)
 
             If bTopRoutine And Not bSilent Then

@@ -26,6 +26,11 @@ Imports System.Runtime.InteropServices
 	''' </summary>
 	Private matPatternInfo() As TypePatternInfo
 	
+	Public Sub New()
+		ReDim matPatternInfo(5)
+		Reset()
+	End Sub
+	
 	Public Sub Reset()
 		
 		Dim sNatExData As String = String.Empty

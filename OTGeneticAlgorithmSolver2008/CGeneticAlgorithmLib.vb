@@ -1,0 +1,7 @@
+''' <summary>
+''' Library object of the genetic algorithm solver; 001 keeps one in goGeneticAlgorithmLib and
+''' imports the class. No caller uses a member of it.
+''' </summary>
+<ComClass()> _
+Public Class CGeneticAlgorithmLib
+End Class
