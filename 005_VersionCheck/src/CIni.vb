@@ -72,6 +72,7 @@ Partial Public Class CIni
 
   ' Get and Save to INI files
 
+#If False Then ' kernel32 is not here: GPPS and WPPS are managed, in OTUtility2008's CIni.2.vb
   Private Declare Function GPPS Lib "kernel32" _
         Alias "GetPrivateProfileStringA" _
         (ByVal sSection As String, _
@@ -91,6 +92,7 @@ Partial Public Class CIni
          ByVal sItem As String, _
          ByVal sNewValue As String, _
          ByVal lpFileName As String) As Integer
+#End If
 
 #End Region
 

@@ -4,7 +4,7 @@ Option Strict On
 Imports System.Text
 Imports System.Globalization
 Imports System.IO
-Imports System.Data.OleDb
+Imports JetOleDb
 
 Public Module modDBUtils
 
@@ -435,7 +435,7 @@ Public Module modDBUtils
             ' 14:07:09 gives "03/05/" plus the four-digit year, then " 14:07:09". DateStringToUS
             ' reads this layout back.
             DateFormatToUS = Format(Month(dDate), "00") & "/" & _
-                             Format(Day(dDate), "00") & "/" & _
+                             Format(DateAndTime.Day(dDate), "00") & "/" & _
                              Format(Year(dDate), "0000") & " " & _
                              Format(Hour(dDate), "00") & ":" & _
                              Format(Minute(dDate), "00") & ":" & _

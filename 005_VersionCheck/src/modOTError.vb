@@ -604,9 +604,9 @@ Public Module modOTError
         Dim oStackTrace As New Diagnostics.StackTrace(True)
         ErrorData = Nothing
         ' Frame 0 is this function and frame 2 is whoever called the public member. When both come
-        ' from the same source file, the public member was reached from inside this module, and
+        ' from this module, the public member was reached from inside this module, and
         ' GetCallingAssembly would key on this module's own assembly.
-        If oStackTrace.FrameCount > 2 AndAlso oStackTrace.GetFrame(0).GetFileName() = oStackTrace.GetFrame(2).GetFileName() Then
+        If oStackTrace.FrameCount > 2 AndAlso oStackTrace.GetFrame(0).GetMethod().DeclaringType Is oStackTrace.GetFrame(2).GetMethod().DeclaringType Then
             Throw New ApplicationException("This method should not be called from within this module.")
         End If
         moLogLock.AcquireWriterLock(-1)

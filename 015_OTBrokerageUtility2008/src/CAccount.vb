@@ -53,9 +53,9 @@ Public Class CAccount
     ''' <summary>
     ''' Transactions in insertion order, indexed from zero. AddTransaction grows the array by
     ''' one, DeleteTransaction shifts later entries down, and ClearTransactions leaves a
-    ''' zero-length array.
+    ''' zero-length array, as a new account starts with.
     ''' </summary>
-    Private matTransactions() As IAccount.TypeAccountTransaction
+    Private matTransactions(-1) As IAccount.TypeAccountTransaction
 #End Region
 
 #Region " Property results "
@@ -440,7 +440,7 @@ Public Class CAccount
     ''' from the other account's side. With AccountName "B" there and "A" here,
     ''' "B".CompareTo("A") gives 1.
     ''' </summary>
-    Public Function CompareTo(ByVal oObject As Object) As Integer
+    Public Function CompareTo(ByVal oObject As Object) As Integer Implements IComparable.CompareTo
         Dim oAccount As AlbeTix.IAccount
         Dim nDiff As Integer
         Dim sStack As String = String.Empty
@@ -790,7 +790,7 @@ Public Class CAccount
     ''' position. This method is not part of IAccount, so callers holding only the interface
     ''' cannot reach it.
     ''' </summary>
-    Public Sub EditTransaction(ByVal nTransactionNumber As Integer, ByVal dTransDate As Date, ByVal nTransType As IAccount.enuTransactionType, ByVal dAmount As Double, ByVal sMemo As String)
+    Public Sub EditTransaction(ByVal nTransactionNumber As Integer, ByVal dTransDate As Date, ByVal nTransType As IAccount.enuTransactionType, ByVal dAmount As Double, ByVal sMemo As String) Implements IAccount.EditTransaction
         Dim sStack As String = String.Empty
         Try
             ' With on the array element writes into the array slot itself, not into a local
@@ -812,7 +812,7 @@ Public Class CAccount
     ''' Removes the entry at a zero-based index and closes the gap, keeping the remaining
     ''' entries in order.
     ''' </summary>
-    Public Sub DeleteTransaction(ByVal nTransactionNumber As Integer)
+    Public Sub DeleteTransaction(ByVal nTransactionNumber As Integer) Implements IAccount.DeleteTransaction
         Dim sStack As String = String.Empty
         Try
             Dim nCounter As Integer

@@ -77,7 +77,7 @@ Public Class CAccountCollection
 #Region " Properties "
 
     Public Property Accounts(ByVal sAccountName As String) As AlbeTix.IAccount _
-                Implements IAccountCollection.Accounts
+                Implements IAccountCollection.Account
         Get
             ' Unknown names return Nothing. The setter ignores them rather than adding an
             ' entry.

@@ -100,7 +100,7 @@ Public Class COrder
     ''' has the larger value, the reverse of the usual sign. For example, other.Quantity 10 against
     ''' this Quantity 5 gives a positive result.
     ''' </summary>
-    Public Function CompareTo(ByVal oObject As Object) As Integer
+    Public Function CompareTo(ByVal oObject As Object) As Integer Implements IComparable.CompareTo
         Dim sError As String = String.Empty
 
         Try
@@ -574,10 +574,10 @@ Public Class COrder
     End Property
 
     ''' <summary>
-    ''' Friend and not part of IOrder, so only code in this assembly can reach it. Clone and
-    ''' CopyProperties do not carry it over, and CompareTo does not use it.
+    ''' Reached through IOrder.TimeLimit. Clone and CopyProperties do not carry it over, and
+    ''' CompareTo does not use it.
     ''' </summary>
-    Friend Property TimeLimit() As Integer
+    Friend Property TimeLimit() As Integer Implements IOrder.TimeLimit
         Get
             TimeLimit = mnTimeLimit
         End Get

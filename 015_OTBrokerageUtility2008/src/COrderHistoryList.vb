@@ -72,7 +72,7 @@ Public Class COrderHistoryList
 		End Get
 	End Property
 
-	Private Property OrderHistList_Item(ByVal nIndex As Integer) As AlbeTix.IOrder Implements AlbeTix.IOrderHistoryList.Item
+	Private Property OrderHistList_Item(ByVal nIndex As Integer) As AlbeTix.IOrder Implements AlbeTix.IOrderHistoryList.Item, AlbeTix.IOrderHistoryList.Order
 		Get
 			' An out-of-range index returns Nothing instead of throwing.
 			If ValidIndex(nIndex) Then

@@ -44,7 +44,7 @@ Public Class COrderNotification
 	''' value, and the first difference decides the result. Periodicity and compression are
 	''' never compared.
 	''' </summary>
-	Public Function CompareTo(ByVal oObject As Object) As Integer
+	Public Function CompareTo(ByVal oObject As Object) As Integer Implements IComparable.CompareTo
 		Dim sNativeStack As String = String.Empty
 
 		Try

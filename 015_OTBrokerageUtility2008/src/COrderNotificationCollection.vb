@@ -110,7 +110,7 @@ Public Class COrderNotificationCollection
 	''' <summary>
 	''' The getter returns Nothing for a missing key.
 	''' </summary>
-	Private Property OrderNotifications_Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As AlbeTix.enuSymbolType, ByVal dDate As Date) As AlbeTix.IOrderNotification Implements AlbeTix.IOrderNotificationCollection.Item
+	Private Property OrderNotifications_Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As AlbeTix.enuSymbolType, ByVal dDate As Date) As AlbeTix.IOrderNotification Implements AlbeTix.IOrderNotificationCollection.Item, AlbeTix.IOrderNotificationCollection.Notification
 		Get
 			Dim sKey As String = Key(sAccountName, sSymbol, sCountry, sExchange, nSymbolType, dDate)
 

@@ -2,8 +2,8 @@ Imports System.Runtime.InteropServices
 
 
 Imports AlbeTix
-Imports AlbeTix.IBrokerClient
-Imports AlbeTix.IOrder
+Imports TypePlaceOrderDetails = AlbeTix.IBrokerClient.TypePlaceOrderDetails
+Imports enuOrderAction = AlbeTix.IOrder.enuOrderAction
 Imports AlbeTix.IOrder.enuOrderType
 
 Imports OTUtility2008.modMathUtils

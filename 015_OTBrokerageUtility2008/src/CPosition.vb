@@ -36,10 +36,10 @@ Public Class CPosition
     Private mdOrderPrice As Double
     Private mnBarsInTrade As Integer
     ''' <summary>
-    ''' This array is Nothing until CopyProperties sizes it to zero elements. AddTransaction,
-    ''' DeleteTransaction and NumTransactions read its Length, so they need it to exist.
+    ''' Starts with zero elements. AddTransaction, DeleteTransaction and NumTransactions read its
+    ''' Length, so it must always exist.
     ''' </summary>
-    Private matTransactions() As AlbeTix.IPosition.TypePositionTransaction
+    Private matTransactions(-1) As AlbeTix.IPosition.TypePositionTransaction
 
     ''' <summary>
     ''' Returning Nothing gives a remote proxy an unlimited lease, so the object is not dropped when
@@ -64,7 +64,7 @@ Public Class CPosition
     ''' result. Nothing or a non-IPosition argument returns -1. Fields are checked in a fixed order,
     ''' and the first one that differs decides the result.
     ''' </summary>
-    Public Function CompareTo(ByVal oObject As Object) As Integer
+    Public Function CompareTo(ByVal oObject As Object) As Integer Implements IComparable.CompareTo
         Const THIS_PROC As String = "CompareTo"
         Dim sNativeInfo As String = String.Empty
         'Catch any native Win32 structured exceptions (ie. Access Violations) that will not be caught by the VB.NET

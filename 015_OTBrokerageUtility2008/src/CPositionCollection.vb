@@ -158,7 +158,7 @@ Public Class CPositionCollection
     ''' Get returns Nothing for an unknown key. Set replaces only an existing entry and ignores
     ''' unknown keys. It does not check that the new value's own fields match the key.
     ''' </summary>
-    Private Property Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As IPosition Implements IPositionCollection.Item
+    Private Property Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As IPosition Implements IPositionCollection.Item, IPositionCollection.Position
         Get
             Dim sKey As String
 
@@ -199,7 +199,7 @@ Public Class CPositionCollection
         End Get
     End Property
 
-    Private ReadOnly Property PositionCount(ByVal sAccountName As String) As Integer Implements IPositionCollection.PositionCount
+    Private ReadOnly Property PositionCount(ByVal sAccountName As String) As Integer Implements IPositionCollection.PositionCount, IPositionCollection.NumPositionsByAccount
         Get
             Dim aPositions() As IPosition
 

@@ -723,7 +723,7 @@ Public Class CPositionHistoryList
 
     End Function
 
-    Private Property Positions(ByVal nIndex As Integer) As AlbeTix.IPosition Implements IPositionHistoryList.Item
+    Private Property Positions(ByVal nIndex As Integer) As AlbeTix.IPosition Implements IPositionHistoryList.Item, IPositionHistoryList.Position
         Get
             ' An index outside the list returns Nothing.
             If ValidIndex(nIndex) Then

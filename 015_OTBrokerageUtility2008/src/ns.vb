@@ -511,7 +511,7 @@ Public Class COrderCollection
     End Function
 
     'Public Properties
-    Private Property Item(ByVal sOrderNumber As String) As AlbeTix.IOrder Implements AlbeTix.IOrderCollection.Item
+    Private Property Item(ByVal sOrderNumber As String) As AlbeTix.IOrder Implements AlbeTix.IOrderCollection.Item, AlbeTix.IOrderCollection.Order
         Get
             If ContainsOrder(sOrderNumber) Then
                 Return CType(Dictionary.Item(sOrderNumber), AlbeTix.IOrder)
@@ -542,7 +542,7 @@ Public Class COrderCollection
         End Get
     End Property
 
-    Private ReadOnly Property Orders(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As AlbeTix.enuSymbolType) As AlbeTix.IOrder() Implements AlbeTix.IOrderCollection.Orders
+    Private ReadOnly Property Orders(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As AlbeTix.enuSymbolType) As AlbeTix.IOrder() Implements AlbeTix.IOrderCollection.OrdersEx
         Get
             Dim aoOrders(-1) As AlbeTix.IOrder
             Dim sKey As String
@@ -572,7 +572,7 @@ Public Class COrderCollection
         End Get
     End Property
 
-    Private ReadOnly Property NumOrders(ByVal sAccountName As String) As Integer Implements AlbeTix.IOrderCollection.NumOrders
+    Private ReadOnly Property NumOrders(ByVal sAccountName As String) As Integer Implements AlbeTix.IOrderCollection.NumOrdersByAccount
         Get
             Dim aoOrders() As AlbeTix.IOrder
 

@@ -37,10 +37,14 @@ Imports OTWeb2008.OTWebService
 
     Private Const TIME_OUT As Integer = 5 'seconds
     
-    Private moOTWebService As OTWebService
+    Private moOTWebService As OTWebService.OTWebService
     Private mbCheckedMessages As Boolean
 
     Const OT_SITE_KEY As String = "YOUR_SITE_KEY"
+
+    Public Sub New()
+        moOTWebService = New OTWebService.OTWebService
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
 

@@ -19,6 +19,16 @@ Imports System.Runtime.InteropServices
     Private mbAnalyzePatterns As Boolean
     Private mnLastBars As Integer
     Private mnMinRecs As Integer
+
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
+    ''' <summary>A period of nPeriodicity with nCompression bars per bar (as Initialize).</summary>
+    Public Sub New(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+        MyBase.New()
+        Initialize(nPeriodicity, nCompression)
+    End Sub
     ''' <summary>
     ''' Orders by periodicity first and uses compression only to break ties. Only the sign matters:
     ''' 5-minute against 15-minute gives 5 - 15 = -10. Two periods with equal periodicity and
@@ -75,6 +85,9 @@ Imports System.Runtime.InteropServices
         enuShortTL = 3
         enuXShort = 4
         enuXShortTL = 5
+        ' The names callers use for the full, untranslated description.
+        Full = enuRegular
+        cpdDefault = enuRegular
     End Enum
     ''' <summary>
     ''' Convenience overload that reads the periodicity and compression from oPeriod.
@@ -805,9 +818,9 @@ Imports System.Runtime.InteropServices
                 Case enuPeriodicity.enuPeriodicity_YEARLY
                     sReturn = "y_"
                 Case enuPeriodicity.enuPeriodicity_QUARTERLY
-                    sReturn = "o_"
+                    sReturn = "q_"
                 Case enuPeriodicity.enuPeriodicity_MONTHLY
-                    sReturn = "m"
+                    sReturn = "o_"
                 Case enuPeriodicity.enuPeriodicity_WEEKLY
                     sReturn = "w_"
                 Case enuPeriodicity.enuPeriodicity_DAILY

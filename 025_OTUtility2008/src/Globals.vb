@@ -88,7 +88,6 @@ End Class
 ''' keeps a stack of pointer states for one window and relays process status to moProcess.
 ''' </summary>
 <ClassInterface(ClassInterfaceType.None)> _
-<Microsoft.VisualBasic.ComClass("83B89642-1A01-4ece-907A-6107842F9DEC", "8499AE1A-6865-4f19-8449-D8CEEFC49845")> _
 <GuidAttribute("83B89642-1A01-4ece-907A-6107842F9DEC")> _
 Public Class CBusy
     Implements INSMouse
@@ -120,6 +119,14 @@ Public Class CBusy
     ''' default values.
     ''' </summary>
     Private moProcess As IOTProcessStatus
+
+    ' The pointer stack (the base entry plus MAX_DEPTH pushes) and the listener list exist from the start.
+    Public Sub New()
+        MyBase.New()
+        ReDim maMouse(MAX_DEPTH)
+        maMouse(0).nMousePointer = enuMousePointers.omDefault
+        mcolCBObjects = New SortedList(Of String, INSMouseCB)
+    End Sub
 
     Private Sub UpdateMouse()
         Dim oObject As INSMouseCB
@@ -661,4 +668,20 @@ Public Class CBusy
             msGameSymbol = value
         End Set
     End Property
+
+    ' The status members IOTProcessStatus gained, relayed to moProcess like the others.
+    Public Event StatusSet(ByVal strInfo As String, ByVal strRefId As String) Implements IOTProcessStatus.StatusSet
+
+    Private Sub FileExit() Implements IOTProcessStatus.FileExit
+        If moProcess IsNot Nothing Then
+            moProcess.FileExit()
+        End If
+    End Sub
+
+    Private Sub SetProcessStatus(ByVal entry As String, ByVal strRefId As String) Implements IOTProcessStatus.SetProcessStatus
+        If moProcess IsNot Nothing Then
+            moProcess.SetProcessStatus(entry, strRefId)
+        End If
+        RaiseEvent StatusSet(entry, strRefId)
+    End Sub
 End Class

@@ -138,6 +138,17 @@ Public Module modSignals
         enuNone = 0
         enuLong = 1
         enuShort = -1
+        ' The names callers use for the same three values.
+        [Long] = enuLong
+        [Short] = enuShort
+        None = enuNone
+        Positive = enuLong
+        Negative = enuShort
+        eLong = enuLong
+        eShort = enuShort
+        eLongSigSign = enuLong
+        eShortSigSign = enuShort
+        _nOTLongSig = enuLong
     End Enum
     ''' <summary>
     ''' Expands a compact list (signal values plus the record of each) into one slot per record.

@@ -423,7 +423,7 @@ Public Class CIDE
                 ' Example line: "FileName: Foo.txt; Line: 12;  Symbol :ABC;  " followed by the
                 ' exception message.
                 sFileError &= sERRORFILENAME & sERRORVALUESEP & " " & sName & sERRORITEMSEP & " "
-                nLine = Sf.GetFileLineNumber
+                nLine = CVBCompiler.GetFileLineNumber(Sf)
                 ' A line missing from the table is reported as the line in the parsed file.
                 If oListing.ContainsKey(nLine) Then
                     nLine = CInt(oListing(nLine))
@@ -874,7 +874,7 @@ Public Class CIDE
         ' them after every rebuild.
         nNewHash = CalculateHash(sArray)
 
-        sOldVersion = CIni.LoadStringFromIni(msStatsFile, sProjectName, "Version")
+        sOldVersion = CIni.LoadStringFromIni(msStatsFile, sProjectName, "Version", "")
         sNewVersion = Assembly.GetExecutingAssembly.GetName.Version.ToString
         ' A project built by a different version of this assembly is always rebuilt.
         If Not (sNewVersion = sOldVersion) Then
@@ -882,7 +882,7 @@ Public Class CIDE
         End If
 
 
-        sExistingDll = CIni.LoadStringFromIni(msStatsFile, sProjectName, "Dll")
+        sExistingDll = CIni.LoadStringFromIni(msStatsFile, sProjectName, "Dll", "")
         sSavedDll = sExistingDll
         If Not File.Exists(sExistingDll) Then
             Return True
@@ -981,7 +981,7 @@ Public Class CIDE
         Dim sNewVersion As String
         Dim sOldVersion As String
 
-        sOldVersion = CIni.LoadStringFromIni(msStatsFile, "_General_", "Version")
+        sOldVersion = CIni.LoadStringFromIni(msStatsFile, "_General_", "Version", "")
         sNewVersion = Assembly.GetExecutingAssembly.GetName.Version.ToString
 
         Return Not (sNewVersion = sOldVersion)

@@ -248,7 +248,7 @@ Partial Friend Class CLangParser
 		Return sInputFile
 	End Function
 	
-	Private Function InvokeExpParser(ByRef sInputFile As String, ByVal sExpression As String, ByRef sNewExp As String, ByVal sVarName As String, ByVal bInd As Boolean) As Boolean
+	Private Function InvokeExpParser(ByRef sInputFile As String, ByVal sExpression As String, Optional ByRef sNewExp As String = Nothing, Optional ByVal sVarName As String = Nothing, Optional ByVal bInd As Boolean = False) As Boolean
 		Dim bNoError As Boolean
 		Dim asArgs() As ArgumentsSet
 		Dim sOldCode As String

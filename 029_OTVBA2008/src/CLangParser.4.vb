@@ -4,14 +4,7 @@ Option Compare Text
 
 Partial Friend Class CLangParser
 
-    Private msClose,
-            msOpen,
-            msHigh,
-            msLow,
-            msVol,
-            msBar,
-            msNumRec,
-            msGlobalParameters As String
+    Private msClose As String
 
 
     Private Sub HandleNext(ByVal sLine As String, ByVal sVarName As String)

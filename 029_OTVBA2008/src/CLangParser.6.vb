@@ -415,7 +415,7 @@ Partial Friend Class CLangParser
         Return False
     End Function
 
-    Private Function HandleRelaBars(ByVal sVars As String, ByVal sLoopVar As String, ByRef scode As String, ByVal sOriLine As String, ByVal bNeedProc As Boolean) As String
+    Private Function HandleRelaBars(ByVal sVars As String, ByVal sLoopVar As String, ByRef scode As String, ByVal sOriLine As String, Optional ByVal bNeedProc As Boolean = True) As String
         Dim sBarCode As String
         Dim sTempVarName As String
         Dim sVarInit As String

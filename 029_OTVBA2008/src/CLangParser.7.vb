@@ -263,8 +263,8 @@ Partial Class CLangParser
     ''' sLeftExp.
     ''' </summary>
     Private Function FormatVariable(ByVal sVar As String, ByVal sLoopName As String, _
-        ByVal sLeftExp As String, ByRef bSelf As Boolean, ByVal bLeft As Boolean, _
-        ByVal bCalc As Boolean) As String
+        Optional ByVal sLeftExp As String = Nothing, Optional ByRef bSelf As Boolean = False, Optional ByVal bLeft As Boolean = False, _
+        Optional ByVal bCalc As Boolean = False) As String
         Dim bSingle, bError As Boolean
         Dim sBarNum, sOriVar As String
         Dim sResult As String = Nothing

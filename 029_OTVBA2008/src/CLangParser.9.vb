@@ -667,7 +667,7 @@ Partial Friend Class CLangParser
     End Function
 #End Region
 
-    Private Function ReturnVarFormat(ByVal sVar As String, ByVal sLoopVar As String, ByVal bConst As Boolean) As String
+    Private Function ReturnVarFormat(ByVal sVar As String, ByVal sLoopVar As String, Optional ByVal bConst As Boolean = False) As String
         ' No return array was declared for this script type, so there is no return assignment.
         If mbHasReturn = False Then Return Nothing
 

@@ -234,7 +234,7 @@ Partial Friend Class CLangParser
     End Function
 
     Private Function ParseExpression(ByVal sExp As String, ByVal sLoopVar As String, _
-                        ByRef sVarInit As String, ByRef bWrappable As Boolean) As String
+                        Optional ByRef sVarInit As String = Nothing, Optional ByRef bWrappable As Boolean = False) As String
         '**Parsing expressions within expression. Invoked by ParseEquation only for function argument list
         'well as one level of indicator function invoked within boolean expression. Invoked by ParseBoolExp
         '** Calls   :    ParseOriExp, RemoveOuterParentheses, HandleBarValues, CParserUtils.IsNumericOrLiteral, 

@@ -14,7 +14,7 @@ Namespace C1.Win.C1TrueDBGrid
         Inherits UserControl
         Implements ISupportInitialize
 
-        Private WithEvents moView As DataGridView
+        Private WithEvents moView As GridView
         Private ReadOnly moColumns As C1DataColumnCollection
         Private ReadOnly moSplits As SplitCollection
         Private ReadOnly moSelected As SelectedRowCollection
@@ -61,7 +61,7 @@ Namespace C1.Win.C1TrueDBGrid
         Public Event OwnerDrawCell As OwnerDrawCellEventHandler
 
         Public Sub New()
-            moView = New DataGridView
+            moView = New GridView
             moColumns = New C1DataColumnCollection(Me)
             moSplits = New SplitCollection(Me)
             moSelected = New SelectedRowCollection(Me)
@@ -713,9 +713,9 @@ Namespace C1.Win.C1TrueDBGrid
 
         Private Sub moView_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles moView.SelectionChanged
             If mbSyncing Then Exit Sub
-            If Not moView.ContainsFocus Then
-                ' Not the user's doing (the view selects its first row when shown): the rows
-                ' selected through SelectedRows stay.
+            If moView.UserAction = 0 Then
+                ' Not the user's doing (the view selects its current row when shown or refilled):
+                ' the rows selected through SelectedRows stay.
                 SelectionToView()
                 Exit Sub
             End If
@@ -953,6 +953,49 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
 #End Region
 
+    End Class
+
+    ''' <summary>The view under the grid; it tells when a change comes from the user's mouse or keys.</summary>
+    Friend Class GridView
+        Inherits DataGridView
+
+        Friend UserAction As Integer
+
+        Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+            UserAction += 1
+            Try
+                MyBase.OnMouseDown(e)
+            Finally
+                UserAction -= 1
+            End Try
+        End Sub
+
+        Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+            UserAction += 1
+            Try
+                MyBase.OnKeyDown(e)
+            Finally
+                UserAction -= 1
+            End Try
+        End Sub
+
+        Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
+            UserAction += 1
+            Try
+                Return MyBase.ProcessDialogKey(keyData)
+            Finally
+                UserAction -= 1
+            End Try
+        End Function
+
+        Protected Overrides Function ProcessDataGridViewKey(ByVal e As KeyEventArgs) As Boolean
+            UserAction += 1
+            Try
+                Return MyBase.ProcessDataGridViewKey(e)
+            Finally
+                UserAction -= 1
+            End Try
+        End Function
     End Class
 
 End Namespace

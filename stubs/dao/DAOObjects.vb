@@ -14,8 +14,8 @@ Namespace dao
                    TypeOf oIndex Is Double OrElse TypeOf oIndex Is Single OrElse TypeOf oIndex Is Decimal
         End Function
 
-        Friend Function NotInCollection() As CJetException
-            Return New CJetException(3265, "Item not found in this collection.")
+        Friend Function NotInCollection() As Exception
+            Return CJetError.Make(3265, "Item not found in this collection.")
         End Function
 
         ''' <summary>An optional DAO argument as a number (Nothing and Missing give nDefault).</summary>
@@ -57,12 +57,14 @@ Namespace dao
         ''' <summary>Writes a compacted copy of SrcName to DstName (which must not exist).</summary>
         Public Sub CompactDatabase(ByVal SrcName As String, ByVal DstName As String, Optional ByVal DstLocale As Object = Nothing, Optional ByVal Options As Object = Nothing, Optional ByVal SrcLocale As Object = Nothing)
             Dim sDst As String = CJetFile.ResolvePath(DstName)
-            If IO.File.Exists(sDst) Then Throw New CJetException(3204, "Database already exists.")
+            If IO.File.Exists(sDst) Then Throw CJetError.Make(3204, "Database already exists.")
+            ' As Jet, compaction needs the file closed (this also keeps no handle on a file about to be replaced).
+            If CJetFile.IsOpen(SrcName) Then Throw CJetError.Make(3356, "You attempted to open a database that is already opened exclusively by user 'Admin'.")
             Dim oFile As CJetFile = CJetFile.Open(SrcName, False)
             Try
                 oFile.ExecuteRaw("VACUUM INTO ?", sDst)
             Catch ex As Mono.Data.Sqlite.SqliteException
-                Throw CJetException.FromSqlite(ex, "")
+                Throw CJetError.FromSqlite(ex, "")
             Finally
                 oFile.Release()
             End Try
@@ -85,7 +87,7 @@ Namespace dao
 
         Friend ReadOnly Property File As CJetFile
             Get
-                If moFile Is Nothing Then Throw New CJetException(3420, "Object invalid or no longer set.")
+                If moFile Is Nothing Then Throw CJetError.Make(3420, "Object invalid or no longer set.")
                 Return moFile
             End Get
         End Property
@@ -109,7 +111,7 @@ Namespace dao
                 If String.Equals(CStr(aoQuery(0)), Unbracket(Query), StringComparison.OrdinalIgnoreCase) Then sSql = CStr(aoQuery(1))
             Next
             Dim oBatch As CJetBatch = File.Translate(sSql, True, False, bFail)
-            If oBatch.IsSelect Then Throw New CJetException(3065, "Cannot execute a select query.")
+            If oBatch.IsSelect Then Throw CJetError.Make(3065, "Cannot execute a select query.")
             mnAffected = File.Execute(oBatch, Nothing, Nothing)
         End Sub
 
@@ -187,9 +189,12 @@ Namespace dao
         Private moFields As Fields
         Private mbClosed As Boolean
 
-        Friend Sub New(ByVal oDb As _Database, ByVal sSource As String, ByVal nType As Integer, ByVal nOptions As Integer, ByVal oBatch As CJetBatch, ByVal oNamed As IDictionary(Of String, Object))
+        Private ReadOnly moPositional As IList(Of Object)
+
+        Friend Sub New(ByVal oDb As _Database, ByVal sSource As String, ByVal nType As Integer, ByVal nOptions As Integer, ByVal oBatch As CJetBatch, ByVal oNamed As IDictionary(Of String, Object), Optional ByVal oPositional As IList(Of Object) = Nothing)
             moDb = oDb
             moNamed = oNamed
+            moPositional = oPositional
             Dim oFile As CJetFile = oDb.File
             If oBatch Is Nothing Then
                 Dim sTable As String = oFile.TableName(Unbracket(sSource))
@@ -207,7 +212,7 @@ Namespace dao
             If nType = 0 Then nType = RecordsetTypeEnum.dbOpenDynaset
             mnType = nType
             moBatch = oBatch
-            If Not oBatch.IsSelect Then Throw New CJetException(3219, "Invalid operation.")
+            If Not oBatch.IsSelect Then Throw CJetError.Make(3219, "Invalid operation.")
             mbReadOnly = (nOptions And RecordsetOptionEnum.dbReadOnly) <> 0 OrElse nType = RecordsetTypeEnum.dbOpenSnapshot OrElse nType = RecordsetTypeEnum.dbOpenForwardOnly
             If oBatch.IsSimple AndAlso Not oFile.IsLink(oBatch.BaseTable) Then msTable = oFile.TableName(oBatch.BaseTable)
             Load()
@@ -216,7 +221,7 @@ Namespace dao
 
         Private ReadOnly Property File As CJetFile
             Get
-                If mbClosed Then Throw New CJetException(3420, "Object invalid or no longer set.")
+                If mbClosed Then Throw CJetError.Make(3420, "Object invalid or no longer set.")
                 Return moDb.File
             End Get
         End Property
@@ -245,7 +250,7 @@ Namespace dao
             Dim bFirst As Boolean = moCols.Count = 0
             moRows = New List(Of Object())
             moIds = New List(Of Long)
-            Using oReader As Mono.Data.Sqlite.SqliteDataReader = oFile.OpenReader(moBatch, moNamed, Nothing, sSql)
+            Using oReader As Mono.Data.Sqlite.SqliteDataReader = oFile.OpenReader(moBatch, moNamed, moPositional, sSql)
                 Dim nStart As Integer = If(msTable Is Nothing, 0, 1)
                 If bFirst Then
                     For i As Integer = nStart To oReader.FieldCount - 1
@@ -314,8 +319,8 @@ Namespace dao
         End Property
 
         Friend Sub CheckCurrent()
-            If mbDeleted Then Throw New CJetException(3167, "Record is deleted.")
-            If BOF OrElse EOF Then Throw New CJetException(3021, "No current record.")
+            If mbDeleted Then Throw CJetError.Make(3167, "Record is deleted.")
+            If BOF OrElse EOF Then Throw CJetError.Make(3021, "No current record.")
         End Sub
 
         Private Sub LeaveEdit()
@@ -324,31 +329,32 @@ Namespace dao
 
         Public Sub MoveNext()
             LeaveEdit()
-            If EOF Then Throw New CJetException(3021, "No current record.")
             If mbDeleted Then
+                ' the row after the deleted one is already at mnPos (or EOF when it was the last)
                 mbDeleted = False
-            Else
-                mnPos += 1
+                Return
             End If
+            If EOF Then Throw CJetError.Make(3021, "No current record.")
+            mnPos += 1
         End Sub
 
         Public Sub MovePrevious()
             LeaveEdit()
-            If BOF Then Throw New CJetException(3021, "No current record.")
+            If BOF Then Throw CJetError.Make(3021, "No current record.")
             mbDeleted = False
             mnPos -= 1
         End Sub
 
         Public Sub MoveFirst()
             LeaveEdit()
-            If moRows.Count = 0 Then Throw New CJetException(3021, "No current record.")
+            If moRows.Count = 0 Then Throw CJetError.Make(3021, "No current record.")
             mbDeleted = False
             mnPos = 0
         End Sub
 
         Public Sub MoveLast(Optional ByVal Options As Integer = 0)
             LeaveEdit()
-            If moRows.Count = 0 Then Throw New CJetException(3021, "No current record.")
+            If moRows.Count = 0 Then Throw CJetError.Make(3021, "No current record.")
             mbDeleted = False
             mnPos = moRows.Count - 1
         End Sub
@@ -381,12 +387,12 @@ Namespace dao
         End Function
 
         Friend Sub SetValue(ByVal nCol As Integer, ByVal oValue As Object)
-            If mnEdit = 0 Then Throw New CJetException(3020, "Update or CancelUpdate without AddNew or Edit.")
+            If mnEdit = 0 Then Throw CJetError.Make(3020, "Update or CancelUpdate without AddNew or Edit.")
             Dim oCol As CCol = moCols(nCol)
-            If oCol.BaseName Is Nothing Then Throw New CJetException(3164, "Field can't be updated.")
+            If oCol.BaseName Is Nothing Then Throw CJetError.Make(3164, "Field can't be updated.")
             Dim oJet As Object = CJetTypes.ToJet(oValue, oCol.Type)
             If oCol.Type = DataTypeEnum.dbText AndAlso oCol.Size > 0 AndAlso TypeOf oJet Is String AndAlso CStr(oJet).Length > oCol.Size Then
-                Throw New CJetException(3163, "The field is too small to accept the amount of data you attempted to add. Try inserting or pasting less data.")
+                Throw CJetError.Make(3163, "The field is too small to accept the amount of data you attempted to add. Try inserting or pasting less data.")
             End If
             moBuffer(nCol) = oJet
             mabChanged(nCol) = True
@@ -395,7 +401,7 @@ Namespace dao
         ' ---------- changes ----------
 
         Private Sub CheckUpdatable()
-            If mbReadOnly OrElse msTable Is Nothing Then Throw New CJetException(3027, "Cannot update. Database or object is read-only.")
+            If mbReadOnly OrElse msTable Is Nothing Then Throw CJetError.Make(3027, "Cannot update. Database or object is read-only.")
         End Sub
 
         Public ReadOnly Property EditMode As Integer
@@ -423,7 +429,7 @@ Namespace dao
         End Sub
 
         Public Sub Update(Optional ByVal UpdateType As Integer = 1, Optional ByVal Force As Boolean = False)
-            If mnEdit = 0 Then Throw New CJetException(3020, "Update or CancelUpdate without AddNew or Edit.")
+            If mnEdit = 0 Then Throw CJetError.Make(3020, "Update or CancelUpdate without AddNew or Edit.")
             Dim oFile As CJetFile = File
             Dim oNames As New List(Of String)
             Dim oValues As New List(Of Object)
@@ -440,6 +446,7 @@ Namespace dao
                         oValues.Add(moIds(mnPos))
                         oFile.ExecuteRaw("UPDATE " & sTable & " SET " & String.Join(" = ?, ", oNames.ToArray()) & " = ? WHERE rowid = ?", oValues.ToArray())
                         RefreshRow(mnPos)
+                        PlaceRow(mnPos)
                     End If
                 Else
                     If oNames.Count = 0 Then
@@ -453,9 +460,11 @@ Namespace dao
                     moRows.Add(CType(moBuffer.Clone(), Object()))
                     RefreshRow(moRows.Count - 1)
                     If bWasEOF Then mnPos = moRows.Count
+                    PlaceRow(moRows.Count - 1)
+                    If bWasEOF Then mnPos = moRows.Count
                 End If
             Catch ex As Mono.Data.Sqlite.SqliteException
-                Throw CJetException.FromSqlite(ex, "")
+                Throw CJetError.FromSqlite(ex, "")
             End Try
             mnEdit = 0
         End Sub
@@ -484,7 +493,7 @@ Namespace dao
             Try
                 File.ExecuteRaw("DELETE FROM " & CJetSql.QuoteName(msTable) & " WHERE rowid = ?", moIds(mnPos))
             Catch ex As Mono.Data.Sqlite.SqliteException
-                Throw CJetException.FromSqlite(ex, "")
+                Throw CJetError.FromSqlite(ex, "")
             End Try
             moRows.RemoveAt(mnPos)
             moIds.RemoveAt(mnPos)
@@ -503,7 +512,7 @@ Namespace dao
         ' ---------- Find and Seek ----------
 
         Private Function Matching(ByVal sCriteria As String) As HashSet(Of Long)
-            If msTable Is Nothing Then Throw New CJetException(3251, "Operation is not supported for this type of object.")
+            If msTable Is Nothing Then Throw CJetError.Make(3251, "Operation is not supported for this type of object.")
             Dim oSet As New HashSet(Of Long)
             Dim oBatch As CJetBatch = File.Translate("SELECT rowid FROM " & CJetSql.QuoteName(msTable) & " WHERE " & sCriteria, True, False)
             Using oReader As Mono.Data.Sqlite.SqliteDataReader = File.OpenReader(oBatch, Nothing, Nothing)
@@ -552,8 +561,8 @@ Namespace dao
                 Return msIndex
             End Get
             Set(ByVal Value As String)
-                If mnType <> RecordsetTypeEnum.dbOpenTable Then Throw New CJetException(3251, "Operation is not supported for this type of object.")
-                If File.RealIndexName(msTable, Value) Is Nothing Then Throw New CJetException(3800, "'" & Value & "' is not an index in this table.")
+                If mnType <> RecordsetTypeEnum.dbOpenTable Then Throw CJetError.Make(3251, "Operation is not supported for this type of object.")
+                If File.RealIndexName(msTable, Value) Is Nothing Then Throw CJetError.Make(3800, "'" & Value & "' is not an index in this table.")
                 msIndex = Value
                 SortByIndex()
                 mnPos = 0
@@ -589,13 +598,59 @@ Namespace dao
             moIds = anOrder.Select(Function(i) oIds(i)).ToList()
         End Sub
 
-        Public Sub Seek(ByVal Comparison As String, ByVal Key1 As Object, Optional ByVal Key2 As Object = Nothing, Optional ByVal Key3 As Object = Nothing, Optional ByVal Key4 As Object = Nothing, Optional ByVal Key5 As Object = Nothing)
-            If mnType <> RecordsetTypeEnum.dbOpenTable Then Throw New CJetException(3251, "Operation is not supported for this type of object.")
-            If msIndex Is Nothing Then Throw New CJetException(3019, "Operation invalid without a current index.")
+        ''' <summary>Binary search over the index order: the first row whose key compares above (bAbove) or not below the keys.</summary>
+        Private Function Bound(ByVal fnCompare As Func(Of Integer, Integer), ByVal bAbove As Boolean) As Integer
+            Dim nLow As Integer = 0
+            Dim nHigh As Integer = moRows.Count
+            While nLow < nHigh
+                Dim nMid As Integer = (nLow + nHigh) \ 2
+                Dim n As Integer = fnCompare(nMid)
+                If n < 0 OrElse (bAbove AndAlso n = 0) Then
+                    nLow = nMid + 1
+                Else
+                    nHigh = nMid
+                End If
+            End While
+            Return nLow
+        End Function
+
+        ''' <summary>Moves row nRow to its place in the current index order; keeps the current record current.</summary>
+        Private Sub PlaceRow(ByVal nRow As Integer)
+            If msIndex Is Nothing Then Return
+            Dim oCols As List(Of Integer) = IndexColumns()
+            Dim aoRow As Object() = moRows(nRow)
+            Dim nId As Long = moIds(nRow)
+            Dim bCurrent As Boolean = (nRow = mnPos)
+            moRows.RemoveAt(nRow)
+            moIds.RemoveAt(nRow)
+            If mnPos > nRow Then mnPos -= 1
+            Dim nAt As Integer = Bound(Function(i)
+                                           For Each nCol As Integer In oCols
+                                               Dim n As Integer = CJetTypes.Compare(moRows(i)(nCol), aoRow(nCol))
+                                               If n <> 0 Then Return n
+                                           Next
+                                           Return 0
+                                       End Function, True)
+            moRows.Insert(nAt, aoRow)
+            moIds.Insert(nAt, nId)
+            If bCurrent Then
+                mnPos = nAt
+            ElseIf mnPos >= nAt Then
+                mnPos += 1
+            End If
+        End Sub
+
+        Public Sub Seek(ByVal Comparison As String, ByVal Key1 As Object, Optional ByVal Key2 As Object = Nothing, Optional ByVal Key3 As Object = Nothing,
+                        Optional ByVal Key4 As Object = Nothing, Optional ByVal Key5 As Object = Nothing, Optional ByVal Key6 As Object = Nothing,
+                        Optional ByVal Key7 As Object = Nothing, Optional ByVal Key8 As Object = Nothing, Optional ByVal Key9 As Object = Nothing,
+                        Optional ByVal Key10 As Object = Nothing, Optional ByVal Key11 As Object = Nothing, Optional ByVal Key12 As Object = Nothing,
+                        Optional ByVal Key13 As Object = Nothing)
+            If mnType <> RecordsetTypeEnum.dbOpenTable Then Throw CJetError.Make(3251, "Operation is not supported for this type of object.")
+            If msIndex Is Nothing Then Throw CJetError.Make(3019, "Operation invalid without a current index.")
             mnEdit = 0
             Dim oCols As List(Of Integer) = IndexColumns()
             Dim aoKeys As New List(Of Object)
-            For Each oKey As Object In New Object() {Key1, Key2, Key3, Key4, Key5}
+            For Each oKey As Object In New Object() {Key1, Key2, Key3, Key4, Key5, Key6, Key7, Key8, Key9, Key10, Key11, Key12, Key13}
                 If oKey Is Nothing OrElse TypeOf oKey Is System.Reflection.Missing OrElse aoKeys.Count >= oCols.Count Then Exit For
                 aoKeys.Add(CJetTypes.ToJet(oKey, moCols(oCols(aoKeys.Count)).Type))
             Next
@@ -607,21 +662,25 @@ Namespace dao
                     Next
                     Return 0
                 End Function
+            ' the rows are in index order: the first row not below the keys, and the first row above them
+            Dim nLower As Integer = Bound(fnCompare, False)
+            Dim nUpper As Integer = Bound(fnCompare, True)
             Dim nFound As Integer = -1
             Select Case Comparison.Trim()
                 Case "="
-                    nFound = Enumerable.Range(0, moRows.Count).Where(Function(i) fnCompare(i) = 0).DefaultIfEmpty(-1).First()
+                    If nLower < moRows.Count AndAlso fnCompare(nLower) = 0 Then nFound = nLower
                 Case ">="
-                    nFound = Enumerable.Range(0, moRows.Count).Where(Function(i) fnCompare(i) >= 0).DefaultIfEmpty(-1).First()
+                    nFound = nLower
                 Case ">"
-                    nFound = Enumerable.Range(0, moRows.Count).Where(Function(i) fnCompare(i) > 0).DefaultIfEmpty(-1).First()
+                    nFound = nUpper
                 Case "<="
-                    nFound = Enumerable.Range(0, moRows.Count).Where(Function(i) fnCompare(i) <= 0).DefaultIfEmpty(-1).Last()
+                    nFound = nUpper - 1
                 Case "<"
-                    nFound = Enumerable.Range(0, moRows.Count).Where(Function(i) fnCompare(i) < 0).DefaultIfEmpty(-1).Last()
+                    nFound = nLower - 1
                 Case Else
-                    Throw New CJetException(3001, "Invalid argument.")
+                    Throw CJetError.Make(3001, "Invalid argument.")
             End Select
+            If nFound >= moRows.Count Then nFound = -1
             mbNoMatch = nFound < 0
             If Not mbNoMatch Then
                 mnPos = nFound
@@ -709,11 +768,11 @@ Namespace dao
 
         Public Property Value As Object
             Get
-                If moRs Is Nothing Then Throw New CJetException(3219, "Invalid operation.")
+                If moRs Is Nothing Then Throw CJetError.Make(3219, "Invalid operation.")
                 Return moRs.GetValue(mnCol)
             End Get
             Set(ByVal v As Object)
-                If moRs Is Nothing Then Throw New CJetException(3219, "Invalid operation.")
+                If moRs Is Nothing Then Throw CJetError.Make(3219, "Invalid operation.")
                 moRs.SetValue(mnCol, v)
             End Set
         End Property
@@ -724,7 +783,7 @@ Namespace dao
                 Return msName
             End Get
             Set(ByVal v As String)
-                If moRs IsNot Nothing OrElse IsBound Then Throw New CJetException(3219, "Invalid operation.")
+                If moRs IsNot Nothing OrElse IsBound Then Throw CJetError.Make(3219, "Invalid operation.")
                 msName = v
             End Set
         End Property
@@ -735,7 +794,7 @@ Namespace dao
                 Return CShort(mnType)
             End Get
             Set(ByVal v As Short)
-                If moRs IsNot Nothing OrElse IsBound Then Throw New CJetException(3219, "Invalid operation.")
+                If moRs IsNot Nothing OrElse IsBound Then Throw CJetError.Make(3219, "Invalid operation.")
                 mnType = v
             End Set
         End Property
@@ -746,7 +805,7 @@ Namespace dao
                 Return mnSize
             End Get
             Set(ByVal v As Integer)
-                If moRs IsNot Nothing OrElse IsBound Then Throw New CJetException(3219, "Invalid operation.")
+                If moRs IsNot Nothing OrElse IsBound Then Throw CJetError.Make(3219, "Invalid operation.")
                 mnSize = v
             End Set
         End Property
@@ -932,12 +991,12 @@ Namespace dao
         End Property
 
         Public Sub Append(ByVal [Object] As Object)
-            If mfnAppend Is Nothing Then Throw New CJetException(3219, "Invalid operation.")
+            If mfnAppend Is Nothing Then Throw CJetError.Make(3219, "Invalid operation.")
             mfnAppend(CType([Object], Field))
         End Sub
 
         Public Sub Delete(ByVal Name As String)
-            If mfnDelete Is Nothing Then Throw New CJetException(3219, "Invalid operation.")
+            If mfnDelete Is Nothing Then Throw CJetError.Make(3219, "Invalid operation.")
             mfnDelete(Name)
         End Sub
 
@@ -1022,7 +1081,7 @@ Namespace dao
 
         Private Sub AppendField(ByVal oField As Field)
             For Each oOld As Field In FieldList()
-                If String.Equals(oOld.Name, oField.Name, StringComparison.OrdinalIgnoreCase) Then Throw New CJetException(3191, "Cannot define field more than once.")
+                If String.Equals(oOld.Name, oField.Name, StringComparison.OrdinalIgnoreCase) Then Throw CJetError.Make(3191, "Cannot define field more than once.")
             Next
             If Not mbBound Then
                 moNewFields.Add(oField)
@@ -1091,13 +1150,13 @@ Namespace dao
         ''' <summary>Creates the table (or the link) in the file; from then on the TableDef is bound to it.</summary>
         Friend Sub Create()
             Dim oFile As CJetFile = Db.File
-            If oFile.TableName(msName) IsNot Nothing Then Throw New CJetException(3010, "Table '" & msName & "' already exists.")
+            If oFile.TableName(msName) IsNot Nothing Then Throw CJetError.Make(3010, "Table '" & msName & "' already exists.")
             If msConnect <> "" Then
                 Dim nAt As Integer = msConnect.IndexOf("DATABASE=", StringComparison.OrdinalIgnoreCase)
                 Dim sPath As String = If(nAt >= 0, msConnect.Substring(nAt + 9).Split(";"c)(0), msConnect)
                 oFile.AddLink(msName, sPath, If(msSourceTable <> "", msSourceTable, msName), True)
             Else
-                If moNewFields.Count = 0 Then Throw New CJetException(3264, "No field defined--cannot append TableDef or Index.")
+                If moNewFields.Count = 0 Then Throw CJetError.Make(3264, "No field defined--cannot append TableDef or Index.")
                 Dim oDefs As New List(Of String)
                 For Each oField As Field In moNewFields
                     oDefs.Add(oField.Definition())
@@ -1228,7 +1287,7 @@ Namespace dao
         End Property
 
         Public Sub Execute(Optional ByVal Options As Object = Nothing)
-            If Batch.IsSelect Then Throw New CJetException(3065, "Cannot execute a select query.")
+            If Batch.IsSelect Then Throw CJetError.Make(3065, "Cannot execute a select query.")
             Dim bFail As Boolean = (OptInt(Options, 0) And RecordsetOptionEnum.dbFailOnError) <> 0
             Dim oBatch As CJetBatch = If(bFail, Batch, moDb.File.Translate(msSql, True, True, False))
             mnAffected = moDb.File.Execute(oBatch, moValues, Nothing)
@@ -1515,8 +1574,8 @@ Namespace dao
             Get
                 Try
                     Return FindItem(List(), Index, Function(p) p.Name)
-                Catch ex As CJetException
-                    Throw New CJetException(3270, "Property not found.")
+                Catch ex As System.Runtime.InteropServices.COMException
+                    Throw CJetError.Make(3270, "Property not found.")
                 End Try
             End Get
         End Property
@@ -1530,7 +1589,7 @@ Namespace dao
         Public Sub Append(ByVal [Object] As Object)
             Dim oProp As [Property] = CType([Object], [Property])
             For Each oOld As [Property] In List()
-                If String.Equals(oOld.Name, oProp.Name, StringComparison.OrdinalIgnoreCase) Then Throw New CJetException(3367, "Cannot append. An object with that name already exists in the collection.")
+                If String.Equals(oOld.Name, oProp.Name, StringComparison.OrdinalIgnoreCase) Then Throw CJetError.Make(3367, "Cannot append. An object with that name already exists in the collection.")
             Next
             oProp.Attach(moField)
             moField.moCustom.Add(oProp)

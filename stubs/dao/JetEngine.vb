@@ -13,43 +13,45 @@ Imports Mono.Data.Sqlite
 
 Namespace JetEngine
 
-    ''' <summary>A Jet error: Err.Number (and the HelpLink's last four digits) carry the Jet error number.</summary>
-    Public Class CJetException
-        Inherits System.Runtime.InteropServices.COMException
+    ''' <summary>Jet errors: a COMException with HRESULT 0x800A0000 + the Jet error number, so that VB's Err.Number
+    ''' (which maps only that exact type) and the HelpLink's last four digits give the number as Jet did.</summary>
+    Public NotInheritable Class CJetError
 
-        Public ReadOnly Property Number As Integer
+        Public Shared Function Make(ByVal nNumber As Integer, ByVal sMessage As String, Optional ByVal oInner As Exception = Nothing) As System.Runtime.InteropServices.COMException
+            Dim ex As New System.Runtime.InteropServices.COMException(sMessage, &H800A0000 Or nNumber)
+            ex.HelpLink = "jeterr40.chm#500" & CStr(nNumber)
+            ex.Source = "DAO.Database"
+            If oInner IsNot Nothing Then ex.Data("Inner") = oInner.Message
+            Return ex
+        End Function
 
-        Public Sub New(ByVal nNumber As Integer, ByVal sMessage As String, Optional ByVal oInner As Exception = Nothing)
-            MyBase.New(sMessage, &H800A0000 Or nNumber)
-            Number = nNumber
-            Me.HelpLink = "jeterr40.chm#500" & CStr(nNumber)
-            Me.Source = "DAO.Database"
-            If oInner IsNot Nothing Then Me.Data("Inner") = oInner.Message
-        End Sub
+        Public Shared Function IsJet(ByVal ex As Exception) As Boolean
+            Return TypeOf ex Is System.Runtime.InteropServices.COMException AndAlso (ex.HResult And &HFFFF0000) = &H800A0000
+        End Function
 
         ''' <summary>Maps an SQLite error to the Jet error the program would have seen.</summary>
-        Public Shared Function FromSqlite(ByVal ex As Exception, ByVal sSql As String) As CJetException
-            If TypeOf ex Is CJetException Then Return DirectCast(ex, CJetException)
+        Public Shared Function FromSqlite(ByVal ex As Exception, ByVal sSql As String) As System.Runtime.InteropServices.COMException
+            If IsJet(ex) Then Return DirectCast(ex, System.Runtime.InteropServices.COMException)
             Dim sMsg As String = ex.Message
             Dim sLow As String = sMsg.ToLowerInvariant()
             If sLow.Contains("unique constraint") OrElse sLow.Contains("not unique") Then
-                Return New CJetException(3022, "The changes you requested to the table were not successful because they would create duplicate values in the index, primary key, or relationship.", ex)
+                Return Make(3022, "The changes you requested to the table were not successful because they would create duplicate values in the index, primary key, or relationship.", ex)
             ElseIf sLow.Contains("not null constraint") OrElse sLow.Contains("may not be null") Then
-                Return New CJetException(3314, "The field cannot contain a Null value because the Required property for this field is set to True. (" & sMsg & ")", ex)
+                Return Make(3314, "The field cannot contain a Null value because the Required property for this field is set to True. (" & sMsg & ")", ex)
             ElseIf sLow.Contains("no such table") Then
-                Return New CJetException(3078, "The Microsoft Jet database engine cannot find the input table or query '" & AfterColon(sMsg) & "'.", ex)
+                Return Make(3078, "The Microsoft Jet database engine cannot find the input table or query '" & AfterColon(sMsg) & "'.", ex)
             ElseIf sLow.Contains("no such column") Then
-                Return New CJetException(3061, "Too few parameters. Expected 1. (" & AfterColon(sMsg) & ")", ex)
+                Return Make(3061, "Too few parameters. Expected 1. (" & AfterColon(sMsg) & ")", ex)
             ElseIf sLow.Contains("already exists") Then
-                Return New CJetException(3010, "Table or object already exists. (" & sMsg & ")", ex)
+                Return Make(3010, "Table or object already exists. (" & sMsg & ")", ex)
             ElseIf sLow.Contains("locked") OrElse sLow.Contains("busy") Then
-                Return New CJetException(3050, "Could not lock file.", ex)
+                Return Make(3050, "Could not lock file.", ex)
             ElseIf sLow.Contains("syntax error") OrElse sLow.Contains("incomplete input") Then
-                Return New CJetException(3075, "Syntax error in query expression '" & sSql & "'. (" & sMsg & ")", ex)
+                Return Make(3075, "Syntax error in query expression '" & sSql & "'. (" & sMsg & ")", ex)
             ElseIf sLow.Contains("not a database") OrElse sLow.Contains("malformed") Then
-                Return New CJetException(3343, "Unrecognized database format.", ex)
+                Return Make(3343, "Unrecognized database format.", ex)
             End If
-            Return New CJetException(3000, sMsg, ex)
+            Return Make(3000, sMsg, ex)
         End Function
 
         Private Shared Function AfterColon(ByVal s As String) As String
@@ -116,19 +118,19 @@ Namespace JetEngine
 
         ''' <summary>Opens (or with bCreate creates) the file; the caller must Release it.</summary>
         Public Shared Function Open(ByVal sPath As String, ByVal bCreate As Boolean) As CJetFile
-            If String.IsNullOrEmpty(sPath) Then Throw New CJetException(3044, "'' isn't a valid path.")
+            If String.IsNullOrEmpty(sPath) Then Throw CJetError.Make(3044, "'' isn't a valid path.")
             Dim sFull As String = ResolvePath(sPath)
             SyncLock moLock
                 RegisterFunctions()
                 Dim oFile As CJetFile = Nothing
                 If bCreate Then
-                    If IO.File.Exists(sFull) Then Throw New CJetException(3204, "Database already exists.")
-                    If Not IO.Directory.Exists(IO.Path.GetDirectoryName(sFull)) Then Throw New CJetException(3044, "'" & IO.Path.GetDirectoryName(sPath) & "' isn't a valid path.")
+                    If IO.File.Exists(sFull) Then Throw CJetError.Make(3204, "Database already exists.")
+                    If Not IO.Directory.Exists(IO.Path.GetDirectoryName(sFull)) Then Throw CJetError.Make(3044, "'" & IO.Path.GetDirectoryName(sPath) & "' isn't a valid path.")
                 ElseIf moFiles.TryGetValue(sFull, oFile) AndAlso IO.File.Exists(sFull) Then
                     oFile.mnRefs += 1
                     Return oFile
                 ElseIf Not IO.File.Exists(sFull) Then
-                    Throw New CJetException(3024, "Could not find file '" & sPath & "'.")
+                    Throw CJetError.Make(3024, "Could not find file '" & sPath & "'.")
                 End If
                 Dim oBuilder As New SqliteConnectionStringBuilder()
                 oBuilder.DataSource = sFull
@@ -148,11 +150,18 @@ Namespace JetEngine
                     End If
                 Catch ex As Exception
                     oConn.Close()
-                    Throw New CJetException(3343, "Unrecognized database format '" & sPath & "'.", ex)
+                    Throw CJetError.Make(3343, "Unrecognized database format '" & sPath & "'.", ex)
                 End Try
                 oFile.mnRefs = 1
                 moFiles(sFull) = oFile
                 Return oFile
+            End SyncLock
+        End Function
+
+        ''' <summary>True while some DAO, OLE DB or ADODB object holds the file open.</summary>
+        Public Shared Function IsOpen(ByVal sPath As String) As Boolean
+            SyncLock moLock
+                Return moFiles.ContainsKey(ResolvePath(sPath))
             End SyncLock
         End Function
 
@@ -360,7 +369,7 @@ Namespace JetEngine
             EnsureMeta()
             If bNew Then
                 If CLng(ExecuteScalarRaw("SELECT count(*) FROM MSysJetQueries WHERE Name=?", sName)) > 0 OrElse TableName(sName) IsNot Nothing Then
-                    Throw New CJetException(3012, "Object '" & sName & "' already exists.")
+                    Throw CJetError.Make(3012, "Object '" & sName & "' already exists.")
                 End If
             End If
             ExecuteRaw("INSERT OR REPLACE INTO MSysJetQueries (Name, SQL) VALUES (?, ?)", sName, sSql)
@@ -368,7 +377,7 @@ Namespace JetEngine
 
         Public Sub DeleteQuery(ByVal sName As String)
             If Not HasMeta() OrElse ExecuteRaw("DELETE FROM MSysJetQueries WHERE Name=?", sName) = 0 Then
-                Throw New CJetException(3265, "Item not found in this collection.")
+                Throw CJetError.Make(3265, "Item not found in this collection.")
             End If
         End Sub
 
@@ -377,7 +386,7 @@ Namespace JetEngine
         ''' <summary>A linked table is an attached database and a temporary view of its table.</summary>
         Public Sub AddLink(ByVal sName As String, ByVal sDatabase As String, ByVal sSource As String, ByVal bSave As Boolean)
             Dim sPath As String = ResolvePath(sDatabase)
-            If Not IO.File.Exists(sPath) Then Throw New CJetException(3024, "Could not find file '" & sDatabase & "'.")
+            If Not IO.File.Exists(sPath) Then Throw CJetError.Make(3024, "Could not find file '" & sDatabase & "'.")
             mnLinkSeq += 1
             Dim sSchema As String = "jetlink" & CStr(mnLinkSeq)
             ExecuteRaw("ATTACH DATABASE ? AS " & sSchema, sPath)
@@ -396,6 +405,21 @@ Namespace JetEngine
             moLinks.Remove(sName)
             If HasMeta() Then ExecuteRaw("DELETE FROM MSysJetLinks WHERE Name=?", sName)
         End Sub
+
+        Private ReadOnly moExternal As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+
+        ''' <summary>Attaches another Jet file (for Jet's "table IN 'file'"); returns its schema name.</summary>
+        Public Function AttachExternal(ByVal sDatabase As String) As String
+            Dim sPath As String = ResolvePath(sDatabase)
+            Dim sSchema As String = Nothing
+            If moExternal.TryGetValue(sPath, sSchema) Then Return sSchema
+            If Not IO.File.Exists(sPath) Then Throw CJetError.Make(3024, "Could not find file '" & sDatabase & "'.")
+            mnLinkSeq += 1
+            sSchema = "jetin" & CStr(mnLinkSeq)
+            ExecuteRaw("ATTACH DATABASE ? AS " & sSchema, sPath)
+            moExternal(sPath) = sSchema
+            Return sSchema
+        End Function
 
         Private Sub RestoreLinks()
             If Not HasMeta() Then Return
@@ -427,7 +451,7 @@ Namespace JetEngine
                     nNext += 1
                 ElseIf sSlot IsNot Nothing Then
                     oCmd.Dispose()
-                    Throw New CJetException(3061, "Too few parameters. Expected " & CStr(oStmt.Slots.Count) & ".")
+                    Throw CJetError.Make(3061, "Too few parameters. Expected " & CStr(oStmt.Slots.Count) & ".")
                 End If
                 oCmd.Parameters.Add(New SqliteParameter() With {.Value = CJetTypes.ToStore(oValue)})
             Next
@@ -455,7 +479,7 @@ Namespace JetEngine
                             End Using
                     End Select
                 Catch ex As SqliteException
-                    Throw CJetException.FromSqlite(ex, oBatch.Original)
+                    Throw CJetError.FromSqlite(ex, oBatch.Original)
                 End Try
             Next
             Return nAffected
@@ -494,7 +518,7 @@ Namespace JetEngine
                 If sSqlOverride IsNot Nothing Then oCmd.CommandText = sSqlOverride
                 Return oCmd.ExecuteReader()
             Catch ex As SqliteException
-                Throw CJetException.FromSqlite(ex, oBatch.Original)
+                Throw CJetError.FromSqlite(ex, oBatch.Original)
             End Try
         End Function
 

@@ -282,6 +282,19 @@ Namespace JetEngine
             Dim sVerb As String = SigAt(oToks, nFirst).Value.ToUpperInvariant()
             Dim bDDL As Boolean = (sVerb = "CREATE" OrElse sVerb = "ALTER" OrElse sVerb = "DROP")
 
+            ' [table] IN 'other file' -> the table of that file, attached
+            If oFile IsNot Nothing Then
+                For i As Integer = oToks.Count - 1 To 0 Step -1
+                    If Not oToks(i).IsWord("IN") Then Continue For
+                    Dim nPath As Integer = NextSig(oToks, i)
+                    Dim nTable As Integer = PrevSig(oToks, i)
+                    If SigAt(oToks, nPath).Kind <> enuTok.Str OrElse Not SigAt(oToks, nTable).IsName Then Continue For
+                    Dim sSchema As String = oFile.AttachExternal(oToks(nPath).Value)
+                    oToks(nTable) = New CTok(enuTok.Word, sSchema & "." & QuoteName(oToks(nTable).Value))
+                    oToks.RemoveRange(i, nPath - i + 1)
+                Next
+            End If
+
             ' token by token
             For i As Integer = 0 To oToks.Count - 1
                 Dim oTok As CTok = oToks(i)
@@ -692,7 +705,7 @@ Namespace JetEngine
                     Continue For
                 End If
                 Dim sColumn As String = Nothing
-                Dim bPrimary, bUnique, bCounter As Boolean
+                Dim bPrimary As Boolean = False, bUnique As Boolean = False, bCounter As Boolean = False
                 oColumns.Add(ColumnDef(oItem, False, sColumn, bPrimary, bUnique, bCounter))
                 If bPrimary OrElse bUnique Then oIndexBatch.Statements.Add(IndexStatement(sTable, If(bPrimary, "PrimaryKey", sColumn), bPrimary, True, "(" & QuoteName(sColumn) & ")"))
                 If bCounter Then oAfter.Add(CounterTrigger(sTable, sColumn))
@@ -735,7 +748,7 @@ Namespace JetEngine
                 For Each oItem As List(Of CTok) In SplitCommas(oToks, nStart, oToks.Count)
                     If Sig(oItem).Count = 0 Then Continue For
                     Dim sColumn As String = Nothing
-                    Dim bPrimary, bUnique, bCounter As Boolean
+                    Dim bPrimary As Boolean = False, bUnique As Boolean = False, bCounter As Boolean = False
                     Dim sDef As String = ColumnDef(oItem, True, sColumn, bPrimary, bUnique, bCounter)
                     oBatch.Statements.Add(New CJetStatement() With {.Sql = "ALTER TABLE " & QuoteName(sTable) & " ADD COLUMN " & sDef, .Counts = False})
                     If bPrimary OrElse bUnique Then oBatch.Statements.Add(IndexStatement(sTable, If(bPrimary, "PrimaryKey", sColumn), bPrimary, True, "(" & QuoteName(sColumn) & ")"))
@@ -754,7 +767,7 @@ Namespace JetEngine
                     oBatch.Statements.Add(New CJetStatement() With {.Sql = "ALTER TABLE " & QuoteName(sTable) & " DROP COLUMN " & QuoteName(oCol(0).Value), .Counts = False})
                 Next
             Else
-                Throw New CJetException(3293, "Syntax error in ALTER TABLE statement. (ALTER COLUMN is not supported by this engine.)")
+                Throw CJetError.Make(3293, "Syntax error in ALTER TABLE statement. (ALTER COLUMN is not supported by this engine.)")
             End If
         End Sub
 

@@ -97,7 +97,7 @@ Namespace JetEngine
                 Case DataTypeEnum.dbDecimal, DataTypeEnum.dbNumeric : Return "DECIMAL"
                 Case DataTypeEnum.dbBigInt : Return "BIGINT"
             End Select
-            Throw New CJetException(3259, "Invalid field data type.")
+            Throw CJetError.Make(3259, "Invalid field data type.")
         End Function
 
         Public Shared Function IsText(ByVal nType As Integer) As Boolean
@@ -170,8 +170,8 @@ Namespace JetEngine
                         If TypeOf oValue Is Guid Then Return "{" & oValue.ToString().ToUpperInvariant() & "}"
                         Return CStr(oValue)
                 End Select
-            Catch ex As Exception When Not TypeOf ex Is CJetException
-                Throw New CJetException(3421, "Data type conversion error.", ex)
+            Catch ex As Exception When Not CJetError.IsJet(ex)
+                Throw CJetError.Make(3421, "Data type conversion error.", ex)
             End Try
             Return oValue
         End Function

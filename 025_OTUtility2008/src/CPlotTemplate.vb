@@ -1,0 +1,86 @@
+Option Strict Off
+Option Explicit On
+
+''' <summary>
+''' One plot of a chart template: its type, the chart zone it goes in (-1 for any), the plottable
+''' with its settings, and the ProgID (and sub-ProgID) of the indicator, system or strategy it shows.
+''' </summary>
+Public Class CPlotTemplate
+    Implements IDisposable
+
+    Private mnType As enuPlotType
+    Private mnPlotArea As enuPCDChartZone = CType(-1, enuPCDChartZone)
+    Private moPlottable As INSPlottable
+    Private msProgID As String = ""
+    Private mnSubProgId As Integer
+
+    Public Sub New(ByVal nType As enuPlotType)
+        MyBase.New()
+        mnType = nType
+    End Sub
+
+    Public Sub New(ByVal nPlotArea As enuPCDChartZone, ByVal nType As enuPlotType, ByVal oPlottable As INSPlottable, ByVal sProgId As String)
+        Me.New(nPlotArea, nType, oPlottable, sProgId, 0)
+    End Sub
+
+    Public Sub New(ByVal nPlotArea As enuPCDChartZone, ByVal nType As enuPlotType, ByVal oPlottable As INSPlottable, ByVal sProgId As String, ByVal nSubProgId As Integer)
+        MyBase.New()
+        mnPlotArea = nPlotArea
+        mnType = nType
+        moPlottable = oPlottable
+        msProgID = sProgId
+        mnSubProgId = nSubProgId
+    End Sub
+
+    Public Property Type() As enuPlotType
+        Get
+            Return mnType
+        End Get
+        Set(ByVal value As enuPlotType)
+            mnType = value
+        End Set
+    End Property
+
+    Public Property PlotArea() As enuPCDChartZone
+        Get
+            Return mnPlotArea
+        End Get
+        Set(ByVal value As enuPCDChartZone)
+            mnPlotArea = value
+        End Set
+    End Property
+
+    Public Property Plottable() As INSPlottable
+        Get
+            Return moPlottable
+        End Get
+        Set(ByVal value As INSPlottable)
+            moPlottable = value
+        End Set
+    End Property
+
+    Public Property ProgID() As String
+        Get
+            Return msProgID
+        End Get
+        Set(ByVal value As String)
+            msProgID = value
+        End Set
+    End Property
+
+    Public Property SubProgId() As Integer
+        Get
+            Return mnSubProgId
+        End Get
+        Set(ByVal value As Integer)
+            mnSubProgId = value
+        End Set
+    End Property
+
+
+    ''' <summary>Releases the plottable reference; the collection disposes the plottable itself.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        moPlottable = Nothing
+    End Sub
+
+End Class

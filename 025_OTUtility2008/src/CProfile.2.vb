@@ -1,0 +1,122 @@
+Option Strict Off
+Option Explicit On
+
+' The IWorld half of CProfile: the profile as the world the other parts see through goWorld.
+Partial Public Class CProfile
+
+#Region "IWorld: forwards to the profile's own members"
+
+    Private Property IWorld_Name() As String Implements IWorld.Name
+        Get
+            Return Name
+        End Get
+        Set(ByVal value As String)
+            Name = value
+        End Set
+    End Property
+
+    Private ReadOnly Property IWorld_MinPeriodicity() As enuPeriodicity Implements IWorld.MinPeriodicity
+        Get
+            Return MinPeriodicity
+        End Get
+    End Property
+
+    Private ReadOnly Property IWorld_MinCompression() As Short Implements IWorld.MinCompression
+        Get
+            Return MinCompression
+        End Get
+    End Property
+
+    Private Function IWorld_GetAnalyzeSettings(ByVal nMinPeriodicity As enuPeriodicity, ByVal nMinCompression As Short, ByRef tSettings As TypeAnalyzeSettings) As Boolean Implements IWorld.GetAnalyzeSettings
+        Return GetAnalyzeSettings(nMinPeriodicity, nMinCompression, tSettings)
+    End Function
+
+    Private ReadOnly Property IWorld_ProfileMode() As enuProfileMode Implements IWorld.ProfileMode
+        Get
+            Return ProfileMode
+        End Get
+    End Property
+
+    Private ReadOnly Property IWorld_IsEODProfile() As Boolean Implements IWorld.IsEODProfile
+        Get
+            Return IsEODProfile
+        End Get
+    End Property
+
+    Private ReadOnly Property IWorld_IsRTProfile() As Boolean Implements IWorld.IsRTProfile
+        Get
+            Return IsRTProfile
+        End Get
+    End Property
+
+    Private ReadOnly Property IWorld_IsTestProfile() As Boolean Implements IWorld.IsTestProfile
+        Get
+            Return IsTestProfile
+        End Get
+    End Property
+
+    Private Function IWorld_GetIndicatorColumns(ByRef asFields() As String, ByRef asSettings() As String) As Integer Implements IWorld.GetIndicatorColumns
+        Return GetIndicatorColumns(asFields, asSettings)
+    End Function
+
+#End Region
+
+#Region "IWorld: the profile's data periods (held by goVote, loaded by LoadPeriods)"
+
+    Public ReadOnly Property NumPCS() As Integer Implements IWorld.NumPCS
+        Get
+            If goVote Is Nothing Then Return 0
+            Return goVote.NumPeriods
+        End Get
+    End Property
+
+    Public Sub PCByIndex(ByVal nIndex As Integer, ByRef nPeriodicity As enuPeriodicity, ByRef nCompression As Short, ByRef bAnalyzeStrategies As Boolean, ByRef bAnalyzePatterns As Boolean) Implements IWorld.PCByIndex
+        Dim oPeriod As CPeriod = goVote.Period(nIndex)
+        nPeriodicity = oPeriod.Periodicity
+        nCompression = oPeriod.Compression
+        bAnalyzeStrategies = oPeriod.AnalyzeStrategies
+        bAnalyzePatterns = oPeriod.AnalyzePatterns
+    End Sub
+
+    ''' <summary>True when the profile holds the period and analyses it.</summary>
+    Public Function PCAnalyzed(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean Implements IWorld.PCAnalyzed
+        If goVote Is Nothing Then Return False
+        Dim oPeriod As CPeriod = goVote.Period(nPeriodicity, nCompression)
+        Return oPeriod IsNot Nothing AndAlso oPeriod.Analyze
+    End Function
+
+#End Region
+
+#Region "IWorld: symbols, groups and updates"
+
+    Public Function GetRTDataGroup(ByVal sGroup As String) As IOTRTData Implements IWorld.GetRTDataGroup
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function GroupExists(ByVal sGroup As String) As Boolean Implements IWorld.GroupExists
+        Throw New NotImplementedException()
+    End Function
+
+    Public Sub Transform() Implements IWorld.Transform
+        Throw New NotImplementedException()
+    End Sub
+
+    Public Sub UpdateWorld(ByVal bForced As Boolean) Implements IWorld.UpdateWorld
+        Throw New NotImplementedException()
+    End Sub
+
+    Public Function FindSymbolEx(ByVal sSymbol As String, ByRef sBaseSymbol As String, ByRef sName As String, ByRef sCountry As String, ByRef sExchange As String, ByRef sGroup As String, ByRef nSymbolType As enuSymbolType) As Boolean Implements IWorld.FindSymbolEx
+        Throw New NotImplementedException()
+    End Function
+
+    Public Sub ClickVote(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal nRec As Integer, ByVal oDP As IOTDP, ByVal oAnalyze As IAnalyze, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IWorld.ClickVote
+        Throw New NotImplementedException()
+    End Sub
+
+    Public Sub ResetDataLoadStatistics() Implements IWorld.ResetDataLoadStatistics
+        Throw New NotImplementedException()
+    End Sub
+
+#End Region
+
+End Class

@@ -1,0 +1,153 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.IO
+
+''' <summary>Helpers the parts share: keys and mouse buttons, colours, scales, numbers, files and the results database.</summary>
+Public Class CUtility
+
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
+#Region "Keyboard, mouse and windows"
+
+    ''' <summary>The Shift/Ctrl/Alt keys held now.</summary>
+    Public Shared Function GetModifierKeys() As enuKeyMasks
+        Dim nKeys As enuKeyMasks = 0
+        If (Control.ModifierKeys And Keys.Shift) = Keys.Shift Then nKeys = nKeys Or enuKeyMasks.enuShiftMask
+        If (Control.ModifierKeys And Keys.Control) = Keys.Control Then nKeys = nKeys Or enuKeyMasks.enuCtrlMask
+        If (Control.ModifierKeys And Keys.Alt) = Keys.Alt Then nKeys = nKeys Or enuKeyMasks.enuAltMask
+        Return nKeys
+    End Function
+
+    Public Shared Function GetMouseButton(ByVal nButton As MouseButtons) As enuMouseButtons
+        Dim nResult As enuMouseButtons = 0
+        If (nButton And MouseButtons.Left) = MouseButtons.Left Then nResult = nResult Or enuMouseButtons.enuLeftButton
+        If (nButton And MouseButtons.Right) = MouseButtons.Right Then nResult = nResult Or enuMouseButtons.enuRightButton
+        If (nButton And MouseButtons.Middle) = MouseButtons.Middle Then nResult = nResult Or enuMouseButtons.enuMiddleButton
+        Return nResult
+    End Function
+
+    Public Shared Sub MakeWindowStayOnTop(ByVal hWnd As IntPtr, ByVal bOnTop As Boolean)
+        Dim oForm As Form = TryCast(Control.FromHandle(hWnd), Form)
+        If oForm IsNot Nothing Then oForm.TopMost = bOnTop
+    End Sub
+
+    Public Shared Function RunningInIDE() As Boolean
+        Return Debugger.IsAttached
+    End Function
+
+    ''' <summary>Opens sFile (with sParameters) as the shell would; returns a value above 32 on success, as ShellExecute.</summary>
+    Public Shared Function ShellExecute(ByVal hWnd As Integer, ByVal sOperation As String, ByVal sFile As String, ByVal sParameters As String, ByVal sDirectory As String, ByVal nShowCmd As Integer) As Integer
+        Try
+            Dim oInfo As New ProcessStartInfo(sFile, If(sParameters, ""))
+            oInfo.UseShellExecute = True
+            If Len(sDirectory) > 0 Then oInfo.WorkingDirectory = sDirectory
+            If Len(sOperation) > 0 Then oInfo.Verb = sOperation
+            Process.Start(oInfo)
+            Return 33
+        Catch ex As System.ComponentModel.Win32Exception
+            Return 2
+        End Try
+    End Function
+
+    ''' <summary>Opens the web page named by sItem in section sSection of sIniPath, for customer sCustomerNumber.</summary>
+    Public Shared Sub JumpToWeb(ByVal sCustomerNumber As String, ByVal sIniPath As String, ByVal sSection As String, ByVal sItem As String, ByVal sParameters As String)
+        Throw New NotImplementedException()
+    End Sub
+
+    ''' <summary>Sets the computer's date.</summary>
+    Public Shared Sub SetDate(ByVal dNewDate As Date)
+        Throw New NotImplementedException()
+    End Sub
+
+#End Region
+
+#Region "Colours, scales and numbers"
+
+    ''' <summary>Swaps the red and blue bytes (RGB to BGR and back); the top byte stays.</summary>
+    Public Shared Function ReverseColor(ByVal nColor As Integer) As Integer
+        Return (nColor And &HFF00FF00) Or ((nColor And &HFF) << 16) Or ((nColor >> 16) And &HFF)
+    End Function
+
+    ''' <summary>
+    ''' Maps the point (fX, fY) of the rectangle tFrom onto the rectangle tTo. A log scale
+    ''' (bLogFrom, bLogTo) is logarithmic in y.
+    ''' </summary>
+    Public Shared Sub ScaleCoordinates(ByRef tFrom As tScale, ByVal bLogFrom As Boolean, ByRef tTo As tScale, ByVal bLogTo As Boolean, ByVal fX As Single, ByVal fY As Single, ByRef fXOut As Single, ByRef fYOut As Single)
+        If tFrom.fWidth <> 0 Then
+            fXOut = CSng(tTo.fOriginX + (fX - tFrom.fOriginX) * tTo.fWidth / tFrom.fWidth)
+        End If
+        Dim dFrom0 As Double = ScaleValue(tFrom.fOriginY, bLogFrom)
+        Dim dFrom1 As Double = ScaleValue(tFrom.fOriginY + tFrom.fHeight, bLogFrom)
+        If dFrom1 = dFrom0 Then Exit Sub
+        Dim dPart As Double = (ScaleValue(fY, bLogFrom) - dFrom0) / (dFrom1 - dFrom0)
+        Dim dTo0 As Double = ScaleValue(tTo.fOriginY, bLogTo)
+        Dim dTo1 As Double = ScaleValue(tTo.fOriginY + tTo.fHeight, bLogTo)
+        Dim dY As Double = dTo0 + dPart * (dTo1 - dTo0)
+        fYOut = CSng(If(bLogTo, Math.Exp(dY), dY))
+    End Sub
+
+    Private Shared Function ScaleValue(ByVal fValue As Double, ByVal bLog As Boolean) As Double
+        If Not bLog Then Return fValue
+        Return Math.Log(Math.Max(fValue, Single.Epsilon))
+    End Function
+
+    Public Shared Function FormatPrice(ByVal dPrice As Double) As String
+        Return dPrice.ToString("0.00####")
+    End Function
+
+    Public Shared Function FormatVolume(ByVal dVolume As Double) As String
+        Return dVolume.ToString("#,##0")
+    End Function
+
+    ''' <summary>True when nNumBars bars fit the period; nMaxNumBars receives the most allowed.</summary>
+    Public Shared Function ValidateNumBars(ByVal nNumBars As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal dNow As Date, ByRef nMaxNumBars As Integer) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    ''' <summary>The strategy name with the characters a file name may not hold taken out.</summary>
+    Public Shared Function CleanStrategyNameEx(ByVal sStrategy As String) As String
+        Dim sResult As String = If(sStrategy, "")
+        For Each c As Char In Path.GetInvalidFileNameChars()
+            sResult = sResult.Replace(c.ToString(), "")
+        Next
+        For Each c As Char In "\/:*?""<>|"
+            sResult = sResult.Replace(c.ToString(), "")
+        Next
+        Return sResult
+    End Function
+
+#End Region
+
+#Region "Files and the results database"
+
+    Public Function GetDirectoryCommonApplicationData() As String
+        Return modAppUtils.GetDirectoryCommonApplicationData()
+    End Function
+
+    ''' <summary>Attaches oDB as the results database (goDBResults); Nothing detaches it.</summary>
+    Public Sub SetDBResults(ByVal oDB As dao.Database)
+        modUtility.SetDBResults(oDB)
+    End Sub
+
+    ''' <summary>Deletes the results file of profile sProfileName (AppPath\RESULTS\name.otr).</summary>
+    Public Sub DeleteResults(ByVal sProfileName As String)
+        Dim sPath As String = AppPath() & "\RESULTS\" & sProfileName & RESULTS_EXT
+        If File.Exists(sPath) Then File.Delete(sPath)
+    End Sub
+
+    ''' <summary>Creates the results database of profile sProfileName and attaches it as goDBResults.</summary>
+    Public Sub InitializeResults(ByVal sProfileName As String)
+        Throw New NotImplementedException()
+    End Sub
+
+    ''' <summary>Replaces installed script files by newer ones when the version key in sDatabase says so, and tells the user which.</summary>
+    Public Sub ReplaceFiles(ByVal sStartDir As String, ByVal sReplacedDir As String, ByVal sExtension As String, ByVal sDatabase As String, ByVal sTable As String, ByVal sVersionKey As String, ByVal sMessage As String, ByVal sCaption As String)
+        Throw New NotImplementedException()
+    End Sub
+
+#End Region
+
+End Class

@@ -1,0 +1,8 @@
+Partial Public Class frmFormulaBuilder
+
+    Public Sub New()
+        InitializeComponent()
+        AddEditorControl()
+    End Sub
+
+End Class

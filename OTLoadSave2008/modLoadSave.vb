@@ -1,0 +1,14 @@
+''' <summary>
+''' Module of the load/save library that 027 imports (mdiMain_Tools_File_Edit, frmChartOptions.2).
+''' No caller names a member of it.
+''' </summary>
+Public Module modLoadSave
+End Module
+
+Namespace OTXml
+
+    ''' <summary>Module that 027 frmChartOptions.2 imports; no caller names a member of it.</summary>
+    Public Module modXml
+    End Module
+
+End Namespace

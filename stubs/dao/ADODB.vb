@@ -1,0 +1,432 @@
+' Stand-in for ADODB (Microsoft ActiveX Data Objects 2.x, namespace ADODB): Connection, Command, Parameter(s),
+' Recordset, Field(s) and the enums, as 027's ctlChart and the files importing ADODB use them, over the Jet
+' engine stand-in. A Jet connection string opens its Data Source file; any other provider (the SQL Server
+' of ctlChart.SaveInMSSQLDB) is served by a local Jet file named after its Initial Catalog beside the program.
+Option Strict Off
+Imports System.Collections.Generic
+Imports System.Data.Common
+Imports JetEngine
+
+Namespace ADODB
+
+    Public Enum CursorTypeEnum
+        adOpenUnspecified = -1
+        adOpenForwardOnly = 0
+        adOpenKeyset = 1
+        adOpenDynamic = 2
+        adOpenStatic = 3
+    End Enum
+
+    Public Enum LockTypeEnum
+        adLockUnspecified = -1
+        adLockReadOnly = 1
+        adLockPessimistic = 2
+        adLockOptimistic = 3
+        adLockBatchOptimistic = 4
+    End Enum
+
+    Public Enum DataTypeEnum
+        adEmpty = 0
+        adSmallInt = 2
+        adInteger = 3
+        adSingle = 4
+        adDouble = 5
+        adCurrency = 6
+        adDate = 7
+        adBSTR = 8
+        adBoolean = 11
+        adVariant = 12
+        adDecimal = 14
+        adTinyInt = 16
+        adUnsignedTinyInt = 17
+        adBigInt = 20
+        adGUID = 72
+        adBinary = 128
+        adChar = 129
+        adWChar = 130
+        adNumeric = 131
+        adDBDate = 133
+        adDBTime = 134
+        adDBTimeStamp = 135
+        adVarChar = 200
+        adLongVarChar = 201
+        adVarWChar = 202
+        adLongVarWChar = 203
+        adVarBinary = 204
+        adLongVarBinary = 205
+    End Enum
+
+    Public Enum ParameterDirectionEnum
+        adParamUnknown = 0
+        adParamInput = 1
+        adParamOutput = 2
+        adParamInputOutput = 3
+        adParamReturnValue = 4
+    End Enum
+
+    Public Enum AffectEnum
+        adAffectCurrent = 1
+        adAffectGroup = 2
+        adAffectAll = 3
+    End Enum
+
+    Public Enum CommandTypeEnum
+        adCmdUnspecified = -1
+        adCmdText = 1
+        adCmdTable = 2
+        adCmdStoredProc = 4
+        adCmdUnknown = 8
+    End Enum
+
+    Public Enum ObjectStateEnum
+        adStateClosed = 0
+        adStateOpen = 1
+    End Enum
+
+    Public Class Connection
+        Friend moDb As dao.Database
+
+        Public Property ConnectionString As String = ""
+
+        Public ReadOnly Property State As Integer
+            Get
+                Return If(moDb Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
+            End Get
+        End Property
+
+        Friend ReadOnly Property File As CJetFile
+            Get
+                If moDb Is Nothing Then Throw CJetError.Make(3704, "Operation is not allowed when the object is closed.")
+                Return moDb.File
+            End Get
+        End Property
+
+        Public Sub Open(Optional ByVal ConnectionString As String = "", Optional ByVal UserID As String = "", Optional ByVal Password As String = "", Optional ByVal Options As Integer = -1)
+            If ConnectionString <> "" Then Me.ConnectionString = ConnectionString
+            Dim oBuilder As New DbConnectionStringBuilder()
+            oBuilder.ConnectionString = Me.ConnectionString
+            Dim oValue As Object = Nothing
+            Dim sProvider As String = If(oBuilder.TryGetValue("Provider", oValue), CStr(oValue), "Microsoft.Jet.OLEDB.4.0")
+            Dim sPath As String
+            Dim bCreate As Boolean = False
+            If sProvider.IndexOf("Jet", StringComparison.OrdinalIgnoreCase) >= 0 Then
+                sPath = If(oBuilder.TryGetValue("Data Source", oValue), CStr(oValue), "")
+            Else
+                Dim sCatalog As String = If(oBuilder.TryGetValue("Initial Catalog", oValue), CStr(oValue), "Database")
+                sPath = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sCatalog & ".mdb")
+                bCreate = Not IO.File.Exists(sPath)
+            End If
+            moDb = New dao.Database(CJetFile.Open(sPath, bCreate), sPath)
+        End Sub
+
+        Public Function Execute(ByVal CommandText As String, Optional ByRef RecordsAffected As Object = Nothing, Optional ByVal Options As Integer = -1) As Recordset
+            Dim oBatch As CJetBatch = File.Translate(CommandText, False, False)
+            Dim oRs As New Recordset()
+            If oBatch.IsSelect Then
+                oRs.OpenOn(Me, CommandText, oBatch, Nothing, LockTypeEnum.adLockReadOnly)
+            Else
+                RecordsAffected = File.Execute(oBatch, Nothing, Nothing)
+            End If
+            Return oRs
+        End Function
+
+        Public Sub Close()
+            If moDb Is Nothing Then Return
+            moDb.Close()
+            moDb = Nothing
+        End Sub
+    End Class
+
+    Public Class Parameter
+        Public Property Name As String = ""
+        Public Property Type As DataTypeEnum
+        Public Property Direction As ParameterDirectionEnum = ParameterDirectionEnum.adParamInput
+        Public Property Size As Integer
+        Public Property Value As Object
+    End Class
+
+    Public Class Parameters
+        Implements IEnumerable
+
+        Private ReadOnly moList As New List(Of Parameter)
+
+        Public Sub Append(ByVal [Object] As Object)
+            moList.Add(CType([Object], Parameter))
+        End Sub
+
+        Default Public ReadOnly Property Item(ByVal Index As Object) As Parameter
+            Get
+                If TypeOf Index Is String Then Return moList.First(Function(p) String.Equals(p.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
+                Return moList(CInt(Index))
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return moList.Count
+            End Get
+        End Property
+
+        Public Sub Delete(ByVal Index As Object)
+            moList.Remove(Item(Index))
+        End Sub
+
+        Public Sub Refresh()
+        End Sub
+
+        Friend Function Values() As List(Of Object)
+            Return moList.Select(Function(p) p.Value).ToList()
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return moList.GetEnumerator()
+        End Function
+    End Class
+
+    Public Class Command
+        Public Property ActiveConnection As Object
+        Public Property CommandText As String = ""
+        Public Property CommandType As CommandTypeEnum = CommandTypeEnum.adCmdText
+        Public ReadOnly Property Parameters As New Parameters()
+
+        Public Function CreateParameter(Optional ByVal Name As String = "", Optional ByVal Type As DataTypeEnum = DataTypeEnum.adEmpty, Optional ByVal Direction As ParameterDirectionEnum = ParameterDirectionEnum.adParamInput, Optional ByVal Size As Integer = 0, Optional ByVal Value As Object = Nothing) As Parameter
+            Return New Parameter() With {.Name = Name, .Type = Type, .Direction = Direction, .Size = Size, .Value = Value}
+        End Function
+
+        Public Function Execute(Optional ByRef RecordsAffected As Object = Nothing, Optional ByVal Parameters As Object = Nothing, Optional ByVal Options As Integer = -1) As Recordset
+            Dim oConn As Connection = CType(ActiveConnection, Connection)
+            Dim oBatch As CJetBatch = oConn.File.Translate(CommandText, False, False)
+            Dim oRs As New Recordset()
+            If oBatch.IsSelect Then
+                oRs.OpenOn(oConn, CommandText, oBatch, Me.Parameters.Values(), LockTypeEnum.adLockReadOnly)
+            Else
+                RecordsAffected = oConn.File.Execute(oBatch, Nothing, Me.Parameters.Values())
+            End If
+            Return oRs
+        End Function
+    End Class
+
+    Public Class Recordset
+        Private moRs As dao.Recordset
+        Private moConnection As Connection
+        Private mbOwnConnection As Boolean
+
+        Public ReadOnly Property State As Integer
+            Get
+                Return If(moRs Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
+            End Get
+        End Property
+
+        Friend ReadOnly Property Inner As dao.Recordset
+            Get
+                If moRs Is Nothing Then Throw CJetError.Make(3704, "Operation is not allowed when the object is closed.")
+                Return moRs
+            End Get
+        End Property
+
+        ''' <summary>Source is a Command or an SQL text or table name; ActiveConnection a Connection or a connection string.</summary>
+        Public Sub Open(Optional ByVal Source As Object = Nothing, Optional ByVal ActiveConnection As Object = Nothing, Optional ByVal CursorType As CursorTypeEnum = CursorTypeEnum.adOpenUnspecified, Optional ByVal LockType As LockTypeEnum = LockTypeEnum.adLockUnspecified, Optional ByVal Options As Integer = -1)
+            Dim sSql As String
+            Dim oValues As List(Of Object) = Nothing
+            Dim oConn As Connection
+            If TypeOf Source Is Command Then
+                Dim oCmd As Command = CType(Source, Command)
+                oConn = CType(oCmd.ActiveConnection, Connection)
+                sSql = oCmd.CommandText
+                oValues = oCmd.Parameters.Values()
+            Else
+                sSql = CStr(Source)
+                If TypeOf ActiveConnection Is String Then
+                    oConn = New Connection()
+                    oConn.Open(CStr(ActiveConnection))
+                    mbOwnConnection = True
+                Else
+                    oConn = CType(ActiveConnection, Connection)
+                End If
+            End If
+            If oConn.File.TableName(sSql.Trim("["c, "]"c)) IsNot Nothing Then sSql = "SELECT * FROM " & CJetSql.QuoteName(oConn.File.TableName(sSql.Trim("["c, "]"c)))
+            OpenOn(oConn, sSql, oConn.File.Translate(sSql, False, False), oValues, LockType)
+        End Sub
+
+        Friend Sub OpenOn(ByVal oConn As Connection, ByVal sSql As String, ByVal oBatch As CJetBatch, ByVal oValues As List(Of Object), ByVal nLock As LockTypeEnum)
+            moConnection = oConn
+            Dim bReadOnly As Boolean = nLock = LockTypeEnum.adLockReadOnly OrElse nLock = LockTypeEnum.adLockUnspecified
+            moRs = New dao.Recordset(oConn.moDb, sSql, dao.RecordsetTypeEnum.dbOpenDynaset, If(bReadOnly, dao.RecordsetOptionEnum.dbReadOnly, 0), oBatch, Nothing, oValues)
+        End Sub
+
+        Public ReadOnly Property EOF As Boolean
+            Get
+                Return Inner.EOF
+            End Get
+        End Property
+
+        Public ReadOnly Property BOF As Boolean
+            Get
+                Return Inner.BOF
+            End Get
+        End Property
+
+        Public ReadOnly Property RecordCount As Integer
+            Get
+                Return Inner.RecordCount
+            End Get
+        End Property
+
+        Public ReadOnly Property Fields As Fields
+            Get
+                Return New Fields(Inner)
+            End Get
+        End Property
+
+        ''' <summary>ADO saves a pending change before it moves.</summary>
+        Private Sub SavePending()
+            If Inner.EditMode <> 0 Then Inner.Update()
+        End Sub
+
+        Public Sub MoveNext()
+            SavePending()
+            Inner.MoveNext()
+        End Sub
+
+        Public Sub MovePrevious()
+            SavePending()
+            Inner.MovePrevious()
+        End Sub
+
+        Public Sub MoveFirst()
+            SavePending()
+            Inner.MoveFirst()
+        End Sub
+
+        Public Sub MoveLast()
+            SavePending()
+            Inner.MoveLast()
+        End Sub
+
+        Public Sub AddNew()
+            SavePending()
+            Inner.AddNew()
+        End Sub
+
+        Public Sub Update()
+            SavePending()
+        End Sub
+
+        Public Sub UpdateBatch(Optional ByVal AffectRecords As AffectEnum = AffectEnum.adAffectAll)
+            SavePending()
+        End Sub
+
+        Public Sub CancelUpdate()
+            Inner.CancelUpdate()
+        End Sub
+
+        Public Sub Delete(Optional ByVal AffectRecords As AffectEnum = AffectEnum.adAffectCurrent)
+            Inner.Delete()
+            If Not Inner.EOF Then Inner.MoveNext()
+        End Sub
+
+        Public Sub Close()
+            If moRs Is Nothing Then Return
+            SavePending()
+            moRs.Close()
+            moRs = Nothing
+            If mbOwnConnection Then moConnection.Close()
+        End Sub
+    End Class
+
+    Public Class Fields
+        Implements IEnumerable
+
+        Private ReadOnly moRs As dao.Recordset
+
+        Friend Sub New(ByVal oRs As dao.Recordset)
+            moRs = oRs
+        End Sub
+
+        Default Public ReadOnly Property Item(ByVal Index As Object) As Field
+            Get
+                Return New Field(moRs, moRs.Fields(Index))
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return moRs.Fields.Count
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Dim oList As New List(Of Field)
+            For i As Integer = 0 To moRs.Fields.Count - 1
+                oList.Add(Item(i))
+            Next
+            Return oList.GetEnumerator()
+        End Function
+    End Class
+
+    Public Class Field
+        Private ReadOnly moRs As dao.Recordset
+        Private ReadOnly moField As dao.Field
+        Private mnChunkOffset As Integer
+
+        Friend Sub New(ByVal oRs As dao.Recordset, ByVal oField As dao.Field)
+            moRs = oRs
+            moField = oField
+        End Sub
+
+        Public ReadOnly Property Name As String
+            Get
+                Return moField.Name
+            End Get
+        End Property
+
+        Public ReadOnly Property Type As DataTypeEnum
+            Get
+                Select Case moField.Type
+                    Case dao.DataTypeEnum.dbText : Return DataTypeEnum.adVarWChar
+                    Case dao.DataTypeEnum.dbMemo : Return DataTypeEnum.adLongVarWChar
+                    Case dao.DataTypeEnum.dbLongBinary : Return DataTypeEnum.adLongVarBinary
+                    Case dao.DataTypeEnum.dbBinary : Return DataTypeEnum.adVarBinary
+                End Select
+                Return CType(CInt(JetOleDb.modOleDbTypes.OleDbTypeOf(moField.Type)), DataTypeEnum)
+            End Get
+        End Property
+
+        Public ReadOnly Property DefinedSize As Integer
+            Get
+                Return moField.Size
+            End Get
+        End Property
+
+        Public ReadOnly Property ActualSize As Integer
+            Get
+                Return moField.FieldSize
+            End Get
+        End Property
+
+        ''' <summary>Setting a value starts an edit of the current row, as in ADO.</summary>
+        Public Property Value As Object
+            Get
+                Return moField.Value
+            End Get
+            Set(ByVal v As Object)
+                If moRs.EditMode = 0 Then moRs.Edit()
+                moField.Value = v
+            End Set
+        End Property
+
+        Public Sub AppendChunk(ByVal Data As Object)
+            If moRs.EditMode = 0 Then moRs.Edit()
+            moField.AppendChunk(Data)
+        End Sub
+
+        ''' <summary>Reads the next Length bytes (or characters) of the value.</summary>
+        Public Function GetChunk(ByVal Length As Integer) As Object
+            Dim oChunk As Object = moField.GetChunk(mnChunkOffset, Length)
+            If TypeOf oChunk Is Byte() Then mnChunkOffset += CType(oChunk, Byte()).Length
+            If TypeOf oChunk Is String Then mnChunkOffset += CStr(oChunk).Length
+            Return oChunk
+        End Function
+    End Class
+
+End Namespace
