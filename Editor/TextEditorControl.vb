@@ -71,9 +71,15 @@ Public Class TextEditorControl
 #Region " Text and file"
     Public Overrides Property Text() As String
         Get
+            ' The base constructor reads Text before the text box exists.
+            If mtxtText Is Nothing Then Return MyBase.Text
             Return mtxtText.Text
         End Get
         Set(ByVal value As String)
+            If mtxtText Is Nothing Then
+                MyBase.Text = value
+                Return
+            End If
             mtxtText.Text = If(value, "")
         End Set
     End Property

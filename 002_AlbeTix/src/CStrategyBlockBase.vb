@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Collections.Generic
 Imports System.Runtime.InteropServices
 Imports dao
-Imports System.Data.OleDb
+Imports JetOleDb
 
 ''' <summary>
 ''' Shared base for strategy blocks. Concrete blocks supply the MustOverride members, and this class

@@ -398,6 +398,7 @@ Public Enum enuSymbolType
     sytCOT = 65
     sytStock = enuSymbolTypeStock
     tySYMBOLTYPE_GENERIC = 67
+    enuUOM = 68
 End Enum
 
 <System.Runtime.InteropServices.Guid("BDA22BCC-F31B-446D-86A7-2040348F2E80")> _
@@ -407,6 +408,8 @@ Public Enum enuSystemClass
     enuSystemClassTrend
     enuSystemClassPattern
     enuSystemClassDivergence
+    ' Name a caller uses (001 CBlockTradePlans, for the voting block's system assistant).
+    eVoting
 End Enum
 
 <System.Runtime.InteropServices.Guid("E400E706-4ACE-4B41-BDE3-36A6E2A7EC2E")> _

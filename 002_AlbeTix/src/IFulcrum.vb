@@ -33,7 +33,7 @@ Public Interface IFulcrum
         enuLastTradeCrossesLevel = 0
         enuBarClosesThruLevel
     ' Further names that callers use (added for the callers; see albetix notes).
-    Close = 2
+    Close = enuBarClosesThruLevel
     End Enum
 
     <System.Runtime.InteropServices.Guid("15BFC97F-C3CE-46f5-B076-BA1F5D128A5F")> _
@@ -41,7 +41,7 @@ Public Interface IFulcrum
         enuLastTradeCrossesLevel = 0
         enuBarClosesThruLevel
     ' Further names that callers use (added for the callers; see albetix notes).
-    Close = 2
+    Close = enuBarClosesThruLevel
     End Enum
 
     ''' <summary>
@@ -53,12 +53,13 @@ Public Interface IFulcrum
         enuShort
         enuBoth
     ' Further names that callers use (added for the callers; see albetix notes).
-    BreakAbove = 3
-    BreakBelow = 4
-    BreakBoth = 5
-    ftcAbove = 6
-    ftcBelow = 7
-    ftcBoth = 8
+    BreakAbove = enuLong
+    BreakBelow = enuShort
+    BreakBoth = enuBoth
+    ftcAbove = enuLong
+    ftcBelow = enuShort
+    ftcBoth = enuBoth
+    ftcAny = 3
     End Enum
 
 #End Region

@@ -47,7 +47,7 @@ Public Interface INSStrategyBlock
 	''' Results come back both as the returned array and through the ByRef bValidParams flag.
 	''' </summary>
 	Function GetParametersOfRightClickedItem(ByVal sUniqueId As String, ByVal sName As String, ByVal oSignals As INSVotingSignals, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal bSystem As Boolean, ByRef bValidParams As Boolean) As Single()
-	Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+	Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As JetOleDb.OleDbConnection)
 	''' <summary>
 	''' The dates, advisor and closest stop come back only through the ByRef outputs. The Boolean
 	''' return carries none of them.

@@ -8,6 +8,8 @@
 ''' </summary>
 Friend Class CBaronizer
 
+    Private Const NEXT_BAR_LABEL As String = "_NextBar"
+
     Private Shared ReadOnly masSeries() As String = {"Open", "High", "Low", "Close", "Volume"}
 
     Public Shared Function Baronize(ByVal oInfo As CParseInfo, ByVal oVBA As CStatements, ByVal bOptimizeCode As Boolean) As CStatements
@@ -31,6 +33,7 @@ Friend Class CBaronizer
 
         SplitBody(oInfo, oBody, oResult, oLoop)
 
+        If oInfo.bBarReturn Then oLoop.Add(New CStatementLiteral(NEXT_BAR_LABEL & ":"))
         oResult.Add(New CStatementForLoop(New CExprVariableReference("Bar"), GetType(Integer), _
             New CExprLiteral(oInfo.sStartRec), New CExprLiteral(oInfo.sEndRec), Nothing, oLoop, True))
         If oInfo.oReturnType IsNot Nothing Then
@@ -47,6 +50,7 @@ Friend Class CBaronizer
                 SplitBody(oInfo, DirectCast(oStatement, CStatements), oResult, oLoop)
                 Continue For
             End If
+            oStatement = PerBarReturn(oInfo, oStatement)
             BaronizeStatement(oInfo, oStatement)
             If TypeOf oStatement Is CStatementVariableDeclaration OrElse TypeOf oStatement Is CStatementPragma Then
                 oResult.Add(oStatement)
@@ -65,10 +69,39 @@ Friend Class CBaronizer
             Next
             oStatement.TopExpressions = aoNew
         End If
-        For Each oChild As CStatementBase In oStatement.TopStatements
-            If oChild IsNot Nothing Then BaronizeStatement(oInfo, oChild)
-        Next
+        Dim aoChildren() As CStatementBase = oStatement.TopStatements
+        If aoChildren IsNot Nothing AndAlso aoChildren.Length > 0 Then
+            Dim bChanged As Boolean = False
+            For nIndex As Integer = 0 To aoChildren.Length - 1
+                If aoChildren(nIndex) Is Nothing Then Continue For
+                Dim oChild As CStatementBase = PerBarReturn(oInfo, aoChildren(nIndex))
+                If oChild IsNot aoChildren(nIndex) Then
+                    aoChildren(nIndex) = oChild
+                    bChanged = True
+                End If
+                BaronizeStatement(oInfo, oChild)
+            Next
+            If bChanged Then oStatement.TopStatements = aoChildren
+        End If
     End Sub
+
+    ''' <summary>
+    ''' In the bar loop, "Return value" of a script that gives a series is the value of this bar:
+    ''' it becomes "Result = value" (written at Result(Bar)) and the rest of the bar is skipped
+    ''' (GoTo the label that ends the loop's body).
+    ''' </summary>
+    Private Shared Function PerBarReturn(ByVal oInfo As CParseInfo, ByVal oStatement As CStatementBase) As CStatementBase
+        If TypeOf oStatement Is CStatementReturn AndAlso oInfo.oReturnType IsNot Nothing AndAlso oInfo.oReturnType.IsArray Then
+            Dim oAssignment As New CStatementAssignment(New CExprVariableReference(GetReturnVarName(oInfo.oReturnType)), _
+                DirectCast(oStatement, CStatementReturn).ReturnExpression)
+            oAssignment.nLine = oStatement.nLine
+            oInfo.bBarReturn = True
+            Dim oStatements As New CStatements(oAssignment)
+            oStatements.Add(New CStatementLiteral("GoTo " & NEXT_BAR_LABEL))
+            Return oStatements
+        End If
+        Return oStatement
+    End Function
 
     Private Shared Function IsSeries(ByVal oInfo As CParseInfo, ByVal sName As String) As Boolean
         For Each sSeries As String In masSeries

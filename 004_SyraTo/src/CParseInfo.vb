@@ -14,6 +14,8 @@ Friend Class CParseInfo
     Public delIsNETConstant As CParser.DelegateIsNETConstant
     Public delIsNETKeyword As CParser.DelegateIsKeyWord
     Public delIsOmniLanguageKeyword As CParser.DelegateIsKeyWord
+    ' Set by CBaronizer when a Return became the value of a bar.
+    Public bBarReturn As Boolean
 
     Public Sub New(ByVal sStartRec As String, ByVal sEndRec As String, ByVal oReturnType As Type, _
             ByVal sScriptPath As String, ByVal oStatus As CParseStatus, _

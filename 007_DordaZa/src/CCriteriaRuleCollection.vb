@@ -20,7 +20,7 @@ Public Class CCriteriaRuleCollection
     Public Const InterfaceId As String = "0433DD69-63D5-4860-8063-85488F940152"
     Public Const EventsId As String = "0B66B39D-02C8-4333-A6B8-50F81E135ACC"
 #End Region
-    Public Property Item(ByVal index As Integer) As CCriteriaRule
+    Default Public Property Item(ByVal index As Integer) As CCriteriaRule
         Get
             Dim sNativeInfo As String = String.Empty
             Try

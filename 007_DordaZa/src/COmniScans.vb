@@ -159,7 +159,7 @@ Public Class COmniScans
         End Try
     End Function
 
-    Public Function GetFields(ByRef atFields() As TypeOmniField) As Integer Implements AlbeTix.IOmniScans.GetFields
+    Public Function GetFields(ByRef atFields() As TypeOmniField) As Integer
         Dim sEnvironmentInfo As String = ""
 
         Try
@@ -221,7 +221,7 @@ Public Class COmniScans
         End Try
     End Function
 
-    Public Function GetLists(ByVal bAnalyzedOnly As Boolean) As CSymbolListFolderCollection Implements AlbeTix.IOmniScans.GetLists
+    Public Function GetLists(ByVal bAnalyzedOnly As Boolean) As CSymbolListFolderCollection
         Dim sEnvironmentInfo As String = ""
 
         Try
@@ -255,7 +255,7 @@ Public Class COmniScans
         End Try
     End Function
 
-    Public Function GetListsReferences(ByVal bAnalyzeOnly As Boolean, ByVal sBasedOn As String) As CSymbolListCollection Implements AlbeTix.IOmniScans.GetListsReferences
+    Public Function GetListsReferences(ByVal bAnalyzeOnly As Boolean, ByVal sBasedOn As String) As CSymbolListCollection
         Dim sEnvironmentInfo As String = ""
 
         Try
@@ -266,7 +266,7 @@ Public Class COmniScans
         End Try
     End Function
 
-    Public Function GetFolder(ByVal sFolderId As String, ByVal bAnalyzedOnly As Boolean) As CSymbolListFolder Implements AlbeTix.IOmniScans.GetFolder
+    Public Function GetFolder(ByVal sFolderId As String, ByVal bAnalyzedOnly As Boolean) As CSymbolListFolder
         Dim sEnvironmentInfo As String = ""
 
         Try
@@ -286,7 +286,7 @@ Public Class COmniScans
         End Try
     End Function
 
-    Public Function GetList(ByVal sListId As String, ByVal bAnalyzedOnly As Boolean) As CSymbolList Implements AlbeTix.IOmniScans.GetList
+    Public Function GetList(ByVal sListId As String, ByVal bAnalyzedOnly As Boolean) As CSymbolList
         Dim sEnvironmentInfo As String = ""
 
         Try
@@ -307,7 +307,7 @@ Public Class COmniScans
         End Try
     End Function
 
-    Public Function GetListReference(ByVal sListId As String, ByVal bAnalyzedOnly As Boolean) As CSymbolList Implements AlbeTix.IOmniScans.GetListReference
+    Public Function GetListReference(ByVal sListId As String, ByVal bAnalyzedOnly As Boolean) As CSymbolList
         Dim sEnvironmentInfo As String = ""
 
         Try
@@ -323,7 +323,7 @@ Public Class COmniScans
         End Try
     End Function
 
-    Public Function GetListSymbols(ByVal sListId As String, ByRef atSymbols() As modNSDataStorage.TypeSymbol, ByRef nNumSymbols As Integer) As Boolean Implements AlbeTix.IOmniScans.GetListSymbols
+    Public Function GetListSymbols(ByVal sListId As String, ByRef atSymbols() As modNSDataStorage.TypeSymbol, ByRef nNumSymbols As Integer) As Boolean
         Dim sEnvironmentInfo As String = ""
 
         Try
@@ -569,12 +569,12 @@ Public Class COmniScans
         End Try
     End Function
 
-    Public Function GetComponentSymbols(ByVal oComponentSymbol As CNSSymbol, ByRef aoSymbols() As CNSSymbol, ByRef sFilter As String) As Integer Implements AlbeTix.IOmniScans.GetComponentSymbols
+    Public Function GetComponentSymbols(ByVal oComponentSymbol As CNSSymbol, ByRef aoSymbols() As CNSSymbol, ByRef sFilter As String) As Integer
         Dim sEnvironmentInfo As String = ""
         Dim oDB As CClientDatabase
         Dim tInfo As modNSDataStorage.TypeHistoryInfo
         Dim sSQL As String
-        Dim oDR As System.Data.OleDb.OleDbDataReader
+        Dim oDR As System.Data.IDataReader
         Dim nSymbolCol As Integer
         Dim nCountryCol As Integer
         Dim nExchangeCol As Integer
@@ -746,7 +746,7 @@ Public Class COmniScans
         Try
 
             'Save settings
-            CIni.SaveStringToIni(gsNirvanaINI, "OmniScan", "NumBarsCached", Format(nNumBars))
+            modGeneral.SaveStringToIni(gsNirvanaINI, "OmniScan", "NumBarsCached", CStr(nNumBars))
 
             ' The setting is saved before this check, so it persists even when no cache file
             ' exists.
@@ -996,7 +996,7 @@ Public Class COmniScans
         mbUserAbort = True
     End Sub
 
-    Public Function AnalyzeList(ByVal oSymbolList As CSymbolList, ByVal bForce As Boolean, ByRef sErrors As String) As Boolean Implements AlbeTix.IOmniScans.AnalyzeList
+    Public Function AnalyzeList(ByVal oSymbolList As CSymbolList, ByVal bForce As Boolean, ByRef sErrors As String) As Boolean
         Dim sEnvironmentInfo As String = ""
 
         Try

@@ -176,10 +176,10 @@ Public Class CTechnicalScans
             If Not mbInitialized Then Initialize()
 
             ' this saves all the added formula files for
-            If goIDE Is Nothing Then Exit Sub
+            If OTVBA2008.modGlobals.goIDE Is Nothing Then Exit Sub
             ' Compile errors come back through sCompileErrors; it is left unchanged when goIDE is
             ' Nothing.
-            goIDE.Compile(enuVBACompileProject.VBAProjectOTFormula, sListName, False, False, True, False, Date.MinValue, sCompileErrors)
+            OTVBA2008.modGlobals.goIDE.Compile(enuVBACompileProject.VBAProjectOTFormula, sListName, False, False, True, False, Date.MinValue, sCompileErrors)
 
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMSG)
             modOTError.LogError(ex, Err.Number, Err.Description, _

@@ -257,7 +257,7 @@ ExitProc:
 
   End Sub
 
-    Private Function IsSelectedNodeStatic(ByRef bIsList As Boolean) As Boolean
+    Private Function IsSelectedNodeStatic(Optional ByRef bIsList As Boolean = False) As Boolean
 
         Dim oFolder As CSymbolListFolder = SelectedFolder
         Dim oStaticFolder As CSymbolListFolder = goSymbolListManager.GetMySymbolsFolder

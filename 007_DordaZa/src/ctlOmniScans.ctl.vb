@@ -17,18 +17,18 @@ Imports System.ComponentModel
 Partial Public Class ctlOmniScans
     Inherits AlbeTix.ctlVB6UserControlBase
 
-    Public Event CopySymbolsToList(ByVal lToListID As Integer, ByVal lFromListID As Integer, ByVal lFromSet As eSetType, ByVal sBonusParameters As String)
-    Public Event UpdateSymbolCount(ByVal lID As Integer, ByVal eSet As eSetType, ByVal lSymCount As Integer)
-    Public Event StaticSymbolAdded(ByVal lID As Integer, ByVal sSym As String)
-    Public Event StaticSymbolDeleted(ByVal lID As Integer, ByVal sSym As String)
+    Public Event CopySymbolsToList As CopySymbolsToListEventHandler
+    Public Event UpdateSymbolCount As UpdateSymbolCountEventHandler
+    Public Event StaticSymbolAdded As StaticSymbolAddedEventHandler
+    Public Event StaticSymbolDeleted As StaticSymbolDeletedEventHandler
     ''' <summary>
     ''' eResult is ByRef, so the host's answer comes back in it. If no handler is attached,
     ''' RaiseEvent does nothing and eResult keeps its initial value, so the raiser must start it
     ''' at a usable default.
     ''' </summary>
-    Public Event MessageBox(ByVal sMessage As String, ByVal eButtons As MsgBoxStyle, ByVal sTitle As String, ByRef eResult As MsgBoxResult, ByVal sHelpFile As String, ByVal lContext As Integer)
-    Public Event ReleaseDatabaseObjects()
-    Public Event ReOpenDatabaseObjects()
+    Public Event MessageBox As MessageBoxEventHandler
+    Public Event ReleaseDatabaseObjects As ReleaseDatabaseObjectsEventHandler
+    Public Event ReOpenDatabaseObjects As ReOpenDatabaseObjectsEventHandler
 
     'API Calls
     Private Declare Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal Int32 As Long) As Long

@@ -1,7 +1,7 @@
 #If VBA_ERROR Then
 Imports ValneNix.UI
 #End If
-Imports OTNSDatastorage2008.modNSDataStorage
+Imports DordaZa.modNSDataStorage
 Imports OTNSDatastorage2008.CBreadthDatabase.modBreadthUtils
 Imports AlbeTix.modOTError
 Imports AlbeTix.modOTDebug

@@ -18,9 +18,11 @@ Module modGeneral
 
 #Region "*** Dll Declares for Load/Save INI ***"
     'Dll declarations for loading/saving data to/from the INI files
+#If False Then ' kernel32 is not here: GPPS, WPPS and GPPI are managed, in modGeneral.2.vb
     Private Declare Function GPPS Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal sSection As String, ByVal sItem As String, ByVal sDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
     Private Declare Function WPPS Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal sSection As String, ByVal sItem As String, ByVal sValue As String, ByVal sFileName As String) As Integer
     Private Declare Function GPPI Lib "kernel32" Alias "GetPrivateProfileIntA" (ByVal sSection As String, ByVal sItem As String, ByVal nDefault As Integer, ByVal lpFileName As String) As Integer
+#End If
 #End Region
 
     Public Function NSMsgBox(ByVal sMessage As String, ByVal nStyle As MsgBoxStyle, ByVal sTitle As String) As MsgBoxResult
@@ -460,9 +462,9 @@ Module modGeneral
             Catch ex As Exception
                 ' On Windows 95/98 the exception text is not written to the log.
                 If System.Environment.OSVersion.Platform = PlatformID.Win32Windows Then
-                    Log("GetComputerID error: WIN95/98 OS, so the actual error is not logged.")
+                    modOTError.Log("GetComputerID error: WIN95/98 OS, so the actual error is not logged.")
                 Else
-                    Log("GetComputerID error: " & ex.Message)
+                    modOTError.Log("GetComputerID error: " & ex.Message)
                 End If
                 ' "ERROR!" is the failure value callers receive instead of an exception.
                 Return "ERROR!"
@@ -504,9 +506,9 @@ Module modGeneral
                 Next
             Catch ex As Exception
                 If System.Environment.OSVersion.Platform = PlatformID.Win32Windows Then
-                    Log("GetMACAddress error: WIN95/98 OS, so the actual error is not logged.")
+                    modOTError.Log("GetMACAddress error: WIN95/98 OS, so the actual error is not logged.")
                 Else
-                    Log("GetMACAddress error: " & ex.Message)
+                    modOTError.Log("GetMACAddress error: " & ex.Message)
                 End If
             End Try
             ' An empty string means no adapter matched or the query failed, and GetComputerID then

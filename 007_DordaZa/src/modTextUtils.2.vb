@@ -1,6 +1,8 @@
 Option Explicit On
 Option Strict On
 
+Namespace Global.DordaZa
+
 ''' <summary>
 ''' enuNone is 0 and the rest count 1 to 5 in order. Inserting a member renumbers those after it.
 ''' </summary>
@@ -116,3 +118,5 @@ Public Enum enuRangeType
     enuUpperRangeOnly
     enuLowerRangeOnly
 End Enum
+
+End Namespace

@@ -2,7 +2,7 @@ Imports AlbeTix.modOTError
 Imports AlbeTix.modOTDebug
 Imports AlbeTix.modOTString
 Imports AlbeTix.enuSymbolType
-Imports OTNSDatastorage2008.modNSDataStorage
+Imports DordaZa.modNSDataStorage
 Imports OTNSDatastorage2008.CBreadthDatabase.modBreadthUtils
 Imports DordaZa.modGeneral
 Imports AlbeTix

@@ -52,3 +52,57 @@ Partial Public Class CIDE
     End Function
 
 End Class
+
+Partial Public Class CIDE
+
+    ''' <summary>
+    ''' Translates a script with SyraTo's parser (004), the translator whose look-ups are this
+    ''' class's GetArgType, GetVBAArgType, IsNETConstant and IsOmniLanguageKeyword, into the module
+    ''' form ParseScript gives: "_mod&lt;name&gt;" with the typed wrapper and the procedure GetProcInfo
+    ''' declares. '#NATIVE scripts pass unchanged. Errors come back as "Line n, message"; the
+    ''' generated-line table is left in CLangParser.moSortedLineNumTable, where ParseDLL reads it.
+    ''' </summary>
+    Friend Function ParseScriptSyraTo(ByVal sScript As String, ByVal sPath As String, _
+            ByRef sCode As String, ByRef sError As String, _
+            ByVal delIsValidKeyword As DelegateIsValidKeyword, _
+            ByVal delGetOriPrototype As DelegateGetOriFunctionPrototype, _
+            ByVal delGetRealName As DelegateGetRealFuncName) As Boolean
+
+        Dim sProcDeclaration As String = ""
+        Dim sParamID As String = ""
+        Dim sPlotFlag As String = ""
+        Dim oReturnType As Type = Nothing
+        Dim colLines As SortedList = Nothing
+
+        sError = ""
+        CLangParser.moSortedLineNumTable = New SortedList
+        If Regex.IsMatch(sScript, "^\s*'#NATIVE", RegexOptions.Multiline Or RegexOptions.IgnoreCase) Then
+            sCode = sScript
+            Return True
+        End If
+
+        sCode = ""
+        Dim sFileName As String = Path.GetFileNameWithoutExtension(sPath)
+        Dim nScriptType As enumVBAScriptType = DetermineScriptType(sPath)
+        If Not GetProcInfo(nScriptType, sPath, sFileName, sProcDeclaration, sParamID, oReturnType, sError, sPlotFlag) Then
+            Return False
+        End If
+        ' The directive's line stays (empty), so the script's line numbers do not move.
+        sScript = Regex.Replace(sScript, GetScriptDirective(nScriptType), "", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+
+        Dim bWrapper As Boolean = nScriptType <> enumVBAScriptType.enuSymbolList AndAlso _
+            nScriptType <> enumVBAScriptType.enumNamedFormula AndAlso nScriptType <> enumVBAScriptType.enuMeasurement
+        Dim oStatus As New SyraTo.CParseStatus
+        sCode = SyraTo.CParser.Parse("_mod" & sFileName, sPath, sScript, "0", "NumRec - 1", sProcDeclaration, sFileName, _
+            sParamID, sPlotFlag, bWrapper, False, oReturnType, sPlotFlag.Length > 0, oStatus, colLines, _
+            New SyraTo.CParser.DelegateTranslateFunctionName(AddressOf delGetRealName.Invoke), AddressOf GetArgType, AddressOf GetVBAArgType, _
+            AddressOf IsNETConstant, AddressOf Editor.TextEditorControl.IsValidDotNetKeyWord, AddressOf IsOmniLanguageKeyword)
+        If colLines IsNot Nothing Then CLangParser.moSortedLineNumTable = colLines
+        If Not oStatus.bOK Then
+            sError = "Line " & (oStatus.nLine + 1) & ", " & If(oStatus.sErrorMsg, "").Trim() & vbCrLf
+            Return False
+        End If
+        Return True
+    End Function
+
+End Class

@@ -1022,7 +1022,7 @@ Public Class CIDE
                 ' bFailure is reset after each failing file so errors are reported per file, while
                 ' bHasAnyFailure stays set.
                 bFailure = bFailure Or _
-                        Not ParseScript(sScript, asPaths(nIndex), sParsedCode, sParsedPerror, _
+                        Not ParseScriptSyraTo(sScript, asPaths(nIndex), sParsedCode, sParsedPerror, _
                             AddressOf Editor.TextEditorControl.IsValidKeyWord, _
                             AddressOf Editor.TextEditorControl.GetOriginalPrototype, _
                             AddressOf Editor.TextEditorControl.GetOtherName)

@@ -70,7 +70,12 @@ Friend Class CVBAFuncFloat
 End Class
 
 ''' <summary>A technical formula of a symbol list: True/False per bar, never plotted.</summary>
-Friend Class CVBATechnicalFormula
+Public Class CVBATechnicalFormula
+    ''' <summary>The formula's value on the last bar of oDP (007 CTechnicalScans).</summary>
+    Public Function Evaluate(ByVal oDP As AlbeTix.CNSDPBase, ByVal oIndiLib As AlbeTix.CIndicatorLibBase) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
     Public Shared Sub GetProcInfo(ByVal sName As String, ByRef sProcDeclaration As String, ByRef sParamID As String, _
             ByRef oReturnType As Type)
         Dim sPlotFlag As String = ""

@@ -3,6 +3,7 @@ Partial Public Class frmIDE
     Private Const MODULE_NAME As String = "frmIDE"
 
     Public Sub New()
+        msDebugMsg = New System.Text.StringBuilder
         InitializeComponent()
         InitializeEditorControl()
     End Sub

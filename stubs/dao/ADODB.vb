@@ -70,34 +70,15 @@ Namespace ADODB
         adAffectAll = 3
     End Enum
 
-    Public Enum CommandTypeEnum
-        adCmdUnspecified = -1
-        adCmdText = 1
-        adCmdTable = 2
-        adCmdStoredProc = 4
-        adCmdUnknown = 8
-    End Enum
-
-    Public Enum ObjectStateEnum
-        adStateClosed = 0
-        adStateOpen = 1
-    End Enum
-
     Public Class Connection
         Friend moDb As dao.Database
 
         Public Property ConnectionString As String = ""
 
-        Public ReadOnly Property State As Integer
-            Get
-                Return If(moDb Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
-            End Get
-        End Property
-
-        Friend ReadOnly Property File As CJetFile
+        Friend ReadOnly Property Database As dao.Database
             Get
                 If moDb Is Nothing Then Throw CJetError.Make(3704, "Operation is not allowed when the object is closed.")
-                Return moDb.File
+                Return moDb
             End Get
         End Property
 
@@ -119,17 +100,6 @@ Namespace ADODB
             moDb = New dao.Database(CJetFile.Open(sPath, bCreate), sPath)
         End Sub
 
-        Public Function Execute(ByVal CommandText As String, Optional ByRef RecordsAffected As Object = Nothing, Optional ByVal Options As Integer = -1) As Recordset
-            Dim oBatch As CJetBatch = File.Translate(CommandText, False, False)
-            Dim oRs As New Recordset()
-            If oBatch.IsSelect Then
-                oRs.OpenOn(Me, CommandText, oBatch, Nothing, LockTypeEnum.adLockReadOnly)
-            Else
-                RecordsAffected = File.Execute(oBatch, Nothing, Nothing)
-            End If
-            Return oRs
-        End Function
-
         Public Sub Close()
             If moDb Is Nothing Then Return
             moDb.Close()
@@ -146,85 +116,38 @@ Namespace ADODB
     End Class
 
     Public Class Parameters
-        Implements IEnumerable
-
         Private ReadOnly moList As New List(Of Parameter)
 
         Public Sub Append(ByVal [Object] As Object)
             moList.Add(CType([Object], Parameter))
         End Sub
 
-        Default Public ReadOnly Property Item(ByVal Index As Object) As Parameter
-            Get
-                If TypeOf Index Is String Then Return moList.First(Function(p) String.Equals(p.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
-                Return moList(CInt(Index))
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return moList.Count
-            End Get
-        End Property
-
-        Public Sub Delete(ByVal Index As Object)
-            moList.Remove(Item(Index))
-        End Sub
-
-        Public Sub Refresh()
-        End Sub
-
         Friend Function Values() As List(Of Object)
             Return moList.Select(Function(p) p.Value).ToList()
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return moList.GetEnumerator()
         End Function
     End Class
 
     Public Class Command
         Public Property ActiveConnection As Object
         Public Property CommandText As String = ""
-        Public Property CommandType As CommandTypeEnum = CommandTypeEnum.adCmdText
         Public ReadOnly Property Parameters As New Parameters()
 
         Public Function CreateParameter(Optional ByVal Name As String = "", Optional ByVal Type As DataTypeEnum = DataTypeEnum.adEmpty, Optional ByVal Direction As ParameterDirectionEnum = ParameterDirectionEnum.adParamInput, Optional ByVal Size As Integer = 0, Optional ByVal Value As Object = Nothing) As Parameter
             Return New Parameter() With {.Name = Name, .Type = Type, .Direction = Direction, .Size = Size, .Value = Value}
         End Function
-
-        Public Function Execute(Optional ByRef RecordsAffected As Object = Nothing, Optional ByVal Parameters As Object = Nothing, Optional ByVal Options As Integer = -1) As Recordset
-            Dim oConn As Connection = CType(ActiveConnection, Connection)
-            Dim oBatch As CJetBatch = oConn.File.Translate(CommandText, False, False)
-            Dim oRs As New Recordset()
-            If oBatch.IsSelect Then
-                oRs.OpenOn(oConn, CommandText, oBatch, Me.Parameters.Values(), LockTypeEnum.adLockReadOnly)
-            Else
-                RecordsAffected = oConn.File.Execute(oBatch, Nothing, Me.Parameters.Values())
-            End If
-            Return oRs
-        End Function
     End Class
 
     Public Class Recordset
         Private moRs As dao.Recordset
-        Private moConnection As Connection
-        Private mbOwnConnection As Boolean
 
-        Public ReadOnly Property State As Integer
-            Get
-                Return If(moRs Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
-            End Get
-        End Property
-
-        Friend ReadOnly Property Inner As dao.Recordset
+        Private ReadOnly Property Inner As dao.Recordset
             Get
                 If moRs Is Nothing Then Throw CJetError.Make(3704, "Operation is not allowed when the object is closed.")
                 Return moRs
             End Get
         End Property
 
-        ''' <summary>Source is a Command or an SQL text or table name; ActiveConnection a Connection or a connection string.</summary>
+        ''' <summary>Source is a Command (with '?' parameters) or an SQL text or table name on the Connection ActiveConnection.</summary>
         Public Sub Open(Optional ByVal Source As Object = Nothing, Optional ByVal ActiveConnection As Object = Nothing, Optional ByVal CursorType As CursorTypeEnum = CursorTypeEnum.adOpenUnspecified, Optional ByVal LockType As LockTypeEnum = LockTypeEnum.adLockUnspecified, Optional ByVal Options As Integer = -1)
             Dim sSql As String
             Dim oValues As List(Of Object) = Nothing
@@ -235,23 +158,16 @@ Namespace ADODB
                 sSql = oCmd.CommandText
                 oValues = oCmd.Parameters.Values()
             Else
+                oConn = CType(ActiveConnection, Connection)
                 sSql = CStr(Source)
-                If TypeOf ActiveConnection Is String Then
-                    oConn = New Connection()
-                    oConn.Open(CStr(ActiveConnection))
-                    mbOwnConnection = True
-                Else
-                    oConn = CType(ActiveConnection, Connection)
-                End If
             End If
-            If oConn.File.TableName(sSql.Trim("["c, "]"c)) IsNot Nothing Then sSql = "SELECT * FROM " & CJetSql.QuoteName(oConn.File.TableName(sSql.Trim("["c, "]"c)))
-            OpenOn(oConn, sSql, oConn.File.Translate(sSql, False, False), oValues, LockType)
-        End Sub
-
-        Friend Sub OpenOn(ByVal oConn As Connection, ByVal sSql As String, ByVal oBatch As CJetBatch, ByVal oValues As List(Of Object), ByVal nLock As LockTypeEnum)
-            moConnection = oConn
-            Dim bReadOnly As Boolean = nLock = LockTypeEnum.adLockReadOnly OrElse nLock = LockTypeEnum.adLockUnspecified
-            moRs = New dao.Recordset(oConn.moDb, sSql, dao.RecordsetTypeEnum.dbOpenDynaset, If(bReadOnly, dao.RecordsetOptionEnum.dbReadOnly, 0), oBatch, Nothing, oValues)
+            Dim oFile As CJetFile = oConn.Database.File
+            Dim sTable As String = oFile.TableName(sSql.Trim("["c, "]"c))
+            If sTable IsNot Nothing Then sSql = "SELECT * FROM " & CJetSql.QuoteName(sTable)
+            ' ADO's default lock is read-only
+            Dim bReadOnly As Boolean = LockType = LockTypeEnum.adLockReadOnly OrElse LockType = LockTypeEnum.adLockUnspecified
+            moRs = New dao.Recordset(oConn.Database, sSql, dao.RecordsetTypeEnum.dbOpenDynaset, If(bReadOnly, dao.RecordsetOptionEnum.dbReadOnly, 0),
+                                     oFile.Translate(sSql, False, False), Nothing, oValues)
         End Sub
 
         Public ReadOnly Property EOF As Boolean
@@ -266,41 +182,15 @@ Namespace ADODB
             End Get
         End Property
 
-        Public ReadOnly Property RecordCount As Integer
-            Get
-                Return Inner.RecordCount
-            End Get
-        End Property
-
         Public ReadOnly Property Fields As Fields
             Get
                 Return New Fields(Inner)
             End Get
         End Property
 
-        ''' <summary>ADO saves a pending change before it moves.</summary>
+        ''' <summary>ADO writes a pending change on Update, UpdateBatch, AddNew and Close.</summary>
         Private Sub SavePending()
             If Inner.EditMode <> 0 Then Inner.Update()
-        End Sub
-
-        Public Sub MoveNext()
-            SavePending()
-            Inner.MoveNext()
-        End Sub
-
-        Public Sub MovePrevious()
-            SavePending()
-            Inner.MovePrevious()
-        End Sub
-
-        Public Sub MoveFirst()
-            SavePending()
-            Inner.MoveFirst()
-        End Sub
-
-        Public Sub MoveLast()
-            SavePending()
-            Inner.MoveLast()
         End Sub
 
         Public Sub AddNew()
@@ -316,27 +206,15 @@ Namespace ADODB
             SavePending()
         End Sub
 
-        Public Sub CancelUpdate()
-            Inner.CancelUpdate()
-        End Sub
-
-        Public Sub Delete(Optional ByVal AffectRecords As AffectEnum = AffectEnum.adAffectCurrent)
-            Inner.Delete()
-            If Not Inner.EOF Then Inner.MoveNext()
-        End Sub
-
         Public Sub Close()
             If moRs Is Nothing Then Return
             SavePending()
             moRs.Close()
             moRs = Nothing
-            If mbOwnConnection Then moConnection.Close()
         End Sub
     End Class
 
     Public Class Fields
-        Implements IEnumerable
-
         Private ReadOnly moRs As dao.Recordset
 
         Friend Sub New(ByVal oRs As dao.Recordset)
@@ -348,61 +226,16 @@ Namespace ADODB
                 Return New Field(moRs, moRs.Fields(Index))
             End Get
         End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return moRs.Fields.Count
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Dim oList As New List(Of Field)
-            For i As Integer = 0 To moRs.Fields.Count - 1
-                oList.Add(Item(i))
-            Next
-            Return oList.GetEnumerator()
-        End Function
     End Class
 
     Public Class Field
         Private ReadOnly moRs As dao.Recordset
         Private ReadOnly moField As dao.Field
-        Private mnChunkOffset As Integer
 
         Friend Sub New(ByVal oRs As dao.Recordset, ByVal oField As dao.Field)
             moRs = oRs
             moField = oField
         End Sub
-
-        Public ReadOnly Property Name As String
-            Get
-                Return moField.Name
-            End Get
-        End Property
-
-        Public ReadOnly Property Type As DataTypeEnum
-            Get
-                Select Case moField.Type
-                    Case dao.DataTypeEnum.dbText : Return DataTypeEnum.adVarWChar
-                    Case dao.DataTypeEnum.dbMemo : Return DataTypeEnum.adLongVarWChar
-                    Case dao.DataTypeEnum.dbLongBinary : Return DataTypeEnum.adLongVarBinary
-                    Case dao.DataTypeEnum.dbBinary : Return DataTypeEnum.adVarBinary
-                End Select
-                Return CType(CInt(JetOleDb.modOleDbTypes.OleDbTypeOf(moField.Type)), DataTypeEnum)
-            End Get
-        End Property
-
-        Public ReadOnly Property DefinedSize As Integer
-            Get
-                Return moField.Size
-            End Get
-        End Property
-
-        Public ReadOnly Property ActualSize As Integer
-            Get
-                Return moField.FieldSize
-            End Get
-        End Property
 
         ''' <summary>Setting a value starts an edit of the current row, as in ADO.</summary>
         Public Property Value As Object
@@ -419,14 +252,6 @@ Namespace ADODB
             If moRs.EditMode = 0 Then moRs.Edit()
             moField.AppendChunk(Data)
         End Sub
-
-        ''' <summary>Reads the next Length bytes (or characters) of the value.</summary>
-        Public Function GetChunk(ByVal Length As Integer) As Object
-            Dim oChunk As Object = moField.GetChunk(mnChunkOffset, Length)
-            If TypeOf oChunk Is Byte() Then mnChunkOffset += CType(oChunk, Byte()).Length
-            If TypeOf oChunk Is String Then mnChunkOffset += CStr(oChunk).Length
-            Return oChunk
-        End Function
     End Class
 
 End Namespace

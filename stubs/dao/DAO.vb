@@ -1,6 +1,6 @@
-' Stand-in for Microsoft DAO 3.6 (namespace dao): DBEngine, Workspace, Database, Recordset, Field(s), TableDef(s),
+' Stand-in for Microsoft DAO 3.6 (namespace dao): DBEngine, Database, Recordset, Field(s), TableDef(s),
 ' QueryDef(s), Parameter(s), Index(es), Property(ies) and the DAO enums, as the program calls them.
-' Every Jet database file is one SQLite file, reached through JetEngine.CJetDatabase (shared with JetOleDb and ADODB).
+' Every Jet database file is one SQLite file, reached through JetEngine.CJetFile (shared with JetOleDb and ADODB).
 Option Strict Off
 Imports System.Collections.Generic
 
@@ -29,13 +29,6 @@ Namespace dao
         dbExecDirect = 2048
     End Enum
 
-    Public Enum LockTypeEnum
-        dbPessimistic = 2
-        dbOptimistic = 3
-        dbOptimisticValue = 1
-        dbOptimisticBatch = 5
-    End Enum
-
     Public Enum DataTypeEnum
         dbBoolean = 1
         dbByte = 2
@@ -61,6 +54,13 @@ Namespace dao
     End Enum
 
     Public Enum UpdateTypeEnum
+        dbUpdateBatch = 4
+        dbUpdateRegular = 1
+        dbUpdateCurrentRecord = 2
+    End Enum
+
+    ''' <summary>The name 024's modDBUpdates.3 gives the update type.</summary>
+    Public Enum RecordsetUpdateEnum
         dbUpdateBatch = 4
         dbUpdateRegular = 1
         dbUpdateCurrentRecord = 2
@@ -102,23 +102,9 @@ Namespace dao
         dbDescending = 1
     End Enum
 
-    Public Enum CommitTransOptionsEnum
-        dbForceOSFlush = 1
-    End Enum
-
     Public Enum IdleEnum
         dbFreeLocks = 1
         dbRefreshCache = 8
-    End Enum
-
-    Public Enum WorkspaceTypeEnum
-        dbUseODBC = 1
-        dbUseJet = 2
-    End Enum
-
-    Public Enum QueryDefTypeEnum
-        dbQSelect = 0
-        dbQAction = 240
     End Enum
 
 End Namespace

@@ -338,13 +338,6 @@ Namespace dao
             mnPos += 1
         End Sub
 
-        Public Sub MovePrevious()
-            LeaveEdit()
-            If BOF Then Throw CJetError.Make(3021, "No current record.")
-            mbDeleted = False
-            mnPos -= 1
-        End Sub
-
         Public Sub MoveFirst()
             LeaveEdit()
             If moRows.Count = 0 Then Throw CJetError.Make(3021, "No current record.")
@@ -359,24 +352,11 @@ Namespace dao
             mnPos = moRows.Count - 1
         End Sub
 
-        Public Sub Move(ByVal Rows As Integer, Optional ByVal StartBookmark As Object = Nothing)
-            LeaveEdit()
-            If Rows <> 0 Then CheckCurrent()
-            mbDeleted = False
-            mnPos = Math.Max(-1, Math.Min(moRows.Count, mnPos + Rows))
-        End Sub
-
         ' ---------- fields ----------
 
         Public ReadOnly Property Fields As Fields
             Get
                 Return moFields
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal Index As Object) As Field
-            Get
-                Return moFields(Index)
             End Get
         End Property
 
@@ -404,7 +384,7 @@ Namespace dao
             If mbReadOnly OrElse msTable Is Nothing Then Throw CJetError.Make(3027, "Cannot update. Database or object is read-only.")
         End Sub
 
-        Public ReadOnly Property EditMode As Integer
+        Friend ReadOnly Property EditMode As Integer
             Get
                 Return mnEdit
             End Get
@@ -482,10 +462,6 @@ Namespace dao
             Next
         End Sub
 
-        Public Sub CancelUpdate(Optional ByVal UpdateType As Integer = 1)
-            mnEdit = 0
-        End Sub
-
         Public Sub Delete()
             CheckUpdatable()
             CheckCurrent()
@@ -541,18 +517,6 @@ Namespace dao
 
         Public Sub FindFirst(ByVal Criteria As String)
             Find(Criteria, 0, 1)
-        End Sub
-
-        Public Sub FindLast(ByVal Criteria As String)
-            Find(Criteria, moRows.Count - 1, -1)
-        End Sub
-
-        Public Sub FindNext(ByVal Criteria As String)
-            Find(Criteria, If(mbDeleted, mnPos, mnPos + 1), 1)
-        End Sub
-
-        Public Sub FindPrevious(ByVal Criteria As String)
-            Find(Criteria, mnPos - 1, -1)
         End Sub
 
         ''' <summary>The current index of a table-type recordset; setting it orders the rows by it.</summary>
@@ -854,15 +818,6 @@ Namespace dao
             End Set
         End Property
 
-        Public Property Attributes As Integer
-            Get
-                Return mnAttributes
-            End Get
-            Set(ByVal v As Integer)
-                mnAttributes = v
-            End Set
-        End Property
-
         ''' <summary>Bytes (long binary) or characters (memo, text) in the current value.</summary>
         Public ReadOnly Property FieldSize As Integer
             Get
@@ -1015,7 +970,6 @@ Namespace dao
         Private msConnect As String = ""
         Private msSourceTable As String = ""
         Private ReadOnly moNewFields As New List(Of Field)
-        Private ReadOnly moNewIndexes As New List(Of Index)
         Private moBoundFields As List(Of Field)
 
         Friend Sub New(ByVal oDb As _Database, ByVal sName As String, ByVal bBound As Boolean)
@@ -1107,7 +1061,7 @@ Namespace dao
         End Sub
 
         Private Function IndexList() As List(Of Index)
-            If Not mbBound Then Return moNewIndexes
+            If Not mbBound Then Return New List(Of Index)
             Dim oList As New List(Of Index)
             For Each aoIndex As Object() In Db.File.Indexes(msName)
                 oList.Add(New Index(CStr(aoIndex(0)), CBool(aoIndex(2)), CBool(aoIndex(3)), CType(aoIndex(4), List(Of String))))
@@ -1117,34 +1071,12 @@ Namespace dao
 
         Public ReadOnly Property Indexes As Indexes
             Get
-                Return New Indexes(AddressOf IndexList, AddressOf AppendIndex, AddressOf DeleteIndex)
+                Return New Indexes(AddressOf IndexList)
             End Get
         End Property
 
-        Private Sub AppendIndex(ByVal oIndex As Index)
-            If Not mbBound Then
-                moNewIndexes.Add(oIndex)
-                Return
-            End If
-            Dim oFile As CJetFile = Db.File
-            oFile.Execute(oFile.Translate(oIndex.Definition(msName), True, False), Nothing, Nothing)
-        End Sub
-
-        Private Sub DeleteIndex(ByVal sName As String)
-            If Not mbBound Then
-                moNewIndexes.Remove(FindItem(moNewIndexes, sName, Function(i) i.Name))
-                Return
-            End If
-            Dim oFile As CJetFile = Db.File
-            oFile.Execute(oFile.Translate("DROP INDEX " & CJetSql.QuoteName(sName) & " ON " & CJetSql.QuoteName(msName), True, False), Nothing, Nothing)
-        End Sub
-
         Public Function CreateField(Optional ByVal Name As Object = Nothing, Optional ByVal Type As Object = Nothing, Optional ByVal Size As Object = Nothing) As Field
             Return New Field(If(Name Is Nothing, "", CStr(Name)), OptInt(Type, DataTypeEnum.dbText), OptInt(Size, 0))
-        End Function
-
-        Public Function CreateIndex(Optional ByVal Name As Object = Nothing) As Index
-            Return New Index(If(Name Is Nothing, "", CStr(Name)), False, False, New List(Of String))
         End Function
 
         ''' <summary>Creates the table (or the link) in the file; from then on the TableDef is bound to it.</summary>
@@ -1162,9 +1094,6 @@ Namespace dao
                     oDefs.Add(oField.Definition())
                 Next
                 oFile.Execute(oFile.Translate("CREATE TABLE " & CJetSql.QuoteName(msName) & " (" & String.Join(", ", oDefs.ToArray()) & ")", True, False), Nothing, Nothing)
-                For Each oIndex As Index In moNewIndexes
-                    oFile.Execute(oFile.Translate(oIndex.Definition(msName), True, False), Nothing, Nothing)
-                Next
             End If
             mbBound = True
             For Each oField As Field In moNewFields
@@ -1376,6 +1305,13 @@ Namespace dao
                 moValues(msName) = If(mnType <> 0, CJetTypes.ToJet(v, mnType), v)
             End Set
         End Property
+
+        ''' <summary>Query parameters of Jet are input parameters (DAO's dbParamInput = 1).</summary>
+        Public ReadOnly Property Direction As Short
+            Get
+                Return 1
+            End Get
+        End Property
     End Class
 
     Public Class Parameters
@@ -1404,10 +1340,11 @@ Namespace dao
         End Function
     End Class
 
+    ''' <summary>An index of a table (read from the file; indexes are made and dropped through SQL).</summary>
     Public Class Index
-        Private msName As String
-        Private mbPrimary As Boolean
-        Private mbUnique As Boolean
+        Private ReadOnly msName As String
+        Private ReadOnly mbPrimary As Boolean
+        Private ReadOnly mbUnique As Boolean
         Private ReadOnly moColumns As List(Of String)
 
         Friend Sub New(ByVal sName As String, ByVal bPrimary As Boolean, ByVal bUnique As Boolean, ByVal oColumns As List(Of String))
@@ -1417,62 +1354,38 @@ Namespace dao
             moColumns = oColumns
         End Sub
 
-        Public Property Name As String
+        Public ReadOnly Property Name As String
             Get
                 Return msName
             End Get
-            Set(ByVal Value As String)
-                msName = Value
-            End Set
         End Property
 
-        Public Property Primary As Boolean
+        Public ReadOnly Property Primary As Boolean
             Get
                 Return mbPrimary
             End Get
-            Set(ByVal Value As Boolean)
-                mbPrimary = Value
-            End Set
         End Property
 
-        Public Property Unique As Boolean
+        Public ReadOnly Property Unique As Boolean
             Get
                 Return mbUnique OrElse mbPrimary
             End Get
-            Set(ByVal Value As Boolean)
-                mbUnique = Value
-            End Set
         End Property
 
         Public ReadOnly Property Fields As Fields
             Get
-                Return New Fields(Function() moColumns.Select(Function(s) New Field(s, DataTypeEnum.dbText, 0)).ToList(),
-                                  Sub(f) moColumns.Add(f.Name), Sub(s) moColumns.RemoveAll(Function(c) String.Equals(c, s, StringComparison.OrdinalIgnoreCase)))
+                Return New Fields(Function() moColumns.Select(Function(s) New Field(s, DataTypeEnum.dbText, 0)).ToList(), Nothing, Nothing)
             End Get
         End Property
-
-        Public Function CreateField(Optional ByVal Name As Object = Nothing, Optional ByVal Type As Object = Nothing, Optional ByVal Size As Object = Nothing) As Field
-            Return New Field(If(Name Is Nothing, "", CStr(Name)), OptInt(Type, DataTypeEnum.dbText), OptInt(Size, 0))
-        End Function
-
-        Friend Function Definition(ByVal sTable As String) As String
-            Dim oCols As List(Of String) = moColumns.Select(Function(s) CJetSql.QuoteName(s)).ToList()
-            Return "CREATE " & If(mbUnique AndAlso Not mbPrimary, "UNIQUE ", "") & "INDEX " & CJetSql.QuoteName(msName) & " ON " & CJetSql.QuoteName(sTable) &
-                   " (" & String.Join(", ", oCols.ToArray()) & ")" & If(mbPrimary, " WITH PRIMARY", "")
-        End Function
     End Class
 
     Public Class Indexes
         Implements IEnumerable
 
         Private ReadOnly mfnList As Func(Of List(Of Index))
-        Private ReadOnly mfnAppend As Action(Of Index)
-        Private ReadOnly mfnDelete As Action(Of String)
 
-        Friend Sub New(ByVal fnList As Func(Of List(Of Index)), ByVal fnAppend As Action(Of Index), ByVal fnDelete As Action(Of String))
+        Friend Sub New(ByVal fnList As Func(Of List(Of Index)))
             mfnList = fnList
-            mfnAppend = fnAppend
-            mfnDelete = fnDelete
         End Sub
 
         Default Public ReadOnly Property Item(ByVal Index As Object) As Index
@@ -1486,14 +1399,6 @@ Namespace dao
                 Return CShort(mfnList().Count)
             End Get
         End Property
-
-        Public Sub Append(ByVal [Object] As Object)
-            mfnAppend(CType([Object], Index))
-        End Sub
-
-        Public Sub Delete(ByVal Name As String)
-            mfnDelete(Name)
-        End Sub
 
         Public Sub Refresh()
         End Sub
@@ -1554,7 +1459,7 @@ Namespace dao
     Public Class Properties
         Implements IEnumerable
 
-        Private Shared ReadOnly masBuiltIn() As String = {"Name", "Type", "Size", "Attributes", "Required", "AllowZeroLength", "DefaultValue", "ValidationRule"}
+        Private Shared ReadOnly masBuiltIn() As String = {"Name", "Type", "Size", "Required", "AllowZeroLength", "DefaultValue", "ValidationRule"}
         Private ReadOnly moField As _Field
 
         Friend Sub New(ByVal oField As _Field)

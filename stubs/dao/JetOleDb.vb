@@ -1,6 +1,6 @@
 ' Stand-in for System.Data.OleDb with the Microsoft.Jet.OLEDB.4.0 provider (namespace JetOleDb): OleDbConnection,
 ' OleDbCommand, OleDbDataReader, OleDbDataAdapter, OleDbCommandBuilder, OleDbParameter(Collection), OleDbType,
-' OleDbTransaction, OleDbException, OleDbSchemaGuid, over the Jet engine stand-in (JetEngine.CJetFile), so that
+' OleDbTransaction, OleDbException, over the Jet engine stand-in (JetEngine.CJetFile), so that
 ' OLE DB code sees the same files as DAO code. Mono's own OleDb throws "not implemented" on Open; a caller
 ' switches by changing "Imports System.Data.OleDb" to "Imports JetOleDb" (or System.Data.OleDb.X to JetOleDb.X).
 Option Strict Off
@@ -136,13 +136,6 @@ Namespace JetOleDb
         End Property
     End Class
 
-    Public NotInheritable Class OleDbSchemaGuid
-        Public Shared ReadOnly Tables As New Guid("c8b52229-5cf3-11ce-ade5-00aa0044773d")
-        Public Shared ReadOnly Columns As New Guid("c8b52214-5cf3-11ce-ade5-00aa0044773d")
-        Public Shared ReadOnly Indexes As New Guid("c8b5221e-5cf3-11ce-ade5-00aa0044773d")
-        Public Shared ReadOnly Primary_Keys As New Guid("c8b5224c-5cf3-11ce-ade5-00aa0044773d")
-    End Class
-
     Public Class OleDbConnection
         Inherits DbConnection
 
@@ -173,12 +166,6 @@ Namespace JetOleDb
                 Dim oValue As Object = Nothing
                 If oBuilder.TryGetValue("Data Source", oValue) Then Return CStr(oValue)
                 Return ""
-            End Get
-        End Property
-
-        Public ReadOnly Property Provider As String
-            Get
-                Return "Microsoft.Jet.OLEDB.4.0"
             End Get
         End Property
 
@@ -225,6 +212,11 @@ Namespace JetOleDb
             OnStateChange(New StateChangeEventArgs(ConnectionState.Open, ConnectionState.Closed))
         End Sub
 
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            If disposing Then Close()
+            MyBase.Dispose(disposing)
+        End Sub
+
         Public Overrides Sub ChangeDatabase(ByVal databaseName As String)
             Throw New NotSupportedException("ChangeDatabase is not supported by Jet.")
         End Sub
@@ -251,54 +243,6 @@ Namespace JetOleDb
             Return CreateCommand()
         End Function
 
-        ''' <summary>The Tables and Columns rowsets (restrictions: catalog, schema, table name, table type or column name).</summary>
-        Public Function GetOleDbSchemaTable(ByVal schema As Guid, ByVal restrictions() As Object) As DataTable
-            Dim sTable As String = Nothing
-            If restrictions IsNot Nothing AndAlso restrictions.Length > 2 AndAlso restrictions(2) IsNot Nothing AndAlso Not TypeOf restrictions(2) Is DBNull Then sTable = CStr(restrictions(2))
-            Dim sFourth As String = Nothing
-            If restrictions IsNot Nothing AndAlso restrictions.Length > 3 AndAlso restrictions(3) IsNot Nothing AndAlso Not TypeOf restrictions(3) Is DBNull Then sFourth = CStr(restrictions(3))
-            Dim oFile As CJetFile = File
-            If schema = OleDbSchemaGuid.Tables Then
-                Dim oResult As New DataTable("Tables")
-                For Each sCol As String In New String() {"TABLE_CATALOG", "TABLE_SCHEMA", "TABLE_NAME", "TABLE_TYPE", "DESCRIPTION"}
-                    oResult.Columns.Add(sCol, GetType(String))
-                Next
-                For Each sName As String In oFile.TableNames()
-                    Dim sType As String = If(oFile.IsLink(sName), "LINK", "TABLE")
-                    If sTable IsNot Nothing AndAlso Not String.Equals(sName, sTable, StringComparison.OrdinalIgnoreCase) Then Continue For
-                    If sFourth IsNot Nothing AndAlso Not String.Equals(sType, sFourth, StringComparison.OrdinalIgnoreCase) Then Continue For
-                    oResult.Rows.Add(DBNull.Value, DBNull.Value, sName, sType, DBNull.Value)
-                Next
-                Return oResult
-            ElseIf schema = OleDbSchemaGuid.Columns Then
-                Dim oResult As New DataTable("Columns")
-                oResult.Columns.Add("TABLE_CATALOG", GetType(String))
-                oResult.Columns.Add("TABLE_SCHEMA", GetType(String))
-                oResult.Columns.Add("TABLE_NAME", GetType(String))
-                oResult.Columns.Add("COLUMN_NAME", GetType(String))
-                oResult.Columns.Add("ORDINAL_POSITION", GetType(Long))
-                oResult.Columns.Add("COLUMN_HASDEFAULT", GetType(Boolean))
-                oResult.Columns.Add("COLUMN_DEFAULT", GetType(String))
-                oResult.Columns.Add("IS_NULLABLE", GetType(Boolean))
-                oResult.Columns.Add("DATA_TYPE", GetType(Integer))
-                oResult.Columns.Add("CHARACTER_MAXIMUM_LENGTH", GetType(Long))
-                oResult.Columns.Add("DESCRIPTION", GetType(String))
-                For Each sName As String In oFile.TableNames()
-                    If sTable IsNot Nothing AndAlso Not String.Equals(sName, sTable, StringComparison.OrdinalIgnoreCase) Then Continue For
-                    Dim nOrdinal As Long = 0
-                    For Each aoCol As Object() In oFile.Columns(sName)
-                        nOrdinal += 1
-                        If sFourth IsNot Nothing AndAlso Not String.Equals(CStr(aoCol(0)), sFourth, StringComparison.OrdinalIgnoreCase) Then Continue For
-                        Dim nJet As Integer = CJetTypes.FromDeclared(CStr(aoCol(1)))
-                        oResult.Rows.Add(DBNull.Value, DBNull.Value, sName, CStr(aoCol(0)), nOrdinal, Not TypeOf aoCol(3) Is DBNull,
-                                         If(TypeOf aoCol(3) Is DBNull, DBNull.Value, aoCol(3)), Not CBool(aoCol(2)), CInt(OleDbTypeOf(nJet)),
-                                         If(CJetTypes.IsText(nJet), CLng(ColumnSizeOf(nJet, CStr(aoCol(1)))), CObj(DBNull.Value)), DBNull.Value)
-                    Next
-                Next
-                Return oResult
-            End If
-            Throw New NotSupportedException("Schema rowset " & schema.ToString() & " is not supported by this Jet stand-in.")
-        End Function
     End Class
 
     Public Class OleDbTransaction
@@ -828,9 +772,7 @@ Namespace JetOleDb
         End Function
 
         Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
-            Dim oValue As Object = CJetTypes.ToJet(CJetFile.SafeGetValue(moReader, ordinal), manTypes(ordinal))
-            If manTypes(ordinal) = 0 AndAlso TypeOf oValue Is Long Then Return oValue
-            Return oValue
+            Return CJetTypes.ToJet(CJetFile.SafeGetValue(moReader, ordinal), manTypes(ordinal))
         End Function
 
         Public Overrides Function GetValues(ByVal values() As Object) As Integer
@@ -1055,18 +997,6 @@ Namespace JetOleDb
                 MyBase.DataAdapter = v
             End Set
         End Property
-
-        Public Shadows Function GetInsertCommand() As OleDbCommand
-            Return CType(MyBase.GetInsertCommand(), OleDbCommand)
-        End Function
-
-        Public Shadows Function GetUpdateCommand() As OleDbCommand
-            Return CType(MyBase.GetUpdateCommand(), OleDbCommand)
-        End Function
-
-        Public Shadows Function GetDeleteCommand() As OleDbCommand
-            Return CType(MyBase.GetDeleteCommand(), OleDbCommand)
-        End Function
 
         Protected Overrides Sub ApplyParameterInfo(ByVal parameter As DbParameter, ByVal datarow As DataRow, ByVal statementType As StatementType, ByVal whereClause As Boolean)
             CType(parameter, OleDbParameter).OleDbType = CType(CInt(datarow("ProviderType")), OleDbType)

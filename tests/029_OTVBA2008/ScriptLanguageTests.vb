@@ -4,7 +4,7 @@ Imports System.Runtime.Remoting.Proxies
 Imports Xunit
 
 ''' <summary>
-''' The script language end to end: a script translated (SyraTo, with the editor's catalogue of
+''' The script language end to end: a script translated as CIDE does (SyraTo, with the editor's catalogue of
 ''' OTLanguage2008), compiled by CVBCompiler and run gives the indicator library's numbers; a
 ''' compile error names the script's line; CParserUtils' text rules.
 ''' </summary>
@@ -32,19 +32,6 @@ Public Class ScriptLanguageTests
 
     Private Delegate Function DelegateIndicator(ByVal afParam() As Single, ByVal bPlot As Boolean) As Single()
 
-    Private Shared Function ArgType(ByVal sPath As String, ByVal sName As String, ByVal nArgs As Integer, ByRef aoTypes() As Type, ByRef oReturn As Type) As Boolean
-        Dim aoForms() As Editor.CMethodSignature = Nothing
-        If Not Editor.TextEditorControl.GetSignatures(sName, aoForms) Then Return False
-        For Each oForm As Editor.CMethodSignature In aoForms
-            If oForm.ParamTypes.Length = nArgs Then
-                aoTypes = oForm.ParamTypes
-                oReturn = oForm.ReturnType
-                Return True
-            End If
-        Next
-        Return False
-    End Function
-
     Private Shared Function Compile(ByVal sModule As String, ByVal colLines As Hashtable, ByRef sErrors As String) As OTVBA2008.CVBCompiler
         Dim sFolder As String = Path.Combine(Path.GetTempPath(), "OTVBATest" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(sFolder)
@@ -61,21 +48,25 @@ Public Class ScriptLanguageTests
     <Fact>
     Public Sub ScriptIndicatorGivesTheLibraryNumbers()
         Editor.TextEditorControl.AddLanguageAssembly(GetType(OTLanguage2008._modMain).Assembly)
-        Dim oStatus As New SyraTo.CParseStatus
-        Dim colLines As SortedList = Nothing
-        Dim sModule As String = SyraTo.CParser.Parse("_modTest", "Test.txt", "#param ""Period"", 3" & vbCrLf & "Indicator = SMA(Close, Period) - 1", _
-            "0", "NumRec - 1", "Public Overloads Function Test(ByVal afParam() As Single, ByVal _bPlotFlag As Boolean) As Single()", "Test", _
-            "ByVal afParam() As Single", ", ByVal _bPlotFlag As Boolean", True, False, GetType(Single()), True, oStatus, colLines, _
-            AddressOf Editor.TextEditorControl.GetOtherName, AddressOf ArgType, Nothing, Nothing, Nothing, Nothing)
-        Assert.True(oStatus.bOK, oStatus.sErrorMsg)
+        ' The script as the IDE keeps it (VBA\Indicators\MyInd.txt), translated the way CIDE.ParseDLL does it.
+        Dim sFolder As String = Path.Combine(Path.GetTempPath(), "OTVBATest" & Guid.NewGuid().ToString("N"), "VBA", "Indicators")
+        Directory.CreateDirectory(sFolder)
+        Dim sPath As String = Path.Combine(sFolder, "MyInd.txt")
+        Dim sScript As String = "#Indicator" & vbCrLf & "#param ""Period"", 3" & vbCrLf & "If Close > 7 Then Return 0" & vbCrLf & "Return SMA(C, Period) - 1"
+        File.WriteAllText(sPath, sScript)
+        Dim oIDE As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(OTVBA2008.CIDE))
+        Dim aoArgs() As Object = {sScript, sPath, Nothing, Nothing, Nothing, Nothing, _
+            New OTVBA2008.CIDE.DelegateGetRealFuncName(AddressOf Editor.TextEditorControl.GetOtherName)}
+        Dim bParsed As Boolean = CBool(GetType(OTVBA2008.CIDE).GetMethod("ParseScriptSyraTo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oIDE, aoArgs))
+        Assert.True(bParsed, CStr(aoArgs(3)))
 
         Dim sErrors As String = ""
-        Dim oCompiler As OTVBA2008.CVBCompiler = Compile(sModule, Nothing, sErrors)
+        Dim oCompiler As OTVBA2008.CVBCompiler = Compile(CStr(aoArgs(2)), Nothing, sErrors)
         Assert.True(oCompiler.Compiled, sErrors)
 
         Dim afClose() As Single = {1, 2, 3, 4, 8, 6}
         OTLanguage2008._modMain.SymbolData = DirectCast(New CTestSymbol(afClose).GetTransparentProxy(), AlbeTix.IOTDP)
-        Dim delTest As DelegateIndicator = DirectCast(oCompiler.GetDelegateFromAssembly("_modTest", "Test", GetType(DelegateIndicator), _
+        Dim delTest As DelegateIndicator = DirectCast(oCompiler.GetDelegateFromAssembly("_modMyInd", "MyInd", GetType(DelegateIndicator), _
             {GetType(Single()), GetType(Boolean)}, GetType(Single())), DelegateIndicator)
         Dim afResult() As Single = delTest(New Single() {3}, False)
 
@@ -83,7 +74,7 @@ Public Class ScriptLanguageTests
         Assert.True(New OTIndi2008.CIndicatorLib().indSimpleMovAvg(0, afClose.Length, afClose, 3, afSMA))
         Assert.Equal(afClose.Length, afResult.Length)
         For nBar As Integer = 0 To afClose.Length - 1
-            Assert.Equal(afSMA(nBar) - 1, afResult(nBar), 4)
+            Assert.Equal(If(afClose(nBar) > 7, 0, afSMA(nBar) - 1), afResult(nBar), 4)
         Next
     End Sub
 

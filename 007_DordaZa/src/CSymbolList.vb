@@ -1,0 +1,730 @@
+Imports AlbeTix
+
+''' <summary>
+''' One OmniScan symbol list: a scan (criteria rules over start lists, compiled to SQLText on the
+''' Symbols table, whose result is kept in the Symbols column ListShortName), a static list of
+''' symbols, or a custom group. Held by a CSymbolListFolder and stored by CSymbolListManager in
+''' the Lists table.
+''' </summary>
+<ComClass(COS_SymbolListClassId, COS_SymbolListInterfaceId, COS_SymbolListEventID)> Public Class CSymbolList
+
+    Private msListID As String = ""
+    Private msListName As String = ""
+    Private msDescription As String = ""
+    Private msFolderID As String = ""
+    Private mnListType As enuListType = enuListType.enuCustomList
+    Private mbIsEditable As Boolean
+    Private mbIsViewable As Boolean = True
+    Private mbIsDeletable As Boolean
+    Private mbIsAnalyzed As Boolean
+    Private mbIsAlwaysAnalyzed As Boolean
+    Private mbIsQueryBased As Boolean
+    Private msBasedOn As String = ""
+    Private mnCount As Integer
+    Private mnPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodDaily
+    Private mnCompression As Short = 1
+    Private msSQLText As String = ""
+    Private msScript As String = ""
+    Private mdLastCalculated As Date = #1/1/1900#
+    Private mcolStaticSymbols As New Collection
+    Private mcolStartLists As New CSymbolListCollection
+    Private mcolCriteriaRules As New CCriteriaRuleCollection
+    Private mcolLists As New CSymbolListCollection
+    Private msParentListID As String = ""
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal sListName As String)
+        msListName = sListName
+        msDescription = sListName
+    End Sub
+
+    Public Sub New(ByVal sListName As String, ByVal sFolderID As String)
+        msListName = sListName
+        msDescription = sListName
+        msFolderID = sFolderID
+    End Sub
+
+#Region " Stored properties "
+
+    Public Property ListID() As String
+        Get
+            Return msListID
+        End Get
+        Set(ByVal Value As String)
+            msListID = Value
+        End Set
+    End Property
+
+    Public Property ListName() As String
+        Get
+            Return msListName
+        End Get
+        Set(ByVal Value As String)
+            msListName = Value
+        End Set
+    End Property
+
+    Public Property Description() As String
+        Get
+            Return msDescription
+        End Get
+        Set(ByVal Value As String)
+            msDescription = Value
+        End Set
+    End Property
+
+    Public Property FolderID() As String
+        Get
+            Return msFolderID
+        End Get
+        Set(ByVal Value As String)
+            msFolderID = Value
+        End Set
+    End Property
+
+    Public Property ListType() As enuListType
+        Get
+            Return mnListType
+        End Get
+        Set(ByVal Value As enuListType)
+            mnListType = Value
+        End Set
+    End Property
+
+    Public Property IsEditable() As Boolean
+        Get
+            Return mbIsEditable
+        End Get
+        Set(ByVal Value As Boolean)
+            mbIsEditable = Value
+        End Set
+    End Property
+
+    Public Property IsViewable() As Boolean
+        Get
+            Return mbIsViewable
+        End Get
+        Set(ByVal Value As Boolean)
+            mbIsViewable = Value
+        End Set
+    End Property
+
+    Public Property IsDeletable() As Boolean
+        Get
+            Return mbIsDeletable
+        End Get
+        Set(ByVal Value As Boolean)
+            mbIsDeletable = Value
+        End Set
+    End Property
+
+    Public Property IsAnalyzed() As Boolean
+        Get
+            Return mbIsAnalyzed
+        End Get
+        Set(ByVal Value As Boolean)
+            mbIsAnalyzed = Value
+        End Set
+    End Property
+
+    Public Property IsAlwaysAnalyzed() As Boolean
+        Get
+            Return mbIsAlwaysAnalyzed
+        End Get
+        Set(ByVal Value As Boolean)
+            mbIsAlwaysAnalyzed = Value
+        End Set
+    End Property
+
+    Public Property IsQueryBased() As Boolean
+        Get
+            Return mbIsQueryBased
+        End Get
+        Set(ByVal Value As Boolean)
+            mbIsQueryBased = Value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The IDs of the start lists, joined with "|".
+    ''' </summary>
+    Public Property BasedOn() As String
+        Get
+            Return msBasedOn
+        End Get
+        Set(ByVal Value As String)
+            msBasedOn = Value
+        End Set
+    End Property
+
+    Public Property Count() As Integer
+        Get
+            Return mnCount
+        End Get
+        Set(ByVal Value As Integer)
+            mnCount = Value
+        End Set
+    End Property
+
+    Public Property Periodicity() As enuPeriodicity
+        Get
+            Return mnPeriodicity
+        End Get
+        Set(ByVal Value As enuPeriodicity)
+            mnPeriodicity = Value
+        End Set
+    End Property
+
+    Public Property Compression() As Short
+        Get
+            Return mnCompression
+        End Get
+        Set(ByVal Value As Short)
+            mnCompression = Value
+        End Set
+    End Property
+
+    Public Property SQLText() As String
+        Get
+            Return msSQLText
+        End Get
+        Set(ByVal Value As String)
+            msSQLText = Value
+        End Set
+    End Property
+
+    Public Property Script() As String
+        Get
+            Return msScript
+        End Get
+        Set(ByVal Value As String)
+            msScript = Value
+        End Set
+    End Property
+
+    Public Property LastCalculated() As Date
+        Get
+            Return mdLastCalculated
+        End Get
+        Set(ByVal Value As Date)
+            mdLastCalculated = Value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The symbols of a static list, each keyed by itself.
+    ''' </summary>
+    Public ReadOnly Property StaticSymbols() As Collection
+        Get
+            Return mcolStaticSymbols
+        End Get
+    End Property
+
+    Public ReadOnly Property StartLists() As CSymbolListCollection
+        Get
+            Return mcolStartLists
+        End Get
+    End Property
+
+    Public ReadOnly Property CriteriaRules() As CCriteriaRuleCollection
+        Get
+            Return mcolCriteriaRules
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The lists built on this one (shown under it in the tree).
+    ''' </summary>
+    Public ReadOnly Property Lists() As CSymbolListCollection
+        Get
+            Return mcolLists
+        End Get
+    End Property
+
+    Public Property ParentListID() As String
+        Get
+            Return msParentListID
+        End Get
+        Set(ByVal Value As String)
+            msParentListID = Value
+        End Set
+    End Property
+
+#End Region
+
+#Region " Derived properties "
+
+    Public ReadOnly Property IsStatic() As Boolean
+        Get
+            Return mnListType = enuListType.enuStaticSymbolList
+        End Get
+    End Property
+
+    Public ReadOnly Property IsCustomGroup() As Boolean
+        Get
+            Return mnListType = enuListType.enuCustomGroup
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Lists computed by OmniScan (system and custom scans), which keep a column in Symbols.
+    ''' </summary>
+    Public ReadOnly Property IsOmniScan() As Boolean
+        Get
+            Return mnListType = enuListType.enuCustomList OrElse mnListType = enuListType.enuSystemList
+        End Get
+    End Property
+
+    Public ReadOnly Property IsUserList() As Boolean
+        Get
+            Return mnListType = enuListType.enuCustomList OrElse mnListType = enuListType.enuStaticSymbolList
+        End Get
+    End Property
+
+    Public ReadOnly Property IsClonable() As Boolean
+        Get
+            Return Not IsCustomGroup
+        End Get
+    End Property
+
+    Public ReadOnly Property IsAnalyzable() As Boolean
+        Get
+            Return Not IsCustomGroup
+        End Get
+    End Property
+
+    Public ReadOnly Property HasChildren() As Boolean
+        Get
+            Return mcolStartLists.Count > 0
+        End Get
+    End Property
+
+    Public ReadOnly Property IsAnyChildAnalyzed() As Boolean
+        Get
+            For Each oList As CSymbolList In mcolStartLists
+                If oList.IsAnalyzed OrElse oList.IsAnyChildAnalyzed Then Return True
+            Next
+            Return False
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The list's column in the Symbols table.
+    ''' </summary>
+    Public ReadOnly Property ListShortName() As String
+        Get
+            Return "L" & msListID
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The list name made safe as a file name (export/import).
+    ''' </summary>
+    Public ReadOnly Property ListFileName() As String
+        Get
+            Return ListFileName(msListName)
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property ListFileName(ByVal sListName As String) As String
+        Get
+            Dim sFile As String = sListName
+            For Each cInvalid As Char In IO.Path.GetInvalidFileNameChars()
+                sFile = sFile.Replace(cInvalid, "_"c)
+            Next
+            Return sFile
+        End Get
+    End Property
+
+    Public ReadOnly Property CountText() As String
+        Get
+            Return Format(mnCount, "#,##0")
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The filter that selects the list's symbols once analyzed; empty while it is not.
+    ''' </summary>
+    Public ReadOnly Property SQLTextActive() As String
+        Get
+            If mbIsAnalyzed OrElse mbIsAlwaysAnalyzed Then Return msSQLText
+            Return ""
+        End Get
+    End Property
+
+    Public ReadOnly Property LastCriteriaRule() As CCriteriaRule
+        Get
+            If mcolCriteriaRules.Count = 0 Then Return Nothing
+            Return CType(mcolCriteriaRules.Item(mcolCriteriaRules.Count - 1), CCriteriaRule)
+        End Get
+    End Property
+
+#End Region
+
+#Region " Methods "
+
+    ''' <summary>
+    ''' The flags a new list of the type starts with: user lists are editable, viewable and
+    ''' deletable and not analyzed; scans are query based.
+    ''' </summary>
+    Public Sub SetDefaultProperties(ByVal nListType As enuListType)
+        mnListType = nListType
+        mbIsEditable = True
+        mbIsViewable = True
+        mbIsDeletable = True
+        mbIsAnalyzed = False
+        mbIsAlwaysAnalyzed = False
+        mbIsQueryBased = (nListType = enuListType.enuCustomList)
+        If nListType = enuListType.enuCustomList Then
+            ' A scan's result is its column in Symbols.
+            msSQLText = String.Format("[{0}] <> 0", ListShortName)
+        Else
+            ' Static lists and groups tag their members in the profile's FocusList.StaticLists.
+            msSQLText = "[FocusList].[StaticLists] LIKE '*|" & Replace(msListID, "'", "''") & "|*'"
+        End If
+    End Sub
+
+    Public Sub AddStartList(ByVal oStartList As CSymbolList)
+        If Not mcolStartLists.Contains(oStartList) Then mcolStartLists.AddList(oStartList)
+        msBasedOn = JoinStartListIDs()
+    End Sub
+
+    ''' <summary>
+    ''' False when oStartList is not a start list of this list.
+    ''' </summary>
+    Public Function DeleteStartList(ByVal oStartList As CSymbolList) As Boolean
+        If Not mcolStartLists.Contains(oStartList) Then Return False
+        mcolStartLists.Remove(oStartList)
+        msBasedOn = JoinStartListIDs()
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Adds this list's child lists (and theirs) that pass the filters, as the manager's GetLists
+    ''' does for the folders.
+    ''' </summary>
+    Public Sub GetLists(ByVal oSymbolLists As CSymbolListCollection, ByVal bAnalyzedOnly As Boolean, ByVal sBasedOn As String)
+        For Each oList As CSymbolList In mcolLists
+            If bAnalyzedOnly = False OrElse oList.IsAnalyzed Then
+                If sBasedOn = "" OrElse String.Compare(oList.BasedOn, sBasedOn, True) = 0 Then oSymbolLists.AddList(oList)
+            End If
+            oList.GetLists(oSymbolLists, bAnalyzedOnly, sBasedOn)
+        Next
+    End Sub
+
+    Public Function FindListByID(ByVal sListID As String) As CSymbolList
+        For Each oList As CSymbolList In mcolLists
+            If oList.ListID = sListID Then Return oList
+            Dim oChild As CSymbolList = oList.FindListByID(sListID)
+            If oChild IsNot Nothing Then Return oChild
+        Next
+        Return Nothing
+    End Function
+
+    Public Function FindListByIDForImport(ByVal sListID As String, ByVal sListName As String) As CSymbolList
+        For Each oList As CSymbolList In mcolLists
+            If oList.ListID = sListID AndAlso oList.ListName = sListName Then Return oList
+            Dim oChild As CSymbolList = oList.FindListByIDForImport(sListID, sListName)
+            If oChild IsNot Nothing Then Return oChild
+        Next
+        Return Nothing
+    End Function
+
+    Public Function FindListByName(ByVal sListName As String) As CSymbolList
+        For Each oList As CSymbolList In mcolLists
+            If oList.ListName = sListName Then Return oList
+            Dim oChild As CSymbolList = oList.FindListByName(sListName)
+            If oChild IsNot Nothing Then Return oChild
+        Next
+        Return Nothing
+    End Function
+
+    Private Function JoinStartListIDs() As String
+        Dim asIDs As New List(Of String)
+        For Each oList As CSymbolList In mcolStartLists
+            asIDs.Add(oList.ListID)
+        Next
+        Return String.Join("|", asIDs.ToArray())
+    End Function
+
+    ''' <summary>
+    ''' Copies the list into oDest; with bAnalyzedOnly only the analyzed start lists go along.
+    ''' </summary>
+    Public Sub CopyTo(ByVal oDest As CSymbolList, ByVal bAnalyzedOnly As Boolean)
+        oDest.ListID = msListID
+        oDest.ListName = msListName
+        oDest.Description = msDescription
+        oDest.FolderID = msFolderID
+        oDest.ListType = mnListType
+        oDest.IsEditable = mbIsEditable
+        oDest.IsViewable = mbIsViewable
+        oDest.IsDeletable = mbIsDeletable
+        oDest.IsAnalyzed = mbIsAnalyzed
+        oDest.IsAlwaysAnalyzed = mbIsAlwaysAnalyzed
+        oDest.IsQueryBased = mbIsQueryBased
+        oDest.BasedOn = msBasedOn
+        oDest.Count = mnCount
+        oDest.Periodicity = mnPeriodicity
+        oDest.Compression = mnCompression
+        oDest.SQLText = msSQLText
+        oDest.Script = msScript
+        oDest.LastCalculated = mdLastCalculated
+        For Each sSymbol As String In mcolStaticSymbols
+            oDest.StaticSymbols.Add(sSymbol, sSymbol)
+        Next
+        For Each oList As CSymbolList In mcolStartLists
+            If Not bAnalyzedOnly OrElse oList.IsAnalyzed Then oDest.StartLists.AddList(oList)
+        Next
+        For Each oRule As CCriteriaRule In mcolCriteriaRules
+            oDest.CriteriaRules.Add(oRule)
+        Next
+        oDest.ParentListID = msParentListID
+        For Each oList As CSymbolList In mcolLists
+            If Not bAnalyzedOnly OrElse oList.IsAnalyzed Then
+                Dim oCopy As New CSymbolList(oList.ListName, oList.FolderID)
+                oList.CopyTo(oCopy, bAnalyzedOnly)
+                oDest.Lists.AddList(oCopy)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' True when a criteria rule of the list uses one of the fields (by short name).
+    ''' </summary>
+    Public Function ContainsAnyField(ByVal colFields As System.Collections.Specialized.StringCollection) As Boolean
+        For Each oRule As CCriteriaRule In mcolCriteriaRules
+            For Each sField As String In colFields
+                If String.Compare(oRule.FieldShortName, sField, True) = 0 OrElse _
+                   oRule.SQLText.IndexOf("[" & sField & "]", StringComparison.OrdinalIgnoreCase) >= 0 Then Return True
+            Next
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Compiles the criteria rules into the list's SQL filter and technical script.
+    ''' </summary>
+    Public Function Compile(ByRef sErrors As String, ByRef nCurrentRuleIndex As Integer, ByRef bCurrentRuleFailed As Boolean) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    ''' <summary>
+    ''' Runs the compiled scan over the start lists and stores the result.
+    ''' </summary>
+    Public Sub Evaluate()
+        Throw New NotImplementedException()
+    End Sub
+
+    Public Function GetSymbols(ByRef atSymbols() As TypeSymbol, ByRef nNumSymbols As Integer) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+#End Region
+
+End Class
+
+''' <summary>
+''' The lists of a folder (or the start lists of a list), in order.
+''' </summary>
+<ComClass(COS_SymbolListCollClassId, COS_SymbolListCollInterfaceId, COS_SymbolListCollEventID)> Public Class CSymbolListCollection
+    Inherits System.Collections.CollectionBase
+
+    Public Function AddList(ByVal oList As CSymbolList) As CSymbolList
+        List.Add(oList)
+        Return oList
+    End Function
+
+    Public Sub Remove(ByVal oList As CSymbolList)
+        If List.Contains(oList) Then List.Remove(oList)
+    End Sub
+
+    Public Function Contains(ByVal oList As CSymbolList) As Boolean
+        Return List.Contains(oList)
+    End Function
+
+    Default Public ReadOnly Property Item(ByVal nIndex As Integer) As CSymbolList
+        Get
+            Return CType(List.Item(nIndex), CSymbolList)
+        End Get
+    End Property
+
+    Public Function ToArray() As CSymbolList()
+        Dim aoLists(List.Count - 1) As CSymbolList
+        List.CopyTo(aoLists, 0)
+        Return aoLists
+    End Function
+
+End Class
+
+''' <summary>
+''' A folder of symbol lists. Its kind follows from its ID: the My Symbols folder, the custom
+''' groups folder, the system (OmniScan) folders with negative IDs, and user folders.
+''' </summary>
+<ComClass(COS_SymbolListFolderClassId, COS_SymbolListFolderInterfaceId, COS_SymbolListFolderEventID)> Public Class CSymbolListFolder
+
+    Private msFolderID As String = ""
+    Private msFolderName As String = ""
+    Private mbIsEditable As Boolean = True
+    Private mbIsViewable As Boolean = True
+    Private mbIsDeletable As Boolean = True
+    Private mbIsAlwaysAnalyzed As Boolean
+    Private mcolLists As New CSymbolListCollection
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal sFolderName As String)
+        msFolderName = sFolderName
+    End Sub
+
+    Public Property FolderID() As String
+        Get
+            Return msFolderID
+        End Get
+        Set(ByVal Value As String)
+            msFolderID = Value
+        End Set
+    End Property
+
+    Public Property FolderName() As String
+        Get
+            Return msFolderName
+        End Get
+        Set(ByVal Value As String)
+            msFolderName = Value
+        End Set
+    End Property
+
+    Public Property IsEditable() As Boolean
+        Get
+            Return mbIsEditable
+        End Get
+        Set(ByVal Value As Boolean)
+            mbIsEditable = Value
+        End Set
+    End Property
+
+    Public Property IsViewable() As Boolean
+        Get
+            Return mbIsViewable
+        End Get
+        Set(ByVal Value As Boolean)
+            mbIsViewable = Value
+        End Set
+    End Property
+
+    Public Property IsDeletable() As Boolean
+        Get
+            Return mbIsDeletable
+        End Get
+        Set(ByVal Value As Boolean)
+            mbIsDeletable = Value
+        End Set
+    End Property
+
+    Public Property IsAlwaysAnalyzed() As Boolean
+        Get
+            Return mbIsAlwaysAnalyzed
+        End Get
+        Set(ByVal Value As Boolean)
+            mbIsAlwaysAnalyzed = Value
+        End Set
+    End Property
+
+    Public ReadOnly Property Lists() As CSymbolListCollection
+        Get
+            Return mcolLists
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A folder counts as analyzed when any of its lists is.
+    ''' </summary>
+    Public ReadOnly Property IsAnalyzed() As Boolean
+        Get
+            For Each oList As CSymbolList In mcolLists
+                If oList.IsAnalyzed Then Return True
+            Next
+            Return mbIsAlwaysAnalyzed
+        End Get
+    End Property
+
+    Public ReadOnly Property IsStaticFolder() As Boolean
+        Get
+            Return msFolderID = CSymbolListManager.MYSYMBOLS_FOLDER_ID
+        End Get
+    End Property
+
+    Public ReadOnly Property IsCustomGroupFolder() As Boolean
+        Get
+            Return msFolderID = CSymbolListManager.MYGROUPS_FOLDER_ID
+        End Get
+    End Property
+
+    Public ReadOnly Property IsOmniScanFolder() As Boolean
+        Get
+            Return Not IsStaticFolder AndAlso Not IsCustomGroupFolder
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' User folders have positive numeric IDs; system folders negative ones.
+    ''' </summary>
+    Public ReadOnly Property IsUserFolder() As Boolean
+        Get
+            Dim nID As Integer
+            Return IsOmniScanFolder AndAlso Integer.TryParse(msFolderID, nID) AndAlso nID > 0
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' 0 for the same folder (by ID), else the order of the folder names.
+    ''' </summary>
+    Public Function CompareTo(ByVal oFolder As CSymbolListFolder) As Integer
+        If oFolder Is Nothing Then Return 1
+        If msFolderID = oFolder.FolderID Then Return 0
+        Return String.Compare(msFolderName, oFolder.FolderName, True)
+    End Function
+
+    ''' <summary>
+    ''' Copies the folder and its lists (only analyzed ones with bAnalyzedOnly) into oDest.
+    ''' </summary>
+    Public Sub CopyTo(ByVal oDest As CSymbolListFolder, ByVal bAnalyzedOnly As Boolean)
+        oDest.FolderID = msFolderID
+        oDest.FolderName = msFolderName
+        oDest.IsEditable = mbIsEditable
+        oDest.IsViewable = mbIsViewable
+        oDest.IsDeletable = mbIsDeletable
+        oDest.IsAlwaysAnalyzed = mbIsAlwaysAnalyzed
+        For Each oList As CSymbolList In mcolLists
+            If Not bAnalyzedOnly OrElse oList.IsAnalyzed Then
+                Dim oCopy As New CSymbolList(oList.ListName, oList.FolderID)
+                oList.CopyTo(oCopy, bAnalyzedOnly)
+                oDest.Lists.AddList(oCopy)
+            End If
+        Next
+    End Sub
+
+End Class
+
+<ComClass(COS_SymbolListFolderCollClassId, COS_SymbolListFolderCollInterfaceId, COS_SymbolListFolderCollEventID)> Public Class CSymbolListFolderCollection
+    Inherits System.Collections.CollectionBase
+
+    Public Function AddFolder(ByVal oFolder As CSymbolListFolder) As CSymbolListFolder
+        List.Add(oFolder)
+        Return oFolder
+    End Function
+
+    Public Sub Remove(ByVal oFolder As CSymbolListFolder)
+        If List.Contains(oFolder) Then List.Remove(oFolder)
+    End Sub
+
+    Default Public ReadOnly Property Item(ByVal nIndex As Integer) As CSymbolListFolder
+        Get
+            Return CType(List.Item(nIndex), CSymbolListFolder)
+        End Get
+    End Property
+
+End Class
