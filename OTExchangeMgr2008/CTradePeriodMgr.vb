@@ -32,6 +32,31 @@ Public Class CTradePeriodMgr
         Return oExchange
     End Function
 
+    Friend ReadOnly Property Exchanges() As IEnumerable(Of CExchangeInfo)
+        Get
+            Return mcolExchanges.Values.ToList
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Takes the settings window's exchanges and defaults. Exchanges already known are changed in
+    ''' place, so the trade periods handed out before follow the new hours and holidays.
+    ''' </summary>
+    Friend Sub SetExchanges(ByVal colExchanges As IEnumerable(Of CExchangeInfo), ByVal sDefaultCountry As String, ByVal sDefaultExchange As String)
+        For Each oEdited As CExchangeInfo In colExchanges
+            Dim oExchange As CExchangeInfo = GetExchange(oEdited.Country, oEdited.Exchange)
+            oExchange.OpenMinute = oEdited.OpenMinute
+            oExchange.CloseMinute = oEdited.CloseMinute
+            oExchange.TickSize = oEdited.TickSize
+            oExchange.Zone = oEdited.Zone
+            oExchange.Holidays.Clear()
+            oExchange.Holidays.UnionWith(oEdited.Holidays)
+        Next
+        msDefaultCountry = sDefaultCountry
+        msDefaultExchange = sDefaultExchange
+        mcolDefaultTPs.Clear()
+    End Sub
+
     Default Public ReadOnly Property Item(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC Implements ITradePeriodMgr.Item
         Get
             Return DefaultTP(nPeriodicity, nCompression)
@@ -87,12 +112,16 @@ Public Class CTradePeriodMgr
 
     ''' <summary>Edit > Exchange info: the exchange settings window.</summary>
     Public Sub DoExchangeSettings(ByVal bFirstTime As Boolean) Implements ITradePeriodMgr.DoExchangeSettings
-        Throw New NotImplementedException()
+        Using oForm As New frmExchangeSettings(Me, False)
+            oForm.ShowDialog()
+        End Using
     End Sub
 
-    ''' <summary>Edit > Holiday info: the holiday settings window.</summary>
+    ''' <summary>Edit > Holiday info: the holidays of each exchange.</summary>
     Public Sub DoHolidaySettings() Implements ITradePeriodMgr.DoHolidaySettings
-        Throw New NotImplementedException()
+        Using oForm As New frmExchangeSettings(Me, True)
+            oForm.ShowDialog()
+        End Using
     End Sub
 
 End Class

@@ -185,6 +185,7 @@ Namespace dao
         Private moBuffer() As Object
         Private mabChanged() As Boolean
         Private mbNoMatch As Boolean
+        Private mnChanges As Long ' the file's change count when the rows were read
         Private msIndex As String
         Private moFields As Fields
         Private mbClosed As Boolean
@@ -248,6 +249,7 @@ Namespace dao
                 Next
             End If
             Dim bFirst As Boolean = moCols.Count = 0
+            mnChanges = oFile.Changes()
             moRows = New List(Of Object())
             moIds = New List(Of Long)
             Using oReader As Mono.Data.Sqlite.SqliteDataReader = oFile.OpenReader(moBatch, moNamed, moPositional, sSql)
@@ -611,6 +613,8 @@ Namespace dao
                         Optional ByVal Key13 As Object = Nothing)
             If mnType <> RecordsetTypeEnum.dbOpenTable Then Throw CJetError.Make(3251, "Operation is not supported for this type of object.")
             If msIndex Is Nothing Then Throw CJetError.Make(3019, "Operation invalid without a current index.")
+            ' a table-type recordset sees what other statements changed since it read its rows
+            If File.Changes() <> mnChanges Then Load()
             mnEdit = 0
             Dim oCols As List(Of Integer) = IndexColumns()
             Dim aoKeys As New List(Of Object)

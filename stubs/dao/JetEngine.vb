@@ -208,6 +208,11 @@ Namespace JetEngine
             End Using
         End Function
 
+        ' rows changed on this file's connection so far
+        Public Function Changes() As Long
+            Return Convert.ToInt64(ExecuteScalarRaw("SELECT total_changes()"))
+        End Function
+
         Public Function QueryRaw(ByVal sSql As String, ParamArray aoValues() As Object) As List(Of Object())
             Dim oRows As New List(Of Object())
             Using oCmd As SqliteCommand = NewCommand(sSql)

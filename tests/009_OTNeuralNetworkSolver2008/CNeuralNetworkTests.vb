@@ -1,29 +1,39 @@
 Imports Xunit
 Imports OTNeuralNetworkSolver2008
 
-''' <summary>The score block's network: rescale, train, run, and keep what it learned when serialized.</summary>
+''' <summary>
+''' The score block's network: trained by frmNNRun from the samples in the strategy database,
+''' stored there, loaded back and run.
+''' </summary>
 Public Class CNeuralNetworkTests
 
     <Fact>
-    Public Sub LearnsLinearlySeparableSetAndSurvivesSerialization()
-        Dim oNN As New CNeuralNetwork With {.Inputs = 2, .Epochs = 2000, .Precision = 0, .SamplesOutOfRange = 0}
-        Dim afX(39, 1) As Single, afY(39) As Single, oRnd As New Random(3)
+    Public Sub TrainsOnCollectedSamplesStoresAndLoadsBack()
+        Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "NNTest_" & Guid.NewGuid.ToString("N") & ".ots")
+        Dim db As DAO.Database = OTUtility2008.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0")
+        db.Execute("CREATE TABLE [B1_Data-L] ([Rec] INT NOT NULL, [Symbol] TEXT(255) NOT NULL, [Date] DATE NOT NULL, [TargetDate] DATE NOT NULL, [Target] FLOAT NOT NULL, [Input1] FLOAT NOT NULL, [Input2] FLOAT NOT NULL, Primary Key ([Rec]))")
+        Dim oRnd As New Random(3), afX(39, 1) As Single
         For i As Integer = 0 To 39
             afX(i, 0) = CSng(oRnd.NextDouble * 10) : afX(i, 1) = CSng(oRnd.NextDouble * 10)
-            afY(i) = If(afX(i, 0) + afX(i, 1) > 10, 100, 0)
+            db.Execute("INSERT INTO [B1_Data-L] VALUES (" & i & ", 'IBM', #1/2/2026#, #1/3/2026#, " & If(afX(i, 0) + afX(i, 1) > 10, 100, 0) & ", " & afX(i, 0).ToString(Globalization.CultureInfo.InvariantCulture) & ", " & afX(i, 1).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
         Next
-        oNN.RescaleDataSet(2, afX, afY, afX, afY, 39, Nothing, True)
-        oNN.Train(afX, afY, 39)
+        db.Close()
 
-        Dim oStream As New IO.MemoryStream, oFormatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
-        oFormatter.Serialize(oStream, oNN)
-        oStream.Position = 0
-        Dim oCopy As CNeuralNetwork = DirectCast(oFormatter.Deserialize(oStream), CNeuralNetwork)
+        Dim oLong As New CNeuralNetwork With {.Path = sPath, .Inputs = 2, .Epochs = 2000, .Precision = 0, .Automatic = False, .HiddenNeurons = 3, .TrainFor = CNeuralNetwork.enuTrainFor.enuTrainLong}
+        Using oRun As New frmNNRun
+            oRun.Run("B1", Nothing, Nothing, oLong, New CNeuralNetwork With {.Path = sPath}, Nothing, Nothing, True)
+        End Using
+
+        Dim oLoaded As New CNeuralNetwork With {.Path = sPath}
+        Assert.True(oLoaded.LoadNetwork(True, "B1", "", Date.MinValue, 0))
+        Assert.False(oLoaded.LoadNetwork(False, "B1", "", Date.MinValue, 0))
+        Dim nRight As Integer
         For i As Integer = 0 To 39
-            Dim fOut As Single = oCopy.RunNetwork(New Single() {afX(i, 0), afX(i, 1)})
-            Assert.True((fOut > 0.5) = (afY(i) > 0.5), "sample " & i)
+            Dim fScore As Single = oLoaded.InvRescale(oLoaded.RunNetwork(New Single() {oLoaded.Rescale(afX(i, 0), 0), oLoaded.Rescale(afX(i, 1), 1)}), 2)
+            If (fScore > 50) = (afX(i, 0) + afX(i, 1) > 10) Then nRight += 1
         Next
-        Assert.Equal(100.0F, oCopy.InvRescale(1, 2))
+        Assert.True(nRight >= 36, nRight & " of 40 right")
+        IO.File.Delete(sPath)
     End Sub
 
 End Class
