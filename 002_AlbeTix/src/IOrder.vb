@@ -38,6 +38,8 @@ Public Interface IOrder
     OrderActionBuy = enuBuy
     Sell = enuSell
     Sell_Short = enuSellShort
+    SellShort = enuSellShort
+    Unknown = enuNoAction
     [Short] = enuSellShort
     Undefined = 48
     ctBuy = enuBuy

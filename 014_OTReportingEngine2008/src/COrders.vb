@@ -160,6 +160,8 @@ Public Class COrders
         Try
 
             If goDBResults Is Nothing Or goGlobals.gdbProfile Is Nothing Then InitializeDB = False : Exit Function
+            If moSymbolMgr Is Nothing Then moSymbolMgr = New CResultSymbolMgr(goDBResults)
+            If moConditionMgr Is Nothing Then moConditionMgr = New CConditionManager(goDBResults)
             ' An empty or missing strategy name maps to one shared table.
             If sStrategyName Is Nothing OrElse sStrategyName.Length = 0 Then sStrategyName = "All Strategies"
 
@@ -679,6 +681,7 @@ Public Class COrders
                             End With
                         End If
                     Next
+                    oSW.Close()
                 End If
             End If
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
@@ -3344,6 +3347,30 @@ Public Class COrders
                 Next
             End If
 
+        End Sub
+
+        ''' <summary>
+        ''' Writes what FromBinary reads, in the same order.
+        ''' </summary>
+        Friend Sub ToBinary(ByVal oBin As BinaryWriter, ByVal oConditionMgr As CConditionManager)
+            tBTStats.ToBinaryBTOnly(oBin)
+            oBin.Write(sSymbol)
+            oBin.Write(sCountry)
+            oBin.Write(sExchange)
+            oBin.Write(CShort(nSymbolType))
+            oBin.Write(CShort(nCurrencyIndicator))
+            oBin.Write(dPriceFactor)
+            oBin.Write(nBTLength)
+            oBin.Write(nFTLength)
+            oBin.Write(nNumBarsPerYear)
+            If aoOrders Is Nothing Then
+                oBin.Write(0I)
+            Else
+                oBin.Write(aoOrders.Length)
+                For Each oRecord As COrderRecord In aoOrders
+                    oRecord.ToBinary(oBin, oConditionMgr)
+                Next
+            End If
         End Sub
 
         ''' <summary>

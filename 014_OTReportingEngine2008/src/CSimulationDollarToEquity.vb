@@ -90,4 +90,11 @@ Public Class CSimulationDollarToEquity
             End Try
 		End Get
 	End Property
+	''' <summary>The method's parameter values (kept by the base).</summary>
+	Private ReadOnly Property mafParamValue(ByVal nIndex As Integer) As Single
+		Get
+			Return ParameterValue(nIndex)
+		End Get
+	End Property
+	
 End Class

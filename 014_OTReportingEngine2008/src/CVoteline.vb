@@ -21,6 +21,41 @@ Public Class CVoteline
 
     Private msDBPath As String
 
+    Private Const VOTELINE_TABLE As String = "Voteline"
+
+    ''' <summary>
+    ''' The report reads voterept.mdb beside the program; an empty one is made on first use.
+    ''' </summary>
+    Public Sub New()
+        msDBPath = OTUtility2008.modAppUtils.AppPath & "\" & REPORT_SYMBOL_VOTELINE_DB
+        If Not OTUtility2008.modAppUtils.FileExists(msDBPath) Then
+            Dim oDB As dao.Database = goDBEngine.CreateDatabase(msDBPath, ";LANGID=0x0409;CP=1252;COUNTRY=0")
+            oDB.Execute("CREATE TABLE [" & VOTELINE_TABLE & "] ([Symbol] TEXT(50), [Strategy] TEXT(50), [Date] DATETIME, [VoteLine] DOUBLE, [Signal] TEXT(20))")
+            oDB.Close()
+        End If
+    End Sub
+
+    ''' <summary>The vote lines stored in the report database, as the report's data.</summary>
+    Private Function LoadVotelineData() As DataTable
+        Dim oTable As New DataTable(VOTELINE_TABLE)
+        Dim oDB As dao.Database = goDBEngine.OpenDatabase(msDBPath)
+        Dim oRS As dao.Recordset = oDB.OpenRecordset(VOTELINE_TABLE, dao.RecordsetTypeEnum.dbOpenSnapshot)
+        For Each oField As dao.Field In oRS.Fields
+            oTable.Columns.Add(oField.Name)
+        Next
+        While Not oRS.EOF
+            Dim oRow As DataRow = oTable.NewRow
+            For Each oField As dao.Field In oRS.Fields
+                oRow(oField.Name) = oField.Value
+            Next
+            oTable.Rows.Add(oRow)
+            oRS.MoveNext()
+        End While
+        oRS.Close()
+        oDB.Close()
+        Return oTable
+    End Function
+
 
     ''' <summary>
     ''' Returns False for any report type other than the two voteline types. If the filter passes an
@@ -61,9 +96,11 @@ Public Class CVoteline
 
         '-- Connection info
         CCrystalUtils.ApplyConnectionInfo(oCrpt, "Admin", "", msDBPath)
+        oCrpt.SetDataSource(LoadVotelineData())
 
         '-- Show report
         CCrystalUtils.ShowReport(oCrpt, enuReportTypes.REPORT_VOTELINE_REPORT, TITLE_VOTELINE_REPORT, Nothing, bPrint, True)
+        GenerateVotelineReport = True
 
     End Function
 
@@ -75,9 +112,11 @@ Public Class CVoteline
 
         '-- Connection info
         CCrystalUtils.ApplyConnectionInfo(oCrpt, "Admin", "", msDBPath)
+        oCrpt.SetDataSource(LoadVotelineData())
 
         '-- Show report
         CCrystalUtils.ShowReport(oCrpt, enuReportTypes.REPORT_VOTELINE_SUMMARY, TITLE_VOTELINE_SUMMARY, Nothing, bPrint, True)
+        GenerateVotelineSummary = True
 
     End Function
 

@@ -118,6 +118,8 @@ Friend Class frmSymbolReport
 					crvReport.ReportSource = moPerfDetail.GetSymbolReport(sSymbol)
 				Case enuReportTypes.eSummaryPerformance
 					crvReport.ReportSource = moPerfSummary.GetSymbolReport(sSymbol)
+				Case enuReportTypes.eEquityPerformance
+					crvReport.ReportSource = moEquity.GetSymbolReport(sSymbol)
 			End Select
 			
 			' Set only after the report loads, so a failed load lets the same symbol be tried

@@ -1,7 +1,7 @@
 Imports AlbeTix.modLocalize
 Imports AlbeTix.modOTError
 Imports OTUtility2008.modDBUtils
-Imports AlbeTix.IOrder
+Imports AlbeTix
 Imports OTBrokerageUtility2008.COrderUtils
 Imports System.Runtime.InteropServices
 

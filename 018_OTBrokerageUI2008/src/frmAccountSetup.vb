@@ -41,7 +41,7 @@ Public Class frmAccountSetup
 
     End Sub
 
-    Private Sub frmAccountSetup_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmAccountSetup_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         Dim strStackTraceAdditional As String = String.Empty
 

@@ -6,7 +6,7 @@ Partial Class frmNewPosition
         If disposing Then
             moOTUtility = Nothing
 
-            mConnExchange.Close()
+            If Not mConnExchange Is Nothing Then mConnExchange.Close()
             mConnExchange = Nothing
 
             If Not (components Is Nothing) Then

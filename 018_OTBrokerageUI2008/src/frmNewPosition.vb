@@ -153,7 +153,7 @@ Public Class frmNewPosition
     End Sub
 
     Private Sub frmTemplate_KeyDown(ByVal sender As Object, _
-            ByVal e As System.Windows.Forms.KeyEventArgs)
+            ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         ' ********************************************************************************
         ' Process special key combinations.
         ' ********************************************************************************
@@ -398,6 +398,7 @@ Public Class frmNewPosition
 
         sSQL = "SELECT DISTINCT COUNTRY FROM ExchangeInfo ORDER BY Country ASC"
 
+        If mConnExchange Is Nothing Then mConnExchange = New CADOConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CDBUtils.OTDBPath())
         drCountries = mConnExchange.GetDataTable(sSQL, "ExchangeInfo").Rows
 
         Me.cmbCountry.Items.Clear()

@@ -27,7 +27,7 @@ Public Structure TypeProfit
     End Sub
 
     ''' <summary>Profit of a trade of nBarsInTrade bars in direction nSigSign from fEntry to fExit.</summary>
-    Public Sub Calculate(ByVal nBarsInTrade As Integer, ByVal nNumBarsPerYear As Integer, ByVal oProfitData As IProfitData, ByVal tCommissions As TypeTradeCommissions, ByVal nSigSign As enuSigSign, _
+    Public Sub Calculate(ByVal nBarsInTrade As Integer, ByVal nNumBarsPerYear As Integer, ByVal oProfitData As IProfitData, ByVal fCommissions As Single, ByVal nSigSign As enuSigSign, _
                          ByVal nEntryRec As Integer, ByVal fEntry As Single, ByVal nExitRec As Integer, ByVal fExit As Single)
         Throw New NotImplementedException()
     End Sub

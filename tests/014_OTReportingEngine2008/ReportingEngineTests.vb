@@ -1,0 +1,87 @@
+Imports AlbeTix
+Imports OTReportingEngine2008
+Imports Xunit
+
+Public Class ReportingEngineTests
+
+    Private Shared Function Trade(ByVal fEntry As Single, ByVal fExit As Single, ByVal fHigh As Single, ByVal fLow As Single) As COrders.COrderRecord
+        Dim oRecord As New COrders.COrderRecord
+        oRecord.bBackTest = True
+        oRecord.nNumOrderTradePlan = 2
+        oRecord.aoOrderTradePlan = {New COrderTradePlan With {.fQuantity = 1, .fPrice = fEntry}, New COrderTradePlan With {.fQuantity = -1, .fPrice = fExit}}
+        oRecord.fHighestHigh = fHigh
+        oRecord.fLowestLow = fLow
+        Return oRecord
+    End Function
+
+    <Fact>
+    Public Sub OrderStatistics_HitRateProfitAndDrawdown()
+        Dim oOrders As New COrders
+        Dim oData As New COrders.COrderData
+        oData.sSymbol = "AAA"
+        oData.nSymbolType = enuSymbolType.enuSymbolTypeStock
+        oData.dPriceFactor = 1
+        oData.aoOrders = {Trade(10, 12, 12.5!, 9), Trade(20, 18, 21, 17), Trade(10, 15, 15, 10)}
+        oOrders.AddOrderData(oData)
+
+        Assert.Equal(3, oOrders.NumberofTrades("AAA", True, enuTradeTypes.enuBoth))
+        Assert.Equal(66.67!, oOrders.AverageHitRate("AAA", True, enuTradeTypes.enuBoth), 2)
+        Assert.Equal(5.0!, oOrders.HighestProfit("AAA", True, enuTradeTypes.enuBoth), 4)
+        Assert.Equal(15.0!, oOrders.WorstWDD("AAA", True, enuTradeTypes.enuBoth), 3)
+        Assert.Equal(0, oOrders.NumberofTrades("AAA", False, enuTradeTypes.enuBoth))
+    End Sub
+
+    ''' <summary>Each sizing method's amount on one equity path: equity 50000 (start 47500, 40000 at the
+    ''' last order), 10 closed trades (6 won, average +200 / -100, worst -500), optimal f 0.2, score 50.</summary>
+    <Theory>
+    <InlineData("Fixed Dollar Amount", New Single() {5000}, 5000.0)>
+    <InlineData("Fixed Trade Size", New Single() {100}, 100.0)>
+    <InlineData("Percent of Equity", New Single() {2}, 1000.0)>
+    <InlineData("Dollar to Equity", New Single() {2000, 1000, 500}, 3000.0)>
+    <InlineData("Size to Equity", New Single() {100, 1000, 10}, 120.0)>
+    <InlineData("Kelly", New Single() {7, 10, 0.5}, 20.0)>
+    <InlineData("Optimal F", New Single() {0.5}, 5000.0)>
+    <InlineData("NN Percent of Equity", New Single() {0, 1, 100, 5}, 1500.0)>
+    <InlineData("NN Trade Size", New Single() {0, 10, 100, 110}, 60.0)>
+    Public Sub SizingMethods_AmountOnOneEquityPath(ByVal sMethod As String, ByVal afParameters() As Single, ByVal dExpected As Double)
+        Dim oEquity As New CEquity
+        Dim oMethod As CSimulationMethodBase = oEquity.SimulationMethods.Find(Function(m) m.Name = sMethod)
+        Dim oParams As New CEquityParameters With {.dblStartingBalance = 47500}
+        Dim oRun As New CEquityRunDetails With {.dCurrentEquity = 50000, .dEquityAtLastOrder = 40000, .nNumPositionsClosed = 10, .nNumWinners = 6, .nNumLosers = 4,
+                                               .dAvgProfit = 200, .dAvgLoss = -100, .dMaximumLoss = -500, .dOptimalF = 0.2}
+        Dim oOrder As New CEquityOrder With {.fCurrentPrice = 10, .nADV = 50, .bNewPosition = True}
+        For i As Integer = 0 To afParameters.Length - 1
+            oMethod.ParameterValue(i) = afParameters(i)
+        Next
+        Assert.Equal(dExpected, oEquity.PerformInvestmentMethod(oMethod, Nothing, oParams, oRun, oOrder, Nothing), 3)
+    End Sub
+
+    <Fact>
+    Public Sub EquityCurve_TwoTrades()
+        Dim oEquity As New CEquity
+        Dim nMethod As Integer = oEquity.SimulationMethods.FindIndex(Function(m) m.Name = "Fixed Trade Size")
+        Dim oParams As New CEquityParameters With {.dblStartingBalance = 100000}
+        Dim aoStats() As CEquityStatistics = Nothing
+        Dim vCalcs() As CCalculationsBase = Nothing
+        Dim oData As DataSet = Nothing
+        Dim aoOrders() As CEquityOrder = {
+            New CEquityOrder With {.sSymbol = "AAA", .bLong = True, .bNewPosition = True, .dDate = #1/2/2007#, .fCurrentPrice = 10},
+            New CEquityOrder With {.sSymbol = "AAA", .bLong = True, .bExit = True, .dDate = #1/5/2007#, .fCurrentPrice = 12},
+            New CEquityOrder With {.sSymbol = "BBB", .bLong = False, .bNewPosition = True, .dDate = #1/8/2007#, .fCurrentPrice = 20},
+            New CEquityOrder With {.sSymbol = "BBB", .bLong = False, .bExit = True, .dDate = #1/9/2007#, .fCurrentPrice = 23}}
+        oEquity.SimulationMethods(nMethod).ParameterValue(0) = 100
+
+        Assert.True(oEquity.CalculateEquityCurve(oParams, Nothing, Nothing, Nothing, vCalcs, aoOrders, aoStats, False))
+        With aoStats(nMethod)
+            Assert.Equal(99900.0, .dblEndingEquity, 3)
+            Assert.Equal(2, .nNumberOfTrades)
+            Assert.Equal(50.0, .dblHR, 3)
+            Assert.Equal(CSng(300 / 100200 * 100), .fMaxDrawDownPercent, 3)
+        End With
+        oEquity.ViewTradeReport(nMethod, oParams, True, oData)
+        Dim oTrades As DataTable = oData.Tables("Fixed Trade Size")
+        Assert.Equal(200.0, CDbl(oTrades.Rows(0)("Profit")), 3)
+        Assert.Equal(-300.0, CDbl(oTrades.Rows(1)("Profit")), 3)
+    End Sub
+
+End Class
