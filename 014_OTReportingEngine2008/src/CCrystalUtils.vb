@@ -1,7 +1,6 @@
-' The program's own Crystal helpers that 014 CVoteline calls and that no file of the tree holds:
-' CCrystalUtils (point a report's tables at a database, show or print a report) and the vote-line
-' report class CReportVoteline, which was made from an .rpt file that is not in the tree. They are
-' written here, beside the Crystal stand-in they wrap, in the global namespace the caller uses.
+' The reporting engine's Crystal helpers that CVoteline and CEquity call: CCrystalUtils (point a report's
+' tables at a database, show or print a report) and the vote-line report class CReportVoteline, which
+' was made from an .rpt file that is not in the tree.
 Imports System.Windows.Forms
 Imports CrystalDecisions.CrystalReports.Engine
 Imports CrystalDecisions.Shared
