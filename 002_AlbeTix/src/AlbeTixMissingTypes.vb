@@ -88,3 +88,21 @@ Public Structure TypeBarInfo
         Return 0
     End Function
 End Structure
+
+''' <summary>
+''' The user scales of a chart picture (IOTPicture.UserScales, WithinArea, YUserToDev): the price
+''' area's scale is 0 (as CChart's enuChartAreaPrice). Used by 028 CTradePlanPlotManager.
+''' </summary>
+Public Enum enuUserScales
+    UserScaleAgY = 0
+End Enum
+
+''' <summary>
+''' The nFlags of IOTPicture.Line: a line, a filled box, a filled box with a border line.
+''' Used by 028 CTradePlanPlotManager.
+''' </summary>
+Public Enum enuDrawingTools
+    NoFill = 0
+    FilledBox = 1
+    FilledBoxWithLine = 2
+End Enum

@@ -42,6 +42,12 @@ Option Explicit On
     Public nPeriodicity As enuPeriodicity
     Public nCompression As Short
     Public tCommissions As TypeTradeCommissions
+    ' Fields 027 (frmPortfolioSimulation, frmPortfolioSimulationSettings) reads and writes (see helpers/core.md).
+    Public sAccount As String
+    Public sList As String
+    Public sSymbol As String
+    Public dStartDate As Date
+    Public dEndDate As Date
 End Class
 
 ''' <summary>

@@ -34,32 +34,32 @@ Public Enum enuVBACompileProject
     enuCompileTradePlans
     ' Further names that callers use (added for the callers; see albetix notes).
     [Global] = enuCompileGlobal
-    Project = 13
-    TradePlanProject = 14
-    User = 15
-    VBAProjectOTFormula = 16
+    Project = enuCompileUserDefined
+    TradePlanProject = enuCompileTradePlans
+    User = enuCompileUserDefined
+    VBAProjectOTFormula = enuCompileLists
     eDrawToolCompile = 17
     eSupportModuleCompile = 18
     eSystemSDKDelegate = 19
     eTradePlansCompile = enuCompileTradePlans
     enuAll = enuCompileAll
     enuAllLists = enuCompileAllLists
-    enuAllProjects = 21
+    enuAllProjects = enuCompileAllUserDefined
     enuAllStrategies = enuCompileAllStrategies
     enuColorChart = enuCompileColorCharts
-    enuDev = 22
+    enuDev = enuCompileStrategies
     enuEditorOnly = 23
     enuGlobal = enuCompileGlobal
     enuList = enuCompileLists
     enuOmniPilot = 24
-    enuProject = 25
+    enuProject = enuCompileUserDefined
     enuRapidSettings = 26
-    enuStrategy = 27
-    enuSystemCode = 28
+    enuStrategy = enuCompileStrategies
+    enuSystemCode = enuCompileStrategies
     enuTradePlan = enuCompileTradePlans
     enuVBACompileProject_ColorChart = enuCompileColorCharts
-    vbProjectStrategy = 29
-    vbcpStrategy = 30
+    vbProjectStrategy = enuCompileStrategies
+    vbcpStrategy = enuCompileStrategies
 End Enum
 
 <System.Runtime.InteropServices.Guid("6989C58E-DAB7-4055-B363-78D6184787E3")> _
@@ -145,16 +145,16 @@ Public Enum enumVBAScriptType
     dateTimeSeries = 46
     doubleBar = 47
     eIndicator = enuIndicator
-    eVBAStops = 48
+    eVBAStops = enuStop
     eVBATradePlans = enuTradePlans
-    enuAll = 50
-    enuBooleanFunc = 51
-    enuColorChartFunc = 52
-    enuFilterFunc = 53
-    enuNone = 54
-    enuSymbolList = 55
+    enuAll = enuAny
+    enuBooleanFunc = enuBoolFunc
+    enuColorChartFunc = enuColorChartsFunc
+    enuFilterFunc = enuFilter
+    enuNone = enuInvalid
+    enuSymbolList = enuTechFormula
     enuTradePlan = enuTradePlans
-    enuVBAEndUser = 56
+    enuVBAEndUser = enuOmniPilot
     enumNamedFormula = enuNamedFormulas
     singleBar = 57
     timeSeries = 58
@@ -265,12 +265,12 @@ Public Enum enumNotifyPriority
     ' Further names that callers use (added for the callers; see albetix notes).
     Medium = enuMedium
     NOTIFY_DO_NOT_NOTIFY = 4
-    ProjectLevel = 5
-    Support_Script_Changed = 6
-    TradePlan = 7
-    VBA_Script_Changed = 8
-    enuCoreObjects = 9
-    enuVeryLast = 10
+    ProjectLevel = enuMedium
+    Support_Script_Changed = enuHighest2
+    TradePlan = enuMedium
+    VBA_Script_Changed = enuLowest
+    enuCoreObjects = enuHighest1
+    enuVeryLast = enuLowest
 End Enum
 
 <System.Runtime.InteropServices.Guid("592D2BD6-6ABB-436A-A5BC-8F6A2DD8E895")> _
@@ -323,15 +323,15 @@ Public Enum enuSymbolType
     Bond = 14
     Commodity = enuSymbolTypeCommodity
     Composite = enuSymbolTypeComposite
-    CompositeBasket = 15
-    CompositeCurrency = 16
-    CompositeStock = 17
-    Contract = 18
-    Currency = 19
-    CurrencyType = 20
+    CompositeBasket = enuSymbolTypeComposite
+    CompositeCurrency = enuSymbolTypeComposite
+    CompositeStock = enuSymbolTypeComposite
+    Contract = enuSymbolTypeFuture
+    Currency = enuSymbolTypeForex
+    CurrencyType = enuSymbolTypeForex
     CurrentMonthFuture = 21
     ETF = 22
-    Equity = 23
+    Equity = enuSymbolTypeStock
     FarMonthFuture = 24
     Forex = enuSymbolTypeForex
     ForexType = enuSymbolTypeForex
@@ -341,19 +341,19 @@ Public Enum enuSymbolType
     FutureOption = 26
     Futures = enuSymbolTypeFuture
     Group = enuSymbolTypeGroup
-    GroupIndex = 27
-    GroupWithChildren = 28
+    GroupIndex = enuSymbolTypeGroup
+    GroupWithChildren = enuSymbolTypeGroup
     Index = enuSymbolTypeIndex
-    Indexes = 29
+    Indexes = enuSymbolTypeIndex
     ManualIndex = 30
     MutualFunds = enuSymbolTypeFund
     NearMonthFuture = 32
     NewsHeadline = 33
-    NoSymbolType = 34
-    None = 35
+    NoSymbolType = enuSymbolTypeInvalid
+    None = enuSymbolTypeInvalid
     OT_CASH_RATE = 36
     OT_COMMODITY = enuSymbolTypeCommodity
-    OT_CONTINUOUS_CONTRACT = 37
+    OT_CONTINUOUS_CONTRACT = enuSymbolTypeFuture
     OT_FIXED_INCOME_SECURITY = 38
     OT_FUTURES = enuSymbolTypeFuture
     OT_INDEX = enuSymbolTypeIndex
@@ -368,20 +368,20 @@ Public Enum enuSymbolType
     SYMBOLTYPE_COMPOSITE = enuSymbolTypeComposite
     SingleSecurity = 45
     Stock = enuSymbolTypeStock
-    Undefined = 46
-    Unknown = 47
-    eCurrency = 48
+    Undefined = enuSymbolTypeInvalid
+    Unknown = enuSymbolTypeInvalid
+    eCurrency = enuSymbolTypeForex
     eDerivative = 49
     eForex = enuSymbolTypeForex
     eIC = 50
     eStock = enuSymbolTypeStock
     enBond = 51
-    enEquity = 52
-    enFund = 53
+    enEquity = enuSymbolTypeStock
+    enFund = enuSymbolTypeFund
     enMoneyMarket = 54
     enuCBOTBond = 55
     enuCommodity = enuSymbolTypeCommodity
-    enuContinuousContract = 56
+    enuContinuousContract = enuSymbolTypeFuture
     enuCustomGroup = 57
     enuFixedPercentage = 58
     enuForex = enuSymbolTypeForex
@@ -391,14 +391,17 @@ Public Enum enuSymbolType
     enuMutualFund = enuSymbolTypeFund
     enuSectorGroup = 60
     enuStock = enuSymbolTypeStock
-    enuStockGroup = 61
-    onctGroup = 62
-    onctWatchGroup = 63
+    enuStockGroup = enuSymbolTypeGroup
+    onctGroup = enuSymbolTypeGroup
+    onctWatchGroup = enuSymbolTypeGroup
     symtyStock = enuSymbolTypeStock
     sytCOT = 65
     sytStock = enuSymbolTypeStock
     tySYMBOLTYPE_GENERIC = 67
     enuUOM = 68
+    ' Names 027 uses (added for 027, see helpers/core.md).
+    enuPerformance = 93
+    enuSymbolTypeTickItem = 94
 End Enum
 
 <System.Runtime.InteropServices.Guid("BDA22BCC-F31B-446D-86A7-2040348F2E80")> _

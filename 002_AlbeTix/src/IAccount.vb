@@ -41,14 +41,17 @@ Public Interface IAccount
         enuShareContract = 1
         enuTrade = 2
     ' Further names that callers use (added for the callers; see albetix notes).
-    CommPerTrade = 3
-    Contract = 4
+    CommPerTrade = enuTrade
+    Contract = enuShareContract
     MarketValue = 5
-    Quantity = 6
-    Share = 7
+    Quantity = enuShareContract
+    Share = enuShareContract
     Trade = enuTrade
     enuCommissionReferences_First_Exchange_Second_Exchange_ECN = 8
-    kPerShare = 9
+    kPerShare = enuShareContract
+    ' Names 027 uses (added for 027, see helpers/core.md).
+    eReferenceByShare = enuShareContract
+    eReferenceByTrade = enuTrade
     End Enum
 
     <Guid("955B00C7-DCC7-44D6-ABDF-1866AD339DF7")> _

@@ -31,10 +31,14 @@ Public Interface INSStops
 		enuOpen = 3
     ' Further names that callers use (added for the callers; see albetix notes).
     DefinedByClient = 4
-    TP_ENTRYCALC_CLOSE = 5
-    TP_ENTRYCALC_ENTRY = 6
-    TP_ENTRYCALC_HIGHLOW = 7
-    TP_ENTRYCALC_NEXTOPEN = 8
+    TP_ENTRYCALC_CLOSE = enuClose
+    TP_ENTRYCALC_ENTRY = enuEntry
+    TP_ENTRYCALC_HIGHLOW = enuHighLow
+    TP_ENTRYCALC_NEXTOPEN = enuOpen
+    enHighLow = enuHighLow
+    enClose = enuClose
+    enEntry = enuEntry
+    enOpen = enuOpen
 	End Enum
 	ReadOnly Property StopLossType() As Boolean
 	''' <summary>

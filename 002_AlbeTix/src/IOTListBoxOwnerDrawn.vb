@@ -14,7 +14,7 @@ Public Interface IOTListBoxOwnerDrawn
         enuEmpty = 2
         enuEmptyHalf = 3
     ' Further names that callers use (added for the callers; see albetix notes).
-    eHR = 4
+    eHR = enuLine
     eHRTop = 5
     eNone = 6
     End Enum

@@ -13,7 +13,7 @@ Imports System.Runtime.InteropServices
    ''' lNumPoints says how many points to draw.
    ''' </summary>
    Sub PolyLine(ByRef afArrXCoord() As Single, ByRef afArrYCoord() As Single, ByVal lNumPoints As Integer, ByVal lColor As Integer)
-   Sub Text(ByVal sText As String, ByVal fX As Single, ByVal fY As Single, ByVal Width As Single, ByVal Height As Single, ByVal Color As Object, ByVal Font As Object, ByVal Format As enuTextFormat)
+   Sub Text(ByVal sText As String, ByVal fX As Single, ByVal fY As Single, Optional ByVal Width As Single = 0, Optional ByVal Height As Single = 0, Optional ByVal Color As Object = Nothing, Optional ByVal Font As Object = Nothing, Optional ByVal Format As enuTextFormat = 0)
 
    Function TextWidth(ByVal sText As String) As Single
    Function TextWidthEx(ByVal sText As String, ByVal oFont As Object) As Single
@@ -101,7 +101,7 @@ Imports System.Runtime.InteropServices
    'Async only command
    Function CreateBuffer(ByVal oGraph As IOTGraph, ByVal lZOrder As enuZOrder, ByVal sDescription As String) As Integer
    Sub DestroyBuffer(ByVal lHandle As Integer)
-   Sub EnableBuffer(ByVal lHandle As Integer, ByVal bEnable As Boolean, ByVal lScale As Integer)
+   Sub EnableBuffer(ByVal lHandle As Integer, ByVal bEnable As Boolean, Optional ByVal lScale As Integer = 0)
    Sub ClearBuffer(ByVal lHandle As Integer)
    Sub DrawBuffer(ByVal lHandle As Integer)
    ''' <summary>

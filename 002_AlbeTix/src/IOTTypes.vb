@@ -13,20 +13,20 @@ Public Enum enuDataChangedType
     ' Further names that callers use (added for the callers; see albetix notes).
     DATACHANGED_DISPOSE = 6
     DATACHANGED_LOADED = 7
-    DataLoadDone = 8
+    DataLoadDone = DATACHANGED_LOADED
     EODReload = 9
     LoadFailed = 10
     Loading = 11
     NewDataArrived = 12
     NewSourceMode = 13
     eCompressionChange = 14
-    eDPUnload = 15
-    eDataAdded = 16
+    eDPUnload = DATACHANGED_DISPOSE
+    eDataAdded = enuDataChangeOnHistory
     ePeriodicityChange = 17
-    enuClear = 18
+    enuClear = DATACHANGED_DISPOSE
     enuDataAllDataLoaded = 19
     enuDataChangeOnHistory = 20
-    enuDataUpdated = 21
+    enuDataUpdated = enuDataChangeOnHistory
     enuPartialData = 22
     enuRealtimeUpdated = 23
 End Enum
@@ -47,26 +47,26 @@ Public Enum enuDPCalculationType
     enuDPCalculationEquityCurve = 9
     enuDPCalculationTypeSeasonalityModule = 10
     ' Further names that callers use (added for the callers; see albetix notes).
-    CalcObjectCOTData = 11
-    CalcObjectMedian = 12
-    CalcObjectPointAndFigure = 13
-    CalcObjectSimpleMovingAverage = 14
-    CalcObjectTrendLines = 15
-    CalcObjectVolatility = 16
-    CalcObjectZigZags = 17
-    DPCALC_COTDATA = 18
-    DPCALC_EQUITY_CURVE = 19
-    DPCALC_MEDIAN = 20
-    DPCALC_POINTANDFIGURE = 21
-    DPCALC_SEASONALITY = 22
-    DPCALC_SIMPLEMOVAVG = 23
-    DPCALC_SWING_LEVELS = 24
-    DPCALC_TRENDLINES = 25
-    DPCALC_VOLATILITY = 26
+    CalcObjectCOTData = enuDPCalculationTypeCOTNetLongData
+    CalcObjectMedian = enuDPCalculationTypeMedian
+    CalcObjectPointAndFigure = enuDPCalculationTypePointAndFigure
+    CalcObjectSimpleMovingAverage = enuDPCalculationTypeSimpleMovAvg
+    CalcObjectTrendLines = enuDPCalculationTypeTrendLines
+    CalcObjectVolatility = enuDPCalculationTypeVolatility
+    CalcObjectZigZags = DPCALC_ZIGZAGS
+    DPCALC_COTDATA = enuDPCalculationTypeCOTNetLongData
+    DPCALC_EQUITY_CURVE = enuDPCalculationEquityCurve
+    DPCALC_MEDIAN = enuDPCalculationTypeMedian
+    DPCALC_POINTANDFIGURE = enuDPCalculationTypePointAndFigure
+    DPCALC_SEASONALITY = enuDPCalculationTypeSeasonalityModule
+    DPCALC_SIMPLEMOVAVG = enuDPCalculationTypeSimpleMovAvg
+    DPCALC_SWING_LEVELS = enuDPCalculationSWLevels
+    DPCALC_TRENDLINES = enuDPCalculationTypeTrendLines
+    DPCALC_VOLATILITY = enuDPCalculationTypeVolatility
     DPCALC_ZIGZAGS = 27
-    cltEquitySimulation = 28
+    cltEquitySimulation = enuDPCalculationEquityCurve
     dpADV = 29
-    eCalcEquityVS = 30
+    eCalcEquityVS = enuDPCalculationEquityCurve
 End Enum
 
 <Guid("D3E92CD8-E5E6-43FF-96DD-EAD88A71C6AA")>
@@ -79,12 +79,12 @@ Public Enum enuDPConfirmation
     ' Further names that callers use (added for the callers; see albetix notes).
     CONFIRM_GROUP = enuDPConfirmationGroup
     CONFIRM_INDEX = enuDPConfirmationIndex
-    CONFIRM_INDUSTRY = 24
-    CONFIRM_NONE = 32
+    CONFIRM_INDUSTRY = enuDPConfirmationSubGroup
+    CONFIRM_NONE = enuDPConfirmationTimeFrame
     CONFIRM_SECTOR = enuDPConfirmationSector
-    enuConfirmReadOnly = 48
-    enuDPRealTime = 56
-    enuFinal = 64
+    enuConfirmReadOnly = enuDPConfirmationTimeFrame
+    enuDPRealTime = enuDPConfirmationTimeFrame
+    enuFinal = enuDPConfirmationTimeFrame
 End Enum
 
 ''' <summary>
@@ -136,48 +136,48 @@ Public Enum enuErrorCode
     enuErrorAPIInstallationEnforced = -40
     enuErrorProgramaticDisconnect = -41              ' this error code is internal usage only
     ' Further names that callers use (added for the callers; see albetix notes).
-    RTS_ACCESS_DENIED = 1
-    RTS_ADDRESS_CHANGE_DISCONNECT = 2
-    RTS_ALREADY_CONNECTED = 3
+    RTS_ACCESS_DENIED = enuErrorAccessDenied
+    RTS_ADDRESS_CHANGE_DISCONNECT = enuErrorAddressChange
+    RTS_ALREADY_CONNECTED = enuErrorAlreadyConnected
     RTS_ANOTHER_USER_LOGIN = 4
-    RTS_BAD_DATA_FROM_SERVER = 5
-    RTS_BAD_RESPONSE_FROM_SERVER = 6
+    RTS_BAD_DATA_FROM_SERVER = enuErrorBadData
+    RTS_BAD_RESPONSE_FROM_SERVER = enuErrorBadResponse
     RTS_CONNECTION_FAILED = 7
-    RTS_CONNECTION_REFUSED = 8
+    RTS_CONNECTION_REFUSED = enuErrorConnRefused
     RTS_DLL_NOT_FOUND = 9
-    RTS_DLL_SERVER_CLOSED = 10
+    RTS_DLL_SERVER_CLOSED = enuErrorServerClosed
     RTS_DLL_SERVER_SHUTDOWN = 11
-    RTS_FAILED_ACCOUNT_CONNECTION_LIMIT = 12
-    RTS_FAILED_OUT_OF_MEMORY = 13
-    RTS_FAILED_SERVER_OVERLOADED = 14
-    RTS_FAILED_SYMBOL_LIMIT_FOR_SERVICE = 15
-    RTS_FUNCTION_NOT_SUPPORTED = 16
-    RTS_INVALID_HOSTNAME_OR_IP_ADDRESS = 17
-    RTS_INVALID_PARAMETER = 18
-    RTS_INVALID_PASSWORD = 19
-    RTS_INVALID_SYMBOL = 20
-    RTS_INVALID_USERNAME = 21
-    RTS_INVALID_USERNAME_AND_PASSWORD = 22
+    RTS_FAILED_ACCOUNT_CONNECTION_LIMIT = enuErrorTooManyConnections
+    RTS_FAILED_OUT_OF_MEMORY = enuErrorMemoryAlloc
+    RTS_FAILED_SERVER_OVERLOADED = enuErrorServerBusy
+    RTS_FAILED_SYMBOL_LIMIT_FOR_SERVICE = enuErrorTooManySymbols
+    RTS_FUNCTION_NOT_SUPPORTED = enuErrorNotSupported
+    RTS_INVALID_HOSTNAME_OR_IP_ADDRESS = enuErrorInvalidHostAddress
+    RTS_INVALID_PARAMETER = enuErrorInvalidParam
+    RTS_INVALID_PASSWORD = enuErrorWrongPassword
+    RTS_INVALID_SYMBOL = enuErrorInvalidSymbol
+    RTS_INVALID_USERNAME = enuErrorWrongUserName
+    RTS_INVALID_USERNAME_AND_PASSWORD = enuErrorWrongUserNamePassword
     RTS_LOAD_PROVIDER_FAILED = 23
-    RTS_LOGIN_CANCELLED = 24
-    RTS_NOERROR = 25
+    RTS_LOGIN_CANCELLED = enuErrorLoginCancelledByUser
+    RTS_NOERROR = enuSuccess
     RTS_NOT_AUTHORIZED_OUTSIDE_RTH = 26
-    RTS_NOT_CONNECTED = 27
-    RTS_NOT_ENTITLED = 28
-    RTS_NOT_INITIALIZED = 29
-    RTS_PASSWORD_EXPIRED = 30
-    RTS_PASSWORD_LOCKED = 31
-    RTS_PROGRAM_CLOSED_BY_ADMIN = 32
-    RTS_PROVIDER_INCORRECT_VERSION = 33
-    RTS_PROVIDER_INSTALL_CORRUPT = 34
+    RTS_NOT_CONNECTED = enuErrorNotConnected
+    RTS_NOT_ENTITLED = enuErrorNotEntitled
+    RTS_NOT_INITIALIZED = enuErrorNotInitialized
+    RTS_PASSWORD_EXPIRED = enuErrorPasswordExpired
+    RTS_PASSWORD_LOCKED = enuErrorPasswordLockedTooManyLoginFailures
+    RTS_PROGRAM_CLOSED_BY_ADMIN = enuErrorClosedByAdmin
+    RTS_PROVIDER_INCORRECT_VERSION = enuErrorAPIIncorrectVersion
+    RTS_PROVIDER_INSTALL_CORRUPT = enuErrorAPIInstallationCorrupted
     RTS_PROVIDER_INSTALL_FAILED = 35
-    RTS_PROVIDER_NOT_INSTALLED = 36
-    RTS_PROXY_SERVER_ERROR = 37
-    RTS_SERVER_UNAVAILABLE = 38
-    RTS_UNKNOWN_ERROR = 39
-    RTS_UNKNOWN_ERROR_FATAL = 40
-    RTS_WINSOCK_ERROR = 41
-    SymbolError = 42
+    RTS_PROVIDER_NOT_INSTALLED = enuErrorAPINotInstalled
+    RTS_PROXY_SERVER_ERROR = enuErrorProxy
+    RTS_SERVER_UNAVAILABLE = enuErrorServerNotAvailable
+    RTS_UNKNOWN_ERROR = enuErrorUnknown
+    RTS_UNKNOWN_ERROR_FATAL = enuErrorFatal
+    RTS_WINSOCK_ERROR = enuErrorWinsock
+    SymbolError = enuErrorInvalidSymbol
 End Enum
 
 ' ATTN: If you change this enumeration, you must also change the corresponding enumeration 
@@ -228,27 +228,27 @@ Public Enum enuField
     BidSize = enuFieldBidSize
     DayNet = 2097152
     DayNetPct = 4194304
-    F_52WEEKHIGH = 6291456
-    F_52WEEKLOW = 8388608
-    F_ASK = 10485760
-    F_ASKEX = 12582912
-    F_ASKSIZE = 14680064
-    F_BID = 16777216
-    F_BIDEX = 18874368
-    F_BIDINDICATOR = 20971520
-    F_BIDSIZE = 23068672
-    F_HIGH = 25165824
-    F_LAST = 27262976
-    F_LOW = 29360128
-    F_NET = 31457280
-    F_NETPCT = 33554432
-    F_OPEN = 35651584
-    F_OPENINT = 37748736
-    F_PREVCLOSE = 39845888
-    F_REQUESTFIELDS = 41943040
-    F_TRADESIZE = 44040192
-    F_TRADETIME = 46137344
-    F_VOLUME = 48234496
+    F_52WEEKHIGH = enuField52WeekHigh
+    F_52WEEKLOW = enuField52WeekLow
+    F_ASK = enuFieldAsk
+    F_ASKEX = enuFieldAskExchange
+    F_ASKSIZE = enuFieldAskSize
+    F_BID = enuFieldBid
+    F_BIDEX = enuFieldBidExchange
+    F_BIDINDICATOR = enuFieldBidIndicator
+    F_BIDSIZE = enuFieldBidSize
+    F_HIGH = enuFieldHigh
+    F_LAST = enuFieldLast
+    F_LOW = enuFieldLow
+    F_NET = enuFieldNet
+    F_NETPCT = enuFieldNetPct
+    F_OPEN = enuFieldOpen
+    F_OPENINT = enuFieldOpenInt
+    F_PREVCLOSE = enuFieldPrevClose
+    F_REQUESTFIELDS = &H800000
+    F_TRADESIZE = enuFieldTradeSize
+    F_TRADETIME = enuFieldTradeTime
+    F_VOLUME = enuFieldVolume
     High = enuFieldHigh
     High52Week = enuField52WeekHigh
     Last = enuFieldLast
@@ -256,17 +256,17 @@ Public Enum enuField
     Low52Week = enuField52WeekLow
     Net = enuFieldNet
     NetPct = enuFieldNetPct
-    None = 54525952
-    OI = 56623104
+    None = 0
+    OI = enuFieldOpenInt
     Open = enuFieldOpen
     PrevClose = enuFieldPrevClose
     TradeSize = enuFieldTradeSize
     TradeTime = enuFieldTradeTime
-    Trades = 58720256
+    Trades = &H1000000
     Volume = enuFieldVolume
-    VolumeDn = 60817408
-    VolumeUp = 62914560
-    enuFieldAskIndicator = 65011712
+    VolumeDn = &H2000000
+    VolumeUp = &H4000000
+    enuFieldAskIndicator = &H8000000
 End Enum
 
 ''' <summary>
@@ -284,17 +284,17 @@ Public Enum enuFieldType
     ' Further names that callers use (added for the callers; see albetix notes).
     [Boolean] = enuFieldTypeBoolean
     CONFIG_FIELD_COMBO = 7
-    [Integer] = 8
-    Numeric = 9
-    NumericField = 10
-    ShortDateType = 11
+    [Integer] = enuFieldTypeLong
+    Numeric = enuFieldTypeDouble
+    NumericField = enuFieldTypeDouble
+    ShortDateType = enuFieldTypeDate
     StringType = enuFieldTypeString
     TradePlan = 13
-    TrueFalseField = 14
+    TrueFalseField = enuFieldTypeBoolean
     enuCurrency = 15
     enuDouble = enuFieldTypeDouble
     enuLong = enuFieldTypeLong
-    enuNumeric = 16
+    enuNumeric = enuFieldTypeDouble
     enuPercentage = 17
     otBoolean = enuFieldTypeBoolean
 End Enum
@@ -329,6 +329,21 @@ Public Enum enuDrawCommand
     enuDrawFulcrum = 18
     ' Further names that callers use (added for the callers; see albetix notes).
     INS_FULCRUM = 19
+    ' Names 027 uses (added for 027, see helpers/core.md).
+    enuLine = enuDrawLine
+    enuRay = enuDrawRay
+    enuSegment = enuDrawSegment
+    enuLabel = enuDrawText
+    enuFibonacciRetracement = enuDrawFibonacciRetracement
+    enuRectangleGraph = 21
+    enuPolygon = 22
+    enuTrendChannel = 23
+    enuEllipse = 24
+    enuFibonacciProjection = 25
+    enuFibonacciExtension = 26
+    enuFibonacciFan = 27
+    enuGannAngle = 28
+    enuAndrewsPitchfork = 29
 End Enum
 
 ''' <summary>
@@ -353,6 +368,10 @@ Public Enum enuChartType
     Line = enuChartTypeLine
     enuChartTypeCandleStick = enuChartTypeCandle
     enuChartTypeWeb = 6
+    ' Names 027 uses (added for 027, see helpers/core.md).
+    enuChartTypeLineCandle = 11
+    enuChartTypePrices = 12
+    enuChartTypeTics = 13
 End Enum
 
 ''' <summary>
@@ -408,17 +427,17 @@ Public Enum enuCommandId
     enuCloseHandle
     enuRequestData
     ' Further names that callers use (added for the callers; see albetix notes).
-    PROC_SHUTDOWN = 41
+    PROC_SHUTDOWN = enuExit
     RTAddDataItem = 42
-    SetModeCommandId = 43
-    cidCopyStrategy = 44
-    cidImportStrategy = 45
-    cidNewStrategy = 46
-    cidOpenStrategy = 47
-    cmdEdBrokerage = 48
-    cmdEdDataSettings = 49
+    SetModeCommandId = enuModeChange
+    cidCopyStrategy = enuCopyProfile
+    cidImportStrategy = enuImportProfile
+    cidNewStrategy = enuNewProfile
+    cidOpenStrategy = enuOpenProfile
+    cmdEdBrokerage = enuMDI_ViewBrokerageSettings
+    cmdEdDataSettings = enuMDI_ViewDataSettings
     cmdEditStrategy = 50
-    cmdMeasureMode = 51
-    cmdReportPrint = 52
-    cmdUpdateCurrentSetup = 53
+    cmdMeasureMode = enuModeChange
+    cmdReportPrint = enuMDI_PrintReports
+    cmdUpdateCurrentSetup = enuSelectProfile
 End Enum

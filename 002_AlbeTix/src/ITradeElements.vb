@@ -15,6 +15,9 @@ End Enum
 Public Enum enuAllocationMode
     enuDefineSingleSymbolAllocation = 0
     enuDefineBuyingPower = 1
+    ' Names 027 uses (added for 027, see helpers/core.md).
+    ePerTradeAllocation = enuDefineSingleSymbolAllocation
+    eTotalAllocation = enuDefineBuyingPower
 End Enum
 
 <Guid("7A5398F2-5A69-4D39-9093-475872C0FE9B")>
@@ -51,14 +54,17 @@ Public Enum enuCalculationMethod
     enuCalculationMethodPercent = 1
     ' Further names that callers use (added for the callers; see albetix notes).
     Amount = 2
-    Dollars = 3
+    Dollars = Amount
     PERCENT = enuCalculationMethodPercent
     PerShare = 5
-    eCalcTypeFlat = 6
+    eCalcTypeFlat = Amount
     enuNet = enuCalculationMethodNet
-    enuPerShare = 7
-    kDollars = 8
+    enuPerShare = PerShare
+    kDollars = Amount
     nCMClosedGross = 9
+    ' Names 027 uses (added for 027, see helpers/core.md).
+    eCalculationByAmount = Amount
+    eCalculationByPercent = enuCalculationMethodPercent
 End Enum
 
 ''' <summary>
@@ -150,4 +156,24 @@ Public Structure TypeTradeCommissions
     Dim fSlippage As Single
     Dim fEntryCommission As Single
     Dim fExitCommission As Single
+    ' The account commission's fields under the same names (027 frmPortfolioSimulation reads CEquityParameters.tCommissions as those; see helpers/core.md).
+    Dim dCommissionStocks As Double
+    Dim nCommissionTypeStocks As enuCalculationMethod
+    Dim nCommissionReferenceStocks As IAccount.enuCommissionReference
+    Dim bMaxCommissionEnabled As Boolean
+    Dim dMaxCommission As Double
+    Dim nMaxCommissionType As enuCalculationMethod
+    Dim bMinCommissionEnabled As Boolean
+    Dim dMinCommission As Double
+    Dim bIncrementalCommissionEnabled As Boolean
+    Dim dIncrementalCommission As Double
+    Dim nIncrementalCommissionType As enuCalculationMethod
+    Dim nIncrementalCommissionLimit As Integer
+    Dim dCommissionFunds As Double
+    Dim nCommissionTypeFunds As enuCalculationMethod
+    Dim dCommissionOptions As Double
+    Dim nCommissionTypeOptions As enuCalculationMethod
+    Dim dCommissionFutures As Double
+    Dim nCommissionTypeFutures As enuCalculationMethod
+    Dim nCommissionReferenceFutures As IAccount.enuCommissionReference
 End Structure

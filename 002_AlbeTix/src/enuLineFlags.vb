@@ -6,8 +6,8 @@ Public Enum enuLineFlags As Int16
     B = 2 Or 16 Or 4
     BF = 2 Or 32 Or 4
     ' Further names that callers use (added for the callers; see albetix notes).
-    enuLineData = 39
-    enuLineInvisible = 40
-    enuLinePriceScale = 41
-    enuLineUnScaled = 42
+    enuLineData = &H40
+    enuLineInvisible = &H80
+    enuLinePriceScale = &H100
+    enuLineUnScaled = &H200
 End Enum

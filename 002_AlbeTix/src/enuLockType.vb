@@ -12,4 +12,9 @@ Public Enum enuLockType
     ' Further names that callers use (added for the callers; see albetix notes).
     eNone = 6
     enuLockSymbol = enuLockSymbolSymbol
+    ' Names 027 uses (added for 027, see helpers/core.md).
+    enuLockGroup = enuLockSymbolGroup
+    enuLockSector = enuLockSymbolSector
+    enuLockSubGroup = enuLockSymbolSubGroup
+    enuLockSymbolEx = 9
 End Enum

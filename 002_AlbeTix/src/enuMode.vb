@@ -30,6 +30,9 @@ Public Enum enuMode
     GameMode = GAME_MODE
     GoLive = 21
     LabMode = LAB_MODE
+    eLabMode = LAB_MODE
+    eGameMode = GAME_MODE
+    LiveUpdateMode = REAL_MODE
     MODE_GAME = GAME_MODE
     MODE_SERVER = 23
     NewLab = 24
@@ -46,7 +49,7 @@ Public Enum enuMode
     Quote = 35
     RESULTS = 36
     RT_SIM = 37
-    RealTime = 38
+    RealTime = REAL_MODE
     Realtime_UK = 39
     Remote = REMOTE_MODE
     SBuilder1 = 41

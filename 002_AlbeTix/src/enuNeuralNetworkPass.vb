@@ -11,23 +11,23 @@ Public Enum enuNeuralNetworkPass
     enuTrainPerSymbol
     ' Further names that callers use (added for the callers; see albetix notes).
     Complete = 6
-    NONE = 7
+    NONE = enuAnalyze
     PASS_ERROR = 8
     PASS_SEARCH = 9
     Sample = 10
     Test = 11
     Train = enuTrain
     Training = enuTrain
-    _None = 13
+    _None = enuAnalyze
     enuNeuralNetwork_Analysing = 14
     enuNeuralNetwork_Optimize = 15
     enuNeuralNetwork_Training = enuTrain
     enuNeuralNetwork_TrainingAnalysing = 17
-    enuNoPass = 18
-    kNNCollect = 19
-    kNNInitialize = 20
-    kNNPrepare = 21
-    kNNScore = 22
+    enuNoPass = enuAnalyze
+    kNNCollect = enuCollectData
+    kNNInitialize = enuCollectDataInitialize
+    kNNPrepare = enuCollectDataFinalize
+    kNNScore = enuAnalyze
     kNNTrain = enuTrain
-    kNNTrainSymbol = 23
+    kNNTrainSymbol = enuTrainPerSymbol
 End Enum

@@ -24,4 +24,20 @@ Public Enum enuPCDGraphMode
     enuPCDModeDaily = 16
     enuPointerMode = 17
     enuTrendlineDelete = 18
+    ' Names 027 uses (added for 027, see helpers/core.md).
+    enuLineMode = enuGraphModeLine
+    enuRayMode = enuGraphModeRay
+    enuSegmentMode = enuGraphModeSegment
+    enuTextLabelMode = enuGraphModeText
+    enuFibonacciRetracementMode = enuGraphModeFibonacciRetracement
+    enuRectangleMode = 20
+    enuPolygonMode = 21
+    enuTrendchannelMode = 22
+    enuEllipseMode = 23
+    enuFibonacciProjectionsMode = 24
+    enuFibonacciExtensionsMode = 25
+    enuFibonacciFanMode = 26
+    enuGannFanMode = 27
+    enuAndrewsPitchforkMode = 28
+    enuZoomInMode = 29
 End Enum

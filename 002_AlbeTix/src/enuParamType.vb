@@ -13,11 +13,11 @@ Public Enum enuParamType
     ' Further names that callers use (added for the callers; see albetix notes).
     OTParamType_Label = 7
     OTParamType_String = enuParamTypeString
-    OptionList = 8
-    PARAMETER_STRING = 9
-    Values = 10
-    dtString = 11
+    OptionList = enuParamTypeEnum
+    PARAMETER_STRING = enuParamTypeString
+    Values = enuParamTypeFloat
+    dtString = enuParamTypeString
     eBoolean = enuParamTypeBoolean
-    eDouble = 12
+    eDouble = enuParamTypeFloat
     eInteger = enuParamTypeInteger
 End Enum

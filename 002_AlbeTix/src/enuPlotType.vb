@@ -18,9 +18,9 @@ Public Enum enuPlotType
     Bar = 10
     COMPARISON = 11
     Custom = 12
-    DrawPatterns = 13
-    DrawStops = 14
-    DrawTradePlan = 15
+    DrawPatterns = enuPlotTypePatterns
+    DrawStops = enuPlotTypeStops
+    DrawTradePlan = enuPlotTypeTradePlans
     Indicator = enuPlotTypeIndicator
     Pattern = enuPlotTypePatterns
     Signal = 16
@@ -33,11 +33,11 @@ Public Enum enuPlotType
     enuPlotPatterns = enuPlotTypePatterns
     enuPlotPrice = 21
     enuPlotSignal = 22
-    enuPlotStop = 23
+    enuPlotStop = enuPlotTypeStops
     enuPlotStops = enuPlotTypeStops
     enuPlotStrategy = 25
     enuPlotSystem = enuPlotTypeSystem
-    enuPlotTradePlan = 27
+    enuPlotTradePlan = enuPlotTypeTradePlans
     enuPlotTrades = 28
     enuPlotTypeAccount = 29
     enuPlotTypeCustom = 30
@@ -55,11 +55,19 @@ Public Enum enuPlotType
     nptDateVisibleLine = 41
     nptDefaultArea = 42
     nptRefreshEOD = 43
-    ptIndicator = 44
-    ptSystem = 45
+    ptIndicator = enuPlotTypeIndicator
+    ptSystem = enuPlotTypeSystem
     IndicatorOpenPosType = enuPlotTypeIndicator
     StopPlotType = enuPlotTypeStops
     SystemPlotType = enuPlotTypeSystem
     PatternPlotType = enuPlotTypePatterns
     MeasurePlotType = enuPlotTypeMeasurement
+    ' Names 027 uses (added for 027, see helpers/core.md).
+    ptPrice = enuPlotTypePrice
+    ptFilter = enuPlotTypeFilter
+    ptStop = enuPlotTypeStops
+    ptPattern = enuPlotTypePatterns
+    ptTradePlan = enuPlotTypeTradePlans
+    ptMeasurement = enuPlotTypeMeasurement
+    ptArea = 57
 End Enum

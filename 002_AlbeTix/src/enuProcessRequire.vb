@@ -18,11 +18,11 @@ Public Enum enuProcessRequire
     ' Further names that callers use (added for the callers; see albetix notes).
     AllButRTDataserver = 512
     AlwaysSuspended = 1024
-    BUSINESS_LAYER = 1536
+    BUSINESS_LAYER = &H2000
     PERSISTENCE_LAYER = 2048
-    PROCESS_APPMESSAGE = 2560
-    enuDataAndSignals = 3072
-    prBusy = 3584
+    PROCESS_APPMESSAGE = &H4000
+    enuDataAndSignals = &H8000
+    prBusy = &H10000
     prCommit = 4096
-    prEnd = 4608
+    prEnd = &H20000
 End Enum

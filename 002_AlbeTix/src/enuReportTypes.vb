@@ -25,15 +25,15 @@ Public Enum enuReportTypes
     enuTradeReport
     enuTradesStatsReport
     ' Further names that callers use (added for the callers; see albetix notes).
-    AccountReport = 20
-    ClosedPositionsReport = 21
-    ClosedPositionsReportScheduleD = 22
-    OpenOrdersReport = 23
-    OpenPositionsReport = 24
-    REPORT_VOTELINE_REPORT = 25
-    REPORT_VOTELINE_SUMMARY = 26
-    TransactionReport = 27
-    eDetailPerformance = 28
+    AccountReport = enuPortfolioAccountSummary
+    ClosedPositionsReport = enuPortfolioClosedPositions
+    ClosedPositionsReportScheduleD = enuPortfolioScheduleD
+    OpenOrdersReport = enuPortfolioOrdersPending
+    OpenPositionsReport = enuPortfolioOpenPositions
+    REPORT_VOTELINE_REPORT = enuVoteLineReport
+    REPORT_VOTELINE_SUMMARY = enuVoteLineSummary
+    TransactionReport = enuPortfolioTransactionHistory
+    eDetailPerformance = enuSymbolPerformanceDetail
     eEquityPerformance = 29
-    eSummaryPerformance = 30
+    eSummaryPerformance = enuSymbolPerformanceSummary
 End Enum

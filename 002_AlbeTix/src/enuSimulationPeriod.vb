@@ -13,4 +13,9 @@ Public Enum enuSimulationPeriod
     ForwardTest = enuForwardTest
     SPIBACKTEST = enuBackTest
     SPIFORWARDTEST = enuForwardTest
+    ' Names 027 uses (added for 027, see helpers/core.md).
+    eBTOnly = enuBackTest
+    eFTOnly = enuForwardTest
+    eBTandFT = enuBoth
+    eDateRange = enuDateRange
 End Enum

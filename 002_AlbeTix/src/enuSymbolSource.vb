@@ -6,4 +6,8 @@ Public Enum enuSymbolSource
     enuPortfolio = 0
     enuSymbolList
     enuSymbol
+    ' Names 027 uses (added for 027, see helpers/core.md).
+    eAccount = enuPortfolio
+    eList = enuSymbolList
+    eSingleStock = enuSymbol
 End Enum

@@ -247,6 +247,11 @@ Public Module modOTError
         End If
     End Sub
 
+    '' Write an error to the log file (the exception's own message and stack).
+    '
+    Public Sub LogError(ByVal oException As Exception)
+        LogErrorInternal(ErrorData(Assembly.GetCallingAssembly.FullName), oException, Err.Number, oException.Message, oException.StackTrace, False, mbSilentReport)
+    End Sub
     '' Write an error to the log file.
     '
     Public Sub LogError(ByVal oException As Exception, ByVal nError As Integer, ByVal sErrorDescription As String, ByVal bTopRoutine As Boolean)

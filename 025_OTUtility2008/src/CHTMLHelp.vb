@@ -15,6 +15,10 @@ Public NotInheritable Class CHTMLHelp
         Help.ShowHelp(oParent, sHelpFile, HelpNavigator.Index)
     End Sub
 
+    Public Shared Sub DisplayTopic(ByVal oParent As Control, ByVal sHelpFile As String, ByVal sTopic As String)
+        Help.ShowHelp(oParent, sHelpFile, HelpNavigator.Topic, sTopic)
+    End Sub
+
     Public Shared Sub DisplaySearch(ByVal oParent As Control, ByVal sHelpFile As String)
         Help.ShowHelp(oParent, sHelpFile, HelpNavigator.Find, "")
     End Sub

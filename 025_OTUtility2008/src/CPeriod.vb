@@ -107,6 +107,10 @@ Imports System.Runtime.InteropServices
     ''' periods". Unknown periodicities and unknown formats give the untranslated "UNKNOWN" in every
     ''' format.
     ''' </summary>
+    Public Shared Function GetDescription(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String
+        Return GetDescription(nPeriodicity, nCompression, enuCPeriodDescription.enuRegular)
+    End Function
+
     Public Shared Function GetDescription(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nFormat As enuCPeriodDescription) As String
         Dim sJunk As String = ""
 

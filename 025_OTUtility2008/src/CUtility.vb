@@ -57,9 +57,9 @@ Public Class CUtility
         Throw New NotImplementedException()
     End Sub
 
-    ''' <summary>Sets the computer's date.</summary>
+    ''' <summary>Sets the computer's date (here the stand-in clock, stubs/SystemClock: the machine's clock stays).</summary>
     Public Shared Sub SetDate(ByVal dNewDate As Date)
-        Throw New NotImplementedException()
+        SystemClock.CSystemClock.SetDate(dNewDate)
     End Sub
 
 #End Region

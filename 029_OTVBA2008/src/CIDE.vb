@@ -1746,7 +1746,7 @@ Public Class CIDE
                 Return enumVBAScriptType.enuNone
             End If
 
-            Dim sDirectory1 As String = AppPath & VBA_DIRECTORY
+            Dim sDirectory1 As String = (AppPath & VBA_DIRECTORY).Replace("/", "\")
             sDirectory = Path.GetFileName(Path.GetDirectoryName(sPath))
 
             ' For "...\VBA\Strategies\Alpha\Float\f.txt", sDirectory is "Float" and sName is
@@ -1760,13 +1760,13 @@ Public Class CIDE
                 ' list folder under \Lists named by the parent, or a strategy folder named by the
                 ' grandparent. The first match in enum order wins, and only types from
                 ' enuIndicator to enuMeasurement are tried.
-                If StrComp(("\" & sDirectory), GetScriptDirectory(nScriptType, ""), CompareMethod.Text) = 0 OrElse StrComp(Path.GetDirectoryName(sPath), sDirectory1 & GetScriptDirectory(nScriptType, sDirectory), CompareMethod.Text) = 0 OrElse StrComp(Path.GetDirectoryName(sPath), sDirectory1 & GetScriptDirectory(nScriptType, sName), CompareMethod.Text) = 0 Then
+                If StrComp(("\" & sDirectory), GetScriptDirectory(nScriptType, ""), CompareMethod.Text) = 0 OrElse StrComp(Path.GetDirectoryName(sPath).Replace("/", "\"), sDirectory1 & GetScriptDirectory(nScriptType, sDirectory), CompareMethod.Text) = 0 OrElse StrComp(Path.GetDirectoryName(sPath).Replace("/", "\"), sDirectory1 & GetScriptDirectory(nScriptType, sName), CompareMethod.Text) = 0 Then
                     Return nScriptType
                 End If
             Next
 
             ' Parsed copies in Temp are not classified by content.
-            If StrComp(Path.GetDirectoryName(sPath), sDirectory1 & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then
+            If StrComp(Path.GetDirectoryName(sPath).Replace("/", "\"), sDirectory1 & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then
                 Return enumVBAScriptType.enuNone
             End If
 
@@ -2162,7 +2162,7 @@ Public Class CIDE
 
         Dim sRoot As String = AppPath & VBA_DIRECTORY
         For nScriptType As enumVBAScriptType = enumVBAScriptType.enuIndicator To enumVBAScriptType.enuMeasurement
-            If StrComp(sDirectory, sRoot & GetScriptDirectory(nScriptType, ""), CompareMethod.Text) = 0 Then
+            If StrComp(sDirectory.Replace("/", "\"), (sRoot & GetScriptDirectory(nScriptType, "")).Replace("/", "\"), CompareMethod.Text) = 0 Then
                 Return True
             End If
         Next nScriptType
@@ -2179,7 +2179,7 @@ Public Class CIDE
         Dim sRoot As String = AppPath & VBA_DIRECTORY
 
         For nScriptType As enumVBAScriptType = enumVBAScriptType.enuIndicator To enumVBAScriptType.enuMeasurement
-            If StrComp(sDirectory, sRoot & GetScriptDirectory(nScriptType, ""), CompareMethod.Text) = 0 Then
+            If StrComp(sDirectory.Replace("/", "\"), (sRoot & GetScriptDirectory(nScriptType, "")).Replace("/", "\"), CompareMethod.Text) = 0 Then
                 Return True
             End If
         Next nScriptType

@@ -1,0 +1,168 @@
+using System;
+using System.Collections.Generic;
+using System.Runtime.InteropServices;
+
+namespace PelriTia {
+    /// <summary>
+    /// The main program's signal-watch control (AlbeTix.IOTSignalWatch), created by ProgID
+    /// (027 Debug > Pattern Manager Tool, the pilot language's StartOT). It acts through the main
+    /// program's process callback (OTUtility2008.modMain.goOTProcessCallback), which the program
+    /// sets at its start; it keeps the notification subscriptions of its clients. Members the
+    /// callers of the first commit do not use are large jobs of the main program and throw
+    /// NotImplementedException.
+    /// </summary>
+    [ComVisible(true)]
+    [Guid(modGUIDs.CCTRLSignalWatchClassID)]
+    [ClassInterface(ClassInterfaceType.None)]
+    [ProgId("OT2008.CCTRLSignalWatch")]
+    public class CCTRLSignalWatch : global::AlbeTix.IOTSignalWatch {
+        private static readonly object moLock = new object();
+        /// <summary>Subscribers by handle (analyze, order, alert, position, broker and fulcrum notifications).</summary>
+        private static readonly Dictionary<string, object> mcolSubscribers = new Dictionary<string, object>();
+
+        private static global::AlbeTix.IOTProcessCallback Callback { get { return global::OTUtility2008.modMain.goOTProcessCallback; } }
+
+        /// <summary>Registers oNotifee; an empty sHandle gets a new handle, which is returned.</summary>
+        private static string Subscribe(object oNotifee, string sHandle) {
+            if (oNotifee == null) throw new ArgumentNullException("oNotifee");
+            if (string.IsNullOrEmpty(sHandle)) sHandle = Guid.NewGuid().ToString("N");
+            lock (moLock) { mcolSubscribers[sHandle] = oNotifee; }
+            return sHandle;
+        }
+
+        private static void Unsubscribe(string sHandle) {
+            if (string.IsNullOrEmpty(sHandle)) return;
+            lock (moLock) { mcolSubscribers.Remove(sHandle); }
+        }
+
+        /// <summary>The subscribers of one kind (e.g. AlbeTix.INSAnalyzeNotify), for the parts that raise the notifications.</summary>
+        public static T[] Subscribers<T>() where T : class {
+            lock (moLock) {
+                var colList = new List<T>();
+                foreach (object oItem in mcolSubscribers.Values) { T oNotifee = oItem as T; if (oNotifee != null) colList.Add(oNotifee); }
+                return colList.ToArray();
+            }
+        }
+
+        global::AlbeTix.enuPeriodicity global::AlbeTix.IOTSignalWatch.Periodicity { get { throw new NotImplementedException(); } }
+        global::System.Int16 global::AlbeTix.IOTSignalWatch.Compression { get { throw new NotImplementedException(); } }
+        global::AlbeTix.enuMode global::AlbeTix.IOTSignalWatch.Mode { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.FLVisible { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
+        global::System.DateTime global::AlbeTix.IOTSignalWatch.ChartDate { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
+        global::System.Int16 global::AlbeTix.IOTSignalWatch.ChartBars { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
+        global::System.Single global::AlbeTix.IOTSignalWatch.SIDHeight { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
+        global::System.Object global::AlbeTix.IOTSignalWatch.this[global::System.String @sSymbol, global::System.String @sField] { get { throw new NotImplementedException(); } }
+        global::System.String global::AlbeTix.IOTSignalWatch.ProfileName { get { return CCTRLWalkForward.CurrentProfileName(); } }
+        global::System.String global::AlbeTix.IOTSignalWatch.GameProfileName { get { throw new NotImplementedException(); } }
+        global::System.String global::AlbeTix.IOTSignalWatch.NewLabProfileName { get { throw new NotImplementedException(); } }
+        global::System.DateTime global::AlbeTix.IOTSignalWatch.ProfileDate { get { throw new NotImplementedException(); } }
+        global::System.String global::AlbeTix.IOTSignalWatch.AppPath { get { return global::OTUtility2008.modAppUtils.AppPath(); } }
+        global::System.Int16 global::AlbeTix.IOTSignalWatch.Version { get { throw new NotImplementedException(); } }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.Initialized { get { return Callback != null; } }
+        global::System.Int32 global::AlbeTix.IOTSignalWatch.CommandCount { get { return Callback == null ? 0 : Callback.ProcessSymbolCmdCount(); } }
+        global::System.String global::AlbeTix.IOTSignalWatch.Strategy { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
+        global::System.String global::AlbeTix.IOTSignalWatch.FLSort { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
+        global::System.String global::AlbeTix.IOTSignalWatch.FLList { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
+        void global::AlbeTix.IOTSignalWatch.PeriodicityCompression(global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.OpenProfile(global::System.String @sProfileName, global::System.Boolean @bBypassQueue) { return CCTRLWalkForward.OpenProfileByName(@sProfileName, @bBypassQueue); }
+        void global::AlbeTix.IOTSignalWatch.CloseProfile() { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.SymbolExists(global::System.String @sSymbol) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.AddSymbol(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { throw new NotImplementedException(); }
+        global::System.DateTime global::AlbeTix.IOTSignalWatch.MakeTradeDate(global::System.DateTime @dDate) { throw new NotImplementedException(); }
+        global::System.DateTime global::AlbeTix.IOTSignalWatch.PrevTradeDate(global::System.DateTime @dDate) { throw new NotImplementedException(); }
+        global::System.DateTime global::AlbeTix.IOTSignalWatch.NextTradeDate(global::System.DateTime @dDate) { throw new NotImplementedException(); }
+        global::System.String global::AlbeTix.IOTSignalWatch.GetRTField(global::System.String @sSymbol, global::AlbeTix.enuField @nFieldID) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.SetupChart(global::System.String @sFont, global::System.Single @fFontSize, global::AlbeTix.enuChartType @nChartType, global::AlbeTix.enuChartColorScheme @nColorScheme, global::System.Int32 @lWidth, global::System.Int32 @lHeight) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.AddSignalToChart(global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.DateTime @dSigDate, global::AlbeTix.enuSignals @nSignal) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.IsCharted(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.ReplaceChart(global::System.String @Symbol) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.CurrentOrderDetails(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, ref global::System.DateTime @dSignalDate, ref global::System.DateTime @dEntryDate, ref global::System.Int32 @nAdvisor, ref global::System.String @sClosestStop, ref global::System.Single @fClosestStopLevel) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.CloseCharts() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.EnableFLFilter(global::System.Int32 @nNumProfiles, ref global::System.String[] @asProfiles) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.DisableFLFilter(global::System.Int32 @nNumProfiles, ref global::System.String[] @asProfiles) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.SetDataService(global::System.String @sServiceID, global::System.String @sUserName, global::System.String @sPassword, global::System.Boolean @bEndOfDay, global::System.Boolean @bIntraday, global::System.Boolean @bRealtime, global::System.Int16 @nTab) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.SetDataSettings(global::AlbeTix.IOTSignalWatch.enuCheckState @nOnDemand, global::AlbeTix.IOTSignalWatch.enuCheckState @nAllowIntraday) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.RunAutoMode(global::System.Int32 @nNumProfiles, ref global::System.String[] @asProfiles, global::AlbeTix.IOTSignalWatch.enuCheckState @nCollectData, global::AlbeTix.IOTSignalWatch.enuCheckState @nUpdatePortfolio, global::AlbeTix.IOTSignalWatch.enuCheckState @nAnalyze, global::AlbeTix.IOTSignalWatch.enuCheckState @nOptionAsNeeded) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.MainWindowDetails(ref global::AlbeTix.IWindowInfo @oWindow) { @oWindow = global::OTUtility2008.modMain.goMainWindow; }
+        void global::AlbeTix.IOTSignalWatch.MainChartDetails(ref global::AlbeTix.IWindowInfo @oWindow) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.CloseOT() { CCTRLWalkForward.RequestShutdown(global::AlbeTix.enumShutdownMethod.enuExitOT); }
+        global::System.DateTime global::AlbeTix.IOTSignalWatch.get_LastDPDate(global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
+        global::System.String global::AlbeTix.IOTSignalWatch.get_IniFile(global::System.String @sFile, global::System.String @sSection, global::System.String @sItem) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.set_IniFile(global::System.String @sFile, global::System.String @sSection, global::System.String @sItem, global::System.String @Value) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.SubscribeAnalyzeNotification(global::AlbeTix.INSAnalyzeNotify @oNotifee, ref global::System.String @sHandle) { @sHandle = Subscribe(@oNotifee, @sHandle); }
+        void global::AlbeTix.IOTSignalWatch.UnSubscribeAnalyzeNotification(global::System.String @sHandle) { Unsubscribe(@sHandle); }
+        void global::AlbeTix.IOTSignalWatch.SubscribeOrderNotification(global::AlbeTix.IOrderEventsNotify @oNotifee, ref global::System.String @sHandle) { @sHandle = Subscribe(@oNotifee, @sHandle); }
+        void global::AlbeTix.IOTSignalWatch.UnSubscribeOrderNotification(global::System.String @sHandle) { Unsubscribe(@sHandle); }
+        void global::AlbeTix.IOTSignalWatch.SubscribeAlertNotification(global::AlbeTix.IAlertNotify @oNotifee, ref global::System.String @sHandle) { @sHandle = Subscribe(@oNotifee, @sHandle); }
+        void global::AlbeTix.IOTSignalWatch.UnSubscribeAlertNotification(global::System.String @sName) { Unsubscribe(@sName); }
+        void global::AlbeTix.IOTSignalWatch.SubscribeFulcrumNotification(global::AlbeTix.IFulcrumNotify @oNotifee, ref global::System.String @sHandle) { @sHandle = Subscribe(@oNotifee, @sHandle); }
+        void global::AlbeTix.IOTSignalWatch.UnSubscribeFulcrumNotification(global::System.String @sName) { Unsubscribe(@sName); }
+        void global::AlbeTix.IOTSignalWatch.SubscribePositionNotification(global::AlbeTix.IPositionEventsNotify @oNotifee, ref global::System.String @sHandle) { @sHandle = Subscribe(@oNotifee, @sHandle); }
+        void global::AlbeTix.IOTSignalWatch.UnSubscribePositionNotification(global::System.String @sHandle) { Unsubscribe(@sHandle); }
+        void global::AlbeTix.IOTSignalWatch.SubscribeBrokerNotification(global::AlbeTix.IBrokerEventsNotify @oNotifee, ref global::System.String @sHandle) { @sHandle = Subscribe(@oNotifee, @sHandle); }
+        void global::AlbeTix.IOTSignalWatch.UnSubscribeBrokerNotification(global::System.String @sHandle) { Unsubscribe(@sHandle); }
+        global::AlbeTix.IOTRTData global::AlbeTix.IOTSignalWatch.GetDataReference(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.IOTDataNotify @oNotify) { throw new NotImplementedException(); }
+        global::AlbeTix.IOTRTData global::AlbeTix.IOTSignalWatch.GetDataReferenceEx(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.IOTDataNotify @oNotify, global::AlbeTix.IOTDataNotifyTicks @oNotifyTicks) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.FreeDataReference(global::AlbeTix.IOTRTData @oData, global::AlbeTix.IOTDataNotify @oNotify) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.FreeDataReferenceEx(global::AlbeTix.IOTRTData @oData, global::AlbeTix.IOTDataNotify @oNotify, global::AlbeTix.IOTDataNotifyTicks @oNotifyTicks) { throw new NotImplementedException(); }
+        global::AlbeTix.INSPlottable global::AlbeTix.IOTSignalWatch.CreatePlottable(global::System.String @sProgID) { throw new NotImplementedException(); }
+        global::AlbeTix.INSIndicatorLib global::AlbeTix.IOTSignalWatch.IndicatorLib() { throw new NotImplementedException(); }
+        global::System.Int32 global::AlbeTix.IOTSignalWatch.GetAllStops(ref global::System.String[] @SasNames, ref global::System.String[] @asProgIDs) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.CancelProcess() { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.ProcessIsCancellable() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.RefreshChart(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.RefreshCharts() { throw new NotImplementedException(); }
+        global::System.String global::AlbeTix.IOTSignalWatch.Symbol() { throw new NotImplementedException(); }
+        global::System.String global::AlbeTix.IOTSignalWatch.SymbolName() { throw new NotImplementedException(); }
+        global::AlbeTix.INSSymbol global::AlbeTix.IOTSignalWatch.GetSymbol(global::System.String @sSymbol, global::System.String @sCountry) { throw new NotImplementedException(); }
+        global::System.DateTime global::AlbeTix.IOTSignalWatch.GetMarketDate(global::AlbeTix.INSTradePeriodPC @oTP) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.EnableTrendlineAlert(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lAlertID, global::System.Boolean @bEnable, global::System.Int16 @nAlertLine) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.RemoveTrendlineAlert(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lAlertID, global::System.Boolean @bRemoveChart) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.RemoveFulcrum(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lFulcrumID) { throw new NotImplementedException(); }
+        global::System.Int32 global::AlbeTix.IOTSignalWatch.LoadedPCs(ref global::AlbeTix.enuPeriodicity[] @anPeriodicities, ref global::System.Int16[] @anCompressions) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.SetBroker(global::System.String @sBroker) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.RefreshRowFL(global::System.String @sSymbol) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.NotificationsAlert(global::System.Boolean @bEnable) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.FLListExists(global::System.String @sList, global::System.Boolean @bEnabledOnly) { throw new NotImplementedException(); }
+        global::System.String global::AlbeTix.IOTSignalWatch.GetFLQuery(global::System.String @sList) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.GetFLLists(global::System.Boolean @bEnabledOnly, ref global::System.Int32 @lNumLists, ref global::System.String[] @asLists) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.GetListSymbols(global::System.String @sList, ref global::AlbeTix.tSymbol[] @atSymbols, ref global::System.Int32 @nNumSymbols) { throw new NotImplementedException(); }
+        global::System.Int32 global::AlbeTix.IOTSignalWatch.GetProfileTimeframes(global::System.String @sProfile, ref global::AlbeTix.enuPeriodicity[] @anPeriodicity, ref global::System.Int32[] @anCompression, ref global::System.Boolean[] @abAnalysis) { throw new NotImplementedException(); }
+        global::System.String[] global::AlbeTix.IOTSignalWatch.GetProfileEnabledStrategies(global::System.String @sProfile) { throw new NotImplementedException(); }
+        global::System.String[] global::AlbeTix.IOTSignalWatch.GetProfileLists(global::System.String @sProfile) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.InList(global::System.String @sListName, global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.GetSymbolInfo(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, ref global::AlbeTix.TypeSymbolInfo @tSymbolInfo) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.AddGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.IOTGraph @oGraph) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.ChangeGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.IOTGraph @oGraph) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.DeleteGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.IOTGraph @oGraph) { throw new NotImplementedException(); }
+        global::AlbeTix.IOTGraph global::AlbeTix.IOTSignalWatch.GetGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.enuGraphType @nGraphType, global::System.Int32 @nTag) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.RemoveAllSymbols() { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.ImportMySymbols(global::System.String @sProfile) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.ImportList(global::System.String @sProfile, global::System.String @sListName) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.SendEmail(global::System.Int32 @nCustNum, global::System.String @sFrom, global::System.String @sFromName, global::System.String @sTo, global::System.String @sToName, global::System.String @sSubject, global::System.String @sBody, global::System.Boolean @bHighPriority) { throw new NotImplementedException(); }
+        global::AlbeTix.CSFData global::AlbeTix.IOTSignalWatch.GetParameterList() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.SetParameters(global::AlbeTix.CSFData @oData) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.SaveStrategy(global::System.String @sStrategy) { throw new NotImplementedException(); }
+        global::AlbeTix.CSFData global::AlbeTix.IOTSignalWatch.GetPerformanceDetailReport(global::System.String @sStrategy) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.PerformNirvanaSubCheck() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.RefreshBrokerList() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.CreateListSymbolsTable(global::System.String @sTableName, global::System.String @sListName, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.CreatePage(global::System.String @sPageName) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.DeletePage(global::System.String @sPageName) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.AddChart(global::System.String @sPageName, global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.Int16 @nChartWidth, global::System.Int16 @nChartHeight, global::System.Int32 @nNumBars) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.SaveChart(global::System.String @sPageName, global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.String @sPath) { throw new NotImplementedException(); }
+        global::System.Int32 global::AlbeTix.IOTSignalWatch.MainHandle() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.DeleteListSymbolsTable(global::System.String @sTableName) { throw new NotImplementedException(); }
+        global::System.Int32 global::AlbeTix.IOTSignalWatch.GetSimulationOrdersFromPortfolio(global::System.String @sAccountName, ref global::AlbeTix.CEquityOrder[] @aoOrders) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.GetAnalyzeSettings(global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, ref global::AlbeTix.TypeAnalyzeSettings @tSettings) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.ResetOpenPositions() { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.RefreshList(global::System.String @sListID) { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.SetFieldLong(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sField, global::System.Int32 @nValue) { throw new NotImplementedException(); }
+        global::AlbeTix.INSTimeZoneMgr global::AlbeTix.IOTSignalWatch.TimeZoneMgr() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.BrokerDisconnected() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.BrokerReconnected() { throw new NotImplementedException(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.DoBrokerageAgreementCheck() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.SetMarketDateMode(global::System.Boolean @bFixed) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.SetMarketDate(global::System.DateTime @dMarketDate) { throw new NotImplementedException(); }
+    }
+}
