@@ -1309,13 +1309,6 @@ Namespace dao
                 moValues(msName) = If(mnType <> 0, CJetTypes.ToJet(v, mnType), v)
             End Set
         End Property
-
-        ''' <summary>Query parameters of Jet are input parameters (DAO's dbParamInput = 1).</summary>
-        Public ReadOnly Property Direction As Short
-            Get
-                Return 1
-            End Get
-        End Property
     End Class
 
     Public Class Parameters
