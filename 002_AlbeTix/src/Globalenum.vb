@@ -68,7 +68,7 @@ Public Enum enuUnitType
     enuUnitReturn
     ' Further names that callers use (added for the callers; see albetix notes).
     UTPercent = 3
-    ePercent = 4
+    ePercent = UTPercent
 End Enum
 
 <System.Runtime.InteropServices.Guid("B6044563-1737-4D66-981A-7A9D622E6512")> _
@@ -183,7 +183,7 @@ Public Enum enuZOrder
     enuZOrderFront
     enuZOrderFrontFront
     ' Further names that callers use (added for the callers; see albetix notes).
-    Background = 4
+    Background = enuZOrderBack
 End Enum
 
 <System.Runtime.InteropServices.Guid("431EE1E4-E1F4-4BE3-A345-784304D68955")> _
@@ -460,10 +460,10 @@ Public Enum enuTextFormat
     enuTextFormatEndEllipsis = 32768
     enuTextFormatWordEllipsis = 262144
     ' Further names that callers use (added for the callers; see albetix notes).
-    DT_PATH_ELLIPSIS = 262145
-    DT_RIGHT = 262146
-    DT_VCENTER = 262147
-    enuCentered = 262148
+    DT_PATH_ELLIPSIS = enuTextFormatPathEllipsis
+    DT_RIGHT = enuTextFormatRight
+    DT_VCENTER = enuTextFormatVCenter
+    enuCentered = enuTextFormatCenter
     enuTextFormat_Bottom = enuTextFormatBottom
     enuTextFormat_CenterH = enuTextFormatHCenter
     enuTextFormat_CenterV = enuTextFormatVCenter

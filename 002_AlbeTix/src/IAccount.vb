@@ -95,12 +95,12 @@ Public Interface IAccount
         enuWithdrawal = 2
         enuFee = 3
     ' Further names that callers use (added for the callers; see albetix notes).
-    Credit = 4
-    Debit = 5
+    Credit = enuDeposit
+    Debit = enuWithdrawal
     Deposit = enuDeposit
     InterestPaid = 6
     cashDeposit = enuDeposit
-    cashInterest = 8
+    cashInterest = InterestPaid
     cashWithdrawal = enuWithdrawal
     eTransTypeDeposit = enuDeposit
     End Enum

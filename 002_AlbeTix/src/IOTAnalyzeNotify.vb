@@ -18,7 +18,7 @@ Public Interface IOTAnalyzeNotify
     ' Further names that callers use (added for the callers; see albetix notes).
     eAll = 3
     eBacktestOutOfDate = 4
-    enuClear = 5
+    enuClear = eAll
     enuComplete = 6
     enuResolution = 7
 	End Enum

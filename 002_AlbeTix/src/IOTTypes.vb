@@ -328,7 +328,7 @@ Public Enum enuDrawCommand
     enuDrawPublish = 17
     enuDrawFulcrum = 18
     ' Further names that callers use (added for the callers; see albetix notes).
-    INS_FULCRUM = 19
+    INS_FULCRUM = enuDrawFulcrum
     ' Names 027 uses (added for 027, see helpers/core.md).
     enuLine = enuDrawLine
     enuRay = enuDrawRay

@@ -35,12 +35,12 @@ Public Interface IOTUtility
         enuSystems
     ' Further names that callers use (added for the callers; see albetix notes).
     SDKCollectionStops = enuStops
-    StopBases = 5
-    StopProfiles = 6
-    StopSDK = 7
+    StopBases = enuStops
+    StopProfiles = enuStops
+    StopSDK = enuStops
     Stops = enuStops
     StrategiesAndScreens = 8
-    cStops = 9
+    cStops = enuStops
     eStops = enuStops
     sdkStops = enuStops
     End Enum

@@ -142,11 +142,11 @@ Public Enum enuChartColorScheme
     ''' </summary>
     enuChartColorLast = enuChartColorSchemeBlackWhite
     ' Further names that callers use (added for the callers; see albetix notes).
-    BlackAndWhite = 7
+    BlackAndWhite = enuChartColorSchemeBlackWhite
     BlackWhite = enuChartColorSchemeBlackWhite
-    ClassicOT = 8
+    ClassicOT = enuChartColorSchemeClasssicOT
     Custom = enuChartColorSchemeCustom
-    Gray = 9
+    Gray = enuChartColorSchemeGrey
     Grey = enuChartColorSchemeGrey
     Normal = enuChartColorSchemeNormal
     Reversed = enuChartColorSchemeReversed

@@ -14,7 +14,7 @@ Public Enum enuAITrain
     CanTrain = 3
     DontTrain = enuAITrainNone
     kData = 5
-    kNo = 6
+    kNo = enuAITrainNone
 End Enum
 
 <Guid("5842509F-965C-46E0-A695-C81B1144BCF0")>

@@ -321,7 +321,7 @@
         veNumSteps = enuNoStepsError
         cnInvalidTradePlan = enuTradePlanError
         veStep = 7
-        KorErrBadConditionNext = 8
+        KorErrBadConditionNext = enuNextStepError
         ForexSymbol = 9
         cnDataMissing = 10
         cnStrategyError = 11

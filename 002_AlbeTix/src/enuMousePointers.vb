@@ -24,6 +24,6 @@ Public Enum enuMousePointers
     ' Further names that callers use (added for the callers; see albetix notes).
     HourGlass = enuHourGlass
     omCopy = 100
-    omCustom = 101
-    omDefault = 102
+    omCustom = enuCustom
+    omDefault = enuDefault
 End Enum

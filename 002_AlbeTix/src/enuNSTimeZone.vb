@@ -99,6 +99,6 @@ Public Enum enuNSTimeZone
     ' Further names that callers use (added for the callers; see albetix notes).
     NST_DEFAULT = 75
     None = 76
-    OT_TIMEZONE_LOCAL = 77
+    OT_TIMEZONE_LOCAL = enuTZSystem
     OpenInstTime = 78
 End Enum

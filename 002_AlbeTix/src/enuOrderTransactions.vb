@@ -10,5 +10,5 @@ Public Enum enuOrderTransactions
     enuOrderTransactionsNone
     enuOrderTransactionsInLong
     ' Further names that callers use (added for the callers; see albetix notes).
-    NoPosition = 7
+    NoPosition = enuOrderTransactionsNone
 End Enum

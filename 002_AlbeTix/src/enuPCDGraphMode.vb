@@ -22,8 +22,8 @@ Public Enum enuPCDGraphMode
     enuGraphModeFulcrum
     ' Further names that callers use (added for the callers; see albetix notes).
     enuPCDModeDaily = 16
-    enuPointerMode = 17
-    enuTrendlineDelete = 18
+    enuPointerMode = enuGraphModeNone
+    enuTrendlineDelete = enuGraphModeDelete
     ' Names 027 uses (added for 027, see helpers/core.md).
     enuLineMode = enuGraphModeLine
     enuRayMode = enuGraphModeRay

@@ -12,7 +12,7 @@ Public Enum enuPatternPower
     enuPatternPower5
     ' Further names that callers use (added for the callers; see albetix notes).
     Low = 6
-    PAT_5POINT = 7
+    PAT_5POINT = enuPatternPower5
     PAT_NONE = enuPatternPowerOff
     PowerDT = 9
     PowerPotentialC = 10

@@ -7,8 +7,8 @@ Public Enum enuPivotPointType
     enuValley
     enuAny
     ' Further names that callers use (added for the callers; see albetix notes).
-    R1 = 3
-    S1 = 4
+    R1 = enuPeak
+    S1 = enuValley
     ePivotHigh = enuPeak
     ePivotLow = enuValley
 End Enum

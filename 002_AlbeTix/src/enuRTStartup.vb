@@ -7,5 +7,5 @@ Public Enum enuRTStartup
     enuRTProfile
     enuManual
     ' Further names that callers use (added for the callers; see albetix notes).
-    StartupRTFromMenu = 3
+    StartupRTFromMenu = enuManual
 End Enum

@@ -7,8 +7,8 @@ Public Enum enuRecalcChart
     enuRecalcChartRefresh
     enuRecalcChartAll
     ' Further names that callers use (added for the callers; see albetix notes).
-    OTRecalcDisplaySettings = 4
-    OTRecalcSeries = 5
+    OTRecalcDisplaySettings = enuRecalcChartRefresh
+    OTRecalcSeries = enuRecalcChartSystemPlot
     enuRecalcAll = enuRecalcChartAll
-    enuRecalcPlotOnly = 7
+    enuRecalcPlotOnly = enuRecalcChartSystemPlot
 End Enum

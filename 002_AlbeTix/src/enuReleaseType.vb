@@ -9,7 +9,7 @@ Public Enum enuReleaseType
     PRERELEASE
     OFFICIALRELEASE
     ' Further names that callers use (added for the callers; see albetix notes).
-    PreRelase = 8
-    ProductionRelease = 16
-    enuBeta = 24
+    PreRelase = PRERELEASE
+    ProductionRelease = OFFICIALRELEASE
+    enuBeta = BETARELEASE
 End Enum

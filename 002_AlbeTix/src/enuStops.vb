@@ -27,5 +27,5 @@ Public Enum enuStops
     enuStopEndOfData = &H1F0
 
     ' Further names that callers use (added for the callers; see albetix notes).
-    None = 497
+    None = 0
 End Enum

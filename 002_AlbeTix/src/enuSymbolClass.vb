@@ -10,7 +10,7 @@ Public Enum enuSymbolClass
     enuETF = &H4
     enuOptionable = &H8
     ' Further names that callers use (added for the callers; see albetix notes).
-    Normal = 16
-    enuStockEquity = 32
-    enuStockGroup = 48
+    Normal = enuDefault
+    enuStockEquity = enuDefault
+    enuStockGroup = enuGroup
 End Enum

@@ -18,5 +18,5 @@ Public Enum enuSymbolCommand
     ' Further names that callers use (added for the callers; see albetix notes).
     enuAllocateResources = 2048
     enuAnalyze = enuSymbolAnalyze
-    enuForceFLUpdate = 6144
+    enuForceFLUpdate = &H1000
 End Enum

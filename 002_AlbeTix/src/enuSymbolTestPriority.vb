@@ -16,7 +16,7 @@ Public Enum enuSymbolTestPriority
     ' Further names that callers use (added for the callers; see albetix notes).
     ANALYZING = 10
     Closed = 11
-    Immediate = 12
-    UserCommand = 13
-    enuNormalPriority = 14
+    Immediate = enuPriorityChart
+    UserCommand = enuPriorityManualTest
+    enuNormalPriority = enuPriorityChart
 End Enum
