@@ -109,8 +109,18 @@ Partial Public Class CProfile
         Throw New NotImplementedException()
     End Function
 
+    ''' <summary>
+    ''' A click on the vote line of bar nRec: handed to the voting block (goVote) with the best strategy's
+    ''' signals of the period, as the chart does (left button 1 else 0, Shift 1 else 0).
+    ''' </summary>
     Public Sub ClickVote(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal nRec As Integer, ByVal oDP As IOTDP, ByVal oAnalyze As IAnalyze, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IWorld.ClickVote
-        Throw New NotImplementedException()
+        Dim oVoteBlock As INSStrategyBlock = TryCast(goVote, INSStrategyBlock)
+        Dim oSignals As INSVotingSignals
+
+        If oVoteBlock Is Nothing Or oDP Is Nothing Or oAnalyze Is Nothing Then Exit Sub
+        oSignals = oAnalyze.SignalsPC(goVote.BestStrategy, nPeriodicity, nCompression)
+        oVoteBlock.ClickVote(TIIf(Of Short)((nButton And enuMouseButtons.enuLeftButton) <> 0, 1, 0), TIIf(Of Short)((nShift And enuKeyMasks.enuShiftMask) <> 0, 1, 0), _
+                             goVote.BestStrategy, "", CType(oDP, INSDP), oSignals, oDP.GetSymbolObject(), nPeriodicity, nCompression, nRec, "")
     End Sub
 
     Public Sub ResetDataLoadStatistics() Implements IWorld.ResetDataLoadStatistics

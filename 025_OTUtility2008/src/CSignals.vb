@@ -49,8 +49,43 @@ Public Class CSignals
         mcolZones.Add(nZone)
     End Sub
 
+    ''' <summary>
+    ''' The first trade entered at or after nStartRec: its entry (record, plotted value, direction), its
+    ''' first exit (an exit signal or an entry the other way), the last exit signal before the next entry
+    ''' and that next entry (a reversal enters on the exit bar). Records not found are -1; False when
+    ''' no entry follows nStartRec.
+    ''' </summary>
     Public Overrides Function GetNextTradeEx(ByVal nStartRec As Integer, ByRef nEntryRec As Integer, ByRef nExitRec As Integer, ByRef nNextEntryRec As Integer, ByRef nLastExitRec As Integer, ByRef fEntryValue As Single, ByRef bLong As Boolean) As Boolean
-        Throw New NotImplementedException()
+        Dim nIndex As Integer, nEntryIndex As Integer = -1
+        Dim nSignal As enuSignals
+
+        nEntryRec = -1 : nExitRec = -1 : nNextEntryRec = -1 : nLastExitRec = -1
+        For nIndex = 0 To mcolSignals.Count - 1
+            nSignal = mcolSignals(nIndex)
+            If nEntryIndex < 0 Then
+                If mcolRecords(nIndex) >= nStartRec And (nSignal And (enuSignals.enuSignalsLong Or enuSignals.enuSignalsShort)) <> 0 Then
+                    nEntryIndex = nIndex
+                    nEntryRec = mcolRecords(nIndex)
+                    fEntryValue = mcolValues(nIndex)
+                    bLong = (nSignal And enuSignals.enuSignalsLong) <> 0
+                End If
+            ElseIf mcolRecords(nIndex) > nEntryRec Then
+                If (nSignal And CType(IIf(bLong, enuSignals.enuSignalsShort, enuSignals.enuSignalsLong), enuSignals)) <> 0 Then
+                    ' An entry the other way: exit and next entry on this bar
+                    If nExitRec < 0 Then nExitRec = mcolRecords(nIndex)
+                    nLastExitRec = mcolRecords(nIndex)
+                    nNextEntryRec = mcolRecords(nIndex)
+                    Exit For
+                ElseIf nExitRec >= 0 And (nSignal And enuSignals.enuSignalsLong Or nSignal And enuSignals.enuSignalsShort) <> 0 Then
+                    nNextEntryRec = mcolRecords(nIndex)
+                    Exit For
+                ElseIf (nSignal And enuSignals.enuSignalsExit) <> 0 Then
+                    If nExitRec < 0 Then nExitRec = mcolRecords(nIndex)
+                    nLastExitRec = mcolRecords(nIndex)
+                End If
+            End If
+        Next
+        Return nEntryIndex >= 0
     End Function
 
     Public Overrides Sub Reset()

@@ -53,8 +53,21 @@ Public Class CUtility
     End Function
 
     ''' <summary>Opens the web page named by sItem in section sSection of sIniPath, for customer sCustomerNumber.</summary>
+    ''' <remarks>
+    ''' A "%1" in the address takes the customer number; sParameters is added as the query. The page opens
+    ''' with the desktop's opener (xdg-open on Unix, the shell elsewhere). No address, no page.
+    ''' </remarks>
     Public Shared Sub JumpToWeb(ByVal sCustomerNumber As String, ByVal sIniPath As String, ByVal sSection As String, ByVal sItem As String, ByVal sParameters As String)
-        Throw New NotImplementedException()
+        Dim sURL As String = CIni.LoadStringFromIni(sIniPath, sSection, sItem, "").Trim()
+
+        If sURL.Length = 0 Then Exit Sub
+        sURL = sURL.Replace("%1", If(sCustomerNumber, ""))
+        If Len(sParameters) > 0 Then sURL &= If(sURL.Contains("?"), "&", "?") & sParameters.TrimStart("?"c, "&"c)
+        If Environment.OSVersion.Platform = PlatformID.Unix Or Environment.OSVersion.Platform = PlatformID.MacOSX Then
+            Process.Start(New ProcessStartInfo("xdg-open", Chr(34) & sURL & Chr(34)) With {.UseShellExecute = False})
+        Else
+            ShellExecute(0, "open", sURL, "", "", 1)
+        End If
     End Sub
 
     ''' <summary>Sets the computer's date (here the stand-in clock, stubs/SystemClock: the machine's clock stays).</summary>
@@ -103,8 +116,39 @@ Public Class CUtility
     End Function
 
     ''' <summary>True when nNumBars bars fit the period; nMaxNumBars receives the most allowed.</summary>
+    ''' <remarks>
+    ''' The most bars are those from 1/1/1970 (the first date the profiles keep, see CProfile.MakeBTDate) to
+    ''' dNow: week days for daily data, weeks, months, quarters, years, and for minute data the week days'
+    ''' minutes divided by the compression.
+    ''' </remarks>
     Public Shared Function ValidateNumBars(ByVal nNumBars As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal dNow As Date, ByRef nMaxNumBars As Integer) As Boolean
-        Throw New NotImplementedException()
+        Dim dFirst As Date = #1/1/1970#
+        Dim dWeekDays As Double, dMax As Double
+        Dim nCompress As Integer = Math.Max(1, CInt(nCompression))
+
+        dWeekDays = Math.Floor((dNow.Date - dFirst).TotalDays / 7) * 5
+        Dim dDay As Date = dFirst.AddDays(Math.Floor((dNow.Date - dFirst).TotalDays / 7) * 7)
+        While dDay <= dNow.Date
+            If dDay.DayOfWeek <> DayOfWeek.Saturday And dDay.DayOfWeek <> DayOfWeek.Sunday Then dWeekDays += 1
+            dDay = dDay.AddDays(1)
+        End While
+        Select Case nPeriodicity
+            Case enuPeriodicity.enuPeriodMinutes, enuPeriodicity.enuPeriodTicks
+                dMax = dWeekDays * 24 * 60 / nCompress
+            Case enuPeriodicity.enuPeriodWeekly
+                dMax = Math.Floor((dNow.Date - dFirst).TotalDays / 7) + 1
+            Case enuPeriodicity.enuPeriodMonthly
+                dMax = (dNow.Year - dFirst.Year) * 12 + dNow.Month
+            Case enuPeriodicity.enuPeriodQuarterly
+                dMax = (dNow.Year - dFirst.Year) * 4 + (dNow.Month + 2) \ 3
+            Case enuPeriodicity.enuPeriodYearly
+                dMax = dNow.Year - dFirst.Year + 1
+            Case Else
+                dMax = dWeekDays
+        End Select
+        If nPeriodicity <> enuPeriodicity.enuPeriodMinutes And nPeriodicity <> enuPeriodicity.enuPeriodTicks Then dMax = Math.Floor(dMax / nCompress)
+        nMaxNumBars = CInt(Math.Max(1, Math.Min(dMax, Integer.MaxValue)))
+        Return nNumBars >= 1 And nNumBars <= nMaxNumBars
     End Function
 
     ''' <summary>The strategy name with the characters a file name may not hold taken out.</summary>
@@ -139,8 +183,18 @@ Public Class CUtility
     End Sub
 
     ''' <summary>Creates the results database of profile sProfileName and attaches it as goDBResults.</summary>
+    ''' <remarks>AppPath\RESULTS\name.otr, created empty when missing; the callers create the tables they fill.</remarks>
     Public Sub InitializeResults(ByVal sProfileName As String)
-        Throw New NotImplementedException()
+        Dim sDir As String = AppPath() & "\RESULTS"
+        Dim sPath As String = sDir & "\" & sProfileName & RESULTS_EXT
+
+        VerifyDBEngine()
+        If Not Directory.Exists(sDir) Then Directory.CreateDirectory(sDir)
+        If File.Exists(sPath) Then
+            modUtility.SetDBResults(goDBEngine.OpenDatabase(sPath))
+        Else
+            modUtility.SetDBResults(goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0"))
+        End If
     End Sub
 
     ''' <summary>Replaces installed script files by newer ones when the version key in sDatabase says so, and tells the user which.</summary>
