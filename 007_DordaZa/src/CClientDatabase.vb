@@ -433,19 +433,72 @@ Public Class CClientDatabase
     End Function
 
     Public Sub UpdateListsInfo(ByVal sInfoFile As String, ByVal sTable As String, ByVal sIDMember As String)
-        Throw New NotImplementedException()
+        UpdateTableInfo(sInfoFile, sTable, sIDMember)
     End Sub
 
     Public Sub UpdateIndustryGroupInfo(ByVal sInfoFile As String, ByVal sTable As String, ByVal sIDMember As String)
-        Throw New NotImplementedException()
+        UpdateTableInfo(sInfoFile, sTable, sIDMember)
     End Sub
 
     Public Sub UpdateFoldersInfo(ByVal sInfoFile As String, ByVal sTable As String, ByVal sIDMember As String)
-        Throw New NotImplementedException()
+        UpdateTableInfo(sInfoFile, sTable, sIDMember)
     End Sub
 
     Public Sub UpdateFundamentalCriteriaInfo(ByVal sInfoFile As String, ByVal sTable As String, ByVal sIDMember As String)
-        Throw New NotImplementedException()
+        UpdateTableInfo(sInfoFile, sTable, sIDMember)
+    End Sub
+
+    ''' <summary>
+    ''' Reads a fundamentals text file as CFileDatabase writes it (a header line: version, then the
+    ''' column names; then one tab-separated line per row) into sTable: the row with the same
+    ''' sIDMember is updated, a new one added. Columns the table lacks are skipped; an empty value
+    ''' is Null.
+    ''' </summary>
+    Private Sub UpdateTableInfo(ByVal sInfoFile As String, ByVal sTable As String, ByVal sIDMember As String)
+        Dim asLines() As String = File.ReadAllLines(sInfoFile)
+        Dim asColumns() As String
+        Dim asValues() As String
+        Dim nID As Integer = -1
+        Dim oRS As dao.Recordset
+        Dim oField As dao.Field
+        Dim nCol As Integer
+        Dim colFields As New List(Of String)
+
+        If asLines.Length = 0 Then Exit Sub
+        asColumns = asLines(0).Split(ControlChars.Tab)
+        For nCol = 1 To asColumns.Length - 1
+            If asColumns(nCol).Equals(sIDMember, StringComparison.OrdinalIgnoreCase) Then nID = nCol
+        Next nCol
+        If nID < 0 Then Exit Sub
+
+        oRS = moDB.OpenRecordset("Select * From [" & sTable & "]", dao.RecordsetTypeEnum.dbOpenForwardOnly)
+        For Each oField In oRS.Fields
+            colFields.Add(oField.Name.ToUpper)
+        Next oField
+        oRS.Close()
+
+        For nLine As Integer = 1 To asLines.Length - 1
+            If asLines(nLine).Length = 0 Then Continue For
+            ' The header's first field is the version, so value n is column n + 1.
+            asValues = asLines(nLine).Split(ControlChars.Tab)
+            If asValues.Length < nID Then Continue For
+            oRS = CreateQuery("Select * From [" & sTable & "] Where [" & sIDMember & "] = [par0]", asValues(nID - 1)).OpenRecordset(dao.RecordsetTypeEnum.dbOpenDynaset)
+            If oRS.EOF Then oRS.AddNew() Else oRS.Edit()
+            For nCol = 1 To Math.Min(asColumns.Length - 1, asValues.Length)
+                If colFields.Contains(asColumns(nCol).ToUpper) Then
+                    oField = oRS.Fields(asColumns(nCol))
+                    If asValues(nCol - 1).Length = 0 Then
+                        oField.Value = DBNull.Value
+                    ElseIf oField.Type = dao.DataTypeEnum.dbDate Then
+                        oField.Value = Date.ParseExact(asValues(nCol - 1), "MM/dd/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+                    Else
+                        oField.Value = asValues(nCol - 1)
+                    End If
+                End If
+            Next nCol
+            oRS.Update()
+            oRS.Close()
+        Next nLine
     End Sub
 
 #End Region

@@ -286,9 +286,41 @@ Public Class CCriteriaRuleLibrary
         Return moInstance
     End Function
 
+    Private Const LIBRARY_TABLE As String = "CriteriaLibrary"
+    Private Shared moConnection As CADOConnection
+
+    ''' <summary>
+    ''' Fills the library from the CriteriaLibrary table (one row per named rule; the columns of
+    ''' a rule as AddSavedRule writes them, those the table lacks read as empty).
+    ''' </summary>
     Public Shared Sub LoadCriteriaLibrary(ByVal oConnection As CADOConnection)
-        Throw New NotImplementedException()
+        Dim oLibrary As CCriteriaRuleLibrary = GetInstance()
+        Dim oTable As DataTable
+        Dim oRule As CCriteriaRule
+
+        moConnection = oConnection
+        oLibrary.Clear()
+        oTable = oConnection.GetDataTable("SELECT * FROM [" & LIBRARY_TABLE & "]", LIBRARY_TABLE)
+        For Each oRow As DataRow In oTable.Rows
+            oRule = New CCriteriaRule
+            oRule.Name = RowText(oRow, "Name")
+            oRule.RuleText = RowText(oRow, "RuleText")
+            oRule.Description = RowText(oRow, "Description")
+            oRule.SQLText = RowText(oRow, "SQLText")
+            oRule.CriteriaRuleType = CType(CInt(Val(RowText(oRow, "RuleType"))), enuCriteriaRuleType)
+            oRule.FieldShortName = RowText(oRow, "FieldShortName")
+            oRule.FieldDisplayName = RowText(oRow, "FieldDisplayName")
+            oRule.LowerValue = CDec(Val(RowText(oRow, "LowerValue")))
+            oRule.UpperValue = CDec(Val(RowText(oRow, "UpperValue")))
+            oRule.IsUsingPercentage = (Val(RowText(oRow, "IsUsingPercentage")) <> 0)
+            oLibrary.List.Add(oRule)
+        Next oRow
     End Sub
+
+    Private Shared Function RowText(ByVal oRow As DataRow, ByVal sColumn As String) As String
+        If Not oRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(oRow(sColumn)) Then Return ""
+        Return Convert.ToString(oRow(sColumn), Globalization.CultureInfo.InvariantCulture)
+    End Function
 
     Public Function GetRuleByName(ByVal sName As String) As CCriteriaRule
         For Each oRule As CCriteriaRule In List
@@ -297,16 +329,96 @@ Public Class CCriteriaRuleLibrary
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' Stores a copy of the rule under sName (a technical rule's formula also as a named formula)
+    ''' and tells the lists to refresh.
+    ''' </summary>
     Public Sub AddSavedRule(ByVal sName As String, ByVal oCriteriaRule As CCriteriaRule, ByVal sFormulaText As String)
-        Throw New NotImplementedException()
+        Dim oRule As New CCriteriaRule
+
+        oCriteriaRule.CopyTo(oRule, False)
+        oRule.Name = sName
+        If oRule.IsTechnicalRule AndAlso Not String.IsNullOrEmpty(sFormulaText) Then
+            OTVBA2008.CNamedFormulaMgr.GetInstance.AddNamedFormula(sName, sFormulaText, oRule.Description, "OmniScan")
+        End If
+        If moConnection IsNot Nothing Then
+            Using oCommand As New JetOleDb.OleDbCommand("INSERT INTO [" & LIBRARY_TABLE & "] ([Name],[RuleText],[Description],[SQLText],[RuleType],[FieldShortName],[FieldDisplayName],[LowerValue],[UpperValue],[IsUsingPercentage]) VALUES (?,?,?,?,?,?,?,?,?,?)", moConnection.Connection)
+                oCommand.Parameters.AddWithValue("Name", oRule.Name)
+                oCommand.Parameters.AddWithValue("RuleText", oRule.RuleText)
+                oCommand.Parameters.AddWithValue("Description", oRule.Description)
+                oCommand.Parameters.AddWithValue("SQLText", oRule.SQLText)
+                oCommand.Parameters.AddWithValue("RuleType", CInt(oRule.CriteriaRuleType))
+                oCommand.Parameters.AddWithValue("FieldShortName", oRule.FieldShortName)
+                oCommand.Parameters.AddWithValue("FieldDisplayName", oRule.FieldDisplayName)
+                oCommand.Parameters.AddWithValue("LowerValue", CDbl(oRule.LowerValue))
+                oCommand.Parameters.AddWithValue("UpperValue", CDbl(oRule.UpperValue))
+                oCommand.Parameters.AddWithValue("IsUsingPercentage", oRule.IsUsingPercentage)
+                oCommand.ExecuteNonQuery()
+            End Using
+        End If
+        List.Add(oRule)
+        RaiseEvent RefreshCurrentList()
     End Sub
 
     Public Sub DeleteRule(ByVal sName As String)
-        Throw New NotImplementedException()
+        Dim oRule As CCriteriaRule = GetRuleByName(sName)
+
+        If oRule Is Nothing Then Exit Sub
+        If moConnection IsNot Nothing Then
+            Using oCommand As New JetOleDb.OleDbCommand("DELETE FROM [" & LIBRARY_TABLE & "] WHERE [Name] = ?", moConnection.Connection)
+                oCommand.Parameters.AddWithValue("Name", oRule.Name)
+                oCommand.ExecuteNonQuery()
+            End Using
+        End If
+        List.Remove(oRule)
+        RaiseEvent RefreshCurrentList()
     End Sub
 
+    ''' <summary>
+    ''' Shows the library's rules: Insert hands the chosen rule to the selected list (InsertRule),
+    ''' Delete removes it from the library.
+    ''' </summary>
     Public Sub ShowCriteriaLibrary()
-        Throw New NotImplementedException()
+        Dim frm As New System.Windows.Forms.Form
+        Dim lstRules As New System.Windows.Forms.ListBox
+        Dim pnlButtons As New System.Windows.Forms.FlowLayoutPanel
+        Dim cmdInsert As New System.Windows.Forms.Button
+        Dim cmdDelete As New System.Windows.Forms.Button
+        Dim cmdClose As New System.Windows.Forms.Button
+        Dim oFill As Action = Sub()
+                                  lstRules.Items.Clear()
+                                  For Each oRule As CCriteriaRule In List
+                                      lstRules.Items.Add(oRule.Name)
+                                  Next
+                              End Sub
+
+        Using frm
+            frm.Text = "Criteria Library"
+            frm.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+            frm.Size = New System.Drawing.Size(360, 320)
+            lstRules.Dock = System.Windows.Forms.DockStyle.Fill
+            pnlButtons.Dock = System.Windows.Forms.DockStyle.Bottom
+            pnlButtons.Height = 36
+            cmdInsert.Text = "&Insert"
+            cmdDelete.Text = "&Delete"
+            cmdClose.Text = "&Close"
+            cmdClose.DialogResult = System.Windows.Forms.DialogResult.Cancel
+            frm.CancelButton = cmdClose
+            AddHandler cmdInsert.Click, Sub()
+                                            If lstRules.SelectedItem IsNot Nothing Then RaiseEvent InsertRule(GetRuleByName(CStr(lstRules.SelectedItem)))
+                                        End Sub
+            AddHandler cmdDelete.Click, Sub()
+                                            If lstRules.SelectedItem IsNot Nothing Then
+                                                DeleteRule(CStr(lstRules.SelectedItem))
+                                                oFill()
+                                            End If
+                                        End Sub
+            pnlButtons.Controls.AddRange(New System.Windows.Forms.Control() {cmdInsert, cmdDelete, cmdClose})
+            frm.Controls.Add(lstRules)
+            frm.Controls.Add(pnlButtons)
+            oFill()
+            frm.ShowDialog()
+        End Using
     End Sub
 
     ''' <summary>

@@ -148,7 +148,31 @@ End Class
     ''' Asks for the new group's name and members and adds it; Nothing when cancelled.
     ''' </summary>
     Public Function CreateGroup() As CCustomGroup
-        Throw New NotImplementedException()
+        Dim nNumber As Integer = 1
+        Dim sName As String
+        Dim sSymbol As String
+        Dim oGroup As CCustomGroup
+
+        sName = "My Group"
+        Do While GroupNameExists(sName)
+            nNumber += 1
+            sName = "My Group (" & nNumber & ")"
+        Loop
+        sName = InputBox("Name of the new custom group:", "Custom Group", sName).Trim
+        If sName.Length = 0 Then Return Nothing
+        If GroupNameExists(sName) Then
+            NSMsgBox(String.Format("The Custom Group name '{0}' has already been used.", sName), MsgBoxStyle.Exclamation, "Custom Group")
+            Return Nothing
+        End If
+        ' The group's symbol is its list ID: GROUP1, GROUP2, ...
+        nNumber = 1
+        Do While moGroups.ContainsKey("GROUP" & nNumber)
+            nNumber += 1
+        Loop
+        sSymbol = "GROUP" & nNumber
+        oGroup = New CCustomGroup(sSymbol, sName)
+        moGroups.Add(sSymbol, oGroup)
+        Return oGroup
     End Function
 
     ''' <summary>

@@ -462,23 +462,93 @@ Partial Public Class CFileDatabase
     ''' separated, up to nLastClientFieldPosition.
     ''' </summary>
     Private Sub SaveHeaderData(ByVal swFile As StreamWriter, ByVal nLastClientFieldPosition As Integer, ByVal dccColumns As DataColumnCollection)
-        Throw New NotImplementedException()
+        swFile.Write(FUN_FILE_VERSION)
+        For nCol As Integer = 0 To nLastClientFieldPosition
+            swFile.Write(vbTab & dccColumns(nCol).ColumnName)
+        Next nCol
+        swFile.WriteLine()
     End Sub
 
+    ''' <summary>
+    ''' Every row, its client columns in header order.
+    ''' </summary>
     Private Sub SaveInitialDataSet(ByVal dtDataRows As DataTable, ByVal swFile As StreamWriter)
-        Throw New NotImplementedException()
+        Dim nLast As Integer = GetLastClientFieldPosition(dtDataRows.Columns)
+        For Each oRow As DataRow In dtDataRows.Rows
+            If oRow.RowState <> DataRowState.Deleted Then SaveRecord(swFile, oRow, nLast)
+        Next oRow
     End Sub
 
+    ''' <summary>
+    ''' The added rows and the modified rows whose change is in one of the columns of anOrdinals
+    ''' (any column when Nothing); deleted rows are not written.
+    ''' </summary>
     Private Sub SaveChangedDataSet(ByVal dtDataRows As DataTable, ByVal swFile As StreamWriter, ByVal anOrdinals() As Integer)
-        Throw New NotImplementedException()
+        Dim nLast As Integer = GetLastClientFieldPosition(dtDataRows.Columns)
+        Dim bChanged As Boolean
+        For Each oRow As DataRow In dtDataRows.Rows
+            Select Case oRow.RowState
+                Case DataRowState.Added
+                    SaveRecord(swFile, oRow, nLast)
+                Case DataRowState.Modified
+                    bChanged = (anOrdinals Is Nothing)
+                    If Not bChanged Then
+                        For Each nCol As Integer In anOrdinals
+                            If Not Object.Equals(oRow(nCol, DataRowVersion.Original), oRow(nCol, DataRowVersion.Current)) Then bChanged = True
+                        Next nCol
+                    End If
+                    If bChanged Then SaveRecord(swFile, oRow, nLast)
+            End Select
+        Next oRow
     End Sub
 
     ''' <summary>
     ''' One corporate-actions record: the row's columns but those named in sExceptColumns.
     ''' </summary>
     Private Sub SaveCorporateActionsRecord(ByVal swFile As StreamWriter, ByVal oRow As DataRow, ByVal sExceptColumns As String)
-        Throw New NotImplementedException()
+        Dim colExcept As New List(Of String)
+        Dim sHeader As String = CA_FILE_VERSION
+        Dim sLine As String = ""
+        Dim nNumCols As Integer
+        If sExceptColumns IsNot Nothing Then
+            For Each sCol As String In sExceptColumns.Split(New Char() {","c, ";"c})
+                colExcept.Add(sCol.Trim.ToUpper)
+            Next sCol
+        End If
+        For Each oCol As DataColumn In oRow.Table.Columns
+            If Not colExcept.Contains(oCol.ColumnName.ToUpper) Then
+                sHeader &= vbTab & oCol.ColumnName
+                If nNumCols > 0 Then sLine &= vbTab
+                nNumCols += 1
+                sLine &= FieldText(oRow(oCol))
+            End If
+        Next oCol
+        swFile.WriteLine(sHeader)
+        swFile.WriteLine(sLine)
     End Sub
+
+    Private Sub SaveRecord(ByVal swFile As StreamWriter, ByVal oRow As DataRow, ByVal nLastClientFieldPosition As Integer)
+        For nCol As Integer = 0 To nLastClientFieldPosition
+            If nCol > 0 Then swFile.Write(vbTab)
+            swFile.Write(FieldText(oRow(nCol)))
+        Next nCol
+        swFile.WriteLine()
+    End Sub
+
+    ''' <summary>
+    ''' A value as written to the text files: empty for Null, dates as MM/dd/yyyy HH:mm:ss,
+    ''' numbers in invariant form; tabs and line breaks become spaces.
+    ''' </summary>
+    Friend Shared Function FieldText(ByVal oValue As Object) As String
+        Dim sText As String
+        If oValue Is Nothing OrElse IsDBNull(oValue) Then Return ""
+        If TypeOf oValue Is Date Then
+            sText = CDate(oValue).ToString("MM/dd/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+        Else
+            sText = Convert.ToString(oValue, Globalization.CultureInfo.InvariantCulture)
+        End If
+        Return sText.Replace(vbTab, " ").Replace(vbCr, " ").Replace(vbLf, " ")
+    End Function
 
 #End Region
 

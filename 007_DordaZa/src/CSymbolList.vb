@@ -31,6 +31,11 @@ Imports AlbeTix
     Private mcolCriteriaRules As New CCriteriaRuleCollection
     Private mcolLists As New CSymbolListCollection
     Private msParentListID As String = ""
+    ' Compile's result: the start lists' and rules' filter on Symbols, and whether technical
+    ' rules take part.
+    Private msCriteriaSQL As String = ""
+    Private mbHasTechnicalRules As Boolean
+    Private mbCompiled As Boolean
 
     Public Sub New()
     End Sub
@@ -507,18 +512,130 @@ Imports AlbeTix
     ''' Compiles the criteria rules into the list's SQL filter and technical script.
     ''' </summary>
     Public Function Compile(ByRef sErrors As String, ByRef nCurrentRuleIndex As Integer, ByRef bCurrentRuleFailed As Boolean) As Boolean
-        Throw New NotImplementedException()
+        Dim oDB As dao.Database = modMain.goSymbolListManager.DAOSystemLists
+        Dim asStart As New List(Of String)
+        Dim asRules As New List(Of String)
+        Dim oRule As CCriteriaRule
+        Dim oRS As dao.Recordset
+        Dim sRule As String
+        Dim sCompileErrors As String = ""
+        Dim bTechnical As Boolean
+
+        If sErrors Is Nothing Then sErrors = ""
+        bCurrentRuleFailed = False
+        For Each oStart As CSymbolList In mcolStartLists
+            asStart.Add("(" & StartFilter(oStart) & ")")
+        Next
+        For nIdx As Integer = 0 To mcolCriteriaRules.Count - 1
+            oRule = mcolCriteriaRules(nIdx)
+            Select Case oRule.CriteriaRuleType
+                Case enuCriteriaRuleType.enuBlank
+                Case enuCriteriaRuleType.enuTechnicalFormula
+                    bTechnical = True
+                    goTechnicalScans.SaveFormulaToVBAPath(ListFileName, ListFileName & "_" & nIdx, oRule.RuleText)
+                Case Else
+                    ' A range rule carries its SQL; a fundamental formula is itself the condition.
+                    sRule = oRule.SQLText
+                    If sRule.Length = 0 Then sRule = oRule.RuleText
+                    Try
+                        oRS = oDB.OpenRecordset("SELECT Count(*) AS [NumSymbols] FROM [Symbols] WHERE (" & sRule & ") AND ([Status] = 'A')", dao.RecordsetTypeEnum.dbOpenForwardOnly)
+                        oRule.SymbolCount = CInt(oRS.Fields("NumSymbols").Value)
+                        oRS.Close()
+                        asRules.Add("(" & sRule & ")")
+                    Catch ex As Exception
+                        sErrors &= String.Format("Rule {0} ({1}): {2}", nIdx + 1, oRule.RuleDisplayText, ex.Message) & vbCrLf
+                        If nIdx = nCurrentRuleIndex Then bCurrentRuleFailed = True
+                    End Try
+            End Select
+        Next nIdx
+        If bTechnical Then
+            goTechnicalScans.Compile(ListFileName, sCompileErrors)
+            If Not String.IsNullOrEmpty(sCompileErrors) Then
+                sErrors &= sCompileErrors & vbCrLf
+                If nCurrentRuleIndex >= 0 AndAlso nCurrentRuleIndex < mcolCriteriaRules.Count AndAlso mcolCriteriaRules(nCurrentRuleIndex).IsTechnicalRule Then bCurrentRuleFailed = True
+            End If
+        End If
+
+        If asStart.Count > 0 Then asRules.Insert(0, "(" & String.Join(" OR ", asStart.ToArray()) & ")")
+        msCriteriaSQL = String.Join(" AND ", asRules.ToArray())
+        mbHasTechnicalRules = bTechnical
+        mbCompiled = True
+        Return sErrors.Length = 0
+    End Function
+
+    ''' <summary>
+    ''' The filter of a start list on the Symbols table: a scan's column, or the members of a
+    ''' static list or a custom group.
+    ''' </summary>
+    Private Shared Function StartFilter(ByVal oStart As CSymbolList) As String
+        Dim asSymbols As New List(Of String)
+        If oStart.IsOmniScan Then Return oStart.SQLText
+        Dim atSymbols() As TypeSymbol = Nothing
+        Dim nNumSymbols As Integer
+        oStart.GetSymbols(atSymbols, nNumSymbols)
+        For i As Integer = 0 To nNumSymbols - 1
+            asSymbols.Add("'" & atSymbols(i).sSymbol.Replace("'", "''") & "'")
+        Next
+        If asSymbols.Count = 0 Then Return "0 = 1"
+        Return "[Symbol] IN (" & String.Join(",", asSymbols.ToArray()) & ")"
     End Function
 
     ''' <summary>
     ''' Runs the compiled scan over the start lists and stores the result.
     ''' </summary>
     Public Sub Evaluate()
-        Throw New NotImplementedException()
+        Dim oDB As dao.Database
+        Dim oRS As dao.Recordset
+        Dim sErrors As String = ""
+
+        ' Static lists and groups hold their members; only scans are computed.
+        If Not IsOmniScan Then Exit Sub
+        If Not mbCompiled Then Compile(sErrors, -1, False)
+        If mbHasTechnicalRules Then
+            ' OTVBA2008 hands out no compiled technical formula of a list to run on each symbol.
+            Throw New NotImplementedException("Technical rules need OTVBA2008 to hand out the list's compiled CVBATechnicalFormula.")
+        End If
+
+        oDB = modMain.goSymbolListManager.DAOSystemLists
+        oDB.Execute("UPDATE [Symbols] SET [" & ListShortName & "] = 0")
+        oDB.Execute("UPDATE [Symbols] SET [" & ListShortName & "] = 1 WHERE ([Status] = 'A')" & CStr(IIf(msCriteriaSQL.Length > 0, " AND " & msCriteriaSQL, "")))
+        oRS = oDB.OpenRecordset("SELECT Count(*) AS [NumSymbols] FROM [Symbols] WHERE [" & ListShortName & "] <> 0", dao.RecordsetTypeEnum.dbOpenForwardOnly)
+        modMain.goSymbolListManager.UpdateListCount(msListID, CInt(oRS.Fields("NumSymbols").Value))
+        oRS.Close()
     End Sub
 
+    ''' <summary>
+    ''' The list's symbols: a static list's own symbols, a group's members, or the active symbols
+    ''' the list's filter selects.
+    ''' </summary>
     Public Function GetSymbols(ByRef atSymbols() As TypeSymbol, ByRef nNumSymbols As Integer) As Boolean
-        Throw New NotImplementedException()
+        Dim oSymbols As New List(Of TypeSymbol)
+        Dim tInfo As TypeHistoryInfo
+        Dim oDB As CClientDatabase
+
+        nNumSymbols = 0
+        atSymbols = New TypeSymbol(-1) {}
+        If IsStatic Then
+            oDB = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuStock)
+            For Each sSymbol As String In mcolStaticSymbols
+                If oDB IsNot Nothing AndAlso oDB.GetSymbolInfo(sSymbol, tInfo) Then
+                    oSymbols.Add(tInfo.tSymbol)
+                Else
+                    oSymbols.Add(New TypeSymbol(sSymbol, "US", "", enuSymbolType.enuStock))
+                End If
+            Next
+        ElseIf IsCustomGroup Then
+            If modMain.goGroupsManager Is Nothing OrElse Not modMain.goGroupsManager.GroupExists(msListID) Then Return False
+            For Each oMember As CNSSymbol In modMain.goGroupsManager.Groups(msListID).Symbols
+                oSymbols.Add(New TypeSymbol(oMember.Symbol, oMember.Country, oMember.Exchange, oMember.SymbolType))
+            Next
+        ElseIf msSQLText.Length > 0 Then
+            modMain.goSymbolListManager.GetSymbolsDAO(modMain.goSymbolListManager.DAOSystemLists, enuSymbolType.enuStock, msSQLText, atSymbols, nNumSymbols)
+            Return True
+        End If
+        atSymbols = oSymbols.ToArray()
+        nNumSymbols = oSymbols.Count
+        Return True
     End Function
 
 #End Region

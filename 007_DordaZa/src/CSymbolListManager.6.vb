@@ -20,7 +20,7 @@ Partial Public Class CSymbolListManager
     Private Function UpdateDBWithListInfo(ByVal sSQL As String, ByVal nListType As enuListType) As Boolean
         Dim sCallStack As String = String.Empty
         Try
-            DAOSystemLists.Execute(sSQL)
+            ListsDatabase(nListType).Execute(sSQL)
             Return True
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
@@ -172,6 +172,9 @@ Partial Public Class CSymbolListManager
                 If oFolder IsNot Nothing Then oFolder.Lists.AddList(oList)
             End If
         Next
+        For Each oList As CSymbolList In colLists.Values
+            LoadOmniScript(oList.Script, oList, False)
+        Next
         Return True
     End Function
 
@@ -232,56 +235,468 @@ Partial Public Class CSymbolListManager
 
 #Region " Scripts, files and cleanup "
 
+    Private Const SCRIPT_ROOT As String = "OmniScript"
+    Private Const EXPORT_FILTER As String = "OmniScan Lists (*.osl)|*.osl|All Files (*.*)|*.*"
+
+    ''' <summary>
+    ''' The database that holds the list rows of a type: static lists live in the profile's Lists
+    ''' table (AddProfileListsTable), every other list in the system lists database.
+    ''' </summary>
+    Private Function ListsDatabase(ByVal nListType As enuListType) As Database
+        If nListType = enuListType.enuStaticSymbolList AndAlso OTUtility2008.modMain.goGlobals.gdbProfile IsNot Nothing AndAlso _
+            DAOTableExists(OTUtility2008.modMain.goGlobals.gdbProfile, msSQLSymbolListTable) Then
+            Return OTUtility2008.modMain.goGlobals.gdbProfile
+        End If
+        Return DAOSystemLists
+    End Function
+
+    ''' <summary>
+    ''' Reads the list (its start lists, static symbols and criteria rules) from its script, the
+    ''' XML CreateOmniScript writes; an empty script gives the start lists of BasedOn. With
+    ''' bCompile the list is compiled afterwards. False when the script cannot be read.
+    ''' </summary>
     Public Function LoadOmniScript(ByVal sScript As String, ByVal oSymbolList As CSymbolList, ByVal bCompile As Boolean) As Boolean
-        Throw New NotImplementedException()
+        Dim sCallStack As String = String.Empty
+        Dim oDoc As New System.Xml.XmlDocument
+        Dim oStart As CSymbolList
+        Dim oRule As CCriteriaRule
+        Dim sErrors As String = ""
+        Try
+            oSymbolList.StartLists.Clear()
+            oSymbolList.StaticSymbols.Clear()
+            oSymbolList.CriteriaRules.Clear()
+            If sScript Is Nothing OrElse sScript.Trim.Length = 0 Then
+                For Each sID As String In oSymbolList.BasedOn.Split("|"c)
+                    oStart = FindListByID(sID)
+                    If sID.Length > 0 AndAlso oStart IsNot Nothing Then oSymbolList.StartLists.AddList(oStart)
+                Next
+            Else
+                oDoc.LoadXml(sScript)
+                For Each oNode As System.Xml.XmlElement In oDoc.DocumentElement.ChildNodes
+                    Select Case oNode.Name
+                        Case "StartList"
+                            oStart = FindListByID(oNode.GetAttribute("ID"))
+                            If oStart IsNot Nothing AndAlso Not oSymbolList.StartLists.Contains(oStart) Then oSymbolList.StartLists.AddList(oStart)
+                        Case "Symbol"
+                            If Not oSymbolList.StaticSymbols.Contains(oNode.InnerText) Then oSymbolList.StaticSymbols.Add(oNode.InnerText, oNode.InnerText)
+                        Case "Rule"
+                            oRule = New CCriteriaRule
+                            oRule.Name = oNode.GetAttribute("Name")
+                            oRule.RuleText = oNode.GetAttribute("Text")
+                            oRule.Description = oNode.GetAttribute("Description")
+                            oRule.SQLText = oNode.GetAttribute("SQL")
+                            oRule.CriteriaRuleType = CType(CInt(Val(oNode.GetAttribute("Type"))), enuCriteriaRuleType)
+                            oRule.FieldShortName = oNode.GetAttribute("Field")
+                            oRule.FieldDisplayName = oNode.GetAttribute("FieldName")
+                            oRule.LowerValue = Decimal.Parse("0" & oNode.GetAttribute("Lower"), Globalization.CultureInfo.InvariantCulture)
+                            oRule.UpperValue = Decimal.Parse("0" & oNode.GetAttribute("Upper"), Globalization.CultureInfo.InvariantCulture)
+                            oRule.IsUsingPercentage = (oNode.GetAttribute("Percent") = "1")
+                            oRule.Symbol = oNode.GetAttribute("Symbol")
+                            oSymbolList.CriteriaRules.Add(oRule)
+                    End Select
+                Next
+            End If
+            oSymbolList.Script = sScript
+            If bCompile Then Return oSymbolList.Compile(sErrors, -1, False)
+            Return True
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
+            Return False
+        End Try
     End Function
 
+    ''' <summary>
+    ''' Writes the list's start lists, static symbols and criteria rules into its Script (XML);
+    ''' with bSave the script is stored in the list's row too.
+    ''' </summary>
     Private Sub CreateOmniScript(ByVal oSymbolList As CSymbolList, ByVal bSave As Boolean)
-        Throw New NotImplementedException()
+        Dim oDoc As New System.Xml.XmlDocument
+        Dim oRoot As System.Xml.XmlElement = oDoc.CreateElement(SCRIPT_ROOT)
+        Dim oNode As System.Xml.XmlElement
+        Dim oQD As QueryDef
+
+        oDoc.AppendChild(oRoot)
+        oRoot.SetAttribute("Version", "1")
+        For Each oStart As CSymbolList In oSymbolList.StartLists
+            oNode = oDoc.CreateElement("StartList")
+            oNode.SetAttribute("ID", oStart.ListID)
+            oRoot.AppendChild(oNode)
+        Next
+        For Each sSymbol As String In oSymbolList.StaticSymbols
+            oNode = oDoc.CreateElement("Symbol")
+            oNode.InnerText = sSymbol
+            oRoot.AppendChild(oNode)
+        Next
+        For Each oRule As CCriteriaRule In oSymbolList.CriteriaRules
+            oNode = oDoc.CreateElement("Rule")
+            oNode.SetAttribute("Type", CStr(CInt(oRule.CriteriaRuleType)))
+            oNode.SetAttribute("Name", oRule.Name)
+            oNode.SetAttribute("Text", oRule.RuleText)
+            oNode.SetAttribute("Description", oRule.Description)
+            oNode.SetAttribute("SQL", oRule.SQLText)
+            oNode.SetAttribute("Field", oRule.FieldShortName)
+            oNode.SetAttribute("FieldName", oRule.FieldDisplayName)
+            oNode.SetAttribute("Lower", oRule.LowerValue.ToString(Globalization.CultureInfo.InvariantCulture))
+            oNode.SetAttribute("Upper", oRule.UpperValue.ToString(Globalization.CultureInfo.InvariantCulture))
+            oNode.SetAttribute("Percent", CStr(IIf(oRule.IsUsingPercentage, "1", "0")))
+            oNode.SetAttribute("Symbol", oRule.Symbol)
+            oRoot.AppendChild(oNode)
+        Next
+        oSymbolList.Script = oDoc.OuterXml
+
+        If bSave AndAlso Not oSymbolList.IsCustomGroup Then
+            oQD = ListsDatabase(oSymbolList.ListType).CreateQueryDef("", "PARAMETERS [parScript] Memo, [parListID] Long; " & _
+                "UPDATE [" & msSQLSymbolListTable & "] SET [Script] = [parScript] WHERE [ListID] = [parListID]")
+            oQD.Parameters("parScript").Value = oSymbolList.Script
+            oQD.Parameters("parListID").Value = CInt(oSymbolList.ListID)
+            oQD.Execute()
+        End If
     End Sub
 
+    ''' <summary>
+    ''' Rebuilds the list's script and stores it with its start lists (BasedOn) and edit time.
+    ''' Custom groups have no row and always succeed.
+    ''' </summary>
     Public Function UpdateOmniScript(ByVal oSymbolList As CSymbolList) As Boolean
-        Throw New NotImplementedException()
+        Dim sCallStack As String = String.Empty
+        Dim oQD As QueryDef
+        Try
+            CreateOmniScript(oSymbolList, False)
+            If oSymbolList.IsCustomGroup Then Return True
+            oQD = ListsDatabase(oSymbolList.ListType).CreateQueryDef("", "PARAMETERS [parScript] Memo, [parBasedOn] Text, [parEdited] DateTime, [parListID] Long; " & _
+                "UPDATE [" & msSQLSymbolListTable & "] SET [Script] = [parScript], [BasedOn] = [parBasedOn], [LastEdited] = [parEdited] WHERE [ListID] = [parListID]")
+            oQD.Parameters("parScript").Value = oSymbolList.Script
+            oQD.Parameters("parBasedOn").Value = oSymbolList.BasedOn
+            oQD.Parameters("parEdited").Value = Now
+            oQD.Parameters("parListID").Value = CInt(oSymbolList.ListID)
+            oQD.Execute()
+            Return True
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
+            Return False
+        End Try
     End Function
 
+    ''' <summary>
+    ''' A list as a row of the Lists table (or a list element of an export file) describes it.
+    ''' </summary>
+    Private Shared Sub ReadListFields(ByVal oList As CSymbolList, ByVal oGet As Func(Of String, Object))
+        With oList
+            .ListID = CStr(ScreenForNull(oGet("ListID"), ""))
+            .ListName = CStr(ScreenForNull(oGet("ListName"), ""))
+            .FolderID = CStr(ScreenForNull(oGet("FolderID"), ""))
+            .Description = CStr(ScreenForNull(oGet("Description"), .ListName))
+            .ParentListID = CStr(ScreenForNull(oGet("ParentListID"), .ListID))
+            .IsEditable = CBool(ScreenForNull(oGet("IsEditable"), True))
+            .IsViewable = CBool(ScreenForNull(oGet("IsViewable"), True))
+            .IsDeletable = CBool(ScreenForNull(oGet("IsDeletable"), True))
+            .IsAnalyzed = CBool(ScreenForNull(oGet("IsAnalyzed"), False))
+            .IsAlwaysAnalyzed = CBool(ScreenForNull(oGet("IsAlwaysAnalyzed"), False))
+            .IsQueryBased = CBool(ScreenForNull(oGet("IsQueryBased"), False))
+            .BasedOn = CStr(ScreenForNull(oGet("BasedOn"), ""))
+            .Count = CInt(ScreenForNull(oGet("TotalCount"), 0))
+            .Periodicity = CType(CInt(ScreenForNull(oGet("Periodicity"), CInt(enuPeriodicity.enuPeriodDaily))), enuPeriodicity)
+            .Compression = CShort(ScreenForNull(oGet("Compression"), 1))
+            .SQLText = CStr(ScreenForNull(oGet("SQLText"), ""))
+            .Script = CStr(ScreenForNull(oGet("Script"), ""))
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' Puts the profile's static lists (its Lists table, made on first use) into the My Symbols
+    ''' folder; the row of list "0" gives My Symbols' own script.
+    ''' </summary>
     Private Sub LoadProfileStaticLists()
-        Throw New NotImplementedException()
+        Dim oDB As Database = OTUtility2008.modMain.goGlobals.gdbProfile
+        Dim oFolder As CSymbolListFolder
+        Dim oList As CSymbolList
+        Dim oRS As Recordset
+
+        If oDB Is Nothing Then Exit Sub
+        If Not DAOTableExists(oDB, msSQLSymbolListTable) AndAlso Not AddProfileListsTable() Then Exit Sub
+
+        oFolder = GetMySymbolsFolder()
+        If FindFolderByID(MYSYMBOLS_FOLDER_ID) Is Nothing Then Folders.AddFolder(oFolder)
+        ClearMySymbolsFolder()
+
+        oRS = oDB.OpenRecordset("SELECT * FROM [" & msSQLSymbolListTable & "] ORDER BY [ListID]", RecordsetTypeEnum.dbOpenForwardOnly)
+        Do While Not oRS.EOF
+            oList = Nothing
+            If CStr(oRS.Fields("ListID").Value) = MYSYMBOLS_LIST_ID Then oList = FindListByID(MYSYMBOLS_LIST_ID)
+            If oList Is Nothing Then
+                oList = New CSymbolList
+                ReadListFields(oList, Function(sField As String) oRS.Fields(sField).Value)
+                oList.ListType = enuListType.enuStaticSymbolList
+                oList.FolderID = oFolder.FolderID
+                oFolder.Lists.AddList(oList)
+            End If
+            LoadOmniScript(CStr(ScreenForNull(oRS.Fields("Script").Value, "")), oList, False)
+            oRS.MoveNext()
+        Loop
+        oRS.Close()
     End Sub
 
+    ''' <summary>
+    ''' Drops the profile's analyzed flags of lists that no longer exist.
+    ''' </summary>
     Private Sub CleanupProfileLists()
-        Throw New NotImplementedException()
+        Dim asGone As New List(Of String)
+        Dim oQD As QueryDef
+
+        If mrsProfileLists Is Nothing OrElse (mrsProfileLists.BOF AndAlso mrsProfileLists.EOF) Then Exit Sub
+        mrsProfileLists.MoveFirst()
+        Do While Not mrsProfileLists.EOF
+            If FindListByID(CStr(mrsProfileLists.Fields("ListId").Value)) Is Nothing Then asGone.Add(CStr(mrsProfileLists.Fields("ListId").Value))
+            mrsProfileLists.MoveNext()
+        Loop
+        For Each sListID As String In asGone
+            oQD = OTUtility2008.modMain.goGlobals.gdbProfile.CreateQueryDef("", "PARAMETERS [parListID] Text; DELETE FROM [" & msProfileListTable & "] WHERE [ListId] = [parListID]")
+            oQD.Parameters("parListID").Value = sListID
+            oQD.Execute()
+        Next
+        If asGone.Count > 0 Then OpenProfileDatabase()
     End Sub
 
+    Private Shared Function IsListField(ByVal sField As String) As Boolean
+        Dim nID As Integer
+        Return sField.Length > 1 AndAlso (sField.Chars(0) = "L"c OrElse sField.Chars(0) = "l"c) AndAlso Integer.TryParse(sField.Substring(1), nID)
+    End Function
+
+    ''' <summary>
+    ''' Compares the list columns (L&lt;ID&gt;) of Symbols with the OmniScan lists: the columns a
+    ''' list lacks go into scAddFields, those of lists that are gone into scRemoveFields. True when
+    ''' either has any.
+    ''' </summary>
     Private Function CleanupListFields(ByRef scAddFields As System.Collections.Specialized.StringCollection, ByRef scRemoveFields As System.Collections.Specialized.StringCollection) As Boolean
-        Throw New NotImplementedException()
+        Dim colFields As New List(Of String)
+        Dim colLists As New List(Of String)
+        Dim oTable As TableDef = DAOSystemLists.TableDefs(msSQLSymbolsTable)
+
+        scAddFields = New System.Collections.Specialized.StringCollection
+        scRemoveFields = New System.Collections.Specialized.StringCollection
+        For i As Integer = 0 To oTable.Fields.Count - 1
+            If IsListField(oTable.Fields(i).Name) Then colFields.Add(oTable.Fields(i).Name.ToUpper)
+        Next
+        For Each oList As CSymbolList In GetLists(False, "")
+            ' All Analyzed and Positions are filters over the other lists and keep no column.
+            If oList.IsOmniScan AndAlso oList.ListID <> ALL_ANALYZED_LIST_ID AndAlso oList.ListID <> POSITIONS_LIST_ID Then
+                colLists.Add(oList.ListShortName.ToUpper)
+                If Not colFields.Contains(oList.ListShortName.ToUpper) Then scAddFields.Add(oList.ListShortName)
+            End If
+        Next
+        For Each sField As String In colFields
+            If Not colLists.Contains(sField) Then scRemoveFields.Add(sField)
+        Next
+        Return scAddFields.Count > 0 OrElse scRemoveFields.Count > 0
     End Function
 
     Private Sub AddRemoveFields(ByVal scAddFields As System.Collections.Specialized.StringCollection, ByVal scRemoveFields As System.Collections.Specialized.StringCollection)
-        Throw New NotImplementedException()
+        For Each sField As String In scRemoveFields
+            DAOSystemLists.Execute("ALTER TABLE [" & msSQLSymbolsTable & "] DROP COLUMN [" & sField & "]")
+        Next
+        For Each sField As String In scAddFields
+            DAOSystemLists.Execute("ALTER TABLE [" & msSQLSymbolsTable & "] ADD COLUMN [" & sField & "] SHORT")
+            DAOSystemLists.Execute("UPDATE [" & msSQLSymbolsTable & "] SET [" & sField & "] = 0")
+        Next
+        DAOSystemLists.TableDefs.Refresh()
     End Sub
 
+    ''' <summary>
+    ''' The file of an export or backup: the backup file beside the lists database with bBackup,
+    ''' else the one the user picks (empty when cancelled).
+    ''' </summary>
+    Private Function PickListsFile(ByVal bBackup As Boolean, ByVal bSave As Boolean, ByVal sDefaultName As String) As String
+        If bBackup Then Return IO.Path.Combine(IO.Path.GetDirectoryName(msSystemDatabase), BACKUP_LISTS_FILENAME)
+        Dim oDialog As System.Windows.Forms.FileDialog
+        If bSave Then oDialog = New System.Windows.Forms.SaveFileDialog Else oDialog = New System.Windows.Forms.OpenFileDialog
+        Using oDialog
+            oDialog.Filter = EXPORT_FILTER
+            oDialog.FileName = sDefaultName
+            If oDialog.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Return ""
+            Return oDialog.FileName
+        End Using
+    End Function
+
+    Private Shared Sub WriteListElement(ByVal oWriter As System.Xml.XmlWriter, ByVal oList As CSymbolList)
+        oWriter.WriteStartElement("List")
+        With oList
+            oWriter.WriteAttributeString("ListID", .ListID)
+            oWriter.WriteAttributeString("ListName", .ListName)
+            oWriter.WriteAttributeString("FolderID", .FolderID)
+            oWriter.WriteAttributeString("Description", .Description)
+            oWriter.WriteAttributeString("ParentListID", .ParentListID)
+            oWriter.WriteAttributeString("ListType", CStr(CInt(.ListType)))
+            oWriter.WriteAttributeString("IsAnalyzed", CStr(.IsAnalyzed))
+            oWriter.WriteAttributeString("IsQueryBased", CStr(.IsQueryBased))
+            oWriter.WriteAttributeString("BasedOn", .BasedOn)
+            oWriter.WriteAttributeString("Periodicity", CStr(CInt(.Periodicity)))
+            oWriter.WriteAttributeString("Compression", CStr(.Compression))
+            oWriter.WriteAttributeString("SQLText", .SQLText)
+            oWriter.WriteAttributeString("Script", .Script)
+        End With
+        oWriter.WriteEndElement()
+    End Sub
+
+    Private Shared Function ReadListElement(ByVal oNode As System.Xml.XmlElement) As CSymbolList
+        Dim oList As New CSymbolList
+        ReadListFields(oList, Function(sField As String) IIf(oNode.HasAttribute(sField), oNode.GetAttribute(sField), DBNull.Value))
+        oList.ListType = CType(CInt(Val(oNode.GetAttribute("ListType"))), enuListType)
+        Return oList
+    End Function
+
+    ''' <summary>
+    ''' Adds a list read from a file to oFolder under a new ID and a free name (a scan selects its
+    ''' own column again).
+    ''' </summary>
+    Private Function AddImportedList(ByVal oList As CSymbolList, ByVal oFolder As CSymbolListFolder) As CSymbolList
+        oList.ListName = FindNewListName(oList.ListName, False)
+        oList.ListID = Convert.ToString(GetNewID(True, oList.ListType))
+        oList.ParentListID = oList.ListID
+        oList.FolderID = oFolder.FolderID
+        oList.IsEditable = True
+        oList.IsDeletable = True
+        oList.IsViewable = True
+        If oList.ListType = enuListType.enuSystemList Then oList.ListType = enuListType.enuCustomList
+        If oList.IsOmniScan Then oList.SQLText = String.Format("[{0}] <> 0", oList.ListShortName)
+        LoadOmniScript(oList.Script, oList, False)
+        If Not AddListToDB(oList) Then Return Nothing
+        oFolder.Lists.AddList(oList)
+        Return oList
+    End Function
+
+    ''' <summary>
+    ''' Adds the lists of an export file (the user picks it) to oFolder; the last one added, or
+    ''' Nothing when none.
+    ''' </summary>
     Private Function ImportSymbolList(ByVal oFolder As CSymbolListFolder) As CSymbolList
-        Throw New NotImplementedException()
+        Dim sFile As String = PickListsFile(False, False, "")
+        Dim oDoc As New System.Xml.XmlDocument
+        Dim oList As CSymbolList = Nothing
+
+        If sFile.Length = 0 OrElse oFolder Is Nothing Then Return Nothing
+        oDoc.Load(sFile)
+        For Each oNode As System.Xml.XmlElement In oDoc.GetElementsByTagName("List")
+            oList = AddImportedList(ReadListElement(oNode), oFolder)
+        Next
+        Return oList
     End Function
 
+    ''' <summary>
+    ''' Writes the lists to an export file (the backup file with bBackup).
+    ''' </summary>
     Private Function ExportSymbolLists(ByVal oSymbolLists As CSymbolListCollection, ByVal bBackup As Boolean) As Boolean
-        Throw New NotImplementedException()
+        Dim sFile As String
+        If oSymbolLists.Count = 0 Then Return False
+        sFile = PickListsFile(bBackup, True, oSymbolLists(0).ListFileName & ".osl")
+        If sFile.Length = 0 Then Return False
+        Using oWriter As System.Xml.XmlWriter = System.Xml.XmlWriter.Create(sFile, New System.Xml.XmlWriterSettings With {.Indent = True})
+            oWriter.WriteStartElement("OmniScanLists")
+            For Each oList As CSymbolList In oSymbolLists
+                WriteListElement(oWriter, oList)
+            Next
+            oWriter.WriteEndElement()
+        End Using
+        Return True
     End Function
 
+    ''' <summary>
+    ''' Writes the folders and their lists to an export file (the backup file with bBackup).
+    ''' </summary>
     Private Function BackupSymbolLists(ByVal oFolders As CSymbolListFolderCollection, ByVal bBackup As Boolean) As Boolean
-        Throw New NotImplementedException()
+        Dim sFile As String = PickListsFile(bBackup, True, "OmniScanLists.osl")
+        If sFile.Length = 0 Then Return False
+        Using oWriter As System.Xml.XmlWriter = System.Xml.XmlWriter.Create(sFile, New System.Xml.XmlWriterSettings With {.Indent = True})
+            oWriter.WriteStartElement("OmniScanLists")
+            For Each oFolder As CSymbolListFolder In oFolders
+                oWriter.WriteStartElement("Folder")
+                oWriter.WriteAttributeString("FolderID", oFolder.FolderID)
+                oWriter.WriteAttributeString("FolderName", oFolder.FolderName)
+                For Each oList As CSymbolList In oFolder.Lists
+                    WriteListElement(oWriter, oList)
+                Next
+                oWriter.WriteEndElement()
+            Next
+            oWriter.WriteEndElement()
+        End Using
+        Return True
     End Function
 
+    ''' <summary>
+    ''' Puts back the folders and lists of the backup file that are missing (by ID and name),
+    ''' then reloads the lists.
+    ''' </summary>
     Public Function RestoreFromBackup() As Boolean
-        Throw New NotImplementedException()
+        Dim sCallStack As String = String.Empty
+        Dim sFile As String = PickListsFile(True, False, "")
+        Dim oDoc As New System.Xml.XmlDocument
+        Dim oFolder As CSymbolListFolder
+        Dim oList As CSymbolList
+        Try
+            If Not IO.File.Exists(sFile) Then
+                NSMsgBox("No OmniScan backup was found.", MsgBoxStyle.Exclamation, "OmniScan Restore")
+                Return False
+            End If
+            oDoc.Load(sFile)
+            For Each oFolderNode As System.Xml.XmlElement In oDoc.GetElementsByTagName("Folder")
+                oFolder = FindFolderByID(oFolderNode.GetAttribute("FolderID"))
+                If oFolder Is Nothing Then
+                    oFolder = AddFolder(FindNewFolderName(oFolderNode.GetAttribute("FolderName")), Convert.ToString(GetNewID(False, enuListType.enuCustomList)), True, True, True)
+                    If oFolder Is Nothing Then Return False
+                End If
+                For Each oNode As System.Xml.XmlElement In oFolderNode.GetElementsByTagName("List")
+                    oList = ReadListElement(oNode)
+                    If FindListByIDForImport(oList.ListID, oList.ListName) Is Nothing Then AddImportedList(oList, oFolder)
+                Next
+            Next
+            Return True
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
+            Return False
+        End Try
     End Function
 
+    ''' <summary>
+    ''' Backs up the user's folders and lists (all but the system ones and the custom groups).
+    ''' </summary>
     Public Function BackupOmniScan() As Boolean
-        Throw New NotImplementedException()
+        Dim sCallStack As String = String.Empty
+        Dim oFolders As New CSymbolListFolderCollection
+        Dim oCopy As CSymbolListFolder
+        Try
+            For Each oFolder As CSymbolListFolder In Folders
+                If Not oFolder.IsCustomGroupFolder Then
+                    oCopy = New CSymbolListFolder(oFolder.FolderName)
+                    oCopy.FolderID = oFolder.FolderID
+                    For Each oList As CSymbolList In oFolder.Lists
+                        If oList.IsUserList Then oCopy.Lists.AddList(oList)
+                    Next
+                    If oCopy.Lists.Count > 0 Then oFolders.AddFolder(oCopy)
+                End If
+            Next
+            Return BackupSymbolLists(oFolders, True)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
+            Return False
+        End Try
     End Function
 
+    ''' <summary>
+    ''' Rebuilds the custom groups folder from the groups manager: one group list per group.
+    ''' </summary>
     Public Sub LoadCustomGroups()
-        Throw New NotImplementedException()
+        Dim oFolder As CSymbolListFolder = GetMyGroupsFolder()
+        Dim oList As CSymbolList
+
+        If oFolder Is Nothing Then Exit Sub
+        If FindFolderByID(MYGROUPS_FOLDER_ID) Is Nothing Then Folders.AddFolder(oFolder)
+        oFolder.Lists.Clear()
+        If modMain.goGroupsManager Is Nothing Then Exit Sub
+        For Each oGroup As CCustomGroup In modMain.goGroupsManager.Groups.Values
+            oList = New CSymbolList(oGroup.DisplayName, oFolder.FolderID)
+            oList.ListID = oGroup.Symbol
+            oList.SetDefaultProperties(enuListType.enuCustomGroup)
+            oFolder.Lists.AddList(oList)
+        Next
     End Sub
 
 #End Region

@@ -120,7 +120,7 @@ Partial Public Class CFileDatabase
         If sLockedBy.Length = 0 Then
           'Nobody has this file open
           WPPS("OpenFiles", tInfo.Name, BuildShareString(Nothing, nShare, Now), tInfo.DirectoryName & "\OpenFiles.INI")
-          Exit Do
+          Exit Sub
         End If
         Call ParseShareString(sLockedBy, sMachines, nCurrentShare, dAccessDate)
         ' An entry older than 120 seconds is treated as abandoned. For example, an entry stamped
@@ -129,14 +129,14 @@ Partial Public Class CFileDatabase
           'File was opened more than two minutes ago. Overwrite lock
           LogMsg("LockFile", "{0} unlocked because it was kept locked too long by {1}", sPath, sLockedBy)
           WPPS("OpenFiles", tInfo.Name, BuildShareString(Nothing, nShare, Now), tInfo.DirectoryName & "\OpenFiles.INI")
-          Exit Do
+          Exit Sub
         ElseIf nCurrentShare = FileShare.Read AndAlso nShare = FileShare.Read Then
           'Shared read locking. Go ahead
           AddThisMachineToShare(sMachines)
           ' Joining a shared read rewrites the timestamp to Now, so every reader that joins pushes
           ' back the 120-second staleness limit for all holders.
           WPPS("OpenFiles", tInfo.Name, BuildShareString(sMachines, nShare, Now), tInfo.DirectoryName & "\OpenFiles.INI")
-          Exit Do
+          Exit Sub
         End If
         nNumTrials += 1
       Catch ex As IOException

@@ -19,7 +19,28 @@ Public Module modOmniScanUtils
     ''' </summary>
     Public Sub GetFutureSymbols(ByVal sCountry As String, ByVal bContinuous As Boolean, ByRef nNumSymbols As Integer, ByRef nNumFields As Short, _
         ByRef asCaption() As String, ByRef anType() As AlbeTix.enuFieldType, ByRef avInfo(,) As Object)
-        Throw New NotImplementedException()
+        Dim atSymbols() As TypeHistoryInfo = Nothing
+        Dim nNumAll As Integer
+        Dim oRows As New List(Of TypeHistoryInfo)
+
+        nNumSymbols = 0
+        goDBCD.GetSymbolList(sCountry, enuSymbolType.enuContinuousContract, atSymbols, nNumAll)
+        For nIndex As Integer = 0 To nNumAll - 1
+            If IsPrimateContinuousContract(atSymbols(nIndex).tSymbol.sSymbol) = bContinuous Then oRows.Add(atSymbols(nIndex))
+        Next nIndex
+        If oRows.Count = 0 Then Exit Sub
+
+        nNumSymbols = oRows.Count
+        nNumFields = 4
+        asCaption = New String() {"Symbol", "Name", "Start Date", "End Date"}
+        anType = New AlbeTix.enuFieldType() {enuFieldType.StringType, enuFieldType.StringType, enuFieldType.ShortDateType, enuFieldType.ShortDateType}
+        ReDim avInfo(nNumSymbols - 1, 3)
+        For nIndex As Integer = 0 To nNumSymbols - 1
+            avInfo(nIndex, 0) = SymbolPrimateToNirvana(oRows(nIndex).tSymbol.sSymbol, enuSymbolType.enuFuture)
+            avInfo(nIndex, 1) = oRows(nIndex).tSymbol.sName
+            avInfo(nIndex, 2) = oRows(nIndex).dStartDate
+            avInfo(nIndex, 3) = oRows(nIndex).dEndDate
+        Next nIndex
     End Sub
 
     ''' <summary>

@@ -7,6 +7,7 @@ Imports DordaZa.modNSDataStorage
 ''' The end-of-day file database: history files, and the daily quote and split files that
 ''' modDataGlobal.LoadHistory lays over the history.
 ''' </summary>
+<Collection("OmniData globals")>
 Public Class FileDatabaseTests
 
     Private Shared Function NewRoot() As String
