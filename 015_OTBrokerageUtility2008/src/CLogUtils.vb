@@ -26,6 +26,16 @@ Public Class CLogUtils
       enuNormal = 1
       enuMedium = 2
       enuHigh = 3
+      ' Further names that callers use: each logs at the normal frequency.
+      Always = enuNormal
+      EveryOccurence = enuNormal
+      Normal = enuNormal
+      lfNormal = enuNormal
+      OneTime = enuNormal
+      enuLogOnce = enuNormal
+      otLogDaily = enuNormal
+      cnEnd = enuNormal
+      msGENERALINFO_LOG = enuNormal
    End Enum
 
    Private Shared moLogFile As IO.StreamWriter

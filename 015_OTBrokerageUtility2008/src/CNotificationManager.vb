@@ -71,6 +71,7 @@ Public Class CNotificationManager
         enuOrderHistoryDeleted = &H5
         enuOrderReplacePlaced = &H6
         enuOrderReplaceRejected = &H7
+        OrderDeleted = enuOrderHistoryDeleted
     End Enum
 
     ''' <summary>

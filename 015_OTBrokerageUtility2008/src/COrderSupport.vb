@@ -15,22 +15,22 @@ Public Class COrderSupport
     ''' Holds account names in the order they were added. The SortedLists below hold the same
     ''' names in sorted order, so a position here is not a position in them.
     ''' </summary>
-    Private mcolAccounts As Specialized.StringCollection
-    Private mcolMargin As SortedList
-    Private mcolEquity As SortedList
-    Private mcolBuyingPower As SortedList
-    Private mcolAllocation As SortedList
-    Private mcolStartingBalance As SortedList
+    Private mcolAccounts As New Specialized.StringCollection
+    Private mcolMargin As New SortedList
+    Private mcolEquity As New SortedList
+    Private mcolBuyingPower As New SortedList
+    Private mcolAllocation As New SortedList
+    Private mcolStartingBalance As New SortedList
 
     ''' <summary>
     ''' These five lists are always added to and removed from together, so GetByIndex at one
     ''' position gives the same order type in each.
     ''' </summary>
-    Private mcolOrderTypes As SortedList
-    Private mcolOrderActions As SortedList
-    Private mcolOrderRoutes As SortedList
-    Private mcolOrderTIFs As SortedList
-    Private mcolOrderTimeTrigger As SortedList
+    Private mcolOrderTypes As New SortedList
+    Private mcolOrderActions As New SortedList
+    Private mcolOrderRoutes As New SortedList
+    Private mcolOrderTIFs As New SortedList
+    Private mcolOrderTimeTrigger As New SortedList
     Private msDefaultRoute As String
     Private mbAllorNone As Boolean
     Private mbPaperBased As Boolean

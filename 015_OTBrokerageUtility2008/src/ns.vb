@@ -367,7 +367,7 @@ Public Class COrderCollection
     Inherits System.Collections.DictionaryBase
     Implements AlbeTix.IOrderCollection
 
-    Private mcolKeys As System.Collections.SortedList
+    Private mcolKeys As New System.Collections.SortedList
 
     'Event handlers
     Protected Overrides Sub OnInsert(ByVal oKey As Object, ByVal oValue As Object)
