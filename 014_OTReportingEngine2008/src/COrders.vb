@@ -1272,7 +1272,7 @@ Public Class COrders
     ''' <summary>
     ''' Total orders surviving the symbol, back-test and direction filters.
     ''' </summary>
-    Public Function NumberofTrades(ByVal sSymbol As String, ByVal bBackTest As Boolean, ByVal nOrderType As enuTradeTypes) As Integer
+    Public Function NumberofTrades(Optional ByVal sSymbol As String = "", Optional ByVal bBackTest As Boolean = False, Optional ByVal nOrderType As enuTradeTypes = enuTradeTypes.TT_ALL) As Integer
         Const sPROC_NAME As String = "COrders.NumberofTrades"
         Dim sNativeStack As String = String.Empty
 
@@ -1429,7 +1429,7 @@ Public Class COrders
     ''' Percentage of profitable trades from 0 to 100. 3 profitable out of 4 gives 75. No trades
     ''' gives 0.
     ''' </summary>
-    Public Function AverageHitRate(ByVal sSymbol As String, ByVal bBackTest As Boolean, ByVal nOrderType As enuTradeTypes) As Single
+    Public Function AverageHitRate(Optional ByVal sSymbol As String = "", Optional ByVal bBackTest As Boolean = False, Optional ByVal nOrderType As enuTradeTypes = enuTradeTypes.TT_ALL) As Single
         Const sPROC_NAME As String = "COrders.AverageHitRate"
         Dim sNativeStack As String = String.Empty
 
@@ -1455,7 +1455,7 @@ Public Class COrders
     ''' <summary>
     ''' Plain mean of percent net profit over all filtered trades.
     ''' </summary>
-    Public Function AverageNetProfitPct(ByVal sSymbol As String, ByVal bBackTest As Boolean, ByVal nOrderType As enuTradeTypes) As Single
+    Public Function AverageNetProfitPct(Optional ByVal sSymbol As String = "", Optional ByVal bBackTest As Boolean = False, Optional ByVal nOrderType As enuTradeTypes = enuTradeTypes.TT_ALL) As Single
         Const sPROC_NAME As String = "COrders.AverageNetProfitPct"
         Dim sNativeStack As String = String.Empty
 
@@ -1541,7 +1541,7 @@ Public Class COrders
     ''' <summary>
     ''' Mean net profit per trade in price units, after commissions.
     ''' </summary>
-    Public Function AverageNetProfit(ByVal sSymbol As String, ByVal bBackTest As Boolean, ByVal nOrderType As enuTradeTypes) As Single
+    Public Function AverageNetProfit(Optional ByVal sSymbol As String = "", Optional ByVal bBackTest As Boolean = False, Optional ByVal nOrderType As enuTradeTypes = enuTradeTypes.TT_ALL) As Single
         Const sPROC_NAME As String = "COrders.AverageNetProfit"
         Dim sNativeStack As String = String.Empty
 
@@ -1857,7 +1857,7 @@ Public Class COrders
     ''' Sum of simple percent returns scaled to a year by total bars in trade. 6% total over 30 bars
     ''' at 252 bars per year gives 6 * 252 / 30 = 50.4. No bars in trade gives 0.
     ''' </summary>
-    Public Function AverageAPROffProfitPct(ByVal sSymbol As String, ByVal bBackTest As Boolean, ByVal nOrderType As enuTradeTypes) As Single
+    Public Function AverageAPROffProfitPct(Optional ByVal sSymbol As String = "", Optional ByVal bBackTest As Boolean = False, Optional ByVal nOrderType As enuTradeTypes = enuTradeTypes.TT_ALL) As Single
         Const sPROC_NAME As String = "COrders.AverageAPROffProfitPct"
         Dim sNativeStack As String = String.Empty
 

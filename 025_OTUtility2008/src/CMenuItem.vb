@@ -27,7 +27,7 @@ Public Class CMenuItem
     End Sub
 
     ''' <summary>Adds a plain item ("-" for a separator).</summary>
-    Public Sub AddItem(ByVal sCaption As String, ByVal sId As String, ByVal bBreak As Boolean)
+    Public Sub AddItem(ByVal sCaption As String, ByVal sId As String, Optional ByVal bBreak As Boolean = False)
         Dim oItem As New CMenuItem
         oItem.msCaption = sCaption
         oItem.msId = sId
@@ -51,6 +51,13 @@ Public Class CMenuItem
     Default Public ReadOnly Property Item(ByVal nIndex As Integer) As CMenuItem
         Get
             Return mcolItems(nIndex)
+        End Get
+    End Property
+
+    ''' <summary>The item with the Id sId, or Nothing.</summary>
+    Default Public ReadOnly Property Item(ByVal sId As String) As CMenuItem
+        Get
+            Return mcolItems.Find(Function(oItem) oItem.msId = sId)
         End Get
     End Property
 

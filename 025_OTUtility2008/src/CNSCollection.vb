@@ -7,6 +7,13 @@ Public Class CNSCollection
 
     Private ReadOnly mcolItems As New SortedList
 
+    ''' <summary>The object to lock while enumerating or changing the collection from several threads.</summary>
+    Public ReadOnly Property SyncRoot() As Object
+        Get
+            Return mcolItems.SyncRoot
+        End Get
+    End Property
+
     Public Overridable ReadOnly Property Count() As Integer Implements INSCollection.Count
         Get
             Return mcolItems.Count

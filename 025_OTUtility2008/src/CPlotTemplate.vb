@@ -78,6 +78,20 @@ Public Class CPlotTemplate
     End Property
 
 
+    ''' <summary>Makes this an empty plot of type nType: no plottable, no ProgID, any chart zone.</summary>
+    Public Sub Reset(ByVal nType As enuPlotType)
+        mnType = nType
+        mnPlotArea = CType(-1, enuPCDChartZone)
+        moPlottable = Nothing
+        msProgID = ""
+        mnSubProgId = 0
+    End Sub
+
+    ''' <summary>A copy that shares the plottable.</summary>
+    Public Function Clone() As CPlotTemplate
+        Return CType(MemberwiseClone(), CPlotTemplate)
+    End Function
+
     ''' <summary>Releases the plottable reference; the collection disposes the plottable itself.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         moPlottable = Nothing
