@@ -17,10 +17,10 @@ Public Interface IFulcrum
     ' Further names that callers use (added for the callers; see albetix notes).
     Active = enuActive
     Armed = enuArmed
-    CancelPending = 6
-    Completed = 7
+    CancelPending = enuInTrade
+    Completed = enuExpired
     Fired = enuFired
-    Pending = 8
+    Pending = enuActive
     End Enum
 
     ''' <summary>

@@ -59,8 +59,8 @@ Public Interface IOrder
     enuEntryShortPosition = enuSellShort
     enuExitLongPosition = enuSell
     enuExitShortPosition = enuCover
-    enuOAAutoBuy = 152
-    enuOAAutoSell = 160
+    enuOAAutoBuy = enuBuy
+    enuOAAutoSell = enuSellShort
     enumBUY = enuBuy
     enumCOVER = enuCover
     enumNONE = enuNoAction

@@ -49,11 +49,11 @@ Public Interface ITradeCondition
     DataCompare = 15
     DepBreak_Adjustable = 16
     Dep_Adjustable_Trigger = 17
-    Dependent = 18
+    Dependent = enuBoth
     Enter = enuOrder
     Entry = enuOrder
     [Exit] = enuBoth
-    Independent = 22
+    Independent = enuOrder
     None = enuUndefined
     NotSet = enuUndefined
     OCOOrder = enuBoth
@@ -92,11 +92,11 @@ Public Interface ITradeCondition
     eVirtualStop = enuVirtual
     enuCTFulcrum = 56
     noCondition = enuUndefined
-    otImmediateOrder = 58
+    otImmediateOrder = enuOrder
     otIndicatorBreak = 59
     otStopLevelBreached = 60
     otTradePlanOrder = 61
-    price = 62
+    price = enuOrder
     rule = 63
     virtual = enuVirtual
     End Enum

@@ -13,16 +13,16 @@ Public Class CNotificationManager
     ' Variables
     '----------
 
-    Private mcolBrokerNotify As SortedList
+    Private mcolBrokerNotify As New SortedList
     ''' <summary>
     ''' Keys are broker names compared by the SortedList default comparer, which is case-sensitive,
     ''' so "ABC" and "abc" are separate brokers. A broker name of Nothing makes Contains throw, so
     ''' callers must always pass a name.
     ''' </summary>
-    Private mcolAccountNotify As SortedList
-    Private mcolOrderNotify As SortedList
-    Private mcolOrderNotificationNotify As SortedList
-    Private mcolPositionNotify As SortedList
+    Private mcolAccountNotify As New SortedList
+    Private mcolOrderNotify As New SortedList
+    Private mcolOrderNotificationNotify As New SortedList
+    Private mcolPositionNotify As New SortedList
 
     '-------------------------------
     ' Account Notification Constants

@@ -116,8 +116,17 @@ Public Class CPatternManager
         End Get
     End Property
 
+    ''' <summary>
+    ''' Debug pattern-manager tool run (003 CAnalyze, after the symbol's patterns are analyzed, while the
+    ''' tool is loaded): every pattern found on the symbol's bars goes to the tool's Signal Watch as a
+    ''' signal on its break date (entry up for a long pattern, entry down for a short one), so the
+    ''' symbol's chart there shows where each pattern completed.
+    ''' </summary>
     Public Sub AnalyzePatternForSymbol(ByVal oSymbol As Object, ByVal oDP As INSDP, ByVal oIndiLib As INSIndicatorLib, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
-        Throw New NotImplementedException()
+        If Not IsManagerLoaded OrElse oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
+        For Each oPattern As CActivePattern In moEngine.FindPatterns(oDP, oIndiLib, oDP.NumRec - 1)
+            moSignalWatch.AddSignalToChart(oDP.Symbol, nPeriodicity, nCompression, oPattern.BreakDate, If(oPattern.IsLong, enuSignals.enuEntryUp, enuSignals.enuEntryDown))
+        Next
     End Sub
 
     Private Shared Function ResultKey(ByVal sProfileName As String, ByVal oDP As INSDP) As String

@@ -24,8 +24,11 @@ Public MustInherit Class CCalcBase
     Protected matBoxes() As CPNFBox
     Protected mnNumBoxes As Integer
 
+    Private mafDefaultParam() As Single
+
     Protected Sub New(ByVal asArrayName() As String, ByVal afDefaultParam() As Single)
         masArrayName = asArrayName
+        mafDefaultParam = afDefaultParam
         mafParam = CType(afDefaultParam.Clone(), Single())
         ReDim mafData(asArrayName.Length - 1)
         ReDim manData(asArrayName.Length - 1)
@@ -64,6 +67,13 @@ Public MustInherit Class CCalcBase
         Set(ByVal fValue As Single)
             mafParam(nIndex) = fValue
         End Set
+    End Property
+
+    ''' <summary>The value each parameter starts with (001 CTesting resets its calculations to them).</summary>
+    Public Overrides ReadOnly Property ParameterValueDefault(ByVal nIndex As Integer) As Single
+        Get
+            Return mafDefaultParam(nIndex)
+        End Get
     End Property
 
     Public Overrides ReadOnly Property NumArrays() As Short
@@ -364,12 +374,16 @@ Public Class CCalc_DPZigZags
     End Sub
 End Class
 
-''' <summary>Commitments of Traders data for the symbol. Calculate is not yet written.</summary>
+''' <summary>
+''' Commitments of Traders net longs of the symbol's commodity (COTDPBase.COTCmdtyData), one array per
+''' trader group: commercials, non-commercials, non-reportable. Each bar takes the last weekly report
+''' dated on or before it; bars before the first report, and a symbol without COT reports, get 0.
+''' </summary>
 Public Class CCalc_DPCOTData
     Inherits CCalcBase
 
     Public Sub New()
-        MyBase.New(New String() {}, New Single() {})
+        MyBase.New(New String() {"Commercials", "NonCommercials", "NonReportable"}, New Single() {})
     End Sub
 
     Public Overrides ReadOnly Property Name() As String
@@ -379,16 +393,42 @@ Public Class CCalc_DPCOTData
     End Property
 
     Public Overrides Sub Calculate(ByVal oDP As IOTDP, ByVal lStartRec As Integer)
-        Throw New NotImplementedException()
+        Dim oCOT As CCOTCommodityDataBase = If(TypeOf oDP Is COTDPBase, DirectCast(oDP, COTDPBase).COTCmdtyData(), Nothing)
+        Dim nReports As Integer = If(oCOT Is Nothing, 0, oCOT.NumReports), nReport As Integer = -1
+        mnNumRec = oDP.NumRec
+        For k As Integer = 0 To 2
+            mafData(k) = New Single(Math.Max(mnNumRec, 1) - 1) {}
+        Next
+        For i As Integer = 0 To mnNumRec - 1
+            Do While nReport + 1 < nReports AndAlso oCOT.ReportDate(nReport + 1) <= oDP.Date(i)
+                nReport += 1
+            Loop
+            If nReport >= 0 Then
+                For k As Integer = 0 To 2
+                    mafData(k)(i) = oCOT.NetLongs(nReport, k)
+                Next
+            End If
+        Next
     End Sub
 End Class
 
-''' <summary>Point-and-figure columns and boxes. Calculate is not yet written.</summary>
+''' <summary>
+''' Point-and-figure chart of the bars (checked by 001 CTesting.TestPointAndFigure). Parameters:
+''' 0 price basis (1 close; 2 high for rising and low for falling boxes; 3 typical price (H+L+C)/3),
+''' 1 box size in percent (boxes on a percentage scale from the first record's price), 2 reversal
+''' in boxes. nBox is the box's row counted downward from the first record's price (row 0; one box
+''' higher is row -1), so a column's anBox(0) (its top row) never exceeds anBox(1) (its bottom row):
+''' a rising column lowers anBox(0) as it grows and a falling one raises anBox(1). nColumn and
+''' nBoxColIndex place a box in its column, nPriceIndex is the record that filled it and
+''' nPriceIndexNextBox the first record that may fill the next box (the same record when that record
+''' filled more boxes). A column holds the indexes of its first and last box in the box list. The
+''' chart is worked out from record 0 each time, so a new bar changes nothing that came before it.
+''' </summary>
 Public Class CCalc_PointAndFigure
     Inherits CCalcBase
 
     Public Sub New()
-        MyBase.New(New String() {}, New Single() {0, 0})
+        MyBase.New(New String() {}, New Single() {1, 1, 3})
     End Sub
 
     Public Overrides ReadOnly Property Name() As String
@@ -398,16 +438,85 @@ Public Class CCalc_PointAndFigure
     End Property
 
     Public Overrides Sub Calculate(ByVal oDP As IOTDP, ByVal lStartRec As Integer)
-        Throw New NotImplementedException()
+        Dim nBasis As Integer = CInt(mafParam(0)), fPct As Single = mafParam(1), nReversal As Integer = Math.Max(CInt(mafParam(2)), 1)
+        Dim afHigh() As Single = oDP.ArrHigh, afLow() As Single = oDP.ArrLow, afClose() As Single = oDP.ArrClose
+        Dim colBoxes As New List(Of CPNFBox), colColumns As New List(Of CPNFColumn)
+        Dim dBase As Double = 0, dStep As Double = Math.Log(1 + fPct / 100)
+        Dim nDir As Integer = -1, nTop As Integer = 0, nBottom As Integer = 0
+
+        mnNumRec = oDP.NumRec
+        For i As Integer = 0 To If(fPct > 0, mnNumRec - 1, -1)
+            Dim fUp As Single = afClose(i), fDown As Single = afClose(i)
+            If nBasis = 2 Then
+                fUp = afHigh(i) : fDown = afLow(i)
+            ElseIf nBasis = 3 Then
+                fUp = (afHigh(i) + afLow(i) + afClose(i)) / 3 : fDown = fUp
+            End If
+            If fUp <= 0 OrElse fDown <= 0 Then Continue For
+            If dBase = 0 Then dBase = If(nBasis = 1, afClose(i), (fUp + fDown) / 2)
+            ' Highest level reached by the rising price and lowest by the falling one (level = -row).
+            Dim nUp As Integer = CInt(Math.Floor(Math.Log(fUp / dBase) / dStep + 0.000001))
+            Dim nDown As Integer = CInt(Math.Ceiling(Math.Log(fDown / dBase) / dStep - 0.000001))
+            If (nDir = -1 AndAlso nUp >= 1) OrElse (nDir = enuDirection.Down AndAlso nDown >= nBottom AndAlso nUp >= nBottom + nReversal) Then
+                ' First column, or a reversal up: boxes from one above the last bottom.
+                AddColumn(colColumns, colBoxes, enuDirection.Up, If(nDir = -1, 1, nBottom + 1), nUp, i, dBase, dStep)
+                nDir = enuDirection.Up : nTop = nUp : nBottom = -colColumns(colColumns.Count - 1).anBox(1)
+            ElseIf (nDir = -1 AndAlso nDown <= -1) OrElse (nDir = enuDirection.Up AndAlso nUp <= nTop AndAlso nDown <= nTop - nReversal) Then
+                AddColumn(colColumns, colBoxes, enuDirection.Down, If(nDir = -1, -1, nTop - 1), nDown, i, dBase, dStep)
+                nDir = enuDirection.Down : nBottom = nDown : nTop = -colColumns(colColumns.Count - 1).anBox(0)
+            ElseIf nDir = enuDirection.Up AndAlso nUp > nTop Then
+                AddBoxes(colColumns, colBoxes, nTop + 1, nUp, i, dBase, dStep)
+                nTop = nUp
+            ElseIf nDir = enuDirection.Down AndAlso nDown < nBottom Then
+                AddBoxes(colColumns, colBoxes, nBottom - 1, nDown, i, dBase, dStep)
+                nBottom = nDown
+            End If
+        Next
+        matColumns = colColumns.ToArray() : mnNumColumns = colColumns.Count
+        matBoxes = colBoxes.ToArray() : mnNumBoxes = colBoxes.Count
+    End Sub
+
+    Private Shared Sub AddColumn(ByVal colColumns As List(Of CPNFColumn), ByVal colBoxes As List(Of CPNFBox), ByVal nDirection As enuDirection, ByVal nFromLevel As Integer, ByVal nToLevel As Integer, ByVal nRec As Integer, ByVal dBase As Double, ByVal dStep As Double)
+        Dim oColumn As New CPNFColumn
+        oColumn.nDirection = nDirection
+        oColumn.nFirstBoxIndex = colBoxes.Count
+        oColumn.anBox = New Integer() {-nFromLevel, -nFromLevel}
+        colColumns.Add(oColumn)
+        AddBoxes(colColumns, colBoxes, nFromLevel, nToLevel, nRec, dBase, dStep)
+    End Sub
+
+    ''' <summary>Adds the boxes of levels nFromLevel to nToLevel (either way) to the last column.</summary>
+    Private Shared Sub AddBoxes(ByVal colColumns As List(Of CPNFColumn), ByVal colBoxes As List(Of CPNFBox), ByVal nFromLevel As Integer, ByVal nToLevel As Integer, ByVal nRec As Integer, ByVal dBase As Double, ByVal dStep As Double)
+        Dim oColumn As CPNFColumn = colColumns(colColumns.Count - 1)
+        For nLevel As Integer = nFromLevel To nToLevel Step If(nToLevel >= nFromLevel, 1, -1)
+            If colBoxes.Count > 0 AndAlso colBoxes(colBoxes.Count - 1).nPriceIndex = nRec Then colBoxes(colBoxes.Count - 1).nPriceIndexNextBox = nRec
+            Dim oBox As New CPNFBox
+            oBox.nBox = -nLevel
+            oBox.nColumn = colColumns.Count - 1
+            oBox.nBoxColIndex = oColumn.nNumBoxes
+            oBox.nDirection = oColumn.nDirection
+            oBox.fBoxPrice = CSng(dBase * Math.Exp(nLevel * dStep))
+            oBox.nPriceIndex = nRec
+            oBox.nPriceIndexNextBox = nRec + 1
+            colBoxes.Add(oBox)
+            oColumn.nNumBoxes += 1
+            oColumn.nLastBoxIndex = colBoxes.Count - 1
+            oColumn.anBox(0) = Math.Min(oColumn.anBox(0), -nLevel)
+            oColumn.anBox(1) = Math.Max(oColumn.anBox(1), -nLevel)
+        Next
     End Sub
 End Class
 
-''' <summary>Swing levels. Calculate is not yet written.</summary>
+''' <summary>
+''' Swing levels: Support is the low of the last pivot low and Resistance the high of the last pivot
+''' high that the bars up to each record confirm (the zigzag of CCalc_DPZigZags with the same term and
+''' ParameterValue(0) swing percent); 0 before the first pivot of its kind.
+''' </summary>
 Public Class CCalc_DPSWLevels
     Inherits CCalcBase
 
     Public Sub New()
-        MyBase.New(New String() {}, New Single() {})
+        MyBase.New(New String() {"Support", "Resistance"}, New Single() {0})
     End Sub
 
     Public Overrides ReadOnly Property Name() As String
@@ -417,16 +526,35 @@ Public Class CCalc_DPSWLevels
     End Property
 
     Public Overrides Sub Calculate(ByVal oDP As IOTDP, ByVal lStartRec As Integer)
-        Throw New NotImplementedException()
+        Dim oZZ As New CCalc_DPZigZags
+        oZZ.Term = mnTerm
+        oZZ.ParameterValue(0) = mafParam(0)
+        oZZ.Calculate(oDP, 0)
+        mnNumRec = oDP.NumRec
+        Dim anLow() As Integer = oZZ.ArrayIntegerData(0), anHigh() As Integer = oZZ.ArrayIntegerData(1)
+        Dim afLow() As Single = oDP.ArrLow, afHigh() As Single = oDP.ArrHigh
+        Dim afSupport(Math.Max(mnNumRec, 1) - 1) As Single, afResistance(Math.Max(mnNumRec, 1) - 1) As Single
+        For i As Integer = 0 To mnNumRec - 1
+            If anLow(i) >= 0 Then afSupport(i) = afLow(anLow(i))
+            If anHigh(i) >= 0 Then afResistance(i) = afHigh(anHigh(i))
+        Next
+        mafData(0) = afSupport
+        mafData(1) = afResistance
     End Sub
 End Class
 
-''' <summary>Equity curve of a simulation method (ParameterValue(0)). Calculate is not yet written.</summary>
+''' <summary>
+''' Equity curve of simulation method ParameterValue(0) (027 frmPortfolioSimulation / CPortfolioSimulation):
+''' 014 CEquity.CalculateEquityCurve fills it through SetArray*Data (dates in array 0, equity in 1,
+''' amount invested in 2) with StringValue(0) the method's name and BooleanValue(0)/(1) its enabled and
+''' passed flags. The curve comes from the replayed orders, not from the bars, so Calculate (run again
+''' when bars are added) keeps it as it stands.
+''' </summary>
 Public Class CCalc_EquityCurve
     Inherits CCalcBase
 
     Public Sub New()
-        MyBase.New(New String() {}, New Single() {0})
+        MyBase.New(New String() {"Date", "Equity", "Invested"}, New Single() {0})
     End Sub
 
     Public Overrides ReadOnly Property Name() As String
@@ -436,16 +564,21 @@ Public Class CCalc_EquityCurve
     End Property
 
     Public Overrides Sub Calculate(ByVal oDP As IOTDP, ByVal lStartRec As Integer)
-        Throw New NotImplementedException()
+        mnNumRec = If(madData(0) Is Nothing, 0, madData(0).Length)
     End Sub
 End Class
 
-''' <summary>Seasonality module. Calculate is not yet written.</summary>
+''' <summary>
+''' Seasonality of the symbol's commodity (COTDPBase.SeasonalityData) by bar, in array 0. The seasonal
+''' values (003 season32.otd, by period number) spread evenly over the calendar year, so 12 values are
+''' months, 52 weeks and 365 days: a bar takes value Int((day of year - 1) * NumRecs / days in its year).
+''' 0 for a symbol without seasonal values.
+''' </summary>
 Public Class CCalc_SeasonalityModule
     Inherits CCalcBase
 
     Public Sub New()
-        MyBase.New(New String() {}, New Single() {})
+        MyBase.New(New String() {"Seasonality"}, New Single() {})
     End Sub
 
     Public Overrides ReadOnly Property Name() As String
@@ -455,6 +588,15 @@ Public Class CCalc_SeasonalityModule
     End Property
 
     Public Overrides Sub Calculate(ByVal oDP As IOTDP, ByVal lStartRec As Integer)
-        Throw New NotImplementedException()
+        Dim oSeason As CSeasonalityBase = If(TypeOf oDP Is COTDPBase, DirectCast(oDP, COTDPBase).SeasonalityData(), Nothing)
+        Dim nValues As Integer = If(oSeason Is Nothing, 0, oSeason.NumRecs)
+        mnNumRec = oDP.NumRec
+        Dim afSeason(Math.Max(mnNumRec, 1) - 1) As Single
+        For i As Integer = 0 To If(nValues > 0, mnNumRec - 1, -1)
+            Dim dDate As Date = oDP.Date(i)
+            Dim nDays As Integer = If(Date.IsLeapYear(dDate.Year), 366, 365)
+            afSeason(i) = oSeason.Data()((dDate.DayOfYear - 1) * nValues \ nDays)
+        Next
+        mafData(0) = afSeason
     End Sub
 End Class

@@ -1067,16 +1067,44 @@ Public Class CRelStrengthIndex
 
 End Class
 
-''' <summary>Relative Strength (ProgID OTIndi2008.CRelativeStrength).</summary>
+''' <summary>
+''' Relative Strength (ProgID OTIndi2008.CRelativeStrength): the percent return of the symbol over
+''' Periods bars minus that of the reference symbol. The reference is the indicator's own symbol
+''' (SetSymbol; "$SPX" when none is set, as 006's RelativeStrength defaults it), with the country,
+''' exchange and type given there (else the symbol's), in the symbol's periodicity. Its bars are lined
+''' up by date: each bar takes the reference's last close on or before its date; the bars before the
+''' reference's first one stay 0.
+''' </summary>
 Public Class CRelativeStrength
     Inherits CIndicatorCore
+
+    Public Const DEFAULT_REFERENCE As String = "$SPX"
 
     Public Sub New()
         MyBase.New("Relative Strength", "RS", enuIndicatorType.enuIndicatorTypeLevel, New String() {"Periods"}, New Single() {14}, New String() {"Relative Strength"})
     End Sub
 
     Protected Overrides Function Compute(ByVal oDP As INSDP, ByVal oLib As INSIndicatorLib, ByVal L As Single()()) As Boolean
-        Throw New NotImplementedException()
+        Dim N As Integer = oDP.NumRec, oRef As INSDP
+        If String.IsNullOrEmpty(Symbol) Then
+            oRef = oDP.GetDPEx(DEFAULT_REFERENCE, oDP.Country, oDP.Exchange, oDP.SymbolType, oDP.Periodicity, oDP.Compression)
+        Else
+            oRef = oDP.GetDPEx(Symbol, Country, Exchange, SymbolType, oDP.Periodicity, oDP.Compression)
+        End If
+        If oRef Is Nothing OrElse oRef.NumRec = 0 Then Return False
+        Dim afRefClose(N - 1) As Single, nRef As Integer = -1, nFirst As Integer = -1
+        For i As Integer = 0 To N - 1
+            Do While nRef + 1 < oRef.NumRec AndAlso oRef.Date(nRef + 1) <= oDP.Date(i)
+                nRef += 1
+            Loop
+            If nRef >= 0 Then
+                afRefClose(i) = oRef.Close(nRef)
+                If nFirst < 0 Then nFirst = i
+            End If
+        Next
+        If nFirst < 0 Then Return False
+        L(0) = New Single(N - 1) {}
+        Return oLib.indRelativeStrength(nFirst, N - nFirst, P(0), enuUnitType.ePercent, oDP.ArrClose, afRefClose, L(0))
     End Function
 
 End Class
@@ -1529,7 +1557,11 @@ Public Class CFloorPivotDaily
 
 End Class
 
-''' <summary>Seasonality (ProgID OTIndi2008.CSeasonalityIndicator).</summary>
+''' <summary>
+''' Seasonality (ProgID OTIndi2008.CSeasonalityIndicator): the seasonal value of each bar's date, from
+''' the data packet's seasonality calculation (CCalc_SeasonalityModule); False for a symbol without
+''' seasonal values.
+''' </summary>
 Public Class CSeasonalityIndicator
     Inherits CIndicatorCore
 
@@ -1538,12 +1570,19 @@ Public Class CSeasonalityIndicator
     End Sub
 
     Protected Overrides Function Compute(ByVal oDP As INSDP, ByVal oLib As INSIndicatorLib, ByVal L As Single()()) As Boolean
-        Throw New NotImplementedException()
+        Dim oOTDP As COTDPBase = TryCast(oDP, COTDPBase)
+        If oOTDP Is Nothing OrElse oOTDP.SeasonalityData() Is Nothing OrElse oOTDP.SeasonalityData().NumRecs = 0 Then Return False
+        L(0) = CType(oOTDP.GetDPCalculation(enuDPCalculationType.DPCALC_SEASONALITY, enuTerm.enuTermLong, New Single() {}).ArraySingleData(0).Clone(), Single())
+        Return True
     End Function
 
 End Class
 
-''' <summary>COT Net Longs (ProgID OTIndi2008.CCOTNetLongs).</summary>
+''' <summary>
+''' COT Net Longs (ProgID OTIndi2008.CCOTNetLongs): the commercial traders' net long contracts of the
+''' last weekly report on or before each bar; Periods above 0 gives their simple moving average over
+''' that many bars. False for a symbol without COT reports.
+''' </summary>
 Public Class CCOTNetLongs
     Inherits CIndicatorCore
 
@@ -1552,12 +1591,29 @@ Public Class CCOTNetLongs
     End Sub
 
     Protected Overrides Function Compute(ByVal oDP As INSDP, ByVal oLib As INSIndicatorLib, ByVal L As Single()()) As Boolean
-        Throw New NotImplementedException()
+        Dim afNet() As Single = CCOTNetLongs.CommercialNetLongs(oDP)
+        If afNet Is Nothing Then Return False
+        If P(0) < 1 Then
+            L(0) = CType(afNet.Clone(), Single())
+            Return True
+        End If
+        Return oLib.indSimpleMovAvg(0, oDP.NumRec, afNet, P(0), L(0))
+    End Function
+
+    ''' <summary>The commercials' net longs of each bar (CCalc_DPCOTData); Nothing without COT reports.</summary>
+    Friend Shared Function CommercialNetLongs(ByVal oDP As INSDP) As Single()
+        Dim oOTDP As COTDPBase = TryCast(oDP, COTDPBase)
+        If oOTDP Is Nothing OrElse oOTDP.COTCmdtyData() Is Nothing OrElse oOTDP.COTCmdtyData().NumReports = 0 Then Return Nothing
+        Return oOTDP.GetDPCalculation(enuDPCalculationType.DPCALC_COTDATA, enuTerm.enuTermLong, New Single() {}).ArraySingleData(0)
     End Function
 
 End Class
 
-''' <summary>COT Index (ProgID OTIndi2008.CCOTIndex).</summary>
+''' <summary>
+''' COT Index (ProgID OTIndi2008.CCOTIndex): where the commercials' net longs stand in their range over
+''' the last Periods bars, 0 (lowest) to 100 (highest); 0 for a flat range and before Periods bars.
+''' False for a symbol without COT reports.
+''' </summary>
 Public Class CCOTIndex
     Inherits CIndicatorCore
 
@@ -1566,7 +1622,17 @@ Public Class CCOTIndex
     End Sub
 
     Protected Overrides Function Compute(ByVal oDP As INSDP, ByVal oLib As INSIndicatorLib, ByVal L As Single()()) As Boolean
-        Throw New NotImplementedException()
+        Dim afNet() As Single = CCOTNetLongs.CommercialNetLongs(oDP), N As Integer = oDP.NumRec
+        If afNet Is Nothing OrElse P(0) < 1 Then Return False
+        L(0) = New Single(N - 1) {}
+        For i As Integer = P(0) - 1 To N - 1
+            Dim fMin As Single = afNet(i), fMax As Single = afNet(i)
+            For k As Integer = i - P(0) + 1 To i
+                fMin = Math.Min(fMin, afNet(k)) : fMax = Math.Max(fMax, afNet(k))
+            Next
+            If fMax > fMin Then L(0)(i) = 100 * (afNet(i) - fMin) / (fMax - fMin)
+        Next
+        Return True
     End Function
 
 End Class

@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-Imports AlbeTix.IOrder
-Imports AlbeTix.IFulcrum
+Imports IOrder = AlbeTix.IOrder
+Imports IFulcrum = AlbeTix.IFulcrum
 
 ''' --summary>
 ''' This class implements a fulcrum object.  A fulcrum can be armed

@@ -33,7 +33,7 @@ Public Class CTradePlan
 	''' Ordered steps; a step's position is the number a condition's NextStep refers to. Step 0
 	''' holds the entry, and the linking methods treat a NextStep of 0 or less as no next step.
 	''' </summary>
-	Private mcolTradeSteps As ArrayList
+	Private mcolTradeSteps As New ArrayList
 
 	' General Info
 	Private msAccountName As String
@@ -756,7 +756,7 @@ Public Class CTradePlan
 							oStop = oOTUtility.CreateStop(CStr(colStops(oCondition.StopInfo.sName)))
 							' A stop that is missing or not compiled is not attached and does
 							' not count as a change.
-							If oStop IsNot Nothing AndAlso CType(oStop, CPlottableBase).Compiled Then
+							If oStop IsNot Nothing AndAlso CType(oStop, CStopBase).Compiled Then
 								tStopInfo = oCondition.StopInfo
 								' Saved parameters are applied by position, and only where the
 								' name matches case-insensitively. A position whose name
@@ -1198,7 +1198,7 @@ Public Class CTradePlan
 		End Get
 	End Property
 
-	Private ReadOnly Property Item(ByVal nIndex As Integer) As ITradeStep Implements ITradePlan.Item
+	Private ReadOnly Property Item(ByVal nIndex As Integer) As ITradeStep Implements ITradePlan.Item, ITradePlan.StepByIndex
 		Get
 			Return CType(mcolTradeSteps(nIndex), ITradeStep)
 		End Get

@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
 
-Imports AlbeTix.ITradePlan
+Imports ITradePlan = AlbeTix.ITradePlan
 
 ''''<summary>
 '''' This class handles the activities required to support caching of trade plans

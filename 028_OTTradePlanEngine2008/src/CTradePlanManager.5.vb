@@ -237,7 +237,7 @@ Partial Public Class CTradePlanManager
        ''' <summary>
        ''' Returns Nothing for a chart ID that has no plot.
        ''' </summary>
-       Private ReadOnly Property Plot(ByVal sChartID As String) As AlbeTix.CGraphBase Implements AlbeTix.ITradePlanManager.Plot
+       Private ReadOnly Property Plot(ByVal sChartID As String) As AlbeTix.CGraphBase Implements AlbeTix.ITradePlanManager.Plot, AlbeTix.ITradePlanManager.GraphObject
            Get
                If mcolTradePlanPlots.Contains(sChartID) = True Then
                    Return DirectCast(mcolTradePlanPlots(sChartID), AlbeTix.CGraphBase)

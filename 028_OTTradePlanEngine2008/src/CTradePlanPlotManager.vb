@@ -45,7 +45,10 @@ Public Class CTradePlanPlotManager
     Private moPlot As CSystemPlotExBase
     Private moPicture As IOTPicture
     Private WithEvents moChevronMenu As CContextMenu
-    Private moTemplate As CChartTemplate
+    Private moTemplate As Object
+    Private moDP As COTDPBase
+    Private sud As Integer = enuUserScales.UserScaleAgY
+    Private Const NoFill As Short = enuDrawingTools.NoFill
     Private moOTUtility As IOTUtility
     Private mnColorBackground As Integer
     Private matStepRecord() As TypeStepRecord
@@ -456,7 +459,7 @@ Public Class CTradePlanPlotManager
                 ' Get the date and close for the current bar.
                 moDataManager.GetLastBarInfo(DirectCast(moDP, CNSDPBase), mnEndRec, dtBarDate, dBarOpeningPrice)
 
-                moTemplate = DirectCast(DirectCast(moPicture, INSChart).Template, CChartTemplate)
+                moTemplate = DirectCast(moPicture, INSChart).Template
                 ' The chart font is cloned before resizing, so the chart's own font keeps its
                 ' size.
                 Call DirectCast(moPicture.GetGraphFont, stdole.IFont).Clone(moFont)

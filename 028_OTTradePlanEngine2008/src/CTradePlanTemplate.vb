@@ -1,6 +1,6 @@
 Imports System.IO
 Imports System.Runtime.InteropServices
-Imports AlbeTix.ITradePlan
+Imports ITradePlan = AlbeTix.ITradePlan
 Imports AlbeTix
 
 ''' <summary>
@@ -86,7 +86,7 @@ Public Class CTradePlanTemplate
 	''' argument's side, so a positive result means oTemplate sorts after this one. If a caught
 	''' exception occurs, whatever nRetVal held is returned, which is 0 if the name step failed.
 	''' </summary>
-	Public Function CompareTo(ByVal oTemplate As ITradePlanTemplate) As Integer
+	Public Function CompareTo(ByVal oTemplate As ITradePlanTemplate) As Integer Implements ITradePlanTemplate.CompareTo
 		Dim sCallStack As String
 		Dim nRetVal As Integer
 

@@ -128,11 +128,11 @@ Friend Class CVBAUtils
     ''' saved, so mode, symbol, country, exchange, symbol type and both indices must equal those
     ''' used then.
     ''' </summary>
-    Friend Shared Function FunctionObject(ByVal nMode As enuMode, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nTradeStep As Integer, ByVal nCondition As Integer) As OTVBA2008.CVBAFuncBool
+    Friend Shared Function FunctionObject(ByVal nMode As enuMode, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nTradeStep As Integer, ByVal nCondition As Integer) As Object
 
         Dim sVBAKey As String = VBAKey(nMode, sSymbol, sCountry, sExchange, nSymbolType)
         Dim sVBAFolder As String = OTUtility2008.modAppUtils.AppPath & "\VBA" & OTVBA2008.CIDE.GetScriptDirectory(enumVBAScriptType.tradeplan, sVBAKey)
-        Return New OTVBA2008.CVBAFuncBool(sVBAFolder & "\" & GetFunctionName(sVBAKey, nTradeStep, nCondition))
+        Return Activator.CreateInstance(GetType(OTVBA2008.CIDE).Assembly.GetType("OTVBA2008.CVBAFuncBool", True), sVBAFolder & "\" & GetFunctionName(sVBAKey, nTradeStep, nCondition))
 
     End Function
 
@@ -173,7 +173,7 @@ Public Class CTradeStep
     Implements AlbeTix.ITradeStep
 
     ' Variables declaration
-    Private mcolConditions As ArrayList
+    Private mcolConditions As New ArrayList
     Private mfQuantityPercent As Single
     Private mbLong As Boolean
     Private mbStarted As Boolean

@@ -343,7 +343,7 @@ Partial Public Class ctlTradePlanEditor
 				If iStep >= 0 And iCondition >= 0 Then
 
 					'Allow delete unless the selected condition has already been submitted.
-					mnuRemoveCondition.Visible = Not bNext And Not CType(moTradePlan.Steps.Item(iStep).Conditions(iCondition), ITradePlanOrder).OrderSubmitted
+					mnuRemoveCondition.Visible = Not bNext And Not CType(moTradePlan.Steps(iStep).Conditions(iCondition), ITradePlanOrder).OrderSubmitted
 
 				End If
 

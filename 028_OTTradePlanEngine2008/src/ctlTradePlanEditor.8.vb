@@ -1,7 +1,7 @@
 #Region "Imports"
 
 Imports AlbeTix
-Imports AlbeTix.INSStops
+Imports INSStops = AlbeTix.INSStops
 Imports System.ComponentModel
 Imports C1.Win.C1TrueDBGrid
 Imports OTUtility2008

@@ -1,0 +1,207 @@
+Imports Xunit
+Imports AlbeTix
+Imports OTTradePlanEngine2008
+
+Public Class TradePlanTemplateTests
+
+    ''' <summary>A long plan: step 1 (flat) buys 100% at a limit and goes to step 2; step 2 (holding 100%) sells all on a stop and ends.</summary>
+    Friend Shared Function TwoStepPlan() As ITradePlan
+        Dim oPlan As ITradePlan = New CTradePlan
+        Dim oEntry As ITradeStep = New CTradeStep
+        Dim oExit As ITradeStep = New CTradeStep
+        Dim oBuy As ITradeCondition = New CTradeCondition
+        oBuy.ConditionType = ITradeCondition.enuConditionType.Enter
+        oBuy.OrderAction = IOrder.enuOrderAction.enuBuy
+        oBuy.OrderType = IOrder.enuOrderType.enuLimit
+        oBuy.OrderTIF = IOrder.enuTimeInForce.enuGTC
+        oBuy.LimitOffset = 0.5
+        oBuy.LimitOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitPoints
+        oBuy.LimitOffsetDirection = IOrder.enuOffsetDirection.enuBelowClose
+        oBuy.QuantityPercent = 100
+        oBuy.NextStep = 1
+        Dim oSell As ITradeCondition = New CTradeCondition
+        oSell.ConditionType = ITradeCondition.enuConditionType.Enter
+        oSell.OrderAction = IOrder.enuOrderAction.enuSell
+        oSell.OrderType = IOrder.enuOrderType.enuStopMarket
+        oSell.OrderTIF = IOrder.enuTimeInForce.enuGTC
+        oSell.StopOffset = 2
+        oSell.StopOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitPoints
+        oSell.StopOffsetDirection = IOrder.enuOffsetDirection.enuBelowEntry
+        oSell.QuantityPercent = 100
+        oSell.NextStep = 0
+        oSell.UseOutOfSession = True
+        oEntry.IsLong = True
+        oEntry.AddCondition(oBuy)
+        oExit.IsLong = True
+        oExit.QuantityPercent = 100
+        oExit.AddCondition(oSell)
+        oPlan.AddTradeStep(oEntry)
+        oPlan.AddTradeStep(oExit)
+        oPlan.InitialQuantity = 100
+        oPlan.TradePlanBase = "Swing"
+        Return oPlan
+    End Function
+
+    <Fact>
+    Public Sub TemplateSavedAndLoadedBackIsTheSame()
+        Dim oTemplate As ITradePlanTemplate = New CTradePlanTemplate
+        oTemplate.TemplateName = "Swing"
+        oTemplate.LongPlan = TwoStepPlan()
+        oTemplate.ShortPlan = TwoStepPlan()
+        Dim oStream As New IO.MemoryStream
+        oTemplate.ToBinary(New IO.BinaryWriter(oStream))
+        oStream.Position = 0
+
+        Dim oLoaded As ITradePlanTemplate = New CTradePlanTemplate
+        oLoaded.FromBinary("", "", "", "", enuSymbolType.Undefined, enuPeriodicity.Undefined, 0, New SortedList, Nothing, New IO.BinaryReader(oStream))
+
+        Assert.Equal(oStream.Length, oStream.Position)
+        Dim oSaved As New IO.MemoryStream
+        oLoaded.ToBinary(New IO.BinaryWriter(oSaved))
+        Assert.Equal(oStream.ToArray(), oSaved.ToArray())
+        Dim oSell As ITradeCondition = oLoaded.LongPlan.Steps(1).Conditions(0)
+        Assert.Equal(IOrder.enuOrderType.enuStopMarket, oSell.OrderType)
+        Assert.Equal(2.0, oSell.StopOffset)
+        Assert.True(oSell.UseOutOfSession)
+        Assert.Equal(1, oLoaded.LongPlan.Steps(0).Conditions(0).NextStep)
+    End Sub
+
+End Class
+
+''' <summary>The engine with the paper broker, on bars and ticks of one symbol.</summary>
+Public Class TradePlanEngineTests
+    Implements IDisposable
+
+    Private ReadOnly msBrokerage As String = IO.Path.Combine(OTUtility2008.modAppUtils.AppPath(), "Brokerage", "Brokerage.otd")
+    Private ReadOnly moDB As dao.Database
+    Private ReadOnly moBars As New CTestBars
+    Private ReadOnly moClient As IBrokerClient
+    Private ReadOnly moUtility As IOTUtility
+
+    Public Sub New()
+        AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "TradePlanEngineTests.log")
+        OTUtility2008.modUtility.VerifyDBEngine()
+        AlbeTix.modMain.goProcess = CFake.Make(Of IOTProcessStatus)(Function(s, a) Nothing)
+        AlbeTix.modMain.goMouse = CFake.Make(Of INSMouse)(Function(s, a) Nothing)
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(msBrokerage))
+        If IO.File.Exists(msBrokerage) Then IO.File.Delete(msBrokerage)
+        moDB = New dao.DBEngine().CreateDatabase(msBrokerage, ";LANGID=0x0409;CP=1252;COUNTRY=0")
+        moDB.Execute("CREATE TABLE [LastNums] ([OrderNumber] LONG)")
+        moDB.Execute("INSERT INTO [LastNums] ([OrderNumber]) VALUES (1)")
+        moDB.Execute("CREATE TABLE [Accounts] ([Brokerage] TEXT(255), [AccountNumber] TEXT(255), [AccountData] LONGBINARY)")
+        For Each sTable As String In {"OpenOrders", "HistoricalOrders", "OpenConfirmations", "HistoricalConfirmations"}
+            moDB.Execute("CREATE TABLE [" & sTable & "] ([Brokerage] TEXT(255), [AccountName] TEXT(255), [OrderNumber] TEXT(50), [Symbol] TEXT(50), [Country] TEXT(50), [Exchange] TEXT(50), [SymbolType] SHORT, [Periodicity] SHORT, [Compression] SHORT, [Date] DATETIME, [Event] SHORT, [OrderData] LONGBINARY)")
+        Next
+        For Each sTable As String In {"OpenPositions", "HistoricalPositions"}
+            moDB.Execute("CREATE TABLE [" & sTable & "] ([Brokerage] TEXT(255), [AccountName] TEXT(255), [Symbol] TEXT(50), [Country] TEXT(50), [Exchange] TEXT(50), [SymbolType] SHORT, [Periodicity] SHORT, [Compression] SHORT, [EntryDate] DATETIME, [PositionData] LONGBINARY)")
+        Next
+        moDB.Execute("CREATE TABLE [TradePlans] ([Brokerage] TEXT(255), [AccountName] TEXT(255), [Symbol] TEXT(50), [Country] TEXT(50), [Exchange] TEXT(50), [SymbolType] SHORT, [Periodicity] SHORT, [Compression] SHORT, [Active] BIT, [TradePlanData] LONGBINARY)")
+        moBars.SetBars({{10, 11, 9, 10}, {10, 12, 10, 11}, {11, 12, 11, 11.5!}, {11.5!, 12.5!, 11.5!, 12}})
+
+        Dim oWindow As IWindowInfo = CFake.Make(Of IWindowInfo)(Function(s, a) Nothing)
+        moUtility = CFake.Make(Of IOTUtility)(
+            Function(sName, aoArgs)
+                Select Case sName
+                    Case "GetSDKCollection" : Return New SortedList
+                    Case "get_Mode" : Return enuMode.LiveUpdateMode
+                    Case "SimMode" : Return True
+                    Case "MainWindowDetails" : aoArgs(0) = oWindow
+                End Select
+                Return Nothing
+            End Function)
+        Dim oAnalyze As IAnalyzeManager = CFake.Make(Of IAnalyzeManager)(Function(s, a) Nothing)
+        moClient = New MelneRex.CPaperClient(moBars.DataManager(), oAnalyze, moUtility, New OTBrokerageUtility2008.CNotificationManager, moDB, "Paper", enuMode.LiveUpdateMode)
+        Dim sError As String = ""
+        moClient.AddAccount("Acct", "A1", 10000, Nothing, 0.5, True, sError)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        moClient.Dispose()
+        moDB.Close()
+    End Sub
+
+    Private Sub Tick(ByVal fPrice As Single, ByVal dTime As Date)
+        Dim oRT As IOTRTData = moBars.RTData()
+        Dim afTicks() As Single = {fPrice}
+        Dim adTimes() As Date = {dTime}
+        DirectCast(moClient, IOTDataNotifyTicks).NotifyTrades(oRT, afTicks, adTimes)
+        DirectCast(moClient.TradePlanManager, IOTDataNotifyTicks).NotifyTrades(oRT, afTicks, adTimes)
+    End Sub
+
+    ''' <summary>Saves the two-step plan as a template file and gives its name.</summary>
+    Private Function SaveTemplate(ByVal oManager As ITradePlanManager) As String
+        Dim oTemplate As ITradePlanTemplate = oManager.EmptyTemplate
+        oTemplate.TemplateName = "TwoStep" & Guid.NewGuid().ToString("N")
+        oTemplate.LongPlan = TradePlanTemplateTests.TwoStepPlan()
+        oTemplate.ShortPlan = TradePlanTemplateTests.TwoStepPlan()
+        Dim sError As String = ""
+        Assert.True(oManager.SaveTemplate(oTemplate, sError), sError)
+        Return oTemplate.TemplateName
+    End Function
+
+    <Fact>
+    Public Sub TwoStepPlanAdvancesOnTicks()
+        Dim oManager As ITradePlanManager = moClient.TradePlanManager
+        Dim oTemplate As ITradePlanTemplate = oManager.TradePlanTemplate(SaveTemplate(oManager))
+        Assert.Equal(2, oTemplate.LongPlan.NumSteps)
+        Dim sError As String = ""
+
+        Assert.True(oManager.CreateTradePlanAuto(moBars, 3, 12, "", oTemplate.TemplateName, "Acct", IOrder.enuOrderAction.enuOAAutoBuy, 100, False, sError), sError)
+        Dim oPlan As ITradePlan = oManager.ActiveTradePlan("Acct", "ABC", "", "", CType(0, enuSymbolType))
+        Assert.Equal(0, oPlan.CurrentStep)
+        Assert.Equal(1, moClient.OpenOrderCollection.NumOrders)
+
+        Tick(11.4!, Now.AddSeconds(1))
+        oPlan = oManager.ActiveTradePlan("Acct", "ABC", "", "", CType(0, enuSymbolType))
+        Assert.Equal(1, oPlan.CurrentStep)
+        Assert.Equal(100.0!, moClient.OpenPositionCollection.Position("Acct", "ABC", "", "", CType(0, enuSymbolType)).AggregateQuantity)
+        ' Step 2 put its stop 2 points under the entry (11.4); a tick through it ends the plan flat.
+        Assert.Equal(9.4, moClient.OpenOrderCollection.Orders(0).StopPrice, 4)
+
+        Tick(9.3!, Now.AddSeconds(2))
+        Assert.Null(oManager.ActiveTradePlan("Acct", "ABC", "", "", CType(0, enuSymbolType)))
+        Assert.Equal(0, moClient.OpenPositionCollection.NumPositions)
+        Assert.Equal((9.3 - 11.4) * 100, moClient.HistPositionCollection.Positions(0).RealizedPL, 2)
+    End Sub
+
+
+
+    ''' <summary>
+    ''' A stored fulcrum (level 12 flat, break above, no cushions) activated on the 11.5 close arms at
+    ''' once and fires on the first bar whose high reaches 12, starting its trade plan.
+    ''' </summary>
+    <Fact>
+    Public Sub FulcrumArmsAndFires()
+        Dim sTemplate As String = SaveTemplate(moClient.TradePlanManager)
+        moClient.Dispose()
+        Dim oRS As dao.Recordset = moDB.OpenRecordset("Fulcrums", dao.RecordsetTypeEnum.dbOpenDynaset)
+        oRS.AddNew()
+        For Each oField As dao.Field In oRS.Fields
+            If oField.Name <> "FulcrumID" Then oField.Value = If(oField.Type = dao.DataTypeEnum.dbText, CObj(""), If(oField.Type = dao.DataTypeEnum.dbDate, CObj(#1/6/2020#), CObj(0)))
+        Next
+        Dim colValues As New Dictionary(Of String, Object) From {{"Broker", "Paper"}, {"Symbol", "ABC"}, {"AccountName", "Acct"}, {"State", IFulcrum.enuFulcrumState.enuActive},
+                                        {"Periodicity", enuPeriodicity.eDaily}, {"Compression", 1}, {"Date2", #1/7/2020#}, {"Price1", 12}, {"Price2", 12},
+                                        {"DateActivated", #1/8/2020#}, {"AlwaysActive", True}, {"TradeCondition", IFulcrum.enuFulcrumTradeCondition.BreakAbove},
+                                        {"TradePlan", sTemplate}, {"InitialQuantity", 100}, {"ATRPeriods", 14}}
+        For Each oValue As KeyValuePair(Of String, Object) In colValues
+            oRS.Fields(oValue.Key).Value = oValue.Value
+        Next
+        oRS.Update()
+        oRS.Close()
+        Dim oClient As IBrokerClient = New MelneRex.CPaperClient(moBars.DataManager(), CFake.Make(Of IAnalyzeManager)(Function(s, a) Nothing), moUtility, New OTBrokerageUtility2008.CNotificationManager, moDB, "Paper", enuMode.LiveUpdateMode)
+        Dim oFulcrums As IFulcrumManager = oClient.TradePlanManager.FulcrumManager
+        Dim oFulcrum As IFulcrum = CType(oFulcrums.Fulcrums.GetByIndex(0), IFulcrum)
+        Dim oVote As INSAnalyzeNotify = DirectCast(oFulcrums, INSAnalyzeNotify)
+
+        moBars.SetBars({{10, 11, 9, 10}, {10, 12, 10, 11}, {11, 11.8!, 11, 11.5!}})
+        oVote.NotifyVote("ABC", "", "", CType(0, enuSymbolType), enuPeriodicity.eDaily, 1, "", "", 0, 0, 0, 0, 0, 0)
+        Assert.Equal(IFulcrum.enuFulcrumState.Armed, oFulcrum.State)
+
+        moBars.SetBars({{10, 11, 9, 10}, {10, 12, 10, 11}, {11, 11.8!, 11, 11.5!}, {11.5!, 12.5!, 11.5!, 12}})
+        oVote.NotifyVote("ABC", "", "", CType(0, enuSymbolType), enuPeriodicity.eDaily, 1, "", "", 0, 0, 0, 0, 0, 0)
+        Assert.Equal(IFulcrum.enuFulcrumState.Fired, oFulcrum.State)
+        Assert.NotNull(oClient.TradePlanManager.ActiveTradePlan("Acct", "ABC", "", "", CType(0, enuSymbolType)))
+        oClient.Dispose()
+    End Sub
+
+End Class
