@@ -809,7 +809,7 @@ Partial Public Class CPaperClient
 
     End Sub
 
-    Private Sub moOrderNotifyMgr_OnReplaceChart(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+    Private Sub moOrderNotifyMgr_OnReplaceChart(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Handles moOrderNotifyMgr.OnReplaceChart
         Const PROCEDURE_NAME As String = "moOrderNotifyMgr_OnReplaceChart"
 
         Dim sNativeInfo As String = String.Empty

@@ -9,6 +9,8 @@ Public Class frmNotifyConfirm
     Inherits frmBase
 
     Public Event OnNotificationAcknowledged(ByVal oNotification As IOrderNotification)
+    ''' <summary>A notification was double-clicked: show its symbol's chart.</summary>
+    Public Event OnReplaceChart(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
 
     Friend WithEvents lvwOpen As New ListView
     Friend WithEvents lvwHistory As New ListView
@@ -72,6 +74,14 @@ Public Class frmNotifyConfirm
         For Each oNotification As IOrderNotification In aoSelected
             RaiseEvent OnNotificationAcknowledged(oNotification)
         Next
+    End Sub
+
+    Private Sub lvw_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles lvwOpen.DoubleClick, lvwHistory.DoubleClick
+        Dim lvw As ListView = CType(sender, ListView)
+        If lvw.SelectedItems.Count = 0 Then Exit Sub
+        With CType(lvw.SelectedItems(0).Tag, IOrderNotification)
+            RaiseEvent OnReplaceChart(.Symbol, .Country, .Exchange, .SymbolType, .Periodicity, .Compression)
+        End With
     End Sub
 
     Private Sub cmdClose_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdClose.Click
