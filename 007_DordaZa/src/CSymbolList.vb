@@ -591,14 +591,32 @@ Imports AlbeTix
         ' Static lists and groups hold their members; only scans are computed.
         If Not IsOmniScan Then Exit Sub
         If Not mbCompiled Then Compile(sErrors, -1, False)
-        If mbHasTechnicalRules Then
-            ' OTVBA2008 hands out no compiled technical formula of a list to run on each symbol.
-            Throw New NotImplementedException("Technical rules need OTVBA2008 to hand out the list's compiled CVBATechnicalFormula.")
-        End If
 
         oDB = modMain.goSymbolListManager.DAOSystemLists
         oDB.Execute("UPDATE [Symbols] SET [" & ListShortName & "] = 0")
         oDB.Execute("UPDATE [Symbols] SET [" & ListShortName & "] = 1 WHERE ([Status] = 'A')" & CStr(IIf(msCriteriaSQL.Length > 0, " AND " & msCriteriaSQL, "")))
+        If mbHasTechnicalRules Then
+            ' A symbol the other rules kept must also pass each compiled technical formula on its last bar.
+            Dim aoFormulas As New List(Of OTVBA2008.CVBATechnicalFormula)
+            For nIdx As Integer = 0 To mcolCriteriaRules.Count - 1
+                If mcolCriteriaRules(nIdx).CriteriaRuleType = enuCriteriaRuleType.enuTechnicalFormula Then
+                    aoFormulas.Add(If(OTVBA2008.modGlobals.goIDE Is Nothing, Nothing, OTVBA2008.modGlobals.goIDE.GetTechnicalFormula(ListFileName, ListFileName & "_" & nIdx)))
+                End If
+            Next nIdx
+            Dim atSymbols() As TypeSymbol = Nothing
+            Dim nNumSymbols As Integer
+            modMain.goSymbolListManager.GetSymbolsDAO(oDB, enuSymbolType.enuStock, "[" & ListShortName & "] <> 0", atSymbols, nNumSymbols)
+            Dim oQD As dao.QueryDef = oDB.CreateQueryDef("", "PARAMETERS [parSymbol] Text; UPDATE [Symbols] SET [" & ListShortName & "] = 0 WHERE [Symbol] = [parSymbol]")
+            For nSymbol As Integer = 0 To nNumSymbols - 1
+                For Each oFormula As OTVBA2008.CVBATechnicalFormula In aoFormulas
+                    If oFormula Is Nothing OrElse Not goTechnicalScans.Evaluate(atSymbols(nSymbol), oFormula) Then
+                        oQD.Parameters("parSymbol").Value = atSymbols(nSymbol).sSymbol
+                        oQD.Execute()
+                        Exit For
+                    End If
+                Next oFormula
+            Next nSymbol
+        End If
         oRS = oDB.OpenRecordset("SELECT Count(*) AS [NumSymbols] FROM [Symbols] WHERE [" & ListShortName & "] <> 0", dao.RecordsetTypeEnum.dbOpenForwardOnly)
         modMain.goSymbolListManager.UpdateListCount(msListID, CInt(oRS.Fields("NumSymbols").Value))
         oRS.Close()

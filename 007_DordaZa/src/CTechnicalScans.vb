@@ -54,6 +54,9 @@ Public Class CTechnicalScans
             ' repeat one releases the history file before reloading.
             Terminate()
 
+            ' The lists' formulas are compiled by the script IDE from its Lists folder.
+            msVBAPath = AppPath & "\VBA\Lists"
+
             ' temp - load this here because when using the list they 
             '  may not be loaded yet
             modDataGlobal.goOneHistoryFile.Initialize(True)
@@ -233,7 +236,7 @@ Public Class CTechnicalScans
             Dim nIndex As Integer
             Dim oListDirectory As DirectoryInfo
 
-            oListDirectory = New DirectoryInfo(msVBAPath & oList.ListFileName & "\")
+            oListDirectory = New DirectoryInfo(msVBAPath & "\" & oList.ListFileName & "\")
             If Not oListDirectory.Exists Then Exit Sub
             ' Only files named with the list's file name plus "_" are deleted; other files and the
             ' folder itself are left in place.

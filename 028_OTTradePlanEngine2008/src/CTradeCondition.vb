@@ -469,14 +469,36 @@ Public Class CTradeCondition
     Private Function TestVBA(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal nMode As enuMode, _
                      ByVal nStep As Integer, ByVal nCondition As Integer, ByVal nEntryRec As Integer, _
                      ByVal anLongScore() As Short, ByVal anShortScore() As Short, ByRef nExitRec As Integer) As Boolean Implements ITradeCondition.TestVBA
-        Throw New NotImplementedException()
+        ' True on the first bar from nEntryRec on where the plan's compiled rule is True; nExitRec is that bar.
+        If oDP Is Nothing OrElse nEntryRec < 0 OrElse nEntryRec >= oDP.NumRec Then Return False
+        Dim abValues() As Boolean = CVBAUtils.FunctionObject(nMode, oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, nStep, nCondition).Calculate(oDP, oIndicators)
+        If abValues Is Nothing Then Return False
+        For nRec As Integer = nEntryRec To Math.Min(oDP.NumRec, abValues.Length) - 1
+            If abValues(nRec) Then
+                nExitRec = nRec
+                Return True
+            End If
+        Next
+        Return False
     End Function
 
     Private Function TestVBA_Strategy(ByVal sStrategyName As String, ByVal sBlockID As String, _
                               ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, _
                               ByVal nStep As Integer, ByVal nCondition As Integer, ByVal nEntryRec As Integer, _
                               ByVal anLongScore() As Short, ByVal anShortScore() As Short, ByRef nExitRec As Integer) As Boolean Implements ITradeCondition.TestVBA_Strategy
-        Throw New NotImplementedException()
+        ' The strategy's plans are compiled under the key "_<strategy>_<block>" (001 CBlockTradePlans.CompilePlan).
+        If oDP Is Nothing OrElse nEntryRec < 0 OrElse nEntryRec >= oDP.NumRec Then Return False
+        Dim sVBAKey As String = "_" & sStrategyName & "_" & sBlockID
+        Dim sVBAFolder As String = OTUtility2008.modAppUtils.AppPath & "\VBA" & OTVBA2008.CIDE.GetScriptDirectory(enumVBAScriptType.tradeplan, sVBAKey)
+        Dim abValues() As Boolean = New OTVBA2008.CVBAFuncBool(sVBAFolder & "\" & CVBAUtils.GetFunctionName(sVBAKey, nStep, nCondition)).Calculate(oDP, oIndicators)
+        If abValues Is Nothing Then Return False
+        For nRec As Integer = nEntryRec To Math.Min(oDP.NumRec, abValues.Length) - 1
+            If abValues(nRec) Then
+                nExitRec = nRec
+                Return True
+            End If
+        Next
+        Return False
     End Function
 
     Private Function ConditionDescription() As String Implements ITradeCondition.ConditionDescription

@@ -128,11 +128,11 @@ Friend Class CVBAUtils
     ''' saved, so mode, symbol, country, exchange, symbol type and both indices must equal those
     ''' used then.
     ''' </summary>
-    Friend Shared Function FunctionObject(ByVal nMode As enuMode, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nTradeStep As Integer, ByVal nCondition As Integer) As Object
+    Friend Shared Function FunctionObject(ByVal nMode As enuMode, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nTradeStep As Integer, ByVal nCondition As Integer) As CVBAFuncBool
 
         Dim sVBAKey As String = VBAKey(nMode, sSymbol, sCountry, sExchange, nSymbolType)
         Dim sVBAFolder As String = OTUtility2008.modAppUtils.AppPath & "\VBA" & OTVBA2008.CIDE.GetScriptDirectory(enumVBAScriptType.tradeplan, sVBAKey)
-        Return Activator.CreateInstance(GetType(OTVBA2008.CIDE).Assembly.GetType("OTVBA2008.CVBAFuncBool", True), sVBAFolder & "\" & GetFunctionName(sVBAKey, nTradeStep, nCondition))
+        Return New CVBAFuncBool(sVBAFolder & "\" & GetFunctionName(sVBAKey, nTradeStep, nCondition))
 
     End Function
 

@@ -106,3 +106,21 @@ Partial Public Class CIDE
     End Function
 
 End Class
+
+Partial Public Class CIDE
+
+    ''' <summary>
+    ''' The compiled technical formula sFormulaName of the symbol list sListName (the scripts 007
+    ''' writes to VBA\Lists\&lt;list&gt;\&lt;list&gt;_&lt;i&gt;.TXT, compiled as the list's project),
+    ''' or Nothing when the list's dll holds no such formula.
+    ''' </summary>
+    Public Function GetTechnicalFormula(ByVal sListName As String, ByVal sFormulaName As String) As CVBATechnicalFormula
+        ' The key CompileDLL stores the list's compiler under (VBATempFileName drops the spaces).
+        Dim sAssemblyName As String = ScriptNameFix(AppName() & "_" & Replace(PREFIX & AppName() & "_" & sListName, " ", ""))
+        Dim sName As String = ScriptFileName(sFormulaName)
+        If Not mcolVBCompilers.ContainsKey(sAssemblyName) OrElse Not mcolVBCompilers.Item(sAssemblyName).Compiled Then Return Nothing
+        If Not mcolVBCompilers.Item(sAssemblyName).MethodExistsInAssembly(MODULEPREFIX & sName, sName, {GetType(Single())}) Then Return Nothing
+        Return New CVBATechnicalFormula(sName)
+    End Function
+
+End Class

@@ -2046,7 +2046,8 @@ Public Class CIDE
             As String()
 
         ' .txt files come before .vb files in the result.
-        Dim asfiles() As String = Directory.GetFiles(sDirectory, "*" & VBA_EXTENSION)
+        ' The extension is compared without case (007 writes list formulas as .TXT), also where file names keep case.
+        Dim asfiles() As String = Array.FindAll(Directory.GetFiles(sDirectory), Function(sFile) StrComp(Path.GetExtension(sFile), VBA_EXTENSION, CompareMethod.Text) = 0)
         If bIncludeVBNetFiles Then
             Dim asfiles2() As String = Directory.GetFiles(sDirectory, "*" & VBNET_EXTENSION)
             ReDim Preserve asfiles(asfiles.Length + asfiles2.Length - 1)

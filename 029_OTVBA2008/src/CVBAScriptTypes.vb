@@ -20,6 +20,32 @@ Friend Module modVBAScriptProc
         End If
     End Sub
 
+    ''' <summary>The script's (and its function's) name: the file name of sPath, either separator, without extension.</summary>
+    Friend Function ScriptFileName(ByVal sPath As String) As String
+        Dim sName As String = sPath.Substring(sPath.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
+        If sName.EndsWith(CIDE.VBA_EXTENSION, StringComparison.OrdinalIgnoreCase) Then sName = sName.Substring(0, sName.Length - CIDE.VBA_EXTENSION.Length)
+        Return sName
+    End Function
+
+    ''' <summary>
+    ''' Runs a compiled Boolean script on oDP as the runtime wrapper does: oDP becomes the scripts'
+    ''' SymbolData, the failure flag is cleared before and read after. A failure or a run-time
+    ''' error (reported to the IDE, at the script's line) gives Nothing.
+    ''' </summary>
+    Friend Function RunScript(ByVal sName As String, ByVal oDP As AlbeTix.CNSDPBase, ByVal delRun As Func(Of Boolean())) As Boolean()
+        Dim abResult() As Boolean
+        OTLanguage2008._modMain.SymbolData = CType(oDP, AlbeTix.IOTDP)
+        OTLanguage2008._modMain._SetVBAFailure(False)
+        Try
+            abResult = delRun()
+        Catch ex As Exception
+            goIDE.AddRuntimeError(oDP.Symbol, sName & CIDE.VBA_EXTENSION, ex)
+            Return Nothing
+        End Try
+        If OTLanguage2008._modMain._GetVBAFailure() Then Return Nothing
+        Return abResult
+    End Function
+
     Private Function VBTypeName(ByVal oType As Type) As String
         If oType.IsArray Then Return VBTypeName(oType.GetElementType()) & "()"
         If oType Is GetType(Single) Then Return "Single"
@@ -54,7 +80,31 @@ Friend Class CVBASystem
 End Class
 
 ''' <summary>A Boolean function (filters, color charts, trade-plan conditions): True/False per bar.</summary>
-Friend Class CVBAFuncBool
+Public Class CVBAFuncBool
+
+    Friend Delegate Function DelegateFuncBool(ByVal afParam() As Single, ByVal bPlotFlag As Boolean) As Boolean()
+
+    Private msName As String
+
+    ''' <summary>
+    ''' The compiled function of the script saved (and compiled) as sCompiledFunctionPath, e.g.
+    ''' AppPath\VBA\TradePlans\&lt;key&gt;\&lt;function&gt;: its file name is the function's name.
+    ''' </summary>
+    Public Sub New(ByVal sCompiledFunctionPath As String)
+        msName = ScriptFileName(sCompiledFunctionPath)
+    End Sub
+
+    ''' <summary>
+    ''' The function's value on each bar of oDP (run with oDP as the scripts' SymbolData), or Nothing
+    ''' when the function is not compiled or failed (a run-time error goes to the IDE's Runtime tab).
+    ''' </summary>
+    Public Function Calculate(ByVal oDP As AlbeTix.CNSDPBase, ByVal oIndiLib As AlbeTix.CIndicatorLibBase) As Boolean()
+        Dim delFunction As DelegateFuncBool = CType(goIDE.GetDelegate(CIDE.MODULEPREFIX & msName, msName, GetType(DelegateFuncBool), _
+            {GetType(Single()), GetType(Boolean)}, GetType(Boolean())), DelegateFuncBool)
+        If delFunction Is Nothing Then Return Nothing
+        Return RunScript(msName, oDP, Function() delFunction(New Single() {}, False))
+    End Function
+
     Public Shared Sub GetProcInfo(ByVal sName As String, ByRef sProcDeclaration As String, ByRef sParamID As String, _
             ByRef oReturnType As Type, ByRef sPlotFlag As String)
         SetProcInfo(sName, True, GetType(Boolean()), sProcDeclaration, sParamID, oReturnType, sPlotFlag)
@@ -71,9 +121,25 @@ End Class
 
 ''' <summary>A technical formula of a symbol list: True/False per bar, never plotted.</summary>
 Public Class CVBATechnicalFormula
-    ''' <summary>The formula's value on the last bar of oDP (007 CTechnicalScans).</summary>
+    Friend Delegate Function DelegateTechnicalFormula(ByVal afParam() As Single) As Boolean()
+
+    Private msName As String
+
+    ''' <summary>The compiled formula saved as &lt;VBAPath&gt;\Lists\&lt;list&gt;\sFormulaName.TXT (CIDE.GetTechnicalFormula).</summary>
+    Friend Sub New(ByVal sFormulaName As String)
+        msName = ScriptFileName(sFormulaName)
+    End Sub
+
+    ''' <summary>
+    ''' The formula's value on the last bar of oDP (007 CTechnicalScans); False when the formula is
+    ''' not compiled, oDP has no bars or the formula failed on it.
+    ''' </summary>
     Public Function Evaluate(ByVal oDP As AlbeTix.CNSDPBase, ByVal oIndiLib As AlbeTix.CIndicatorLibBase) As Boolean
-        Throw New NotImplementedException()
+        Dim delFormula As DelegateTechnicalFormula = CType(goIDE.GetDelegate(CIDE.MODULEPREFIX & msName, msName, GetType(DelegateTechnicalFormula), _
+            {GetType(Single())}, GetType(Boolean())), DelegateTechnicalFormula)
+        If delFormula Is Nothing OrElse oDP Is Nothing OrElse oDP.NumRec <= 0 Then Return False
+        Dim abResult() As Boolean = RunScript(msName, oDP, Function() delFormula(New Single() {}))
+        Return abResult IsNot Nothing AndAlso abResult.Length >= oDP.NumRec AndAlso abResult(oDP.NumRec - 1)
     End Function
 
     Public Shared Sub GetProcInfo(ByVal sName As String, ByRef sProcDeclaration As String, ByRef sParamID As String, _
