@@ -362,6 +362,13 @@ Namespace dao
             End Get
         End Property
 
+        ' DAO's default member: rs("Name") is rs.Fields("Name")
+        Default Public ReadOnly Property Item(ByVal Index As Object) As Field
+            Get
+                Return moFields(Index)
+            End Get
+        End Property
+
         Friend Function GetValue(ByVal nCol As Integer) As Object
             If mnEdit <> 0 Then Return moBuffer(nCol)
             CheckCurrent()
