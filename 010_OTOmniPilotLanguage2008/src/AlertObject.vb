@@ -23,6 +23,10 @@ Public Class AlertObject
     ''' </summary>
     Private moAlert As AlbeTix.IAlert
 
+    Public Sub New(ByVal oAlert As AlbeTix.IAlert)
+        moAlert = oAlert
+    End Sub
+
     <Editor.CProperty("IsTrendLineAlert", "", _CATEGORY, "", "", "", Editor.CProperty.enuLongsShorts.enuBoth, _NAMESPACE), Editor.COTLanguageFunctions()> Public ReadOnly Property IsTrendLineAlert() As Boolean
         Get
             Dim sNI As String = String.Empty
@@ -47,7 +51,7 @@ Public Class AlertObject
 
                 ' Support/resistance alerts count as new-signal alerts as well as buy/sell
                 ' signals.
-                IsNewSignalAlert = (moAlert.RTField = AlbeTix.enumRealTimeField.enuNewBuySellSignal) OrElse (moAlert.RTField = AlbeTix.enumRealTimeField.enuSupportResistance)
+                IsNewSignalAlert = (moAlert.RTField = AlbeTix.IAlertManager.enuAlertType.enuNewBuySellSignal) OrElse (moAlert.RTField = AlbeTix.IAlertManager.enuAlertType.enuSupportResistance)
 
             Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNI)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf + vbCrLf & "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNI, False)

@@ -30,6 +30,18 @@ Public Class SignalObject
     Private mnCurrentSignal As Integer
     Private mnCurrentAdv As Integer
 
+    ''' <summary>A vote of one strategy for one symbol and period, as the analyze notification gives it.</summary>
+    Public Sub New(ByVal sStrategy As String, ByVal sProfile As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Integer, ByVal nPreviousSignal As Integer, ByVal nPreviousAdv As Integer, ByVal nCurrentSignal As Integer, ByVal nCurrentAdv As Integer)
+        msStrategy = sStrategy
+        msProfile = sProfile
+        mnPeriodicity = nPeriodicity
+        mnCompression = nCompression
+        mnPreviousSignal = nPreviousSignal
+        mnPreviousAdv = nPreviousAdv
+        mnCurrentSignal = nCurrentSignal
+        mnCurrentAdv = nCurrentAdv
+    End Sub
+
     <Editor.COTLanguageFunctions(), Editor.CProperty("Strategy", "", "Signal Object", "", "", "", Editor.CProperty.enuLongsShorts._SHORT, _NAMESPACE)>
     Public ReadOnly Property Strategy As String
         Get

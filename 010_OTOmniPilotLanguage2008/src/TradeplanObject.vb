@@ -41,6 +41,10 @@ Public Class TradeplanObject
     Private moPosition As PositionObject
 #End Region
 #Region "Constructor & Destructor Class"
+    Public Sub New(ByVal oTradeplan As ITradePlan, ByVal oPosition As PositionObject)
+        moTradeplan = oTradeplan
+        moPosition = oPosition
+    End Sub
 #End Region
 #Region "Properties Public"
     <COTLanguageFunctions()> _

@@ -157,6 +157,10 @@ Friend Class CInet
             ' The callback writes the encoded body and closes the request stream, which has to
             ' happen before the response can arrive.
             oSubmitResult = oRequest.BeginGetRequestStream(New AsyncCallback(AddressOf SubmitRequestCallback), oState)
+            ' The body must be written and closed before the response is asked for (Mono sends a request
+            ' still open as empty and then refuses the body).
+            moResetEvent.WaitOne()
+            moResetEvent.Reset()
 
             RaiseEvent StatusUpdate("Updating Cookies.") 'Update
             UpdateCookies(oUri, oRequest.CookieContainer.GetCookies(oUri))

@@ -159,6 +159,7 @@ Public Class CBrokerManager
 		goSecurity.Initialize()
 
 		CThreadPool.Initialize("", 30000)
+		If Not IO.File.Exists(CDBUtils.BrokerageDBPath) Then CreateBrokerageDB(CDBUtils.BrokerageDBPath)
 		moBrokerageDB = goDBEngine.OpenDatabase(CDBUtils.BrokerageDBPath)
 
 		Dim oSettings As CBrokerSettings = New CBrokerSettings(CDBUtils.BrokerageDBPath)
@@ -216,10 +217,10 @@ Public Class CBrokerManager
         ' Events are advised only after every client has been registered, so each client reports
         ' its broker, account, order and position events back to this manager.
         For Each oClient In mcolBrokers.Clients
-            oClient.AdviseBrokerEvents(Me, mcolBrokerEventHandles.Item(oClient.Broker))
-            oClient.AdviseAccountEvents(Me, mcolAccountEventHandles.Item(oClient.Broker))
-            oClient.AdviseOrderEvents(Me, mcolOrderEventHandles.Item(oClient.Broker))
-			oClient.AdvisePositionEvents(Me, mcolPositionEventHandles.Item(oClient.Broker))
+            oClient.AdviseBrokerEvents(Me, mcolBrokerEventHandles.Item(oClient.Name))
+            oClient.AdviseAccountEvents(Me, mcolAccountEventHandles.Item(oClient.Name))
+            oClient.AdviseOrderEvents(Me, mcolOrderEventHandles.Item(oClient.Name))
+			oClient.AdvisePositionEvents(Me, mcolPositionEventHandles.Item(oClient.Name))
 		Next oClient
 
 		'Check to see if there is a portfolio file in the Brokerage Folder.
@@ -1373,7 +1374,7 @@ Public Class CBrokerManager
 
     End Property
 
-    Public Sub DelegatesUpdated(ByVal nType As enuVBACompileProject)
+    Public Sub DelegatesUpdated(ByVal nType As enuVBACompileProject) Implements IOTVBAScriptNotify.DelegatesUpdated
 
         Dim sNativeFilter As String = String.Empty
         Try

@@ -219,6 +219,8 @@ Public Class CBrokerSettings
 					" [UserID]    TEXT(255) NOT NULL, " & _
 					" [Password]  TEXT(255) NOT NULL, " & _
 					" [Default]   BIT NOT NULL, " & _
+					" [Host] TEXT(255), [Port] Long, [ClientID] Long, [Timeout] Long DEFAULT 60, [MaxLeverage] SINGLE, " & _
+					" [ForexSpotCode] TEXT(255), [ForexContributor] TEXT(255), " & _
 					"Primary Key ([Name]))"
 			moBrokerageDB.ExecuteNonQuery(osSql)
 		End If

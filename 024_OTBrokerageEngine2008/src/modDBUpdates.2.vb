@@ -1,5 +1,5 @@
 Imports AlbeTix
-Imports AlbeTix.IOTUtility
+Imports enuSDKCollectionType = AlbeTix.IOTUtility.enuSDKCollectionType
 Imports OTUtility2008
 Imports OTUtility2008.modDBUtils
 Imports OTUtility2008.modAppUtils
