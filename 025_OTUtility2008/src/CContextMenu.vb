@@ -32,6 +32,7 @@ Public Class CContextMenu
                 oTool = New ToolStripSeparator
             Else
                 Dim oMenuTool As New ToolStripMenuItem(oItem.Caption)
+                oMenuTool.Checked = oItem.Checked
                 If oItem.IsMenu Then
                     AddItems(oMenuTool.DropDownItems, oItem)
                 Else

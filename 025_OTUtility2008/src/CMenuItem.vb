@@ -10,6 +10,7 @@ Public Class CMenuItem
     Private msCaption As String = ""
     Private msId As String = ""
     Private mbBreak As Boolean
+    Private mbChecked As Boolean
     Private ReadOnly mcolItems As New List(Of CMenuItem)
     Private mbIsMenu As Boolean
 
@@ -71,6 +72,16 @@ Public Class CMenuItem
         Get
             Return msCaption
         End Get
+    End Property
+
+    ''' <summary>Shows a check mark beside the item.</summary>
+    Public Property Checked() As Boolean
+        Get
+            Return mbChecked
+        End Get
+        Set(ByVal bValue As Boolean)
+            mbChecked = bValue
+        End Set
     End Property
 
     Public ReadOnly Property Break() As Boolean
