@@ -49,7 +49,7 @@ Friend Class frmMain
         Dim mnuRun As New ToolStripMenuItem("&Run")
         mnuRun.DropDownItems.Add("&Run Script", Nothing, AddressOf mnuRunScript_Click)
         mnuRun.DropDownItems.Add("&Stop Scripts", Nothing, AddressOf mnuRunStop_Click)
-        Dim mnuOT As New ToolStripMenuItem("&OmniTrader")
+        Dim mnuOT As New ToolStripMenuItem("&Main Program")
         mnuOT.DropDownItems.Add("&Start", Nothing, AddressOf mnuOTStart_Click)
         mnuOT.DropDownItems.Add("&Close", Nothing, AddressOf mnuOTClose_Click)
         moMenu.Items.AddRange(New ToolStripItem() {mnuFile, mnuBuild, mnuRun, mnuOT})
