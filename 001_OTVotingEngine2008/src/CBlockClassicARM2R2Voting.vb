@@ -275,7 +275,7 @@ Option Explicit On
 
     Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String,
                                  ByVal sResultsPath As String, ByVal sStrategyPassWord As String,
-                                 ByVal oDB As dao.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+                                 ByVal oDB As dao.Database, ByVal oADOConn As JetOleDb.OleDbConnection)
 
         Const sPROCEDURE_NAME As String = "LoadSettings"
 

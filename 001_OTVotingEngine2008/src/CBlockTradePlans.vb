@@ -964,7 +964,7 @@ Partial Public Class CBlockTradePlans
         Dim oSignals2 As CVotingSignalsBase
         Dim nSignals As Integer
         Dim anSigTBO() As Integer = Nothing
-        Dim anSig() As Short = Nothing
+        Dim anSig() As Integer = Nothing
         Dim anSigLongScore() As Short = Nothing
         Dim anSigShortScore() As Short = Nothing
         Dim aoOrders() As COrderStrategy = Nothing

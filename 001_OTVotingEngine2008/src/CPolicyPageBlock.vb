@@ -62,7 +62,7 @@ Public Class CPolicyPageBlock
         LoadSettings(sStrategyPath, sProfilePath, sResultsPath, sStrategyPassWord, Nothing, Nothing)
     End Sub
 
-    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassword As String, ByVal oDB As dao.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassword As String, ByVal oDB As dao.Database, ByVal oADOConn As JetOleDb.OleDbConnection)
     End Sub
 
     Public Overrides Sub SaveSettings(ByVal sPath As String, ByVal bReSave As Boolean)
@@ -72,7 +72,7 @@ Public Class CPolicyPageBlock
     End Function
 
     Public Overrides Function EditSettingsEx(ByVal sProfileName As String, ByVal sStrategyPath As String, ByVal delAddParam As DelegateAddStrategyFinderParameter) As Boolean
-        MyBase.EditSettingsEx(sProfileName, sStrategyPath, delAddParam)
+        Return EditSettings(sProfileName, sStrategyPath)
     End Function
 
     Public Overrides Sub DeleteSettings(ByVal sPath As String)
@@ -82,13 +82,13 @@ Public Class CPolicyPageBlock
     End Sub
 
     Public Overrides Sub Analyze(ByVal oDP As AlbeTix.CNSDPBase, ByVal nPeriodicity As AlbeTix.enuPeriodicity, ByVal nCompression As Short, ByVal nStartRec As Integer, ByVal nNumRec As Integer, ByVal bOptimize As Boolean, ByRef tSettings As TypeAnalyzeSettings, ByVal oSymbol As AlbeTix.INSSymbol, ByVal oResult As AlbeTix.CVotingResultBase, ByRef oSignals As AlbeTix.CVotingSignalsBase)
-        Dim oPeriod As COTPeriod
-        Dim oSignals2 As COTVotingSignals
+        Dim oPeriod As CPeriod
+        Dim oSignals2 As CVotingSignals
 
         ' The period is built from the arguments so the vote line is keyed by the same
         ' periodicity and compression the caller asked for.
-        oPeriod = New COTPeriod(nPeriodicity, nCompression)
-        ' This assignment narrows CVotingSignalsBase to COTVotingSignals, so the caller must
+        oPeriod = New CPeriod(nPeriodicity, nCompression)
+        ' This assignment narrows CVotingSignalsBase to CVotingSignals, so the caller must
         ' pass that type or the conversion throws InvalidCastException.
         oSignals2 = oSignals
         ' A count of zero with no arrays leaves this block with an empty vote line for the
@@ -135,7 +135,7 @@ Public Class CPolicyPageBlock
             oAssist = New FrmSystemAssistant("Assistant for " & msUniqueID, mdelAddParam, msUniqueID, , "", , , False)
             oAssist.ShowDialog()
         Catch ex As Exception
-            modOTError.LogError(ex)
+            modOTError.LogError(ex, Err.Number, Err.Description, False)
 
         End Try
     End Sub
@@ -144,7 +144,7 @@ Public Class CPolicyPageBlock
         Try
 
         Catch ex As Exception
-            modOTError.LogError(ex)
+            modOTError.LogError(ex, Err.Number, Err.Description, False)
 
         End Try
     End Sub
@@ -156,6 +156,16 @@ Public Class CPolicyPageBlock
     Public Overrides Function Description() As String
         Return "Policy"
     End Function
+
+    Public Overrides Function LongDescription() As String
+        Return "Policy"
+    End Function
+
+    Public Overrides Sub GetParameterList(ByVal colList As SortedList)
+    End Sub
+
+    Public Overrides Sub SetParameters(ByVal colList As SortedList)
+    End Sub
 
     Public Overrides ReadOnly Property VBAScriptNotifyName() As String
         Get

@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+Imports JetOleDb
 Imports dao
 Imports System.IO
 Imports OTUtility2008
@@ -147,7 +147,7 @@ Implements OTUtility2008.IStrategyManager
 
    End Function
 
-   Public Function GetStrategiesInfo(ByRef atStrategyInfo() As TypeStrategyRecord) As Integer
+   Public Function GetStrategiesInfo(ByRef atStrategyInfo() As TypeStrategyRecord) As Integer Implements IStrategyManager.GetStrategiesInfo
       Const sPROC_NAME As String = "CStrategyManager::GetStrategiesInfo()"
       Dim sBackTrace As String = ""
 
@@ -477,7 +477,7 @@ Implements OTUtility2008.IStrategyManager
 
    End Sub
 
-   Public Function GetStrategyNames(ByRef asStrategyNames() As String) As Integer
+   Public Function GetStrategyNames(ByRef asStrategyNames() As String) As Integer Implements IStrategyManager.GetStrategyNames
       Const sPROC_NAME As String = "CStrategyManager::GetStrategyNames()"
       Dim sBackTrace As String = ""
 

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-Imports System.Data.OleDb
+Imports JetOleDb
 Imports System.Runtime.InteropServices
 Imports AlbeTix
 Imports OTUtility2008

@@ -496,7 +496,7 @@ Partial Public Class CStrategyManager
         End Get
     End Property
 
-    Public Overrides ReadOnly Property SettingsDate() As Date
+    Public Overrides ReadOnly Property SettingsDate() As Date Implements IStrategyManager.SettingsDate
         Get
             Dim oStrategy As CStrategyMain
             Dim dDate As Date

@@ -52,7 +52,7 @@ Partial Public Class CStrategyManager
 
     End Sub
 
-    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As JetOleDb.OleDbConnection)
         Dim oIni As CIni
         Dim oStratCol As CIni
         Dim nStrats As Integer

@@ -11,7 +11,7 @@ Partial Public Class CStrategyManager
 	''' analysing, optimising or training pass it only runs the strategies, and leaves oSignals
 	''' untouched.
 	''' </summary>
-	Public Overrides Sub Analyze(ByVal oDP As AlbeTix.CNSDPBase, ByVal nPeriodicity As AlbeTix.enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal bOptimize As Boolean, ByRef tSettings As AlbeTix.TypeAnalyzeSettings, ByVal oSymbol As AlbeTix.INSSymbol, ByVal oResult As AlbeTix.CVotingResultBase, ByRef oSignals As AlbeTix.CVotingSignalsBase)
+	Public Overrides Sub Analyze(ByVal oDP As AlbeTix.CNSDPBase, ByVal nPeriodicity As AlbeTix.enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal bOptimize As Boolean, ByRef tSettings As AlbeTix.TypeAnalyzeSettings, ByVal oSymbol As AlbeTix.INSSymbol, ByVal oResult As AlbeTix.CVotingResultBase, ByRef oSignals As AlbeTix.CVotingSignalsBase) Implements OTUtility2008.IStrategyManager.Analyze
 		Dim sErrorDescription As String = String.Empty
 		Dim abStrategies() As TypeStrategyRun
 		Dim bPriority As Boolean

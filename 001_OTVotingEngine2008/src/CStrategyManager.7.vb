@@ -404,7 +404,7 @@ Partial Public Class CStrategyManager
 
     End Sub
 
-    Public ReadOnly Property Period(ByVal nIndex As Integer) As CPeriod
+    Public ReadOnly Property Period(ByVal nIndex As Integer) As CPeriod Implements IStrategyManager.Period
         Get
             Dim sMessage As String = String.Empty
 
@@ -419,7 +419,7 @@ Partial Public Class CStrategyManager
         End Get
     End Property
 
-    Public ReadOnly Property Period(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CPeriod
+    Public ReadOnly Property Period(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CPeriod Implements IStrategyManager.Period
         Get
             Dim sMessage As String = String.Empty
 

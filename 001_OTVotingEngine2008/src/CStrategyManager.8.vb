@@ -9,7 +9,7 @@ Imports OTUtility2008
 Imports AlbeTix
 Imports OTVBA2008
 Imports OTVBA2008.MicroPred
-Imports System.Data.OleDb
+Imports JetOleDb
 Imports VB = Microsoft.VisualBasic
 Imports System.Collections.Generic
 

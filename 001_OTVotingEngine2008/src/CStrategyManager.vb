@@ -144,7 +144,7 @@ Partial Public Class CStrategyManager
         End Try
     End Function
 
-    Public Function AddStrategy(ByVal sPath As String, ByVal oDB As dao.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection) As CStrategyMain
+    Public Function AddStrategy(ByVal sPath As String, ByVal oDB As dao.Database, ByVal oADOConn As JetOleDb.OleDbConnection) As CStrategyMain
         Const sFUNC_NAME As String = "AddStrategy"
 
         Dim oStrategy As CStrategyMain

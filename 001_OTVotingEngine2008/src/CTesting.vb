@@ -137,9 +137,9 @@ Public Class CTesting
 				' Substring(10) throws for a type name shorter than ten characters.
 				oStrat.UniqueID = "xxx" + SafeTableName(oStrat.GetType().ToString().Substring(10))
 				oStrat.DeleteSettings(sPath)
-				dLoadTime = Timer
+				dLoadTime = DateAndTime.Timer
 				oStrat.LoadSettings(sPath, sPath, AppPath() & "\Results\default.otr", "")
-				Log("Load (new): " & sStratName & vbTab & ": " & Format(Timer - dLoadTime, "0.000"))
+				Log("Load (new): " & sStratName & vbTab & ": " & Format(DateAndTime.Timer - dLoadTime, "0.000"))
 			Next
 
 			Log("")
@@ -147,25 +147,25 @@ Public Class CTesting
 			' Save, Load
 			For Each oStrat As CStrategyBlockBase In colStrategies.Values
 				sStratName = oStrat.GetType().ToString()
-				dLoadTime = Timer
+				dLoadTime = DateAndTime.Timer
 				oStrat.SaveSettings(sPath, False)
-				Log("Save: " & sStratName & vbTab & ": " & Format(Timer - dLoadTime, "0.000"))
+				Log("Save: " & sStratName & vbTab & ": " & Format(DateAndTime.Timer - dLoadTime, "0.000"))
 			Next
 			Log("")
 
 			For Each oStrat As CStrategyBlockBase In colStrategies.Values
 				sStratName = oStrat.GetType().ToString()
-				dLoadTime = Timer
+				dLoadTime = DateAndTime.Timer
 				oStrat.LoadSettings(sPath, sPath, AppPath() & "\Results\default.otr", "")
-				Log("Load: " & sStratName & vbTab & ": " & Format(Timer - dLoadTime, "0.000"))
+				Log("Load: " & sStratName & vbTab & ": " & Format(DateAndTime.Timer - dLoadTime, "0.000"))
 			Next
 			Log("")
 
 			For Each oStrat As CStrategyBlockBase In colStrategies.Values
 				sStratName = oStrat.GetType().ToString()
-				dLoadTime = Timer
+				dLoadTime = DateAndTime.Timer
 				oStrat.DeleteSettings(sPath)
-				Log("Delete: " & sStratName & vbTab & ": " & Format(Timer - dLoadTime, "0.000"))
+				Log("Delete: " & sStratName & vbTab & ": " & Format(DateAndTime.Timer - dLoadTime, "0.000"))
 			Next
 
 			For Each oStrat As CStrategyBlockBase In colStrategies.Values
@@ -187,9 +187,9 @@ Public Class CTesting
 		Dim dLoadTime As Double
 
 		For Each sProgID As String In gcolAllStrategyBlocks.Values
-			dLoadTime = Timer
+			dLoadTime = DateAndTime.Timer
 			oStrategy = CVotingEngineLib.CreateStrategyBlock(sProgID)
-			Log("Creation: " & sProgID & vbTab & ": " & Format(Timer - dLoadTime, "0.000"))
+			Log("Creation: " & sProgID & vbTab & ": " & Format(DateAndTime.Timer - dLoadTime, "0.000"))
 			If Not TypeOf oStrategy Is CStrategyMain AndAlso Not TypeOf oStrategy Is CStrategyManager Then
 				colStrategies.Add(oStrategy.Name(), oStrategy)
 			Else
@@ -816,7 +816,7 @@ Public Class CTesting
 			If (nCnt Mod 1000 = 0) Then CVotingEngineLib.ForceGCShared()
 		Next
 
-		Timing(lSpeedSave, "DataStore Save\Load Time for (" & nNumSymbols.ToString() & ") symbols (" & CStr(nNumSaveLoads) & ") time(s) each loading\saving: ")
+		TraceTiming(lSpeedSave, "DataStore Save\Load Time for (" & nNumSymbols.ToString() & ") symbols (" & CStr(nNumSaveLoads) & ") time(s) each loading\saving: ")
 
 	End Sub
 

@@ -20,7 +20,7 @@ Public Class frmSignalWithStopsSettings
     Private moOrigSettings() As Byte
     Private mbSettingsChanged As Boolean
 
-    Private ctlStops As ctlBlockStopsExits
+    Private ctlStops As New ctlBlockStopsExits
 
     Protected Overrides Sub InitializeNSComponents()
 

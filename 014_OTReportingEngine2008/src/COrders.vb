@@ -612,7 +612,7 @@ Public Class COrders
     ''' Deletes rows whose SymbolIndex has no entry left in the symbol manager's table. An empty
     ''' name means the current strategy table.
     ''' </summary>
-    Public Sub CleanupTable(ByVal sTableName As String)
+    Public Sub CleanupTable(Optional ByVal sTableName As String = "")
         Const sPROC_NAME As String = "COrders.CleanupTable"
         Dim sNativeStack As String = String.Empty
 
@@ -1057,7 +1057,7 @@ Public Class COrders
     ''' trades gives 0. Trades of 2% and 4% have mean 3, squared deviations summing to 2, and give
     ''' sqrt(2 / 1) = 1.414.
     ''' </summary>
-    Public Function StandardDeviation(ByVal sSymbol As String, ByVal bBackTest As Boolean, ByVal nOrderType As enuTradeTypes) As Single
+    Public Function StandardDeviation(Optional ByVal sSymbol As String = "", Optional ByVal bBackTest As Boolean = False, Optional ByVal nOrderType As enuTradeTypes = enuTradeTypes.TT_ALL) As Single
         Const sPROC_NAME As String = "COrders.StandardDeviation"
         Dim sNativeStack As String = String.Empty
 
@@ -1335,7 +1335,7 @@ Public Class COrders
     ''' <summary>
     ''' Sum of the bar lengths of every filtered trade. Each trade counts at least one bar.
     ''' </summary>
-    Public Function NumberOfBarsInTrade(ByVal sSymbol As String, ByVal bBackTest As Boolean, ByVal nOrderType As enuTradeTypes) As Integer
+    Public Function NumberOfBarsInTrade(Optional ByVal sSymbol As String = "", Optional ByVal bBackTest As Boolean = False, Optional ByVal nOrderType As enuTradeTypes = enuTradeTypes.TT_ALL) As Integer
         Const sPROC_NAME As String = "COrders.NumberOfBarsInTrade"
         Dim sNativeStack As String = String.Empty
 
@@ -1392,7 +1392,7 @@ Public Class COrders
     ''' A trade counts as profitable only when its percent net profit is above zero. Break-even
     ''' trades count as losses here.
     ''' </summary>
-    Public Function ProfitableTrades(ByVal sSymbol As String, ByVal bBackTest As Boolean, ByVal nOrderType As enuTradeTypes) As Integer
+    Public Function ProfitableTrades(Optional ByVal sSymbol As String = "", Optional ByVal bBackTest As Boolean = False, Optional ByVal nOrderType As enuTradeTypes = enuTradeTypes.TT_ALL) As Integer
         Const sPROC_NAME As String = "COrders.ProfitableTrades"
         Dim sNativeStack As String = String.Empty
 
@@ -1498,7 +1498,7 @@ Public Class COrders
     ''' that kept at least one trade, giving the average total per symbol. Symbol A with 2% and 3%
     ''' and symbol B with 5% give 10 / 2 = 5.
     ''' </summary>
-    Public Function AverageNetProfitPctSymbol(ByVal sSymbol As String, ByVal bBackTest As Boolean, ByVal nOrderType As enuTradeTypes) As Single
+    Public Function AverageNetProfitPctSymbol(Optional ByVal sSymbol As String = "", Optional ByVal bBackTest As Boolean = False, Optional ByVal nOrderType As enuTradeTypes = enuTradeTypes.TT_ALL) As Single
         Const sPROC_NAME As String = "COrders.AverageNetProfitPctSymbol"
         Dim sNativeStack As String = String.Empty
 
@@ -1623,7 +1623,7 @@ Public Class COrders
     ''' APR averaged with each trade weighted by its bar length. APR 10 over 5 bars and APR 20 over
     ''' 15 bars give (50 + 300) / 20 = 17.5.
     ''' </summary>
-    Public Function AverageAPR(ByVal sSymbol As String, ByVal bBackTest As Boolean, ByVal nOrderType As enuTradeTypes) As Single
+    Public Function AverageAPR(Optional ByVal sSymbol As String = "", Optional ByVal bBackTest As Boolean = False, Optional ByVal nOrderType As enuTradeTypes = enuTradeTypes.TT_ALL) As Single
         Const sPROC_NAME As String = "COrders.AverageAPR"
         Dim sNativeStack As String = String.Empty
 

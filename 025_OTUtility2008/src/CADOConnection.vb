@@ -162,6 +162,20 @@ Public Class CADOConnection
         Return Nothing
     End Function
 
+    ''' <summary>The number of the database's own tables (Jet's MSys tables left out).</summary>
+    Public Function NumTables() As Integer
+        Dim oDB As dao.Database = goDBEngine.OpenDatabase(moConnection.DataSource)
+        Try
+            Dim nCount As Integer
+            For Each oTable As dao.TableDef In oDB.TableDefs
+                If Not oTable.Name.StartsWith("MSys", StringComparison.OrdinalIgnoreCase) Then nCount += 1
+            Next
+            Return nCount
+        Finally
+            oDB.Close()
+        End Try
+    End Function
+
     Public Function TableExists(ByVal sTable As String) As Boolean
         Return ColumnSchema(sTable) IsNot Nothing
     End Function

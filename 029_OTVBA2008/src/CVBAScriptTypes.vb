@@ -63,8 +63,10 @@ Friend Class CVBAIndicator
     End Sub
 End Class
 
-''' <summary>A stop script: the stop level of each bar, plotted.</summary>
-Friend Class CVBAStop
+''' <summary>A stop script: the stop level of each bar, plotted. A trade plan's stop that runs one is a
+''' CStopBase of this type (001 CBlockTradePlans tests for it).</summary>
+Public MustInherit Class CVBAStop
+    Inherits AlbeTix.CStopBase
     Public Shared Sub GetProcInfo(ByVal sName As String, ByRef sProcDeclaration As String, ByRef sParamID As String, _
             ByRef oReturnType As Type, ByRef sPlotFlag As String)
         SetProcInfo(sName, True, GetType(Single()), sProcDeclaration, sParamID, oReturnType, sPlotFlag)

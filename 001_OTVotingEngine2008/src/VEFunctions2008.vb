@@ -1,0 +1,2 @@
+Public Module VEFunctions2008
+End Module

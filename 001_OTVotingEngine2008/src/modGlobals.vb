@@ -1,0 +1,2 @@
+Public Module modGlobals
+End Module

@@ -1,0 +1,430 @@
+Option Strict Off
+Option Explicit On
+
+''' <summary>
+''' The next-pivot-point stop: exits a trade at the next pivot point of the chosen term. It has no
+''' numeric parameters; its term is its setting. Trade plans treat it as a discretionary
+''' (non-mechanical) exit.
+''' </summary>
+<Serializable()> Public Class CStops_NextPivotPoint
+    Inherits CStopBase
+
+    Private mnLineColor As Integer = &HFF
+    Private mnLineStyle As enuLineStyle
+    Private mnLineWidth As Short = 1
+    Private mbEnabled As Boolean = True
+    Private mbActive As Boolean = True
+    Private mbUseClosePrice As Boolean
+    Private mnUnit As enuPriceUnit
+    Private mnEntryCalcOption As INSStops.enuEntryCalcOptions
+    Private mnTerm As enuTerm = enuTerm.enuTermShort
+    Private msSymbol As String = ""
+    Private msCountry As String = ""
+    Private msExchange As String = ""
+    Private mnSymbolType As enuSymbolType
+
+    Public Overrides ReadOnly Property LibraryID() As Integer
+        Get
+            Return 0
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Name() As String
+        Get
+            Return "NextPivotPoint"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ShortName() As String
+        Get
+            Return "NPP"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ShortNameParam() As String
+        Get
+            Return "NPP(" & CInt(mnTerm) & ")"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Abbreviation() As String
+        Get
+            Return "NPP"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Description() As String
+        Get
+            Return "Next Pivot Point"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Summary() As String
+        Get
+            Return "Exits at the next pivot point of the chosen term."
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Proprietary() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides Property Enabled() As Boolean
+        Get
+            Return mbEnabled
+        End Get
+        Set(ByVal Value As Boolean)
+            mbEnabled = Value
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property SignalsBased() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property PlotType() As enuPlotType
+        Get
+            Return enuPlotType.enuPlotTypeStops
+        End Get
+    End Property
+
+#Region " Parameters (none) "
+
+    Public Overrides Property NumParameters() As Integer
+        Get
+            Return 0
+        End Get
+        Set(ByVal Value As Integer)
+        End Set
+    End Property
+
+    Private Shared Function NoParameter(ByVal nIndex As Integer) As ArgumentOutOfRangeException
+        Return New ArgumentOutOfRangeException("nIndex", nIndex, "NextPivotPoint has no parameters.")
+    End Function
+
+    Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterType(ByVal nIndex As Integer) As enuParamType
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+    End Property
+
+    Public Overrides Property ParameterValue(ByVal nIndex As Integer) As Single
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+        Set(ByVal Value As Single)
+            Throw NoParameter(nIndex)
+        End Set
+    End Property
+
+    Public Overrides Property ParameterValueString(ByVal nIndex As Integer) As String
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+        Set(ByVal Value As String)
+            Throw NoParameter(nIndex)
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property ParameterFixedValueString(ByVal nIndex As Integer) As String
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterOptimized(ByVal nIndex As Integer) As Boolean
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterMinValue(ByVal nIndex As Integer) As Single
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterMaxValue(ByVal nIndex As Integer) As Single
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterIncrementValue(ByVal nIndex As Integer) As Single
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterFixedValue(ByVal nIndex As Integer) As Single
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterDisplayMin(ByVal nIndex As Integer) As Single
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterDisplayMax(ByVal nIndex As Integer) As Single
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+    End Property
+
+    Public Overrides Function ParameterDisplayEnum(ByVal nIndex As Integer, ByRef anValues() As Integer, ByRef asNames() As String) As Integer
+        Throw NoParameter(nIndex)
+    End Function
+
+    Public Overrides ReadOnly Property ParameterUsesUnit(ByVal nIndex As Integer) As Boolean
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParamAdjustable(ByVal nIndex As Integer) As Boolean
+        Get
+            Throw NoParameter(nIndex)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ArrParameterValue() As Single()
+        Get
+            Return New Single() {}
+        End Get
+    End Property
+
+    Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
+        Return 0
+    End Function
+
+    Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
+        sErrorDescription = ""
+        Return True
+    End Function
+
+#End Region
+
+#Region " Lines "
+
+    Public Overrides ReadOnly Property NumLines() As Integer
+        Get
+            Return 1
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property LineName(ByVal nIndex As Integer) As String
+        Get
+            Return "Next Pivot Point"
+        End Get
+    End Property
+
+    Public Overrides Property LineColor(ByVal nIndex As Integer) As Integer
+        Get
+            Return mnLineColor
+        End Get
+        Set(ByVal Value As Integer)
+            mnLineColor = Value
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property LineColorDefault(ByVal nIndex As Integer) As Integer
+        Get
+            Return &HFF
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property LineStyleDefault(ByVal nIndex As Integer) As enuLineStyle
+        Get
+            Return CType(0, enuLineStyle)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property LineWidthDefault(ByVal nIndex As Integer) As Short
+        Get
+            Return 1
+        End Get
+    End Property
+
+    Public Overrides Property LineStyle(ByVal nIndex As Integer) As enuLineStyle
+        Get
+            Return mnLineStyle
+        End Get
+        Set(ByVal Value As enuLineStyle)
+            mnLineStyle = Value
+        End Set
+    End Property
+
+    Public Overrides Property LineWidth(ByVal nIndex As Integer) As Short
+        Get
+            Return mnLineWidth
+        End Get
+        Set(ByVal Value As Short)
+            mnLineWidth = Value
+        End Set
+    End Property
+
+#End Region
+
+#Region " Symbol "
+
+    Public Overrides Sub SetSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
+        msSymbol = sSymbol
+        msCountry = sCountry
+        msExchange = sExchange
+        mnSymbolType = nSymbolType
+    End Sub
+
+    Public Overrides ReadOnly Property Symbol() As String
+        Get
+            Return msSymbol
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Country() As String
+        Get
+            Return msCountry
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Exchange() As String
+        Get
+            Return msExchange
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property SymbolType() As enuSymbolType
+        Get
+            Return mnSymbolType
+        End Get
+    End Property
+
+    Public Overrides Function CompareTo(ByVal oPlottable As INSPlottable) As Integer
+        Return String.Compare(Me.ShortNameParam, CType(oPlottable, CPlottableBase).ShortNameParam, StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    Public Overrides Sub Dispose()
+    End Sub
+
+#End Region
+
+#Region " Stop "
+
+    Public Overrides ReadOnly Property StopLossType() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides Property UseClosePrice() As Boolean
+        Get
+            Return mbUseClosePrice
+        End Get
+        Set(ByVal Value As Boolean)
+            mbUseClosePrice = Value
+        End Set
+    End Property
+
+    Public Overrides Property Unit() As enuPriceUnit
+        Get
+            Return mnUnit
+        End Get
+        Set(ByVal Value As enuPriceUnit)
+            mnUnit = Value
+        End Set
+    End Property
+
+    Public Overrides Property EntryCalcOption() As INSStops.enuEntryCalcOptions
+        Get
+            Return mnEntryCalcOption
+        End Get
+        Set(ByVal Value As INSStops.enuEntryCalcOptions)
+            mnEntryCalcOption = Value
+        End Set
+    End Property
+
+    Public Overrides Property Term() As enuTerm
+        Get
+            Return mnTerm
+        End Get
+        Set(ByVal Value As enuTerm)
+            mnTerm = Value
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property TermUsed() As Boolean
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property CalcOptionUsed() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property PriceBased() As Boolean
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ActiveOptionUsed() As Boolean
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public Overrides Property Active() As Boolean
+        Get
+            Return mbActive
+        End Get
+        Set(ByVal Value As Boolean)
+            mbActive = Value
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property Compiled() As Boolean
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property HasThreshold() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides Sub CalculateExit(ByVal bLong As Boolean, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal fEntryValue As Single, ByVal bCloseThruStop As Boolean, ByRef anLongAdvisor() As Short, ByRef anShortAdvisor() As Short, ByRef tExitInfo As INSStops.TypeExitInfo)
+        Throw New NotImplementedException()
+    End Sub
+
+    Public Overrides Sub Plot(ByVal oDP As INSDP, ByVal oSignals As IOTSignals, ByVal oIndicators As INSIndicatorLib, ByVal oPlot As IOTSystemPlot, ByRef anLongAdvisor() As Short, ByRef anShortAdvisor() As Short)
+        Throw New NotImplementedException()
+    End Sub
+
+    Public Overrides Sub CalculateParam(ByVal fEntryValue As Single, ByRef fStopLevel As Single, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean)
+        Throw New NotImplementedException()
+    End Sub
+
+    Public Overrides Sub CalculateThreshold(ByVal fEntryValue As Single, ByRef fThreshold As Single, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean)
+        Throw New NotImplementedException()
+    End Sub
+
+#End Region
+
+End Class
