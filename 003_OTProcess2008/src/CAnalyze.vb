@@ -153,7 +153,7 @@ Partial Public Class CAnalyze
     ''' <param name="nSignalPreviousUnMasked"></param>
     ''' <param name="sStrategy"></param>
     ''' <remarks></remarks>
-    Public Sub GetSignalInfo(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef lSignalCurrent As Integer, ByRef nCurrentAdv As Short, ByRef lSignalPreviousBar As Integer, ByRef nPreviousAdv As Short, ByRef nSignalCurrentUnMasked As Integer, ByRef nSignalPreviousUnMasked As Integer, ByRef sStrategy As String)
+    Public Sub GetSignalInfo(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef lSignalCurrent As Integer, ByRef nCurrentAdv As Short, ByRef lSignalPreviousBar As Integer, ByRef nPreviousAdv As Short, ByRef nSignalCurrentUnMasked As Integer, ByRef nSignalPreviousUnMasked As Integer, ByRef sStrategy As String) Implements IAnalyze.GetSignalInfo
 
         Try
             Dim nIndex As Integer
@@ -1028,7 +1028,7 @@ Partial Public Class CAnalyze
         ' as Null. In Simulation the data is first reduced with ReduceBars.
         If bNeedToTest Then
             If goProfile.ProfileMode = enuProfileMode.Simulation Then
-                moData.ReduceBars()
+                CType(moData, CRTData).ReduceBars()
             End If
             ResetFields()
         End If

@@ -259,7 +259,7 @@ Public Class CProcessGlobals
     Get
       Dim ProcedureName As String = String.Empty
       Try
-        TraceData = modMain.gbTraceData
+        TraceData = OTUtility2008.modMain.gbTraceData
       Catch e As Exception When FilterNativeException(IntPtr.Zero, _
                                                       ProcedureName)
         LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & _
@@ -267,7 +267,7 @@ Public Class CProcessGlobals
       End Try
     End Get
     Set(ByVal bTraceData As Boolean)
-      modMain.gbTraceData = bTraceData
+      OTUtility2008.modMain.gbTraceData = bTraceData
     End Set
   End Property
 

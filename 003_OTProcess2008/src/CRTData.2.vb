@@ -4,7 +4,6 @@ Option Explicit On
 Imports AlbeTix
 Imports OTUtility2008
 
-<ComClass("D6AD8E0E-F094-469e-A8FB-0B35509DB095", "A4F5D780-441B-46d3-B69A-2572D4C1189E")>
 Partial Public Class CRTData
     Implements IOTRTData
     Implements IOTDataNotify
@@ -513,7 +512,7 @@ Partial Public Class CRTData
 
             nStep = 3
             ' The progress text is not updated in playback mode.
-            If goGlobals.Mode <> enuMode.Playback Then goProcess.ProcessMajor = TL("%1: Loading data for %2...", msSymbol, CPeriod.GetDescription(maryPCS(n).Periodicity, maryPCS(n).Compression))
+            If goGlobals.Mode <> enuMode.Playback Then goProcess.ProcessMajor = TL("%1: Loading data for %2...", msSymbol, CPeriod.GetDescription(maryPCS(n).Periodicity, maryPCS(n).Compression, CPeriod.enuCPeriodDescription.Full))
             nStep = 4
             If goWorld.IsEODProfile Then
                 CreateDP_EOD(nIndex)
@@ -566,10 +565,10 @@ Partial Public Class CRTData
                 ' written. Each previous close field is written only if the symbol defines it.
                 If oRec > 0 Then
                     'This will be the previous trading day.
-                    If oSymbol.FieldExists("RT_PREVCLOSE") Then
+                    If oSymbol.FieldExists("RT_PREVCLOSE", enuFieldType.enuFieldTypeDouble) Then
                         oSymbol.SetDouble("RT_PREVCLOSE", idp.Close(oRec - 1))
                     End If
-                    If oSymbol.FieldExists("PREVCLOSE") Then
+                    If oSymbol.FieldExists("PREVCLOSE", enuFieldType.enuFieldTypeDouble) Then
                         oSymbol.SetDouble("PREVCLOSE", idp.Close(oRec - 1))
                     End If
                 End If

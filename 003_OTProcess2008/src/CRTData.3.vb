@@ -3,9 +3,6 @@ Imports AlbeTix
 Imports OTUtility2008
 Imports OTVotingEngine2008
 
-<Guid("D6AD8E0E-F094-469e-A8FB-0B35509DB095"), _
- ClassInterface(ClassInterfaceType.None), _
- ComClass("D6AD8E0E-F094-469e-A8FB-0B35509DB095", "A4F5D780-441B-46d3-B69A-2572D4C1189E")> _
 Partial Public Class CRTData
     Implements IOTRTData, IOTDataNotify
 
@@ -59,7 +56,7 @@ Partial Public Class CRTData
     ''' <remarks>
     ''' classes－CRTData
     ''' </remarks>
-    Public Sub OnSymbolError(ByVal nErrCode As enuErrorCode) Implements IOTDataNotify.OnSymbolError
+    Public Sub OnSymbolError(ByVal nErrCode As enuErrorCode)
         Const PROCNAME As String = "CRTData.OnSymbolError"
 
         Dim sStackTrace As String = String.Empty
@@ -108,7 +105,7 @@ Partial Public Class CRTData
     End Sub
 
     <CLSCompliant(False)> _
-    Public Sub OnMultiFieldChange(ByVal lNumFieldChanges As Integer, ByRef pArrFieldChanges() As t_RTFieldChange) Implements IOTDataNotify.OnMultiFieldChange
+    Public Sub OnMultiFieldChange(ByVal lNumFieldChanges As Integer, ByRef pArrFieldChanges() As t_RTFieldChange)
         Const PROCNAME As String = "CRTData.OnMultiFieldChange"
 
         Dim sStackTrace As String = String.Empty
@@ -156,7 +153,7 @@ Partial Public Class CRTData
         End Try
     End Sub
 
-    Public Sub OnFieldChange(ByVal nNumFields As Integer, ByRef narrFields() As enuField, ByRef varrValues() As Object, ByVal bCorrection As Boolean) Implements IOTDataNotify.OnFieldChange
+    Public Sub OnFieldChange(ByVal nNumFields As Integer, ByRef narrFields() As enuField, ByRef varrValues() As Object, ByVal bCorrection As Boolean)
         Const PROCNAME As String = "CRTData.OnFieldChange"
 
         Dim sStackTrace As String = String.Empty
@@ -189,7 +186,7 @@ Partial Public Class CRTData
         End Try
     End Sub
 
-    Public Sub OnDataChange(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nNumRecs As Integer, ByRef adDateTime() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByVal bEndOfData As Boolean, ByVal bCorrection As Boolean) Implements IOTDataNotify.OnDataChange
+    Public Sub OnDataChange(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nNumRecs As Integer, ByRef adDateTime() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByVal bEndOfData As Boolean, ByVal bCorrection As Boolean)
         'NOTES: ONLY CALL THIS BACK IF THE COMPRESSION IS EQUAL TO 1, OTHERWISE LET OTDATAPROCESSING WORK WITH REALTIMEDATA CLASS
         Const PROCNAME As String = "CRTData.OnDataChange"
 
@@ -577,7 +574,7 @@ Partial Public Class CRTData
         Dim sStackTrace As String = String.Empty
 
         Try
-            Call IOTRTData_Dispose()
+            Call Dispose()
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             'Add this to the message, but don't make it the official stacktrace

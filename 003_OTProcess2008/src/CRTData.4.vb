@@ -9,8 +9,6 @@ Imports OTVotingEngine2008
 Imports OTIndi2008
 Imports OTUtility2008
 
-<ComClass("D6AD8E0E-F094-469e-A8FB-0B35509DB095", "A4F5D780-441B-46d3-B69A-2572D4C1189E")> _
-<Guid("D6AD8E0E-F094-469e-A8FB-0B35509DB095")> _
 Partial Public Class CRTData
     Implements IOTRTData
     Implements IOTDataNotify
@@ -111,7 +109,7 @@ Partial Public Class CRTData
 
     ' Nothing is saved in optimization mode, when disconnected, or for news headlines.
     If goWorld.ProfileMode = enuProfileMode.Optimization Then Exit Sub
-    If goDataServer.RTConnected = False Then Exit Sub
+    If goDataServer.RTConnected(enuService.RTS_DEFAULT_SERVICE) = False Then Exit Sub
     
     If mnSymbolType = enuSymbolType.NewsHeadline Then Exit Sub
     
@@ -459,7 +457,7 @@ Partial Public Class CRTData
     End Try
   End Sub
   
-  Public Function MustNotifyPriorBarCompletion(ByVal nIndex As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean
+  Public Function MustNotifyPriorBarCompletion(ByVal nIndex As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean Implements IOTRTData.MustNotifyPriorBarCompletion
     Dim sNativeErrorStack As String = String.Empty
     Dim nNumRec As Integer
 
@@ -502,7 +500,7 @@ Partial Public Class CRTData
     End Try
   End Function
   
-  Public Sub SetPriorBarCompletionStats(ByVal nIndex As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+  Public Sub SetPriorBarCompletionStats(ByVal nIndex As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTRTData.SetPriorBarCompletionStats
     Dim sNativeErrorStack As String = String.Empty
     Try
       If nIndex < 0 Then

@@ -4,12 +4,11 @@ Option Explicit On
 Imports AlbeTix
 Imports OTUtility2008
 
-<ComClass("D6AD8E0E-F094-469e-A8FB-0B35509DB095", "A4F5D780-441B-46d3-B69A-2572D4C1189E")>
 Partial Public Class CRTData
     Implements IOTRTData, IOTDataNotify
 
 
-    Private Sub IOTRTData_LoadData(ByVal sPath As String, ByVal nSourceIndex As Short) Implements IOTRTData.LoadData
+    Private Sub IOTRTData_LoadData(ByVal sPath As String, ByVal nSourceIndex As Short)
         'Primary Load data, first load previously stored data, then construct the
         'Composite DPs if this RTData's SymbolType is a COMPOSITE, Then request
         'data updates from the SourceDLL
@@ -148,7 +147,7 @@ Partial Public Class CRTData
     ' Purpose: when called, this function will save the data from memory to the data store
     '  device (ex HDD).
     ' ****************************************************************************************
-    Private Sub SaveData() Implements IOTRTData.SaveData
+    Public Sub SaveData() Implements IOTRTData.SaveData
         Dim bNewMin As Boolean = False
 
         ' In EOD mode nothing is written and the bDataSavedUpToDate flags are left unchanged.

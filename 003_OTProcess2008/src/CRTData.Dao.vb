@@ -4,7 +4,6 @@ Imports System.Runtime.InteropServices
 Imports AlbeTix
 Imports OTUtility2008
 
-<ComClass("D6AD8E0E-F094-469e-A8FB-0B35509DB095", "A4F5D780-441B-46d3-B69A-2572D4C1189E")> _
 Partial Public Class CRTData
     Implements IOTRTData
     Implements IOTDataNotify
@@ -122,7 +121,7 @@ Partial Public Class CRTData
 
 #End Region
 
-    Public Sub RecalculateGroupData() Implements IOTDataNotify.RecalculateGroupData
+    Public Sub RecalculateGroupData()
         Dim lRow As Integer
         Dim sNativeExInfo As String = String.Empty     'Holds native exception info
 

@@ -20,6 +20,8 @@ Imports OTUtility2008
         odsFirstDataAlert = 2
         odsDataAlert = 3
         odsDataOKPreviousLate = 4
+        enuRealTime = 5
+        enuDelayed = 6
     End Enum
 
 
@@ -50,7 +52,7 @@ Imports OTUtility2008
     Private msOldParameters As String
     Private mbNativeDataSource As Boolean   'are we loading from our 'native' data source (nirvana db)?
     'thus we know whether we need to do a dataload request at real time
-    Private moLoadSave As AlbeTix.loadsave    'reference to our source for load/save
+    Private moLoadSave As AlbeTix.INSLoadSave    'reference to our source for load/save
     Private mlAddCount As Integer
     Private mbDPIsMine As Boolean
     Private mbOrphanedHandle As Boolean
@@ -63,7 +65,7 @@ Imports OTUtility2008
     Private mdLastSaved As Double
 
     Private Sub Class_Initialize_Renamed()
-
+        ReDim maryPCS(0)
     End Sub
     Public Sub New()
         MyBase.New()
@@ -234,7 +236,7 @@ Imports OTUtility2008
 
     End Property
 
-    Public Property Dirty() As Boolean Implements AlbeTix.IOTDataNotify.Dirty
+    Public Property Dirty() As Boolean
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -335,7 +337,7 @@ Imports OTUtility2008
     ''' Returns the trade period object for one periodicity and compression pair. Cached entries in
     ''' maryPCS are tried first, and the first match wins.
     ''' </summary>
-    Public ReadOnly Property TP(ByVal nPeriodicity As AlbeTix.enuPeriodicity, ByVal nCompression As Short) As AlbeTix.INSTradePeriodPC Implements AlbeTix.IOTRTData.TradePeriodPC
+    Public ReadOnly Property TP(ByVal nPeriodicity As AlbeTix.enuPeriodicity, ByVal nCompression As Short) As AlbeTix.INSTradePeriodPC Implements AlbeTix.IOTRTData.TradePeriodPC, AlbeTix.IOTRTData.TP
         Get
             Dim sNativeInfo As String = String.Empty
             Dim i As Integer
@@ -384,7 +386,7 @@ Imports OTUtility2008
     ''' <summary>
     ''' Looks up the DP for a periodicity and compression under this symbol's mlDP handle.
     ''' </summary>
-    Public ReadOnly Property DPObject(ByVal nPeriodicity As AlbeTix.enuPeriodicity, ByVal nCompression As Short) As AlbeTix.IOTDP
+    Public ReadOnly Property DPObject(ByVal nPeriodicity As AlbeTix.enuPeriodicity, ByVal nCompression As Short) As AlbeTix.IOTDP Implements AlbeTix.IOTRTData.DPObject
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -462,7 +464,7 @@ Imports OTUtility2008
                     If moLoadSave.DirectoryBased Then    'we NEED a handle on LoadSave to return directory based calls
                         ' The full path is always built for end of day data at compression 1,
                         ' whatever periodicity is in use.
-                        DataPathFull = moLoadSave.FullPath(msSymbol, msCountry, msExchange, mnSymbolType, msDataPath, AlbeTix.enuPeriodicity.onepEoD, 1)
+                        DataPathFull = moLoadSave.DataPath(msSymbol, msCountry, msExchange, mnSymbolType, msDataPath, AlbeTix.enuPeriodicity.onepEoD, 1)
                     Else
                         DataPathFull = ""
                     End If

@@ -103,6 +103,12 @@ Public Class CCustomGroup
         End Get
     End Property
 
+    ''' <summary>The group's members in aoSymbols; returns their number.</summary>
+    Public Function GetSymbols(ByRef aoSymbols() As CNSSymbol) As Integer
+        aoSymbols = moSymbols.ToArray()
+        Return aoSymbols.Length
+    End Function
+
     Public Sub Rename(ByVal sNewName As String)
         msName = sNewName
     End Sub

@@ -656,6 +656,20 @@ Imports AlbeTix
         Return True
     End Function
 
+    ''' <summary>GetSymbols in AlbeTix's tSymbol form, which the data-packet manager (003 CDPMgr) reads.</summary>
+    Public Function GetSymbolsUsedInVb60(ByRef atSymbols() As tSymbol, ByRef nNumSymbols As Integer) As Boolean
+        Dim atList() As TypeSymbol = Nothing
+        GetSymbolsUsedInVb60 = GetSymbols(atList, nNumSymbols)
+        ReDim atSymbols(nNumSymbols - 1)
+        For nIndex As Integer = 0 To nNumSymbols - 1
+            atSymbols(nIndex).sSymbol = atList(nIndex).sSymbol
+            atSymbols(nIndex).sName = atList(nIndex).sName
+            atSymbols(nIndex).sCountry = atList(nIndex).sCountry
+            atSymbols(nIndex).sExchange = atList(nIndex).sExchange
+            atSymbols(nIndex).nSymbolType = atList(nIndex).nType
+        Next
+    End Function
+
 #End Region
 
 End Class

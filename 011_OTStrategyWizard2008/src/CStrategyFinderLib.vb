@@ -125,4 +125,25 @@ Public Class CStrategyFinderLib
            End Try
 
        End Sub
+
+       ''' <summary>
+       ''' The older Strategy Finder window (021), for a caller that hands in the strategy manager and
+       ''' the analysis host itself. Shown modelessly.
+       ''' </summary>
+       Public Sub Display(ByVal oVote As CStrategyBlockBase, ByVal oOT As IOTWalkForward, ByVal sProfilePath As String, ByVal sProfileName As String, ByVal sResultsPath As String, ByRef tSettings As TypeAnalyzeSettings)
+
+           '--- Error Handling Code ---
+           Dim sCurrentError As String = ""
+           '--- End of Error Handling Code ---
+
+           Try
+               Dim f As New OTStrategyFinder2008.frmStrategyFinder
+               f.Initialize(oVote, oOT, sProfilePath, sProfileName, sResultsPath, tSettings)
+               f.Show()
+
+           Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
+               LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
+           End Try
+
+       End Sub
    End Class

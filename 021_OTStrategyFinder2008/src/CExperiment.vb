@@ -48,7 +48,7 @@ Friend Class CExperiment
     ''' <summary>
     ''' nGAIteration is the generation number in GA mode; in exhaustive mode it equals nIteration.
     ''' </summary>
-    Public Event Progress(ByVal sDescription As String, ByVal sParam As String, ByVal tBTFinderResults As AlbeTix.TypeEquityStatistics, ByVal tFTFinderResults As AlbeTix.TypeEquityStatistics, ByVal fDeviation As Single, ByVal nIteration As Long, ByVal nGAIteration As Long)
+    Public Event Progress(ByVal sDescription As String, ByVal sParam As String, ByVal tBTFinderResults As AlbeTix.CEquityStatistics, ByVal tFTFinderResults As AlbeTix.CEquityStatistics, ByVal fDeviation As Single, ByVal nIteration As Long, ByVal nGAIteration As Long)
     Private mnNumParam As Integer
     Private matParameters() As TypeParam
     Private msStrategy As String
@@ -69,6 +69,8 @@ Friend Class CExperiment
     Private mfMaxDeviation As Single
     Private mbStopped As Boolean
     Private mfPermutations As Double
+    Private mfLastFitness As Single
+    Private mnSimulationMethod As Integer = -1
 #End Region
 
     ''' <summary>
@@ -140,7 +142,7 @@ Friend Class CExperiment
 
     Friend Sub Execute(ByVal oStrategyMgr As OTVotingEngine2008.CStrategyManager, ByVal oOT As AlbeTix.IOTWalkForward, ByVal sProfileName As String, ByVal sResultsPath As String, ByVal tSettings As AlbeTix.TypeAnalyzeSettings, ByVal nOrderType As AlbeTix.enuTradeTypes)
         Dim bStocks As Boolean
-        Dim tEquityParameters As AlbeTix.TypeEquityParameters
+        Dim tEquityParameters As AlbeTix.CEquityParameters
         Dim oIni As OTUtility2008.CIni = New OTUtility2008.CIni(oOT.ProfileDBPath, "INI")
         Dim oEquity As OTReportingEngine2008.CEquity
         Dim dt As DataTable
@@ -487,6 +489,21 @@ Friend Class CExperiment
             mnCompression = Value
         End Set
     End Property
+    ''' <summary>Fitness of the candidate last reported by Progress (0 when it missed the constraints).</summary>
+    Public ReadOnly Property LastFitness() As Single
+        Get
+            Return mfLastFitness
+        End Get
+    End Property
+    ''' <summary>Index of the portfolio simulation method whose statistics are read; -1 = the first method that ran.</summary>
+    Public Property SimulationMethod() As Integer
+        Get
+            Return mnSimulationMethod
+        End Get
+        Set(ByVal Value As Integer)
+            mnSimulationMethod = Value
+        End Set
+    End Property
     Public Property Permutations() As Double
         Get
             Return mfPermutations
@@ -507,7 +524,7 @@ Friend Class CExperiment
                                     ByVal sStrategy As String, _
                                     ByVal tSettings As AlbeTix.TypeAnalyzeSettings, _
                                     ByVal nOrderType As AlbeTix.enuTradeTypes, _
-                                    ByVal tEquityParameters As AlbeTix.TypeEquityParameters, _
+                                    ByVal tEquityParameters As AlbeTix.CEquityParameters, _
                                     ByVal nIteration As Long, _
                                     ByVal nGAIteration As Long, _
                                     ByRef fFitness As Single) As Boolean
@@ -839,7 +856,7 @@ Friend Class CExperiment
 
         WriteLine(sPath, sLine)
     End Sub
-    Private Function LogStatistics(ByVal oDPManager As AlbeTix.IOTDPMgr, ByVal oOT As AlbeTix.IOTWalkForward, ByVal sProfileName As String, ByVal bStocks As Boolean, ByVal sStrategy As String, ByVal nPeriodicity As AlbeTix.enuPeriodicity, ByVal nCompression As Short, ByVal sOutputPath As String, ByVal tSettings As AlbeTix.TypeAnalyzeSettings, ByVal nOrderType As AlbeTix.enuTradeTypes, ByVal tEquityParameters As AlbeTix.TypeEquityParameters, ByVal atParameters() As TypeParam, ByVal nIteration As Long, ByVal nGAIterations As Long, ByRef fFitness As Single) As Boolean
+    Private Function LogStatistics(ByVal oDPManager As AlbeTix.IOTDPMgr, ByVal oOT As AlbeTix.IOTWalkForward, ByVal sProfileName As String, ByVal bStocks As Boolean, ByVal sStrategy As String, ByVal nPeriodicity As AlbeTix.enuPeriodicity, ByVal nCompression As Short, ByVal sOutputPath As String, ByVal tSettings As AlbeTix.TypeAnalyzeSettings, ByVal nOrderType As AlbeTix.enuTradeTypes, ByVal tEquityParameters As AlbeTix.CEquityParameters, ByVal atParameters() As TypeParam, ByVal nIteration As Long, ByVal nGAIterations As Long, ByRef fFitness As Single) As Boolean
         Dim nParam As Integer
         Dim fDeviation As Single
         Dim sBTResults As String
@@ -847,8 +864,8 @@ Friend Class CExperiment
         Dim sParam As String
         Dim bResult As Boolean
         Dim oDP As OTVotingEngine2008.CDP
-        Dim tBTFinderResults As AlbeTix.TypeEquityStatistics
-        Dim tFTFinderResults As AlbeTix.TypeEquityStatistics
+        Dim tBTFinderResults As AlbeTix.CEquityStatistics
+        Dim tFTFinderResults As AlbeTix.CEquityStatistics
 
         oDP = New OTVotingEngine2008.CDP
         bResult = GetSimulationStats(tEquityParameters, True, oOT, tBTFinderResults)
@@ -924,6 +941,7 @@ Friend Class CExperiment
             End If
 
             ' Raised for rejected candidates too, and before the CSV line is written.
+            mfLastFitness = fFitness
             RaiseEvent Progress("Equity Report Results", sParam, tBTFinderResults, tFTFinderResults, fDeviation, nIteration, nGAIterations)
             'Write the results to the file
             WriteLine(sOutputPath, nIteration & ",    " & sBTResults & ",    " & sFTResults & ",    " & Format(fDeviation, "0.00") & "%,    " & sParam)
@@ -940,7 +958,7 @@ Friend Class CExperiment
     ''' simulation, and returns the first statistics row with a nonzero starting equity. Returns
     ''' False when there is none.
     ''' </summary>
-    Private Function GetSimulationStats(ByVal tEquityParameters As AlbeTix.TypeEquityParameters, ByVal bBackTest As Boolean, ByVal oOT As AlbeTix.IOTWalkForward, ByRef tEquityStatistics As AlbeTix.TypeEquityStatistics) As Boolean
+    Private Function GetSimulationStats(ByVal tEquityParameters As AlbeTix.CEquityParameters, ByVal bBackTest As Boolean, ByVal oOT As AlbeTix.IOTWalkForward, ByRef tEquityStatistics As AlbeTix.CEquityStatistics) As Boolean
         Dim oIni As OTUtility2008.CIni = New OTUtility2008.CIni(oOT.ProfileDBPath, "INI")
         'Load and select the BackTest simulation statistics
         If bBackTest Then
@@ -950,8 +968,8 @@ Friend Class CExperiment
         End If
 
         Dim oEquity As OTReportingEngine2008.CEquity
-        Dim tEquityRunDetails() As AlbeTix.TypeEquityRunDetails
-        Dim tEquityStats() As AlbeTix.TypeEquityStatistics
+        Dim tEquityRunDetails() As AlbeTix.CEquityRunDetails
+        Dim tEquityStats() As AlbeTix.CEquityStatistics
         Dim nStat As Integer
         Dim nNumStats As Integer
         Dim dt As DataTable
@@ -966,6 +984,11 @@ Friend Class CExperiment
 
         If Not tEquityStats Is Nothing Then
             If tEquityStats.Length > 0 Then
+                ' A chosen simulation method gives its own statistics; else the first method that ran.
+                If mnSimulationMethod >= 0 AndAlso mnSimulationMethod < tEquityStats.Length Then
+                    tEquityStatistics = tEquityStats(mnSimulationMethod)
+                    Return tEquityStatistics IsNot Nothing AndAlso tEquityStatistics.dblStartingEquity <> 0
+                End If
                 For nStat = 0 To tEquityStats.Length - 1
                     If tEquityStats(nStat).dblStartingEquity <> 0 Then
 
@@ -982,7 +1005,7 @@ Friend Class CExperiment
     ''' Rates are fractions, shown times 100 with a % sign. The win/loss ratio stays 0 when the
     ''' average loss is 0.
     ''' </summary>
-    Private Sub GetResultDescription(ByVal tEquityStats As AlbeTix.TypeEquityStatistics, ByRef sResults As String)
+    Private Sub GetResultDescription(ByVal tEquityStats As AlbeTix.CEquityStatistics, ByRef sResults As String)
         Dim nNumTrades As Integer
         Dim fAvgGain As Single, fHR As Single, fROI As Single, fMaxDrawDown As Single, fROW As Single, fAvgWin As Single, fAvgLoss As Single
         Dim fWinsLosses As Single

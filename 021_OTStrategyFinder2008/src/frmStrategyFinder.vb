@@ -134,11 +134,11 @@ Partial Friend Class frmStrategyFinder
             ' The handler is attached only around Execute and removed right after. Leaving it
             ' attached would add a second handler on the next run, and every row would then be
             ' appended twice.
-            AddHandler moExperiment.Progress, AddressOf Experiment_Progress
+            AddHandler oExperiment.Progress, AddressOf Experiment_Progress
 
             'execute the experiment
             oExperiment.Execute(CType(moStrategyMgr, OTVotingEngine2008.CStrategyManager), moOT, msProfileName, msResultsPath, mtSettings, AlbeTix.enuTradeTypes.teNetProfit)
-            RemoveHandler moExperiment.Progress, AddressOf Experiment_Progress
+            RemoveHandler oExperiment.Progress, AddressOf Experiment_Progress
         Next oExperiment
 
         'enable run button and strategies drop-down
@@ -364,7 +364,7 @@ Partial Friend Class frmStrategyFinder
     ''' time estimate. The Static timing values survive across calls and across runs, and are
     ''' reset only when nIteration is 1.
     ''' </summary>
-    Public Sub Experiment_Progress(ByVal sDescription As String, ByVal sParam As String, ByVal tBTEquityStatistics As AlbeTix.TypeEquityStatistics, ByVal tFTEquityStatistics As AlbeTix.TypeEquityStatistics, ByVal fDeviation As Single, ByVal nIteration As Long, ByVal nGAIteration As Long)
+    Public Sub Experiment_Progress(ByVal sDescription As String, ByVal sParam As String, ByVal tBTEquityStatistics As AlbeTix.CEquityStatistics, ByVal tFTEquityStatistics As AlbeTix.CEquityStatistics, ByVal fDeviation As Single, ByVal nIteration As Long, ByVal nGAIteration As Long)
 
         Dim nEstMinutes As Integer
         Dim nSeconds As Integer

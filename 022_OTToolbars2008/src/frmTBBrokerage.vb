@@ -345,7 +345,7 @@ Friend Class frmTBBrokerage
 
     ' Unused but required!
 
-    Public ReadOnly Property Name() As String Implements AlbeTix.IBrokerEventsNotify.Name
+    Private ReadOnly Property IBrokerEventsNotify_Name() As String Implements AlbeTix.IBrokerEventsNotify.Name
         Get
             Return Nothing
         End Get

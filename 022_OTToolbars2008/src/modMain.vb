@@ -7,7 +7,7 @@ Imports AlbeTix
 Imports OTUtility2008
 Imports OTVotingEngine2008.VEFunctions2008
 
-Module modMain
+Public Module modMain
 
     Friend Const PROJECT_NAME As String = "Toolbar Library"
     Friend Const PROJECT_ASSEMBLY_KEY As String = "X:\VB60\Dlls\Toolbars.snk"

@@ -11,7 +11,6 @@ Imports OTREPORTINGENGINE2008
 
 '================= Class that Draws Charts (Class Module CChart) ============
 
-<ComClass("8B926362-4C38-4b4e-BB1C-8897176B11D6", "97316383-C43F-4602-86C4-3A368626E067", "D3E1B984-62EB-4d9f-8BAC-B8897AE8C933")> _
 Partial Public Class CChart
     Implements INSChart, IOTGraph, IOTDataNotify, IOTAnalyzeNotify, IOTPicture, IOTGraphManager, _
         IOTGraphNotify, IDisposable
@@ -151,7 +150,7 @@ Partial Public Class CChart
                 If oPlottable.NumLines >= 1 Then
                     ' Takes the RGB part of the first line colour and ORs in mlEXITCOLOR.
                     ' Plottables with no lines use the text colour.
-                    nClr = oPlottable.get_LineColor(0) And &HFFFFFF
+                    nClr = oPlottable.LineColor(0) And &HFFFFFF
                     nClr = nClr Or mlEXITCOLOR
                 Else
                     nClr = mlColorText
@@ -310,7 +309,7 @@ Partial Public Class CChart
 
         moActiveGraph = Nothing
         For Each oPlot In mcolPlots
-            Call oPlot.Terminate()
+            Call oPlot.Terminate(False)
         Next
         mcolPlots.Clear()
 
@@ -322,12 +321,12 @@ Partial Public Class CChart
         Next
 
         For Each oPlot In mcolSystemPlots.Values()
-            Call oPlot.Terminate()
+            Call oPlot.Terminate(False)
         Next
         mcolSystemPlots = New SortedList(Of String, IOTSystemPlotEx)
 
         For Each oPlot In mcolFilterPlots.Values()
-            Call oPlot.Terminate()
+            Call oPlot.Terminate(False)
         Next
         mcolFilterPlots = New SortedList(Of String, IOTSystemPlotEx)
         ' Uses the current msChartID, so it must run before that ID is replaced.

@@ -5,7 +5,6 @@ Imports VB = Microsoft.VisualBasic
 
 ' This class represents a chart on the screen and manages the user interface that the user is interacting with while in the zone.
 
-<ComClass("8B926362-4C38-4b4e-BB1C-8897176B11D6", "97316383-C43F-4602-86C4-3A368626E067", "D3E1B984-62EB-4d9f-8BAC-B8897AE8C933")>
 Partial Public Class CChart
     Implements AlbeTix.INSChart
     Implements AlbeTix.IOTGraph
@@ -38,7 +37,7 @@ Partial Public Class CChart
     Private mnLastActiveZone As AlbeTix.enuPCDChartZone
     Private mcolGrids As Collection
     Private mcolSpecialX As Collection
-    Private moPicture As System.Windows.Forms.PictureBox
+    Private moPicture As AlbeTix.IOTPicture
     Private mnAdjustDateOffsetPixels As Integer
     ''' <summary>
     ''' True only after LoadGraphs finished, or found nothing stored for the symbol.

@@ -10,7 +10,6 @@ Imports OTUtility2008
 Imports AlbeTix
 Imports OTProcess2008
 Imports OTPatternEngine2008.Enums
-<ComClass("8B926362-4C38-4b4e-BB1C-8897176B11D6", "97316383-C43F-4602-86C4-3A368626E067", "D3E1B984-62EB-4d9f-8BAC-B8897AE8C933")>
 Partial Public Class CChart
     Implements AlbeTix.INSChart, AlbeTix.IOTGraph, AlbeTix.IOTDataNotify, AlbeTix.IOTAnalyzeNotify, AlbeTix.IOTPicture, AlbeTix.IOTGraphManager, AlbeTix.IOTGraphNotify, System.IDisposable
 

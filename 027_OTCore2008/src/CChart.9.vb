@@ -11,7 +11,6 @@ Imports System.Collections.Generic
 Imports System.Linq
 Imports System.Runtime.InteropServices
 
-<ComClass("8B926362-4C38-4b4e-BB1C-8897176B11D6", "97316383-C43F-4602-86C4-3A368626E067", "D3E1B984-62EB-4d9f-8BAC-B8897AE8C933")> _
 Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTAnalyzeNotify, IOTPicture, IOTGraphManager, IOTGraphNotify, IDisposable
 
 #Region "Plot updating"
@@ -193,7 +192,7 @@ Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTA
 
     End Function
 
-    Public Function FindSystemPlot(ByVal oPlottable As AlbeTix.INSPlottable) As AlbeTix.IOTSystemPlotEx Implements AlbeTix.IOTGraphManager.FindSystemPlot
+    Public Function FindSystemPlot(ByVal oPlottable As AlbeTix.INSPlottable) As AlbeTix.IOTSystemPlotEx
 
         Dim ofoundplottable As AlbeTix.INSPlottable
         Dim ofoundsystemplot As AlbeTix.IOTSystemPlotEx

@@ -8,7 +8,6 @@ Imports OTUtility2008.modMain
 Imports OTUtility2008.modUtility
 Imports OTReportingEngine2008.modGlobalsRE
 
-<ComClass("8B926362-4C38-4b4e-BB1C-8897176B11D6", "97316383-C43F-4602-86C4-3A368626E067", "D3E1B984-62EB-4d9f-8BAC-B8897AE8C933")> _
 Partial Public Class CChart
     Implements INSChart, IOTGraph, IOTDataNotify, IOTAnalyzeNotify, IOTPicture, IOTGraphManager, IOTGraphNotify, IDisposable
 
@@ -281,7 +280,7 @@ Partial Public Class CChart
     ''' Draws text anchored according to nFormat and, where it crosses the area bounds, moves and
     ''' shrinks its box to stay inside.
     ''' </summary>
-    Private Sub IOTPicture_Text(ByVal sText As String, ByVal fX As Single, ByVal fY As Single, ByVal fTextWidth As Single, ByVal fTextHeight As Single, ByVal vColor As Object, ByVal vFont As Object, ByVal nFormat As AlbeTix.enuTextFormat) Implements AlbeTix.IOTPicture.Text
+    Private Sub IOTPicture_Text(ByVal sText As String, ByVal fX As Single, ByVal fY As Single, Optional ByVal fTextWidth As Single = 0, Optional ByVal fTextHeight As Single = 0, Optional ByVal vColor As Object = Nothing, Optional ByVal vFont As Object = Nothing, Optional ByVal nFormat As AlbeTix.enuTextFormat = 0) Implements AlbeTix.IOTPicture.Text
         Dim bOutsideBounds As Boolean
         Dim bLeftEdge As Boolean
         Dim bRightEdge As Boolean

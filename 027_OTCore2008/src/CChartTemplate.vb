@@ -4,7 +4,6 @@ Option Explicit On
 Imports System.IO
 Imports System.Runtime.InteropServices
 
-<ComClass("D3DDA1BF-D080-490F-894F-7CDC07268A46", "3A4C1A79-7D22-48D8-BC60-4F528CC88075", "3081A7F7-EDE6-4F15-9906-461C74C052AD")> _
 Partial Public Class CChartTemplate
     Implements AlbeTix.IOTVBAScriptNotify, IDisposable
 
@@ -13,13 +12,13 @@ Partial Public Class CChartTemplate
 
     Public Event Apply(ByVal bRefreshFlag As Boolean)
     Public Event SavePlotsToTemplate(ByVal bRefreshFlag As Boolean)
-    Public Event ColorChartAreaChanged(ByVal oRule As INSColorChartRule, ByVal nOldArea As AlbeTix.enuArea)
-    Public Event ColorChartRuleAdded(ByVal oRule As INSColorChartRule)
-    Public Event ColorChartRuleDeleted(ByVal oRule As INSColorChartRule)
-    Public Event ColorChartRuleChanged(ByVal oRule As INSColorChartRule, ByVal sOldName As String)
-    Public Event ColorChartColorChanged(ByVal oColor As INSColorChartColor)
-    Public Event ColorChartSymbolChanged(ByVal oSymbol As INSColorChartSymbol)
-    Public Event ColorChartPriorityChanged(ByVal oColor As INSColorChartColor, ByVal oPrevColor As INSColorChartColor, ByVal nOldPriority As Integer, ByVal nNewPriority As Integer)
+    Public Event ColorChartAreaChanged(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nOldArea As AlbeTix.enuArea)
+    Public Event ColorChartRuleAdded(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer)
+    Public Event ColorChartRuleDeleted(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nOldPriority As Integer, ByVal sOldRule As String, ByVal nOldColor As Integer)
+    Public Event ColorChartRuleChanged(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal sOldRule As String)
+    Public Event ColorChartColorChanged(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nOldColor As Integer)
+    Public Event ColorChartSymbolChanged(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal sOldSymbol As String)
+    Public Event ColorChartPriorityChanged(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nNewRuleIndex As Integer)
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Dim sNativeInfo As String = String.Empty

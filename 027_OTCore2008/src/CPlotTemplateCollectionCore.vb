@@ -9,7 +9,7 @@ Imports OTToolbars2008
 Imports OTVBA2008
 Imports System.Runtime.InteropServices
 
-<Guid("9A88451F-2E5D-4E5B-BDE1-5FC4F75DDCF4"), ComClass("9A88451F-2E5D-4E5B-BDE1-5FC4F75DDCF4", "738472E8-9E22-4128-B9E8-BAC4DF8FFFA5")> _
+<Guid("9A88451F-2E5D-4E5B-BDE1-5FC4F75DDCF4")> _
 Public Class CPlotTemplateCollectionCore
     Inherits CNSCollection
     Implements IDisposable

@@ -6,8 +6,7 @@ Imports OTUtility2008
 Imports OTLoadSave2008
 Imports System.Runtime.InteropServices
 
-<Guid("039C9BA0-499E-4D1C-BDAD-2D3E3E4D03B5"), _
-ComClass("039C9BA0-499E-4D1C-BDAD-2D3E3E4D03B5", "33C14DCA-072E-482D-AE6B-B768B64E8E7B")> _
+<Guid("039C9BA0-499E-4D1C-BDAD-2D3E3E4D03B5")> _
 Public Class CPortfolioSimulation
 
     Private moFrm As frmPortfolioSimulation
@@ -97,7 +96,7 @@ Public Class CPortfolioSimulation
         ' aoChart holds one entry per simulation method plus one more, and the entry at index
         ' Count supplies the data provider. For example, with 3 methods aoChart(3) is used, so the
         ' array needs at least 4 entries.
-        oDP = aoChart(oEq.SimulationMethods.Count).DPEx(oParams.nPeriodicity, oParams.nCompression)
+        oDP = DirectCast(aoChart(oEq.SimulationMethods.Count), AlbeTix.INSChart).DPEx(oParams.nPeriodicity, oParams.nCompression)
 
         ' This must run before CalculateEquityCurve, because it fills the backtest and
         ' forward-test dates in oParams.

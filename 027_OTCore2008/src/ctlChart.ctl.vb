@@ -17,8 +17,6 @@ Partial Public Class ctlChart
     Implements IOTDataNotify
     Implements IOTAnalyzeNotify
 
-    Private Declare Function SetCapture Lib "user32" (ByVal hWnd As Integer) As Integer
-    Private Declare Function ReleaseCapture Lib "user32" () As Integer
 
     Private Const INI_SECT_DEF_GRAPH_SETTINGS As String = "Default Graph Settings"
     Private Const KEY_SEP As String = ";"

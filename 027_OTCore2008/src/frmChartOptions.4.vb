@@ -255,7 +255,7 @@ Partial Friend Class frmChartOptions
         PopulateChartOptionColorChartPanes(moTemplate.ColorChart)
         moTemplate.ColorChart.EndUpdate()
 
-        InitGrid(tdbPanes)
+        OTUtility2008.CGrid.InitGrid(tdbPanes)
         tdbPanes.SetDataBinding(mdtPanes, "", True)
 
         moGridPanes.SelectRow(0)
@@ -361,7 +361,7 @@ Partial Friend Class frmChartOptions
     ''' Returns the pane name followed by the short names of the indicators in the chart zone
     ''' </summary>
     Private Sub GetIndicatorNamesInChartZone(nChartZone As enuPCDChartZone, ByRef sIndicators As String)
-        Dim oPlot As CPlotTemplate
+        Dim oPlot As OTUtility2008.CPlotTemplate
         Dim oPlots As CPlotTemplateCollectionCore
         Dim nPlot As Integer
         Dim nPlotNum As Integer

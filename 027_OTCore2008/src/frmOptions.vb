@@ -9,10 +9,10 @@ Imports System.Runtime.InteropServices
 #End Region ' Imports
 
 ''' <summary>
-''' The ComClass and Guid attributes fix the COM identity of this form. VB6 callers bind to these
+''' The Guid and ClassInterface attributes fix the COM identity of this form. VB6 callers bind to these
 ''' GUIDs, so they must stay the same.
 ''' </summary>
-<ComClass("F8526253-85EC-44b5-BE65-8E6CBE779974", "D2DE8D47-95BE-4bb1-9A09-0F51DF55715B"), _
+<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.AutoDual), _
     Guid("F8526253-85EC-44b5-BE65-8E6CBE779974")>
 Public Class frmOptions
     Inherits AlbeTix.frmBase
@@ -30,8 +30,8 @@ Public Class frmOptions
     Private Const INI_ITEM_SHOW_PATTERNS_MENU As String = "Show Patterns Menu"
     Private Const INI_ITEM_FOLIOFN_ON_STARTUP As String = "Launch FOLIOfn on Startup"
     Private Const INI_ITEM_DEFAULTEXCHANGE As String = "Default Exchange"
-    Private Const INI_ITEM_DEFAULTEXCHANGENAME As String = "Default Exchange Name"
-    Private Const INI_ITEM_DEFAULTCOUNTRY As String = "Default Country"
+    Friend Const INI_ITEM_DEFAULTEXCHANGENAME As String = "Default Exchange Name"
+    Friend Const INI_ITEM_DEFAULTCOUNTRY As String = "Default Country"
     Friend Const INI_ITEM_AUTOCHARTTEMPLATE As String = "AutoChartTemplate"
 
     Private Const INI_SECT_SIG_SETTINGS As String = "Signal Settings"

@@ -1117,7 +1117,7 @@ Partial Friend Class frmPortfolioSimulation
             mapicPictureBox(i).Tag = i
 
             CType(maoGDI(i), OTUtility2008.CGDIPlus).Initialize(mapicPictureBox(i))
-            CType(maoGDI(i), AlbeTix.IOTGraphManager).AddGraph(maoChart(i))
+            CType(maoGDI(i), AlbeTix.IOTGraphManager).AddGraph(maoChart(i), AlbeTix.enuPCDChartZone.enuMainChart)
             'reset the picture box
             maoChart(i).Move(0, 0, mapicPictureBox(i).Width - 1, mapicPictureBox(i).Height - 1)
 
@@ -1154,9 +1154,9 @@ Partial Friend Class frmPortfolioSimulation
 
         'Create pane and graph objects to draw to the chart
         maoGraph(nMethod) = New OTGraphs2008.CDrawEquityCurve(moEquity.SimulationMethods.Count, oSettings)
-        maoGraph(nMethod).SetProperties(AlbeTix.enuGraphProperties.enuCAT1, nMethod)
-        maoGraph(nMethod).SetProperties(AlbeTix.enuGraphProperties.enuMapPeriodicity, moParameters.nPeriodicity)
-        maoGraph(nMethod).SetProperties(AlbeTix.enuGraphProperties.enuMapCompression, moParameters.nCompression)
+        maoGraph(nMethod).SetProperties(AlbeTix.enuGraphProp.enuCAT1, nMethod)
+        maoGraph(nMethod).SetProperties(AlbeTix.enuGraphProp.enuMapPeriodicity, moParameters.nPeriodicity)
+        maoGraph(nMethod).SetProperties(AlbeTix.enuGraphProp.enuMapCompression, moParameters.nCompression)
         CType(maoChart(nMethod), AlbeTix.IOTGraphManager).AddGraph(maoGraph(nMethod), AlbeTix.enuPCDChartZone.enuMainChart)
 
     End Sub

@@ -14,8 +14,6 @@ Imports OTToolbars2008
 Imports OTStrategyWizard2008
 
 
-<ComClass("DD7FF11A-DAC0-4217-BB7E-3B7F6690304F", "375EA147-2FF0-4051-92A4-03644C53AA58")> _
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class mdiMain
     Inherits System.Windows.Forms.Form
     Implements AlbeTix.IOTProcessStatus

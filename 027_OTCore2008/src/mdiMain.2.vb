@@ -1,6 +1,5 @@
 Imports AlbeTix
 
-<ComClass("DD7FF11A-DAC0-4217-BB7E-3B7F6690304F", "375EA147-2FF0-4051-92A4-03644C53AA58")> _
 Partial Public Class mdiMain
     Implements IOTProcessStatus 'for internal state manipulation
 

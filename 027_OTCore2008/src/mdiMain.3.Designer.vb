@@ -1,4 +1,3 @@
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class mdiMain
     Inherits System.Windows.Forms.Form
 #Region "Windows Form Designer generated code "

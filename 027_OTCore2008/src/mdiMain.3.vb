@@ -41,7 +41,7 @@ Imports OTUtility2008.modAppUtils
 Imports OTProcess2008.modMain
 Imports OTToolbars2008.modMain
 
-<Microsoft.VisualBasic.ComClass("DD7FF11A-DAC0-4217-BB7E-3B7F6690304F", "375EA147-2FF0-4051-92A4-03644C53AA58")> Partial Public Class mdiMain
+Partial Public Class mdiMain
 	Inherits System.Windows.Forms.Form
 	Implements IOTProcessStatus
 
@@ -70,7 +70,7 @@ Imports OTToolbars2008.modMain
 
     Private mnLastWindowState As Integer
 
-    Public Property GameSymbol() As String
+    Public Property GameSymbol() As String Implements IOTProcessStatus.GameSymbol
         Get
             Dim sNativeStack As String = String.Empty
             Try
@@ -83,7 +83,7 @@ Imports OTToolbars2008.modMain
         End Set
     End Property
 
-    Private mpicToolpad(4) As PictureBox
+    Private mpicToolpad As New List(Of PictureBox)(New PictureBox(4) {})
 
     Private Sub mdiMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
         Dim sNativeStack As String = String.Empty

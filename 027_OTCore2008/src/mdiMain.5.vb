@@ -14,7 +14,7 @@ Imports OTEditor2008
 Imports OTGraphs2008
 Imports OTReportingEngine2008
 
-<ComClass("DD7FF11A-DAC0-4217-BB7E-3B7F6690304F", "375EA147-2FF0-4051-92A4-03644C53AA58")> Partial Public Class mdiMain
+Partial Public Class mdiMain
     Inherits System.Windows.Forms.Form
     Implements IOTProcessStatus
 #Region "Subs"

@@ -142,16 +142,25 @@ Module modMain
     Friend goPatternMgr As OTPatternEngine2008.CPatternManager
     Friend goSecurity As CSecurity
     Public goSimulation As CPortfolioSimulation
+    ''' <summary>The chart templates (also held late-bound as OTUtility2008.modMain.goChartTemplateMgr).</summary>
+    Public goChartTemplateMgr As CChartTemplateMgr
+    ''' <summary>The process library's graphical objects (OTProcess2008.modMain.goGraphicalObjects) under the name the chart uses.</summary>
+    ''' <summary>The script IDE (OTVBA2008.modGlobals.goIDE; OTUtility2008.modMain holds it late-bound) under one name for this program.</summary>
+    Friend ReadOnly Property goIDE() As OTVBA2008.CIDE
+        Get
+            Return OTVBA2008.modGlobals.goIDE
+        End Get
+    End Property
+    Friend ReadOnly Property goGraphicalObjects() As OTProcess2008.CGraphicalObjects
+        Get
+            Return OTProcess2008.modMain.goGraphicalObjects
+        End Get
+    End Property
 
 #End Region
     Public Sub DrawCommand(ByVal oChartCtl As ctlChart, ByVal oChart As CChart, ByVal nCommand As AlbeTix.enuDrawCommand)
 
     End Sub
-    ''' <summary>
-    ''' The "A" alias is the ANSI entry point, so the strings are marshalled as ANSI. ShellExecute
-    ''' returns a value greater than 32 on success.
-    ''' </summary>
-    Friend Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hWnd As Integer, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As Integer
 
     ''' <summary>
     ''' #12:00:00 AM# is the default value of a Date. An unset Date, such as Commodity.dFnDay,

@@ -53,6 +53,13 @@ Namespace dao
         dbTimeStamp = 23
     End Enum
 
+    Public Enum ParameterDirectionEnum
+        dbParamInput = 1
+        dbParamOutput = 2
+        dbParamInputOutput = 3
+        dbParamReturnValue = 4
+    End Enum
+
     Public Enum UpdateTypeEnum
         dbUpdateBatch = 4
         dbUpdateRegular = 1

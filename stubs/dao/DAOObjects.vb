@@ -1306,6 +1306,13 @@ Namespace dao
             End Get
         End Property
 
+        ' a Jet query's parameters are all input parameters
+        Public ReadOnly Property Direction As ParameterDirectionEnum
+            Get
+                Return ParameterDirectionEnum.dbParamInput
+            End Get
+        End Property
+
         Public Property Value As Object
             Get
                 Dim oValue As Object = Nothing
