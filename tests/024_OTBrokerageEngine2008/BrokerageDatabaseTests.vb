@@ -20,6 +20,20 @@ Public Class BrokerageDatabaseTests
             Assert.NotNull(oDB.TableDefs(sTable))
         Next
         Assert.NotNull(oDB.TableDefs("Brokers").Fields("ForexContributor"))
+
+        ' A paper order placed through the paper client lands in the new database's OpenOrders.
+        Dim oBars As New CTestBars
+        oBars.SetBars({{10, 11, 9, 10}})
+        Dim oClient As AlbeTix.IBrokerClient = New MelneRex.CPaperClient(oBars.DataManager(), Nothing, Nothing, Nothing, oDB, "Paper", AlbeTix.enuMode.LiveUpdateMode)
+        Dim sError As String = ""
+        Assert.True(oClient.AddAccount("Acct", "A1", 10000, Nothing, 0.5, True, sError), sError)
+        Assert.True(oClient.PlaceOrder(New AlbeTix.IBrokerClient.TypePlaceOrderDetails With {.sSymbol = "ABC", .sAccountName = "Acct",
+            .nOrderAction = AlbeTix.IOrder.enuOrderAction.enuBuy, .nOrderType = AlbeTix.IOrder.enuOrderType.enuMarket,
+            .nOrderTIF = AlbeTix.IOrder.enuTimeInForce.enuGTC, .fQuantity = 100}, ""))
+        rs = oDB.OpenRecordset("SELECT [Brokerage], [AccountName], [Symbol] FROM [OpenOrders]")
+        Assert.False(rs.EOF)
+        Assert.Equal("Paper|Acct|ABC", rs.Fields("Brokerage").Value & "|" & rs.Fields("AccountName").Value & "|" & rs.Fields("Symbol").Value)
+        rs.Close()
         oDB.Close()
     End Sub
 
