@@ -28,6 +28,8 @@ Module modStart
 
         Try
             Call CreateFolders()
+            ' The error log, which every Catch of the program writes through LogError.
+            InitError(AppPath() & "\Logs", GetEXEName() & ".log")
 
             ' The application INI: table INI of <app>\OT.otd (frmOptions reads the same), created on first start.
             goGlobals.goIni = New CIni(AppPath() & OTMDB, "INI")
