@@ -828,7 +828,7 @@ Partial Public Class mdiMain
     ''' <summary>
     ''' Creates one CToolPadMDI per alignment and stores it in aoToolPads at the index of that
     ''' alignment value. aoToolPads and mpicToolpad must both have an entry for every value from
-    ''' TB_ALIGN_LEFT to TB_ALIGN_RIGHT.
+    ''' TB_ALIGN_TOP to TB_ALIGN_RIGHT.
     ''' </summary>
     Public Sub InitToolPads(ByRef aoToolPads() As INSToolPad)
         Const sPROC As String = "InitToolPads"
@@ -839,10 +839,10 @@ Partial Public Class mdiMain
 
         Try
 
-            ' The loop visits every integer from TB_ALIGN_LEFT to TB_ALIGN_RIGHT, named member or
-            ' not. If one Initialize call fails, the pads already stored stay in the array and the
+            ' The loop visits every side from TB_ALIGN_TOP to TB_ALIGN_RIGHT (top, bottom, left, right).
+            ' If one Initialize call fails, the pads already stored stay in the array and the
             ' later slots are not filled.
-            For eAlign = enuTB_Align.TB_ALIGN_LEFT To enuTB_Align.TB_ALIGN_RIGHT
+            For eAlign = enuTB_Align.TB_ALIGN_TOP To enuTB_Align.TB_ALIGN_RIGHT
                 oPad = New CToolPadMDI
                 oPad.Initialize(mpicToolpad.Item(eAlign))
                 ' Only elements are assigned here, never the array variable itself, so the caller
