@@ -60,6 +60,11 @@ Public Class COTProcessCallback
     Private mbFLVisible As Boolean
     Private moActiveChart As INSChart
 
+    Public Sub New()
+        ' The loaded profiles: CProfile keeps their short names unique, frmProfileCopy lists them.
+        If goGlobals.gcolProfiles Is Nothing Then goGlobals.gcolProfiles = New SortedList(New CaseInsensitiveComparer())
+    End Sub
+
 #Region "Commands"
 
     ''' <summary>Runs one queued command. The command ids stand under two names each (enuCommandId's and the menus').</summary>
@@ -168,12 +173,69 @@ Public Class COTProcessCallback
 
     ''' <summary>Creates a new profile (its database, strategy and settings) and opens it.</summary>
     Private Sub NewProfile()
-        Throw New NotImplementedException()
+        Dim sProfile As String = Trim(InputBox(TL("Name of the new profile:"), TL("New Profile")))
+        If Len(sProfile) = 0 Then Exit Sub
+        If Len(sProfile) > MAX_PROFILE_LEN OrElse sProfile.IndexOfAny(System.IO.Path.GetInvalidFileNameChars()) >= 0 Then
+            MsgBox(TL("The name %1 is not a valid profile name.", sProfile), MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
+        If System.IO.File.Exists(ProfilePath(sProfile)) Then
+            MsgBox(TL("The profile %1 already exists.", sProfile), MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
+        If CreateProfile(sProfile) Then Call SelectProfile(sProfile)
     End Sub
 
-    ''' <summary>Makes sProfile the open profile (goProfile) and loads its data, charts and strategies.</summary>
+    ''' <summary>Makes the profile's database (.otp) with the settings CProfile reads: a stock, end-of-day profile.</summary>
+    Public Function CreateProfile(ByVal sProfile As String) As Boolean
+        Dim sStack As String = String.Empty
+        Try
+            System.IO.Directory.CreateDirectory(ProfileFolder())
+            ' CIni creates the database and its Ini table when the file is missing.
+            Dim oIni As New CIni(ProfilePath(sProfile), "Ini")
+            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_TYPE, "Stocks")
+            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_MODE, "EOD")
+            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_DESC, sProfile)
+            oIni.Dispose()
+            Return True
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
+            Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>Makes sProfile the open profile (goProfile, goProfileIni, gdbProfile) and opens its symbol lists.</summary>
     Private Sub LoadProfile(ByVal sProfile As String)
-        Throw New NotImplementedException()
+        Dim sStack As String = String.Empty
+        Call CloseProfile()
+        goProfile = New CProfile
+        goProfile.Name = sProfile
+        ' The file as it stands in the Profiles folder (CProfile's path is the upper-cased folder and the lower-cased name).
+        goProfileIni = New CIni(ProfilePath(sProfile), "Ini")
+        goProfile.SetProfileIni(goProfileIni)
+        goGlobals.gcolProfiles.Item(sProfile) = goProfile
+        goGlobals.gdbProfile = goDBEngine.OpenDatabase(ProfilePath(sProfile))
+        ' The symbol lists keep the profile's lists in its database (logged and skipped on failure). The strategy
+        ' manager (goVote) is not loaded here yet: nothing makes it, and its LoadStrategies fails on a new profile.
+        Try
+            If Not DordaZa.modMain.goSymbolListManager Is Nothing Then DordaZa.modMain.goSymbolListManager.InitializeProfile(ProfilePath(sProfile))
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
+            Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
+        End Try
+        If Not gmdiMain Is Nothing AndAlso Not gmdiMain.IsDisposed Then gmdiMain.Text = PRODUCT_NAME & " - " & sProfile
+    End Sub
+
+    ''' <summary>Closes the open profile's database and settings.</summary>
+    Private Sub CloseProfile()
+        If Not DordaZa.modMain.goSymbolListManager Is Nothing Then DordaZa.modMain.goSymbolListManager.TerminateProfile()
+        If Not goGlobals.gdbProfile Is Nothing Then goGlobals.gdbProfile.Close()
+        goGlobals.gdbProfile = Nothing
+        If Not goProfile Is Nothing Then
+            goGlobals.gcolProfiles.Remove(goProfile.Name)
+            goProfile.Dispose()
+        End If
+        goProfile = Nothing
+        goProfileIni = Nothing
     End Sub
 
     ''' <summary>File > Open: the user picks a profile of the Profiles folder.</summary>
