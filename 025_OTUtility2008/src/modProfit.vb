@@ -56,16 +56,22 @@ Public Module modProfit
         Return -1
     End Function
 
-    ''' <summary>Round-trip commissions and slippage of one unit, as OTReportingEngine2008.CalculateCommissions charges them.</summary>
-    Friend Function TradeCommissions(ByVal tCommissions As TypeTradeCommissions, ByVal oProfitData As IProfitData, ByVal fEntryValue As Single, ByVal fExitValue As Single) As Single
+    ''' <summary>
+    ''' Round-trip cost of one unit traded at fEntryValue and closed at fExitValue: the entry and
+    ''' exit commissions plus slippage on both fills. With enuCalculationMethodPercent the
+    ''' commissions and slippage are percents of the fill values (times the price factor where it
+    ''' is above 1); otherwise they are amounts per trade. OTReportingEngine2008.CalculateCommissions
+    ''' charges the same.
+    ''' </summary>
+    Public Function TradeCommissions(ByVal tCommissions As TypeTradeCommissions, ByVal oProfitData As IProfitData, ByVal fEntryValue As Single, ByVal fExitValue As Single) As Double
         Dim dFactor As Double = 1
 
         If Not oProfitData Is Nothing AndAlso oProfitData.PriceFactor > 1 Then dFactor = oProfitData.PriceFactor
         With tCommissions
             If .nCalculationMethod = enuCalculationMethod.enuCalculationMethodPercent Then
-                Return CSng(((CDbl(fEntryValue) * (.fEntryCommission + .fSlippage)) + (CDbl(fExitValue) * (.fExitCommission + .fSlippage))) * dFactor / 100.0#)
+                Return ((CDbl(fEntryValue) * (.fEntryCommission + .fSlippage)) + (CDbl(fExitValue) * (.fExitCommission + .fSlippage))) * dFactor / 100.0#
             Else
-                Return CSng(CDbl(.fEntryCommission) + CDbl(.fExitCommission) + 2.0# * CDbl(.fSlippage))
+                Return CDbl(.fEntryCommission) + CDbl(.fExitCommission) + 2.0# * CDbl(.fSlippage)
             End If
         End With
     End Function
@@ -104,7 +110,7 @@ Public Structure TypeProfit
         End If
         If nBars <= 0 Then nBars = 1
 
-        Calculate(nBars, nNumBarsPerYear, oProfitData, TradeCommissions(tCommissions, oProfitData, oOrder.fEntryValue, oOrder.fExitValue), _
+        Calculate(nBars, nNumBarsPerYear, oProfitData, CSng(TradeCommissions(tCommissions, oProfitData, oOrder.fEntryValue, oOrder.fExitValue)), _
                   CType(IIf(oOrder.bLong, enuSigSign.eLong, enuSigSign.eShort), enuSigSign), oOrder.nEntryRec, oOrder.fEntryValue, oOrder.nExitRec, oOrder.fExitValue)
 
         oOrder.fProfitPctGross = fPctGross
