@@ -41,6 +41,13 @@ Public Class CIniTests
             Assert.Equal(1.5, oRead.LoadData("Chart", "Scale", 0.0))
             Assert.Equal(7, oRead.LoadData("Chart", "Missing", 7))
             oRead.Dispose()
+
+            ' The DAO-written table reads back through the OLE DB connection the blocks use.
+            Using oConn As New CADOConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sPath)
+                oConn.Open()
+                Dim dt As DataTable = oConn.GetDataTable("SELECT [DataString] FROM [Ini] WHERE [Section] = 'Chart' AND [Item] = 'Title'", "Ini")
+                Assert.Equal("Daily", dt.Rows(0)(0))
+            End Using
         Finally
             IO.File.Delete(sPath)
         End Try
