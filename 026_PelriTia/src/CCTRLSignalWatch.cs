@@ -15,7 +15,7 @@ namespace PelriTia {
     [Guid(modGUIDs.CCTRLSignalWatchClassID)]
     [ClassInterface(ClassInterfaceType.None)]
     [ProgId("OT2008.CCTRLSignalWatch")]
-    public class CCTRLSignalWatch : global::AlbeTix.IOTSignalWatch {
+    public partial class CCTRLSignalWatch : global::AlbeTix.IOTSignalWatch {
         private static readonly object moLock = new object();
         /// <summary>Subscribers by handle (analyze, order, alert, position, broker and fulcrum notifications).</summary>
         private static readonly Dictionary<string, object> mcolSubscribers = new Dictionary<string, object>();
@@ -44,9 +44,9 @@ namespace PelriTia {
             }
         }
 
-        global::AlbeTix.enuPeriodicity global::AlbeTix.IOTSignalWatch.Periodicity { get { throw new NotImplementedException(); } }
-        global::System.Int16 global::AlbeTix.IOTSignalWatch.Compression { get { throw new NotImplementedException(); } }
-        global::AlbeTix.enuMode global::AlbeTix.IOTSignalWatch.Mode { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
+        global::AlbeTix.enuPeriodicity global::AlbeTix.IOTSignalWatch.Periodicity { get { return global::OTUtility2008.modMain.goGlobals.MainPeriodicity; } }
+        global::System.Int16 global::AlbeTix.IOTSignalWatch.Compression { get { return global::OTUtility2008.modMain.goGlobals.MainCompression; } }
+        global::AlbeTix.enuMode global::AlbeTix.IOTSignalWatch.Mode { get { return global::OTUtility2008.modMain.goGlobals.Mode; } set { CCTRLWalkForward.RequireCallback().CmdRequest(global::AlbeTix.enuCommandId.enuModeChangeProgramatically, value, global::AlbeTix.enuProcessRequire.PROCESS_APPMESSAGE); } }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.FLVisible { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
         global::System.DateTime global::AlbeTix.IOTSignalWatch.ChartDate { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
         global::System.Int16 global::AlbeTix.IOTSignalWatch.ChartBars { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
@@ -83,6 +83,24 @@ namespace PelriTia {
         void global::AlbeTix.IOTSignalWatch.SetDataService(global::System.String @sServiceID, global::System.String @sUserName, global::System.String @sPassword, global::System.Boolean @bEndOfDay, global::System.Boolean @bIntraday, global::System.Boolean @bRealtime, global::System.Int16 @nTab) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.SetDataSettings(global::AlbeTix.IOTSignalWatch.enuCheckState @nOnDemand, global::AlbeTix.IOTSignalWatch.enuCheckState @nAllowIntraday) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.RunAutoMode(global::System.Int32 @nNumProfiles, ref global::System.String[] @asProfiles, global::AlbeTix.IOTSignalWatch.enuCheckState @nCollectData, global::AlbeTix.IOTSignalWatch.enuCheckState @nUpdatePortfolio, global::AlbeTix.IOTSignalWatch.enuCheckState @nAnalyze, global::AlbeTix.IOTSignalWatch.enuCheckState @nOptionAsNeeded) { throw new NotImplementedException(); }
+        private static global::OTToolbars2008.CToolBars ToolBars { get { return global::OTToolbars2008.modMain.goToolBars; } }
+
+        /// <summary>The brokerage toolbar lists the brokers with sBroker selected, and the default broker's connection.</summary>
+        private static void ShowBrokers(string sBroker) {
+            if (ToolBars == null) return;
+            var oManager = global::OTUtility2008.modMain.goBrokerManager;
+            string[] asBrokers = null;
+            oManager.BrokerList(ref asBrokers);
+            var oClient = oManager.DefaultBroker;
+            ToolBars.BrokerageInitializeBrokerList(ref asBrokers, sBroker, oClient != null && oClient.Connected, oClient != null && oClient.PaperBased);
+        }
+
+        private static void ShowConnection(bool bConnected) {
+            if (ToolBars == null) return;
+            var oClient = global::OTUtility2008.modMain.goBrokerManager.DefaultBroker;
+            ToolBars.BrokerConnectionStatus(bConnected, oClient != null && oClient.PaperBased);
+        }
+
         void global::AlbeTix.IOTSignalWatch.MainWindowDetails(ref global::AlbeTix.IWindowInfo @oWindow) { @oWindow = global::OTUtility2008.modMain.goMainWindow; }
         void global::AlbeTix.IOTSignalWatch.MainChartDetails(ref global::AlbeTix.IWindowInfo @oWindow) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.CloseOT() { CCTRLWalkForward.RequestShutdown(global::AlbeTix.enumShutdownMethod.enuExitOT); }
@@ -110,8 +128,8 @@ namespace PelriTia {
         global::System.Int32 global::AlbeTix.IOTSignalWatch.GetAllStops(ref global::System.String[] @SasNames, ref global::System.String[] @asProgIDs) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.CancelProcess() { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.ProcessIsCancellable() { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.RefreshChart(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.RefreshCharts() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.RefreshChart(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { CCTRLWalkForward.RequireCallback().ChartBookReload(false, @sSymbol); }
+        void global::AlbeTix.IOTSignalWatch.RefreshCharts() { CCTRLWalkForward.RequireCallback().ChartBookReload(true, ""); }
         global::System.String global::AlbeTix.IOTSignalWatch.Symbol() { throw new NotImplementedException(); }
         global::System.String global::AlbeTix.IOTSignalWatch.SymbolName() { throw new NotImplementedException(); }
         global::AlbeTix.INSSymbol global::AlbeTix.IOTSignalWatch.GetSymbol(global::System.String @sSymbol, global::System.String @sCountry) { throw new NotImplementedException(); }
@@ -120,9 +138,9 @@ namespace PelriTia {
         void global::AlbeTix.IOTSignalWatch.RemoveTrendlineAlert(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lAlertID, global::System.Boolean @bRemoveChart) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.RemoveFulcrum(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lFulcrumID) { throw new NotImplementedException(); }
         global::System.Int32 global::AlbeTix.IOTSignalWatch.LoadedPCs(ref global::AlbeTix.enuPeriodicity[] @anPeriodicities, ref global::System.Int16[] @anCompressions) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.SetBroker(global::System.String @sBroker) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.SetBroker(global::System.String @sBroker) { ShowBrokers(@sBroker); }
         void global::AlbeTix.IOTSignalWatch.RefreshRowFL(global::System.String @sSymbol) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.NotificationsAlert(global::System.Boolean @bEnable) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.NotificationsAlert(global::System.Boolean @bEnable) { if (ToolBars != null) ToolBars.BrokerNotificationsAlert(@bEnable); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.FLListExists(global::System.String @sList, global::System.Boolean @bEnabledOnly) { throw new NotImplementedException(); }
         global::System.String global::AlbeTix.IOTSignalWatch.GetFLQuery(global::System.String @sList) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.GetFLLists(global::System.Boolean @bEnabledOnly, ref global::System.Int32 @lNumLists, ref global::System.String[] @asLists) { throw new NotImplementedException(); }
@@ -145,7 +163,7 @@ namespace PelriTia {
         void global::AlbeTix.IOTSignalWatch.SaveStrategy(global::System.String @sStrategy) { throw new NotImplementedException(); }
         global::AlbeTix.CSFData global::AlbeTix.IOTSignalWatch.GetPerformanceDetailReport(global::System.String @sStrategy) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.PerformNirvanaSubCheck() { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.RefreshBrokerList() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.RefreshBrokerList() { var oClient = global::OTUtility2008.modMain.goBrokerManager.DefaultBroker; ShowBrokers(oClient == null ? "" : oClient.Name); }
         void global::AlbeTix.IOTSignalWatch.CreateListSymbolsTable(global::System.String @sTableName, global::System.String @sListName, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.CreatePage(global::System.String @sPageName) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.DeletePage(global::System.String @sPageName) { throw new NotImplementedException(); }
@@ -159,8 +177,8 @@ namespace PelriTia {
         global::System.Boolean global::AlbeTix.IOTSignalWatch.RefreshList(global::System.String @sListID) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.SetFieldLong(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sField, global::System.Int32 @nValue) { throw new NotImplementedException(); }
         global::AlbeTix.INSTimeZoneMgr global::AlbeTix.IOTSignalWatch.TimeZoneMgr() { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.BrokerDisconnected() { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.BrokerReconnected() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.BrokerDisconnected() { ShowConnection(false); }
+        void global::AlbeTix.IOTSignalWatch.BrokerReconnected() { ShowConnection(true); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.DoBrokerageAgreementCheck() { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.SetMarketDateMode(global::System.Boolean @bFixed) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.SetMarketDate(global::System.DateTime @dMarketDate) { throw new NotImplementedException(); }

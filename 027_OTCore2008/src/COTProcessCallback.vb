@@ -136,7 +136,14 @@ Public Class COTProcessCallback
     End Sub
 
     Private Sub ExecuteOtherCommand(ByVal nCmd As enuCommandId, ByVal vtData As Object)
-        Throw New NotImplementedException()
+        Select Case nCmd
+            Case enuCommandId.enuUpdatePortfolio
+                Call goBrokerManager.UpdatePortfolio()
+            Case enuCommandId.enuReloadAllData
+                Call ChartBookReload(True, "")
+            Case Else
+                Throw New NotImplementedException()
+        End Select
     End Sub
 
     Private Sub ChangeMode(ByVal nMode As enuMode)

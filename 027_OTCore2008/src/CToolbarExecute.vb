@@ -41,9 +41,20 @@ Friend Class CToolbarExecute
         Throw New NotImplementedException()
     End Sub
 
+    ''' <summary>The broker chosen on the brokerage toolbar becomes the default broker; the toolbar's own refresh while it switches is no new choice.</summary>
     Public Sub BrokerageSelectBroker(ByVal sBroker As String) Implements INSToolbarExecute.BrokerageSelectBroker
-        Throw New NotImplementedException()
+        Dim sError As String = ""
+        If mbSelectingBroker OrElse Len(sBroker) = 0 Then Exit Sub
+        If goBrokerManager.DefaultBroker IsNot Nothing AndAlso StrComp(goBrokerManager.DefaultBroker.Name, sBroker, CompareMethod.Text) = 0 Then Exit Sub
+        mbSelectingBroker = True
+        Try
+            If Not goBrokerManager.SetDefaultBroker(sBroker, sError) Then MsgBox(sError, MsgBoxStyle.Exclamation)
+        Finally
+            mbSelectingBroker = False
+        End Try
     End Sub
+
+    Private mbSelectingBroker As Boolean
 
     Public Sub ChartBookNewTab(ByVal sCaption As String) Implements INSToolbarExecute.ChartBookNewTab
         Throw New NotImplementedException()

@@ -111,6 +111,9 @@ Module modStart
         Try
             OTToolbars2008.modMain.goToolBars = New OTToolbars2008.CToolBars
             goBrokerManager = New OTBrokerageEngine2008.CBrokerManager
+            ' The brokerage engine reports its alerts, fulcrums, orders, positions and broker events to the signal-watch control's subscribers.
+            Dim oSignalWatch As New PelriTia.CCTRLSignalWatch
+            goBrokerManager.Initialize(oSignalWatch, New OTProcess2008.CDPMgr, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, goSecurity.CustomerNumber)
             goChartTemplateMgr = New CChartTemplateMgr
             OTUtility2008.modMain.goChartTemplateMgr = goChartTemplateMgr
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
