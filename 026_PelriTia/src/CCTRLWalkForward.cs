@@ -53,7 +53,7 @@ namespace PelriTia {
         global::System.String global::AlbeTix.IOTWalkForward.ProfileDBPath { get { return global::OTUtility2008.modMain.goProfile == null ? "" : global::OTUtility2008.modMain.goProfile.ProfileDatabase; } }
         global::System.Boolean global::AlbeTix.IOTWalkForward.FloatingBackTestPeriod { get { throw new NotImplementedException(); } }
         global::System.Boolean global::AlbeTix.IOTWalkForward.LimitDataToFTBTPeriod { get { throw new NotImplementedException(); } }
-        void global::AlbeTix.IOTWalkForward.OTStatus(ref global::System.Boolean @bInitialized, ref global::System.Boolean @bExisting) { @bInitialized = Callback != null; @bExisting = @bInitialized; }
+        void global::AlbeTix.IOTWalkForward.OTStatus(ref global::System.Boolean @bInitialized, ref global::System.Boolean @bExisting) { @bInitialized = Callback != null && global::OTUtility2008.modMain.goGlobals.Mode != global::AlbeTix.enuMode.STARTUP_MODE; @bExisting = @bInitialized; }
         void global::AlbeTix.IOTWalkForward.CloseOT(global::AlbeTix.enumShutdownMethod @nMethod) { RequestShutdown(@nMethod); }
         global::System.String global::AlbeTix.IOTWalkForward.OTPath() { return global::OTUtility2008.modAppUtils.AppPath(); }
         void global::AlbeTix.IOTWalkForward.ProcessCommands() { RequireCallback().ProcessCommands(true, true); }

@@ -35,6 +35,7 @@ Public Class PilotIDETests
         Dim oManager As IBrokerManager = New OTBrokerageEngine2008.CBrokerManager
         OTUtility2008.modMain.goBrokerManager = oManager
         oManager.Initialize(oSignalWatch, New OTProcess2008.CDPMgr, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, 0)
+        OTUtility2008.modMain.goGlobals.Mode = enuMode.WELCOME_MODE
         Dim sFile As String = OTUtility2008.modAppUtils.AppPath() & "\VBA\OmniPilot\PilotAccount.txt"
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sFile))
         IO.File.WriteAllText(sFile, OTVBA2008.CIDE.GetScriptDirective(enumVBAScriptType.enuOmniPilot) & vbCrLf &
@@ -53,6 +54,7 @@ Public Class PilotIDETests
             oManager.Shutdown()
             OTUtility2008.modMain.goBrokerManager = Nothing
             OTUtility2008.modMain.goOTProcessCallback = Nothing
+            OTUtility2008.modMain.goGlobals.Mode = enuMode.STARTUP_MODE
         End Try
     End Sub
 
