@@ -1,0 +1,34 @@
+Imports Xunit
+Imports AlbeTix
+Imports OTCore2008
+Imports OTUtility2008
+Imports modMain = OTUtility2008.modMain
+
+''' <summary>File > New makes the profile's .otp; opening it (the recent-profile command) reads it back into goProfile.</summary>
+Public Class ProfileTests
+    <Fact>
+    Public Sub NewProfileIsOpenedFromItsDatabase()
+        Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim oSavedIni As CIni = modMain.goGlobals.goIni
+        modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), sProfile & ".otd"), "INI")
+        AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "ProfileTests.log")
+        Dim oCallback As New COTProcessCallback
+        Try
+            Assert.True(oCallback.CreateProfile(sProfile))
+            oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
+            oCallback.ProcessCommands(True, False)
+            Assert.Equal(sProfile, modMain.goProfile.Description)
+            Assert.Equal(enuProfileType.PROFTYPE_STOCK, modMain.goProfile.ProfileType)
+            Assert.NotNull(modMain.goGlobals.gdbProfile)
+            Assert.Equal(sProfile, modMain.goGlobals.goIni.LoadData("Profiles", "MRU1", ""))
+        Finally
+            If modMain.goGlobals.gdbProfile IsNot Nothing Then modMain.goGlobals.gdbProfile.Close()
+            modMain.goGlobals.gdbProfile = Nothing
+            If modMain.goProfile IsNot Nothing Then modMain.goProfile.Dispose()
+            IO.File.Delete(IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"))
+            modMain.goProfile = Nothing
+            modMain.goProfileIni = Nothing
+            modMain.goGlobals.goIni = oSavedIni
+        End Try
+    End Sub
+End Class
