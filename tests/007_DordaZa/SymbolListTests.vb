@@ -17,6 +17,7 @@ Public Class SymbolListTests
     Public Sub Dispose() Implements IDisposable.Dispose
         modDataGlobal.TerminateOmniScans()
         modDataGlobal.TerminateDataGlobals()
+        goSymbolListManager = Nothing
         If OTUtility2008.modMain.goGlobals.gdbProfile IsNot Nothing Then OTUtility2008.modMain.goGlobals.gdbProfile.Close()
         OTUtility2008.modMain.goGlobals.gdbProfile = Nothing
     End Sub
