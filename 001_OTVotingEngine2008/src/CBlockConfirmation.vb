@@ -6,7 +6,7 @@ Imports OTUtility2008
 
 ''' <summary>The confirmation part of the Confirm block: keeps the signals confirmed on a second look.</summary>
 <Serializable()> Public Class CBlockConfirmation
-    Inherits AlbeTix.CStrategyBlockBase
+    Inherits CBlockSettingsBase
 
 
     Friend Sub InitUI(ByVal oCtl As ctlBlockConfirmation, ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter)
@@ -56,77 +56,6 @@ Imports OTUtility2008
             Return True
         End Get
     End Property
-
-    Public Overrides Sub GetParameterList(ByVal colList As SortedList)
-    End Sub
-
-    Public Overrides Sub SetParameters(ByVal colList As SortedList)
-    End Sub
-
-    Public Overrides Sub SetTimeFrames(ByVal nNumPCs As Short, ByRef anPeriodicity() As enuPeriodicity, ByRef anCompression() As Short)
-    End Sub
-
-    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String)
-        Me.LoadSettings(sStrategyPath, sProfilePath, sResultsPath, sStrategyPassWord, Nothing, Nothing)
-    End Sub
-
-    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As JetOleDb.OleDbConnection)
-        Dim sError As String = String.Empty
-        Try
-            Dim oIni As New OTUtility2008.CIni(sStrategyPath, msUniqueID, sStrategyPassWord, oDB)
-            LoadIni(oIni)
-            oIni.Dispose()
-            mbDirty = False
-        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
-            ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError)
-        End Try
-    End Sub
-
-    Private Sub LoadIni(ByVal oIni As OTUtility2008.CIni)
-        mdSettingsDate = oIni.LoadData("General", "SettingsDate", Now)
-    End Sub
-
-    Public Overrides Sub SaveSettings(ByVal sPath As String, ByVal bReSave As Boolean)
-        Dim sError As String = String.Empty
-        Try
-            If Not mbDirty And Not bReSave Then Exit Sub
-            Dim oIni As New OTUtility2008.CIni(sPath, msUniqueID)
-            oIni.SaveData("General", "SettingsDate", Now)
-            oIni.Dispose()
-            mdSettingsDate = Now
-            mbDirty = False
-        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
-            ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError)
-        End Try
-    End Sub
-
-    Public Overrides Sub DeleteSettings(ByVal sPath As String)
-        Dim sError As String = String.Empty
-        Try
-            Dim oIni As New OTUtility2008.CIni(sPath, msUniqueID)
-            oIni.DropTable()
-            oIni.Dispose()
-        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
-            ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError)
-        End Try
-    End Sub
-
-    Public Overrides Function EditSettings(ByVal sProfileName As String, ByVal sPath As String) As Boolean
-        Return EditSettingsEx(sProfileName, sPath, Nothing)
-    End Function
-
-    Public Overrides Function EditSettingsEx(ByVal sProfileName As String, ByVal sPath As String, ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter) As Boolean
-        Throw New NotImplementedException()
-    End Function
-
-    Public Overrides Sub Plot(ByVal sUniqueId As String, ByVal sName As String, ByVal oDP As CNSDPBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal oSymbol As INSSymbol, ByVal oResult As CVotingResultBase, ByVal oSignals As CVotingSignalsBase, ByVal oPlot As CSystemPlotExBase, ByVal oDisplaySettings As INSDisplaySettings)
-    End Sub
-
-    Public Overrides Sub ClickVote(ByVal nButton As Short, ByVal nShift As Short, ByVal sStrategyId As String, ByVal sBlockId As String, ByVal oDP As CNSDPBase, ByVal oResult As CVotingResultBase, ByVal oSignals As CVotingSignalsBase, ByVal oSymbol As INSSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lRec As Integer, ByVal sStrategyPath As String)
-    End Sub
-
-    Public Overrides Sub ClickTrack(ByVal nButton As Short, ByVal nShift As Short, ByVal sUniqueId As String, ByVal oDP As CNSDPBase, ByVal oResult As CVotingResultBase, ByVal oSignals As CVotingSignalsBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sName As String, ByVal nType As enuTrackType)
-    End Sub
 
     Public Overrides Sub Analyze(ByVal oDP As CNSDPBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal bOptimize As Boolean, ByRef tSettings As TypeAnalyzeSettings, ByVal oSymbol As INSSymbol, ByVal oResult As CVotingResultBase, ByRef oSignals As CVotingSignalsBase)
         Throw New NotImplementedException()

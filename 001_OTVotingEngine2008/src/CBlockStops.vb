@@ -6,7 +6,7 @@ Imports OTUtility2008
 
 ''' <summary>The Orders block: turns the voted signals into orders with stop exits.</summary>
 <Serializable()> Public Class CBlockStops
-    Inherits AlbeTix.CStrategyBlockBase
+    Inherits CBlockSettingsBase
 
 
     ''' <summary>When the exit of an order is executed.</summary>
@@ -108,34 +108,9 @@ Imports OTUtility2008
         End Get
     End Property
 
-    Public Overrides Sub GetParameterList(ByVal colList As SortedList)
-    End Sub
-
-    Public Overrides Sub SetParameters(ByVal colList As SortedList)
-    End Sub
-
-    Public Overrides Sub SetTimeFrames(ByVal nNumPCs As Short, ByRef anPeriodicity() As enuPeriodicity, ByRef anCompression() As Short)
-    End Sub
-
-    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String)
-        Me.LoadSettings(sStrategyPath, sProfilePath, sResultsPath, sStrategyPassWord, Nothing, Nothing)
-    End Sub
-
-    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As JetOleDb.OleDbConnection)
-        Dim sError As String = String.Empty
-        Try
-            Dim oIni As New OTUtility2008.CIni(sStrategyPath, msUniqueID, sStrategyPassWord, oDB)
-            LoadIni(oIni)
-            oIni.Dispose()
-            mbDirty = False
-        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
-            ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError)
-        End Try
-    End Sub
-
-    Private Sub LoadIni(ByVal oIni As OTUtility2008.CIni)
+    Protected Overrides Sub LoadIni(ByVal oIni As OTUtility2008.CIni)
         Dim i As Integer
-        mdSettingsDate = oIni.LoadData("General", "SettingsDate", Now)
+        MyBase.LoadIni(oIni)
         mnExitExecution = CType(oIni.LoadData("Exits", "ExitExecution", 0), enumExitExecution)
         mnOptimizeExitsBy = CType(oIni.LoadData("Exits", "OptimizeExitsBy", 0), enuCalculationType)
         mbReversingSignals = oIni.LoadData("Exits", "ReversingSignals", True)
@@ -160,44 +135,19 @@ Imports OTUtility2008
         mdtParameters.Columns.Add("Value", GetType(Single))
     End Sub
 
-    Public Overrides Sub SaveSettings(ByVal sPath As String, ByVal bReSave As Boolean)
-        Dim sError As String = String.Empty
-        Try
-            If Not mbDirty And Not bReSave Then Exit Sub
-            Dim oIni As New OTUtility2008.CIni(sPath, msUniqueID)
-            oIni.SaveData("General", "SettingsDate", Now)
-            oIni.SaveData("Exits", "ExitExecution", CInt(mnExitExecution))
-            oIni.SaveData("Exits", "OptimizeExitsBy", CInt(mnOptimizeExitsBy))
-            oIni.SaveData("Exits", "ReversingSignals", mbReversingSignals)
-            If mdtStops Is Nothing Then NewStopTables()
-            oIni.SaveData("Stops", "Count", mdtStops.Rows.Count)
-            For i As Integer = 0 To mdtStops.Rows.Count - 1
-                oIni.SaveData("Stops", "ProgID_" & i, CStr(mdtStops.Rows(i)("ProgID")))
-                oIni.SaveData("Stops", "Active_" & i, CBool(mdtStops.Rows(i)("Active")))
-                oIni.SaveData("Stops", "Params_" & i, String.Join(";", Array.ConvertAll(mdtParameters.Select("Number = " & CInt(mdtStops.Rows(i)("Number")), "Parameter ASC"), Function(r As DataRow) CSng(r("Value")).ToString("R", Globalization.CultureInfo.InvariantCulture))))
-            Next
-            oIni.Dispose()
-            mdSettingsDate = Now
-            mbDirty = False
-        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
-            ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError)
-        End Try
+    Protected Overrides Sub SaveIni(ByVal oIni As OTUtility2008.CIni)
+        MyBase.SaveIni(oIni)
+        oIni.SaveData("Exits", "ExitExecution", CInt(mnExitExecution))
+        oIni.SaveData("Exits", "OptimizeExitsBy", CInt(mnOptimizeExitsBy))
+        oIni.SaveData("Exits", "ReversingSignals", mbReversingSignals)
+        If mdtStops Is Nothing Then NewStopTables()
+        oIni.SaveData("Stops", "Count", mdtStops.Rows.Count)
+        For i As Integer = 0 To mdtStops.Rows.Count - 1
+            oIni.SaveData("Stops", "ProgID_" & i, CStr(mdtStops.Rows(i)("ProgID")))
+            oIni.SaveData("Stops", "Active_" & i, CBool(mdtStops.Rows(i)("Active")))
+            oIni.SaveData("Stops", "Params_" & i, String.Join(";", Array.ConvertAll(mdtParameters.Select("Number = " & CInt(mdtStops.Rows(i)("Number")), "Parameter ASC"), Function(r As DataRow) CSng(r("Value")).ToString("R", Globalization.CultureInfo.InvariantCulture))))
+        Next
     End Sub
-
-    Public Overrides Sub DeleteSettings(ByVal sPath As String)
-        Dim sError As String = String.Empty
-        Try
-            Dim oIni As New OTUtility2008.CIni(sPath, msUniqueID)
-            oIni.DropTable()
-            oIni.Dispose()
-        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
-            ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError)
-        End Try
-    End Sub
-
-    Public Overrides Function EditSettings(ByVal sProfileName As String, ByVal sPath As String) As Boolean
-        Return EditSettingsEx(sProfileName, sPath, Nothing)
-    End Function
 
     ''' <summary>Edits the exits and the stops in ctlBlockStopsExits; on OK they are saved.</summary>
     Public Overrides Function EditSettingsEx(ByVal sProfileName As String, ByVal sPath As String, ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter) As Boolean
@@ -222,15 +172,6 @@ Imports OTUtility2008
         oForm.Dispose()
         Return bOK
     End Function
-
-    Public Overrides Sub Plot(ByVal sUniqueId As String, ByVal sName As String, ByVal oDP As CNSDPBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal oSymbol As INSSymbol, ByVal oResult As CVotingResultBase, ByVal oSignals As CVotingSignalsBase, ByVal oPlot As CSystemPlotExBase, ByVal oDisplaySettings As INSDisplaySettings)
-    End Sub
-
-    Public Overrides Sub ClickVote(ByVal nButton As Short, ByVal nShift As Short, ByVal sStrategyId As String, ByVal sBlockId As String, ByVal oDP As CNSDPBase, ByVal oResult As CVotingResultBase, ByVal oSignals As CVotingSignalsBase, ByVal oSymbol As INSSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lRec As Integer, ByVal sStrategyPath As String)
-    End Sub
-
-    Public Overrides Sub ClickTrack(ByVal nButton As Short, ByVal nShift As Short, ByVal sUniqueId As String, ByVal oDP As CNSDPBase, ByVal oResult As CVotingResultBase, ByVal oSignals As CVotingSignalsBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sName As String, ByVal nType As enuTrackType)
-    End Sub
 
 
 End Class
