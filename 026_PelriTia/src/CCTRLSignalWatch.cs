@@ -85,13 +85,14 @@ namespace PelriTia {
         void global::AlbeTix.IOTSignalWatch.RunAutoMode(global::System.Int32 @nNumProfiles, ref global::System.String[] @asProfiles, global::AlbeTix.IOTSignalWatch.enuCheckState @nCollectData, global::AlbeTix.IOTSignalWatch.enuCheckState @nUpdatePortfolio, global::AlbeTix.IOTSignalWatch.enuCheckState @nAnalyze, global::AlbeTix.IOTSignalWatch.enuCheckState @nOptionAsNeeded) { throw new NotImplementedException(); }
         private static global::OTToolbars2008.CToolBars ToolBars { get { return global::OTToolbars2008.modMain.goToolBars; } }
 
-        /// <summary>The brokerage toolbar lists the brokers with sBroker selected, and the default broker's connection.</summary>
+        /// <summary>The brokerage toolbar lists the brokers with sBroker (null: the default broker) selected, and the default broker's connection.</summary>
         private static void ShowBrokers(string sBroker) {
             if (ToolBars == null) return;
             var oManager = global::OTUtility2008.modMain.goBrokerManager;
             string[] asBrokers = null;
             oManager.BrokerList(ref asBrokers);
             var oClient = oManager.DefaultBroker;
+            if (sBroker == null) sBroker = oClient == null ? "" : oClient.Name;
             ToolBars.BrokerageInitializeBrokerList(ref asBrokers, sBroker, oClient != null && oClient.Connected, oClient != null && oClient.PaperBased);
         }
 
@@ -163,7 +164,7 @@ namespace PelriTia {
         void global::AlbeTix.IOTSignalWatch.SaveStrategy(global::System.String @sStrategy) { throw new NotImplementedException(); }
         global::AlbeTix.CSFData global::AlbeTix.IOTSignalWatch.GetPerformanceDetailReport(global::System.String @sStrategy) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.PerformNirvanaSubCheck() { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.RefreshBrokerList() { var oClient = global::OTUtility2008.modMain.goBrokerManager.DefaultBroker; ShowBrokers(oClient == null ? "" : oClient.Name); }
+        void global::AlbeTix.IOTSignalWatch.RefreshBrokerList() { ShowBrokers(null); }
         void global::AlbeTix.IOTSignalWatch.CreateListSymbolsTable(global::System.String @sTableName, global::System.String @sListName, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.CreatePage(global::System.String @sPageName) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.DeletePage(global::System.String @sPageName) { throw new NotImplementedException(); }

@@ -39,16 +39,6 @@ namespace PelriTia {
             RequireCallback().CmdRequest(global::AlbeTix.enuCommandId.PROC_SHUTDOWN, nMethod, global::AlbeTix.enuProcessRequire.PROCESS_APPMESSAGE);
         }
 
-        /// <summary>Queues the chosen steps of the To Do list as the main program's commands; bWait runs them at once. The steps that have no command of the main program are not served.</summary>
-        internal static void RunToDo(bool bUnserved, bool bUpdatePortfolio, bool bTrain, bool bRunPortfolioSimulation, bool bWait) {
-            if (bUnserved) throw new NotImplementedException();
-            var oCallback = RequireCallback();
-            if (bUpdatePortfolio) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuUpdatePortfolio, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
-            if (bTrain) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuTrainNeuralNetwork, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
-            if (bRunPortfolioSimulation) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuRunPortfolioSimulation, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
-            if (bWait) oCallback.ProcessCommands(true, true);
-        }
-
         global::System.String global::AlbeTix.IOTWalkForward.ProfileName { get { return CurrentProfileName(); } }
         global::System.String global::AlbeTix.IOTWalkForward.ProfileDBPath { get { return global::OTUtility2008.modMain.goProfile == null ? "" : global::OTUtility2008.modMain.goProfile.ProfileDatabase; } }
         global::System.Boolean global::AlbeTix.IOTWalkForward.FloatingBackTestPeriod { get { throw new NotImplementedException(); } }
@@ -64,7 +54,15 @@ namespace PelriTia {
         global::AlbeTix.IOTDP global::AlbeTix.IOTWalkForward.GetDP(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { throw new NotImplementedException(); }
         global::AlbeTix.IOTDP global::AlbeTix.IOTWalkForward.GetDPEx(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTWalkForward.CloseAllCharts() { RequireCallback().CloseAllCharts(); }
-        void global::AlbeTix.IOTWalkForward.RunToDo(global::System.Boolean @bUpdateCOT, global::System.Boolean @bUpdatePortfolio, global::System.Boolean @bConfirmOrders, global::System.Boolean @bDownloadData, global::System.Boolean @bRunLists, global::System.Boolean @bRecalcAllOmniScanLists, global::System.Boolean @bAnalyze, global::System.Boolean @bForceALL, global::System.Boolean @bAnalyzeCurrentListOnly, global::System.Boolean @bTrain, global::System.Boolean @bIncludeGroupComponents, global::System.Boolean @bRunPortfolioSimulation, global::System.Boolean @bWaitForCompletion) { RunToDo(@bUpdateCOT || @bConfirmOrders || @bDownloadData || @bRunLists || @bRecalcAllOmniScanLists || @bAnalyze || @bIncludeGroupComponents, @bUpdatePortfolio, @bTrain, @bRunPortfolioSimulation, @bWaitForCompletion); }
+        void global::AlbeTix.IOTWalkForward.RunToDo(global::System.Boolean @bUpdateCOT, global::System.Boolean @bUpdatePortfolio, global::System.Boolean @bConfirmOrders, global::System.Boolean @bDownloadData, global::System.Boolean @bRunLists, global::System.Boolean @bRecalcAllOmniScanLists, global::System.Boolean @bAnalyze, global::System.Boolean @bForceALL, global::System.Boolean @bAnalyzeCurrentListOnly, global::System.Boolean @bTrain, global::System.Boolean @bIncludeGroupComponents, global::System.Boolean @bRunPortfolioSimulation, global::System.Boolean @bWaitForCompletion) {
+            // The chosen steps are queued as the main program's commands; the steps it has no command for are not served.
+            if (@bUpdateCOT || @bConfirmOrders || @bDownloadData || @bRunLists || @bRecalcAllOmniScanLists || @bAnalyze || @bIncludeGroupComponents) throw new NotImplementedException();
+            var oCallback = RequireCallback();
+            if (@bUpdatePortfolio) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuUpdatePortfolio, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
+            if (@bTrain) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuTrainNeuralNetwork, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
+            if (@bRunPortfolioSimulation) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuRunPortfolioSimulation, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
+            if (@bWaitForCompletion) oCallback.ProcessCommands(true, true);
+        }
         void global::AlbeTix.IOTWalkForward.RunToDoDefault(global::System.Boolean @bWaitForCompletion) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTWalkForward.FreeDataReference() { /* this control holds no data references of its own (GetDP is not served) */ }
         void global::AlbeTix.IOTWalkForward.ReOpenProfile() { OpenProfileByName(CurrentProfileName(), false); }
