@@ -600,19 +600,14 @@ Namespace C1.Win.C1TrueDBGrid
         End Property
     End Class
 
-    Public Class HBar
+    ''' <summary>A scroll bar of the grid: its style shows or hides it.</summary>
+    Public MustInherit Class ScrollBarBase
         Private ReadOnly moGrid As C1TrueDBGrid
         Private mnStyle As ScrollBarStyleEnum = ScrollBarStyleEnum.Automatic
 
         Friend Sub New(ByVal oGrid As C1TrueDBGrid)
             moGrid = oGrid
         End Sub
-
-        Public ReadOnly Property Height() As Integer
-            Get
-                Return SystemInformation.HorizontalScrollBarHeight
-            End Get
-        End Property
 
         Public Property Style() As ScrollBarStyleEnum
             Get
@@ -625,28 +620,31 @@ Namespace C1.Win.C1TrueDBGrid
         End Property
     End Class
 
-    Public Class VBar
-        Private ReadOnly moGrid As C1TrueDBGrid
-        Private mnStyle As ScrollBarStyleEnum = ScrollBarStyleEnum.Automatic
+    Public Class HBar
+        Inherits ScrollBarBase
 
         Friend Sub New(ByVal oGrid As C1TrueDBGrid)
-            moGrid = oGrid
+            MyBase.New(oGrid)
+        End Sub
+
+        Public ReadOnly Property Height() As Integer
+            Get
+                Return SystemInformation.HorizontalScrollBarHeight
+            End Get
+        End Property
+    End Class
+
+    Public Class VBar
+        Inherits ScrollBarBase
+
+        Friend Sub New(ByVal oGrid As C1TrueDBGrid)
+            MyBase.New(oGrid)
         End Sub
 
         Public ReadOnly Property Width() As Integer
             Get
                 Return SystemInformation.VerticalScrollBarWidth
             End Get
-        End Property
-
-        Public Property Style() As ScrollBarStyleEnum
-            Get
-                Return mnStyle
-            End Get
-            Set(ByVal value As ScrollBarStyleEnum)
-                mnStyle = value
-                moGrid.ScrollBarsChanged()
-            End Set
         End Property
     End Class
 
