@@ -132,6 +132,20 @@ Public Class COTProcessCallback
 
     ''' <summary>Analyzes a symbol or loads its data (the analyze and data servers' job).</summary>
     Private Sub ExecuteSymbolItem(ByVal oItem As TypeSymbolItem)
+        If oItem.nDataCommand <> enuCommandId.enuNone Then
+            Call ExecuteDataItem(oItem)
+        Else
+            Call AnalyzeSymbolItem(oItem)
+        End If
+    End Sub
+
+    ''' <summary>A data item (CmdRequestAddDataItem): the data server's job.</summary>
+    Private Sub ExecuteDataItem(ByVal oItem As TypeSymbolItem)
+        Throw New NotImplementedException()
+    End Sub
+
+    ''' <summary>A symbol to analyze or chart (CmdRequestAddSymbolToAnalyze(Ex)): the analyze server's job.</summary>
+    Private Sub AnalyzeSymbolItem(ByVal oItem As TypeSymbolItem)
         Throw New NotImplementedException()
     End Sub
 
