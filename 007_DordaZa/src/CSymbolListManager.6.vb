@@ -76,6 +76,7 @@ Partial Public Class CSymbolListManager
     Private Sub OpenProfileDatabase()
         CloseProfileDatabase()
         If OTUtility2008.modMain.goGlobals.gdbProfile Is Nothing Then Exit Sub
+        AddProfileAnalyzedTable(OTUtility2008.modMain.goGlobals.gdbProfile)
         mrsProfileLists = OTUtility2008.modMain.goGlobals.gdbProfile.OpenRecordset(msProfileListTable, RecordsetTypeEnum.dbOpenTable)
         mrsProfileLists.Index = "ListIdIndex"
     End Sub

@@ -578,10 +578,10 @@ Module modGeneral
 
         GetDefaultOmniDataPath = OTUtility2008.AppPath
 
-        ' The path is trimmed back one character at a time to the last backslash, so AppPath must
-        ' contain one for the loop to stop. "C:\Prog\App" becomes "C:\Prog\" and then
+        ' The path is trimmed back one character at a time to the last backslash (or slash, as
+        ' AppPath has on Linux). "C:\Prog\App" becomes "C:\Prog\" and then
         ' "C:\Prog\OmniData". "C:\Prog\App\" is kept whole and becomes "C:\Prog\App\OmniData".
-        Do Until Right(GetDefaultOmniDataPath, 1) = "\"
+        Do Until Right(GetDefaultOmniDataPath, 1) = "\" OrElse Right(GetDefaultOmniDataPath, 1) = "/"
             GetDefaultOmniDataPath = Left(GetDefaultOmniDataPath, Len(GetDefaultOmniDataPath) - 1)
         Loop
 

@@ -75,18 +75,76 @@ Public Module modEntitlementsUtils
         End Sub
     End Structure
 
+    ''' <summary>
+    ''' One entitlement of the login's comma list: "Subscription[=Element+Element...][;Attributes]", each element
+    ''' "Country/SymbolType[/RT]" (the symbol type by name or number) or "*" for the dynamic elements (any).
+    ''' </summary>
     Public Sub ParseEntitlements(ByVal sEntitlement As String, ByRef sSubscription As String, ByRef sOtherAttributes As String, _
         ByRef bIncludeDynamicElements As Boolean, ByRef aoEntitlements() As TypeEntitlementItem, ByRef nCount As Integer)
-        Throw New NotImplementedException()
+        Dim sElements As String = ""
+        Dim nAt As Integer
+        Dim asParts() As String
+        Dim nSymbolType As enuSymbolType
+
+        sSubscription = sEntitlement.Trim()
+        sOtherAttributes = ""
+        bIncludeDynamicElements = False
+        nCount = 0
+        aoEntitlements = New TypeEntitlementItem(-1) {}
+        nAt = sSubscription.IndexOf(";"c)
+        If nAt >= 0 Then
+            sOtherAttributes = sSubscription.Substring(nAt + 1).Trim()
+            sSubscription = sSubscription.Substring(0, nAt).Trim()
+        End If
+        nAt = sSubscription.IndexOf("="c)
+        If nAt >= 0 Then
+            sElements = sSubscription.Substring(nAt + 1)
+            sSubscription = sSubscription.Substring(0, nAt).Trim()
+        End If
+        For Each sElement As String In sElements.Split("+"c)
+            sElement = sElement.Trim()
+            If sElement = "*" Then
+                bIncludeDynamicElements = True
+            ElseIf sElement.Length > 0 Then
+                asParts = sElement.Split("/"c)
+                If asParts.Length >= 2 AndAlso [Enum].TryParse(asParts(1).Trim(), True, nSymbolType) Then
+                    ReDim Preserve aoEntitlements(nCount)
+                    aoEntitlements(nCount) = New TypeEntitlementItem(asParts(0).Trim(), nSymbolType, asParts.Length > 2 AndAlso String.Equals(asParts(2).Trim(), "RT", StringComparison.OrdinalIgnoreCase))
+                    nCount += 1
+                End If
+            End If
+        Next sElement
     End Sub
 
+    ''' <summary>
+    ''' True when an element grants the item's country and symbol type; a real-time element grants end-of-day too.
+    ''' </summary>
     Public Function EntitlementExists(ByVal aoEntitlements() As TypeEntitlementItem, ByVal nCount As Integer, ByVal oItem As TypeEntitlementItem) As Boolean
-        Throw New NotImplementedException()
+        For nIndex As Integer = 0 To nCount - 1
+            If String.Equals(aoEntitlements(nIndex).sCountry, oItem.sCountry, StringComparison.OrdinalIgnoreCase) AndAlso aoEntitlements(nIndex).nSymbolType = oItem.nSymbolType _
+               AndAlso (aoEntitlements(nIndex).bRealTime OrElse Not oItem.bRealTime) Then Return True
+        Next nIndex
+        Return False
     End Function
 
+    ''' <summary>
+    ''' True when one of the login's entitlements is sSubscription and grants the country and symbol type.
+    ''' </summary>
     Public Function IsEntitledForSubscription(ByVal asEntitlements() As String, ByVal sSubscription As String, ByVal sCountry As String, _
         ByVal nSymbolType As enuSymbolType, ByVal bRealTime As Boolean) As Boolean
-        Throw New NotImplementedException()
+        Dim sName As String = Nothing
+        Dim sOtherAttributes As String = Nothing
+        Dim bDynamic As Boolean
+        Dim aoItems() As TypeEntitlementItem = Nothing
+        Dim nCount As Integer
+
+        If asEntitlements Is Nothing Then Return False
+        For Each sEntitlement As String In asEntitlements
+            ParseEntitlements(sEntitlement, sName, sOtherAttributes, bDynamic, aoItems, nCount)
+            If String.Equals(sName, sSubscription, StringComparison.OrdinalIgnoreCase) AndAlso _
+               (bDynamic OrElse EntitlementExists(aoItems, nCount, New TypeEntitlementItem(sCountry, nSymbolType, bRealTime))) Then Return True
+        Next sEntitlement
+        Return False
     End Function
 
 End Module

@@ -14,7 +14,7 @@ Imports OTProcess2008.modMain
 ''' that the menus, toolbars and libraries fill (CmdRequest) and the main window's timers empty (ProcessCommands), the
 ''' symbol/analysis queue, the profiles (open, select, copy, import, delete, recent), registration and exit.
 ''' </summary>
-Public Class COTProcessCallback
+Partial Public Class COTProcessCallback
     Implements IOTProcessCallback
 
     Private Const PRODUCT_NAME As String = "OmniTrader"
@@ -244,6 +244,7 @@ Public Class COTProcessCallback
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
         If Not gmdiMain Is Nothing AndAlso Not gmdiMain.IsDisposed Then gmdiMain.Text = PRODUCT_NAME & " - " & sProfile
+        Call FLRefresh()
     End Sub
 
     ''' <summary>Closes the open profile's database and settings.</summary>
@@ -366,10 +367,6 @@ Public Class COTProcessCallback
         Throw New NotImplementedException()
     End Sub
 
-    Public Function IsGroupSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef nSymbolClass As enuSymbolClass, ByRef sCorrSymbol As String) As Boolean Implements IOTProcessCallback.IsGroupSymbol
-        Throw New NotImplementedException()
-    End Function
-
     Public Function ResolveSymbolEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tDPSymbol As tSymbol, ByRef tSymbol As tSymbol) As Boolean Implements IOTProcessCallback.ResolveSymbolEx
         Throw New NotImplementedException()
     End Function
@@ -476,38 +473,6 @@ Public Class COTProcessCallback
         Throw New NotImplementedException()
     End Function
 
-    Public Sub frmFocusListDataChanged() Implements IOTProcessCallback.frmFocusListDataChanged
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub frmFocusListDateOfSignals(ByVal dDate As Date) Implements IOTProcessCallback.frmFocusListDateOfSignals
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub frmFocusListFreeObjectReference(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchangeName As String, ByVal nSymbolType As enuSymbolType) Implements IOTProcessCallback.frmFocusListFreeObjectReference
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub frmFocusListRefreshRow(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType) Implements IOTProcessCallback.frmFocusListRefreshRow
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub frmFocusListApplyChartOptions() Implements IOTProcessCallback.frmFocusListApplyChartOptions
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Function frmFocusListSymbolExists(ByVal sSymbol As String, ByVal bAdd As Boolean, ByVal sListID As String) As Boolean Implements IOTProcessCallback.frmFocusListSymbolExists
-        Throw New NotImplementedException()
-    End Function
-
-    Public Sub frmFocusListUpdateSymbolFilter(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType) Implements IOTProcessCallback.frmFocusListUpdateSymbolFilter
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub frmFocusListCheckKeyDown(ByVal nKeyCode As Integer, ByVal nShift As Integer) Implements IOTProcessCallback.frmFocusListCheckKeyDown
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub StartupRealtime(ByVal nStartupType As enuRTStartup) Implements IOTProcessCallback.StartupRealtime
         Throw New NotImplementedException()
     End Sub
@@ -607,23 +572,6 @@ Public Class COTProcessCallback
         Call RemoveRecentProfile(sProfile)
     End Sub
 
-    Public Property FLVisible() As Boolean Implements IOTProcessCallback.FLVisible
-        Get
-            Return mbFLVisible
-        End Get
-        Set(ByVal Value As Boolean)
-            mbFLVisible = Value
-        End Set
-    End Property
-
-    Public Sub FLRefresh() Implements IOTProcessCallback.FLRefresh
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub FLSetFocus() Implements IOTProcessCallback.FLSetFocus
-        Throw New NotImplementedException()
-    End Sub
-
     Public Function ValidProfileToImport(ByVal sPath As String, ByVal bAlertUI As Boolean) As Boolean Implements IOTProcessCallback.ValidProfileToImport
         Dim sReason As String = ""
         If Len(sPath) = 0 OrElse Not System.IO.File.Exists(sPath) Then
@@ -637,14 +585,6 @@ Public Class COTProcessCallback
         Return (Len(sReason) = 0)
     End Function
 
-    Public Function ImportSymbols(ByVal sPath As String, ByVal nImportList As enuScanList, ByVal sListID As String) As Boolean Implements IOTProcessCallback.ImportSymbols
-        Throw New NotImplementedException()
-    End Function
-
-    Public Sub ImportSymbolListByPath(ByVal sPath As String, ByVal bOT As Boolean) Implements IOTProcessCallback.ImportSymbolListByPath
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub ChartBookReload(ByVal bAllCharts As Boolean, ByVal sSpecificSymbol As String) Implements IOTProcessCallback.ChartBookReload
         If gmdiMain Is Nothing Then Exit Sub
         For Each oChild As System.Windows.Forms.Form In gmdiMain.MdiChildren
@@ -653,10 +593,6 @@ Public Class COTProcessCallback
             End If
         Next oChild
     End Sub
-
-    Public Function AddNewSymbol(ByVal nSymbolType As enuSymbolType, ByRef sSymbol As String, ByRef sCountry As String, ByRef sExchange As String) As Boolean Implements IOTProcessCallback.AddNewSymbol
-        Throw New NotImplementedException()
-    End Function
 
     Public Sub EditPatterns() Implements IOTProcessCallback.EditPatterns
         Throw New NotImplementedException()
@@ -744,10 +680,6 @@ Public Class COTProcessCallback
     Public Sub ChartControlClose(ByVal oChart As INSChart) Implements IOTProcessCallback.ChartControlClose
         Dim oForm As frmChart = ChartForm(oChart)
         If Not oForm Is Nothing Then oForm.Close()
-    End Sub
-
-    Public Sub ToggleGroup(ByVal oChart As INSChart) Implements IOTProcessCallback.ToggleGroup
-        Throw New NotImplementedException()
     End Sub
 
 #End Region

@@ -189,7 +189,7 @@ Friend Class CToolbarsInfo
     Implements INSToolbarsInfo
 
     Public Sub FLMove(ByVal fLeft As Single, ByVal fTop As Single) Implements INSToolbarsInfo.FLMove
-        Throw New NotImplementedException()
+        DirectCast(goOTProcessCallback, COTProcessCallback).FLMove(fLeft, fTop)
     End Sub
 
     Public Property FLVisible() As Boolean Implements INSToolbarsInfo.FLVisible

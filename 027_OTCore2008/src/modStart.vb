@@ -119,6 +119,13 @@ Module modStart
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
+
+        Try
+            ' The data library and the OmniScan symbol lists that the focus list shows.
+            Call StartSymbolLists()
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
+            Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
+        End Try
     End Sub
 
     ''' <summary>First start: the folders the program keeps its profiles, strategies, templates, lists and logs in.</summary>
