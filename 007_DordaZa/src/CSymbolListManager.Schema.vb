@@ -11,7 +11,7 @@ Partial Public Class CSymbolListManager
 
     ''' <summary>
     ''' Creates the tables of the system lists database that are missing (the file too), with the
-    ''' OmniScan Lists folder and its All Analyzed list, and a folder for the user's own scans.
+    ''' OmniScan Lists folder and its All Analyzed and Positions lists (their reserved IDs), and a folder for the user's own scans.
     ''' </summary>
     Public Shared Sub CreateSystemListsDatabase(ByVal sDatabase As String)
         Dim oDB As Database
@@ -47,6 +47,8 @@ Partial Public Class CSymbolListManager
                     Case "Lists"
                         oDB.Execute("INSERT INTO [Lists] ([ListID],[FolderID],[ParentListID],[ListName],[IsEditable],[IsViewable],[IsDeletable],[IsAnalyzed],[IsAlwaysAnalyzed],[IsQueryBased]) " & _
                             "VALUES (" & ALL_ANALYZED_LIST_ID & ", -1, " & ALL_ANALYZED_LIST_ID & ", 'All Analyzed', 0, -1, 0, -1, -1, -1)")
+                        oDB.Execute("INSERT INTO [Lists] ([ListID],[FolderID],[ParentListID],[ListName],[IsEditable],[IsViewable],[IsDeletable],[IsAnalyzed],[IsAlwaysAnalyzed],[IsQueryBased]) " & _
+                            "VALUES (" & POSITIONS_LIST_ID & ", -1, " & POSITIONS_LIST_ID & ", 'Positions', 0, -1, 0, 0, 0, -1)")
                 End Select
             Next asTable
         Finally

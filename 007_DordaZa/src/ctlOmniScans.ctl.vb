@@ -62,6 +62,11 @@ Partial Public Class ctlOmniScans
 
 #Region "Windows Form Designer generated code "
     Private components As System.ComponentModel.IContainer
+
+    Public Sub New()
+        MyBase.New()
+        InitializeComponent()
+    End Sub
 #End Region
 
 End Class

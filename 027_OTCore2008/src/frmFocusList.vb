@@ -37,9 +37,10 @@ Friend Class frmFocusList
         Me.FormBorderStyle = FormBorderStyle.SizableToolWindow
         Me.ShowInTaskbar = False
         Me.StartPosition = FormStartPosition.Manual
-        Me.Size = New System.Drawing.Size(420, 560)
+        Me.Size = New System.Drawing.Size(640, 560)
 
         cboLists.DropDownStyle = ComboBoxStyle.DropDownList
+        cboLists.DisplayMember = "ListName"
         cboLists.SetBounds(4, 4, 240, 21)
         cmdAddSymbol.Text = TL("Add Symbol...")
         cmdAddSymbol.SetBounds(250, 3, 100, 23)
@@ -58,9 +59,10 @@ Friend Class frmFocusList
         Next sColumn
         pgList.Controls.AddRange(New Control() {lvSymbols, pnlTop, lblSignals})
 
-        ' The scans control: made here and handed to the data library, whose lists and scans report to it.
+        ' The scans control: made here and handed to the data library, whose lists and scans report to it. It keeps
+        ' its designed size (its panels hold minimum widths), the page scrolls.
         ctlScans = New ctlOmniScans
-        ctlScans.Dock = DockStyle.Fill
+        pgScans.AutoScroll = True
         pgScans.Controls.Add(ctlScans)
         If Not goNSDataLib Is Nothing Then goNSDataLib.OmniScansControl = ctlScans
 
@@ -73,11 +75,11 @@ Friend Class frmFocusList
     Private Sub frmFocusList_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Dim sStack As String = String.Empty
         Try
-            If Not DordaZa.modMain.goSymbolListManager Is Nothing AndAlso DordaZa.modMain.goSymbolListManager.IsInitialized Then ctlScans.Initialize(Me.Handle)
+            If Not DordaZa.modMain.goSymbolListManager Is Nothing AndAlso DordaZa.modMain.goSymbolListManager.IsInitialized Then ctlScans.Initialize(ctlScans.Parent.Handle)
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
-        Call ReloadLists()
+        Call LoadLists()
     End Sub
 
     ''' <summary>The window is hidden, not closed, by its close box (View > Focus List shows it again).</summary>
@@ -95,8 +97,14 @@ Friend Class frmFocusList
         End Get
     End Property
 
-    ''' <summary>Lists every list of the manager (the profile's static lists and the scan lists) and keeps the one shown.</summary>
+    ''' <summary>The lists and the scans control's tree read again (a profile opened, lists imported).</summary>
     Public Sub ReloadLists()
+        If ctlScans.IsInitialized Then ctlScans.Reload()
+        Call LoadLists()
+    End Sub
+
+    ''' <summary>Lists every list of the manager (the profile's static lists and the scan lists) and keeps the one shown.</summary>
+    Private Sub LoadLists()
         Dim sListID As String = ""
         If Not SelectedList Is Nothing Then sListID = SelectedList.ListID
         mbLoading = True
@@ -107,9 +115,12 @@ Friend Class frmFocusList
                 If oList.ListID = sListID Then cboLists.SelectedItem = oList
             Next oList
         End If
+        ' At first the profile's own (static) lists are shown.
+        For Each oList As CSymbolList In cboLists.Items
+            If cboLists.SelectedIndex < 0 AndAlso oList.IsStatic Then cboLists.SelectedItem = oList
+        Next oList
         If cboLists.SelectedIndex < 0 AndAlso cboLists.Items.Count > 0 Then cboLists.SelectedIndex = 0
         mbLoading = False
-        If ctlScans.IsInitialized Then ctlScans.Reload()
         Call ReloadSymbols()
     End Sub
 
@@ -118,10 +129,6 @@ Friend Class frmFocusList
         For Each oList As CSymbolList In cboLists.Items
             If oList.ListID = sListID Then cboLists.SelectedItem = oList
         Next oList
-    End Sub
-
-    Private Sub cboLists_Format(ByVal sender As Object, ByVal e As ListControlConvertEventArgs) Handles cboLists.Format
-        e.Value = DirectCast(e.ListItem, CSymbolList).ListName
     End Sub
 
     Private Sub cboLists_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboLists.SelectedIndexChanged
@@ -231,7 +238,7 @@ Friend Class frmFocusList
 
     ''' <summary>A list added, renamed, deleted or recalculated in the scans control shows here too.</summary>
     Private Sub ctlScans_ListsChanged(ByVal sListID As String) Handles ctlScans.ListAdded, ctlScans.ListDeleted, ctlScans.ListRenamed, ctlScans.ListRecalculated
-        Call ReloadLists()
+        Call LoadLists()
     End Sub
 
     Private Sub ctlScans_ListSelected(ByVal sListID As String) Handles ctlScans.ListSelected
