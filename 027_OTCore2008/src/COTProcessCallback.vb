@@ -14,7 +14,7 @@ Imports OTProcess2008.modMain
 ''' that the menus, toolbars and libraries fill (CmdRequest) and the main window's timers empty (ProcessCommands), the
 ''' symbol/analysis queue, the profiles (open, select, copy, import, delete, recent), registration and exit.
 ''' </summary>
-Public Class COTProcessCallback
+Partial Public Class COTProcessCallback
     Implements IOTProcessCallback
 
     Private Const PRODUCT_NAME As String = "OmniTrader"
@@ -139,11 +139,6 @@ Public Class COTProcessCallback
         End If
     End Sub
 
-    ''' <summary>A data item (CmdRequestAddDataItem): the data server's job.</summary>
-    Private Sub ExecuteDataItem(ByVal oItem As TypeSymbolItem)
-        Throw New NotImplementedException()
-    End Sub
-
     ''' <summary>A symbol to analyze or chart (CmdRequestAddSymbolToAnalyze(Ex)): the analyze server's job.</summary>
     Private Sub AnalyzeSymbolItem(ByVal oItem As TypeSymbolItem)
         Throw New NotImplementedException()
@@ -207,15 +202,15 @@ Public Class COTProcessCallback
         If CreateProfile(sProfile) Then Call SelectProfile(sProfile)
     End Sub
 
-    ''' <summary>Makes the profile's database (.otp) with the settings CProfile reads: a stock, end-of-day profile.</summary>
-    Public Function CreateProfile(ByVal sProfile As String) As Boolean
+    ''' <summary>Makes the profile's database (.otp) with the settings CProfile reads: its type (Stocks, Futures, Funds) and mode (EOD, RT, TEST).</summary>
+    Public Function CreateProfile(ByVal sProfile As String, Optional ByVal sType As String = "Stocks", Optional ByVal sMode As String = "EOD") As Boolean
         Dim sStack As String = String.Empty
         Try
             System.IO.Directory.CreateDirectory(ProfileFolder())
             ' CIni creates the database and its Ini table when the file is missing.
             Dim oIni As New CIni(ProfilePath(sProfile), "Ini")
-            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_TYPE, "Stocks")
-            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_MODE, "EOD")
+            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_TYPE, sType)
+            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_MODE, sMode)
             oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_DESC, sProfile)
             oIni.Dispose()
             Return True
@@ -236,6 +231,7 @@ Public Class COTProcessCallback
         goProfile.SetProfileIni(goProfileIni)
         goGlobals.gcolProfiles.Item(sProfile) = goProfile
         goGlobals.gdbProfile = goDBEngine.OpenDatabase(ProfilePath(sProfile))
+        Call OpenProfileData(sProfile)
         ' The symbol lists keep the profile's lists in its database (logged and skipped on failure). The strategy
         ' manager (goVote) is not loaded here yet: nothing makes it, and its LoadStrategies fails on a new profile.
         Try
@@ -248,6 +244,7 @@ Public Class COTProcessCallback
 
     ''' <summary>Closes the open profile's database and settings.</summary>
     Private Sub CloseProfile()
+        Call CloseProfileData()
         If Not DordaZa.modMain.goSymbolListManager Is Nothing Then DordaZa.modMain.goSymbolListManager.TerminateProfile()
         If Not goGlobals.gdbProfile Is Nothing Then goGlobals.gdbProfile.Close()
         goGlobals.gdbProfile = Nothing
@@ -370,10 +367,6 @@ Public Class COTProcessCallback
         Throw New NotImplementedException()
     End Function
 
-    Public Function ResolveSymbolEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tDPSymbol As tSymbol, ByRef tSymbol As tSymbol) As Boolean Implements IOTProcessCallback.ResolveSymbolEx
-        Throw New NotImplementedException()
-    End Function
-
     Public Sub ProcessCommands(ByVal bProcessCommands As Boolean, ByVal bProcessSymbols As Boolean) Implements IOTProcessCallback.ProcessCommands
         Dim oCmd As TypeCommand
         Dim oItem As TypeSymbolItem
@@ -469,10 +462,6 @@ Public Class COTProcessCallback
     End Sub
 
     Public Function NeedToRunSignalOnSymbol(ByVal oSymbol As INSSymbol, ByVal nSubSet As enumRunType, ByVal dtSettings As Date) As Boolean Implements IOTProcessCallback.NeedToRunSignalOnSymbol
-        Throw New NotImplementedException()
-    End Function
-
-    Public Function LoadOTData(ByVal oSymbol As INSSymbol, ByVal dMarketDate As Date, ByVal nDataType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer Implements IOTProcessCallback.LoadOTData
         Throw New NotImplementedException()
     End Function
 
@@ -682,10 +671,6 @@ Public Class COTProcessCallback
         Throw New NotImplementedException()
     End Sub
 
-    Public Function GetLoadSave(ByVal sDataSource As String, ByVal sDataPath As String) As INSLoadSave Implements IOTProcessCallback.GetLoadSave
-        Throw New NotImplementedException()
-    End Function
-
     Public Sub GetLoginInfo(ByRef sService As String, ByRef sUserName As String, ByRef sPassword As String, ByRef sProgID As String, ByRef sDatafeedName As String, ByRef sHostName As String, ByRef nTimeout As Short) Implements IOTProcessCallback.GetLoginInfo
         ' The last login is kept in the application INI (section Login); the password is not kept.
         sService = goGlobals.goIni.LoadData(INI_SECT_LOGIN, "Service", sService)
@@ -703,10 +688,6 @@ Public Class COTProcessCallback
     Public Sub UpdateProfile(ByVal sProfilePath As String) Implements IOTProcessCallback.UpdateProfile
         Throw New NotImplementedException()
     End Sub
-
-    Public Function GetLoadSaveDataSources() As String() Implements IOTProcessCallback.GetLoadSaveDataSources
-        Throw New NotImplementedException()
-    End Function
 
     Public Sub SetActiveChart(ByVal oChart As INSChart) Implements IOTProcessCallback.SetActiveChart
         moActiveChart = oChart
