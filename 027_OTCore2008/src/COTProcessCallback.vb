@@ -189,7 +189,10 @@ Partial Public Class COTProcessCallback
 
     ''' <summary>Creates a new profile (its database, strategy and settings) and opens it.</summary>
     Private Sub NewProfile()
-        Dim sProfile As String = Trim(InputBox(TL("Name of the new profile:"), TL("New Profile")))
+        Dim sProfile As String = "", sType As String = "", sMode As String = ""
+        Using oDialog As New frmProfileNew
+            If Not oDialog.DisplayForm(sProfile, sType, sMode) Then Exit Sub
+        End Using
         If Len(sProfile) = 0 Then Exit Sub
         If Len(sProfile) > MAX_PROFILE_LEN OrElse sProfile.IndexOfAny(System.IO.Path.GetInvalidFileNameChars()) >= 0 Then
             MsgBox(TL("The name %1 is not a valid profile name.", sProfile), MsgBoxStyle.Exclamation)
@@ -199,7 +202,12 @@ Partial Public Class COTProcessCallback
             MsgBox(TL("The profile %1 already exists.", sProfile), MsgBoxStyle.Exclamation)
             Exit Sub
         End If
-        If CreateProfile(sProfile) Then Call SelectProfile(sProfile)
+        ' The licence decides which types and modes a profile may have.
+        If Not goSecurity.AuthorizedProfile(CType(Array.IndexOf(frmProfileNew.PROFILE_TYPES, sType), enuProfileType), CType(Array.IndexOf(frmProfileNew.PROFILE_MODES, sMode), enuProfileMode)) Then
+            MsgBox(TL("This copy is not licensed for %1 %2 profiles.", sMode, sType), MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
+        If CreateProfile(sProfile, sType, sMode) Then Call SelectProfile(sProfile)
     End Sub
 
     ''' <summary>Makes the profile's database (.otp) with the settings CProfile reads: its type (Stocks, Futures, Funds) and mode (EOD, RT, TEST).</summary>
