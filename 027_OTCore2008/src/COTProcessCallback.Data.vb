@@ -26,6 +26,11 @@ Partial Public Class COTProcessCallback
     ''' </summary>
     Private Sub OpenProfileData(ByVal sProfile As String)
         goWorld = goProfile
+        Dim bPeriods As Boolean
+        For Each td As dao.TableDef In goGlobals.gdbProfile.TableDefs
+            If StrComp(td.Name, PERIODSETTINGS_TABLE, CompareMethod.Text) = 0 Then bPeriods = True : Exit For
+        Next
+        If Not bPeriods Then goGlobals.gdbProfile.Execute("CREATE TABLE " & PERIODSETTINGS_TABLE & " (Periodicity LONG, Compression SHORT, AdvisorThresholdPct SINGLE, votingTolerance SINGLE, enableGoodSys LONG, maxGoodSys LONG, MinSigForGoodSys LONG, [Use] LONG, Bars LONG, LastBars LONG, Description TEXT(50))")
         moProfileData = New DordaZa.CFileDatabase
         moProfileData.Initialize(ProfileDataFolder(sProfile), False, True, False)
         If goDataServer Is Nothing Then Exit Sub
@@ -95,6 +100,22 @@ Partial Public Class COTProcessCallback
         Else
             goDataServer.RequestData(oData, oItem.dStartDate, oItem.dEndDate, oItem.nNumRecs, oItem.nPeriodicity, oItem.nCompression)
         End If
+    End Sub
+
+    ''' <summary>Edit > Data Settings: the open profile's data settings, kept in its INI.</summary>
+    Private Sub EditDataSettings()
+        If goProfile Is Nothing OrElse goDataServer Is Nothing Then Exit Sub
+        Using oDialog As New frmDataSettings
+            oDialog.DisplayForm(GetLoadSaveDataSources(), goProfileIni)
+        End Using
+    End Sub
+
+    ''' <summary>Edit > Data Periods: the open profile's data periods; the strategy manager reads them again once they change.</summary>
+    Public Sub ViewDataPeriod() Implements IOTProcessCallback.ViewDataPeriod
+        If goProfile Is Nothing Then Exit Sub
+        Using oDialog As New frmDataPeriods
+            If oDialog.DisplayForm(goGlobals.gdbProfile) AndAlso Not goVote Is Nothing Then goProfile.LoadPeriods()
+        End Using
     End Sub
 
 End Class

@@ -163,10 +163,6 @@ Partial Public Class COTProcessCallback
         Throw New NotImplementedException()
     End Sub
 
-    Private Sub EditDataSettings()
-        Throw New NotImplementedException()
-    End Sub
-
     Private Sub EditBrokerageSettings()
         Throw New NotImplementedException()
     End Sub
@@ -511,10 +507,6 @@ Partial Public Class COTProcessCallback
 
     Public Sub ManageTemplates() Implements IOTProcessCallback.ManageTemplates
         goChartTemplateMgr.EditTemplate(goChartTemplateMgr.DefaultTemplateObj, AppPath() & OTMDB, CChartTemplateMgr.enuTemplateCategory.enuDefault, goGlobals.Mode)
-    End Sub
-
-    Public Sub ViewDataPeriod() Implements IOTProcessCallback.ViewDataPeriod
-        Throw New NotImplementedException()
     End Sub
 
     Public Sub EditTradeplans() Implements IOTProcessCallback.EditTradeplans

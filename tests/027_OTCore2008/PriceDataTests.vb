@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports Xunit
 Imports AlbeTix
 Imports OTCore2008
@@ -6,27 +7,53 @@ Imports modMain = OTUtility2008.modMain
 
 ''' <summary>
 ''' The price data of a profile: File > Import > Data File on a TEST profile (CLSCSV into the data server's store,
-''' as mdiMain does) keeps the bars in the profile, and they load back after the profile is opened again.
+''' as mdiMain does) keeps the bars in the profile, and they load back after the profile is opened again; Edit >
+''' Data Settings and Edit > Data Periods keep what the user changes.
 ''' </summary>
 Public Class PriceDataTests
-    <Fact>
-    Public Sub ImportedBarsOfATestProfileLoadBackAfterReopening()
-        Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim sCsv As String = IO.Path.Combine(IO.Path.GetTempPath(), sProfile & ".csv")
-        Dim oSavedIni As CIni = modMain.goGlobals.goIni
-        Dim oSavedServer As OTProcess2008.CDataServer = OTProcess2008.modMain.goDataServer
-        modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), sProfile & ".otd"), "INI")
+    Private msProfile As String
+    Private moSavedIni As CIni
+    Private moSavedServer As OTProcess2008.CDataServer
+    Private moCallback As COTProcessCallback
+
+    Private Sub OpenNewProfile(ByVal sMode As String)
+        msProfile = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        moSavedIni = modMain.goGlobals.goIni
+        moSavedServer = OTProcess2008.modMain.goDataServer
+        modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), msProfile & ".otd"), "INI")
         AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "PriceDataTests.log")
         OTProcess2008.modMain.goDataServer = New OTProcess2008.CDataServer
-        Dim oCallback As New COTProcessCallback
+        moCallback = New COTProcessCallback
+        Assert.True(moCallback.CreateProfile(msProfile, "Stocks", sMode))
+        RunCommand(enuCommandId.enuSelectProfile, msProfile)
+    End Sub
+
+    Private Sub RunCommand(ByVal nCmd As enuCommandId, ByVal vtData As Object)
+        moCallback.CmdRequest(nCmd, vtData, enuProcessRequire.None)
+        moCallback.ProcessCommands(True, False)
+    End Sub
+
+    Private Sub CloseProfile()
+        If modMain.goGlobals.gdbProfile IsNot Nothing Then modMain.goGlobals.gdbProfile.Close()
+        modMain.goGlobals.gdbProfile = Nothing
+        If modMain.goProfile IsNot Nothing Then modMain.goProfile.Dispose()
+        modMain.goProfile = Nothing
+        modMain.goProfileIni = Nothing
+        modMain.goWorld = Nothing
+        IO.File.Delete(IO.Path.Combine(modAppUtils.AppPath(), "Profiles", msProfile & ".otp"))
+        If IO.Directory.Exists(moCallback.ProfileDataFolder(msProfile)) Then IO.Directory.Delete(moCallback.ProfileDataFolder(msProfile), True)
+        OTProcess2008.modMain.goDataServer = moSavedServer
+        modMain.goGlobals.goIni = moSavedIni
+    End Sub
+
+    <Fact>
+    Public Sub ImportedBarsOfATestProfileLoadBackAfterReopening()
+        Dim sCsv As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".csv")
         Dim adDate() As Date = Nothing, afO() As Single = Nothing, afH() As Single = Nothing, afL() As Single = Nothing
         Dim afC() As Single = Nothing, afV() As Single = Nothing, afOI() As Single = Nothing, dUpdated As Date
+        OpenNewProfile("TEST")
         Try
-            Assert.True(oCallback.CreateProfile(sProfile, "Stocks", "TEST"))
-            oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
-            oCallback.ProcessCommands(True, False)
             Assert.True(modMain.goProfile.IsTestProfile)
-
             IO.File.WriteAllLines(sCsv, {"Date,Open,High,Low,Close,Volume", "2026-12-01,10,12,9,11,500", "2026-12-02,11,13,10,12,600", "2026-12-03,12,14,11,13,700"})
             Dim oCSV As New OTLoadSave2008.CLSCSV
             oCSV.Initialize(modMain.goTradePeriodMgr, Nothing, False)
@@ -39,25 +66,73 @@ Public Class PriceDataTests
             IO.File.WriteAllLines(sCsv, {"Open,High,Low,Close", "1,2,0.5,1.5"})
             Assert.Equal(0, oCSV.LoadData("", "", "", enuSymbolType.tySYMBOLTYPE_GENERIC, sCsv, modMain.goProfile.ProfileMode, 0, Now, enuPeriodicity.INFERRED, 0, adDate, afO, afH, afL, afC, afV, afOI, dUpdated))
 
-            oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
-            oCallback.ProcessCommands(True, False)
-            Dim oStore As INSLoadSave = oCallback.GetLoadSave("Nirvana", "")
+            RunCommand(enuCommandId.enuSelectProfile, msProfile)
+            Dim oStore As INSLoadSave = moCallback.GetLoadSave("Nirvana", "")
             Assert.Same(oStore, OTProcess2008.modMain.goDataServer.goRTLoadSave)
             Assert.Equal(2, oStore.LoadData(sSymbol, "US", "", enuSymbolType.Stock, "", enuProfileMode.PROFMODE_TEST, -1, #12/2/2026#, enuPeriodicity.Dailys, 1, adDate, afO, afH, afL, afC, afV, afOI, dUpdated))
             Assert.Equal({#12/1/2026#, #12/2/2026#}, adDate)
             Assert.Equal({11.0F, 12.0F}, afC)
         Finally
-            If modMain.goGlobals.gdbProfile IsNot Nothing Then modMain.goGlobals.gdbProfile.Close()
-            modMain.goGlobals.gdbProfile = Nothing
-            If modMain.goProfile IsNot Nothing Then modMain.goProfile.Dispose()
-            modMain.goProfile = Nothing
-            modMain.goProfileIni = Nothing
-            modMain.goWorld = Nothing
-            IO.File.Delete(IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"))
-            If IO.Directory.Exists(oCallback.ProfileDataFolder(sProfile)) Then IO.Directory.Delete(oCallback.ProfileDataFolder(sProfile), True)
+            CloseProfile()
             IO.File.Delete(sCsv)
-            OTProcess2008.modMain.goDataServer = oSavedServer
-            modMain.goGlobals.goIni = oSavedIni
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Answers the dialogs that a command opens: each tick acts, outside the tick, on the newest open form of a type
+    ''' it knows that is not still being answered (an answer may open a dialog of its own).
+    ''' </summary>
+    Private Shared Function AnswerDialogs(ByVal colAnswers As Dictionary(Of Type, Action(Of Form))) As Timer
+        Dim oTimer As New Timer With {.Interval = 100}
+        Dim colBusy As New HashSet(Of Form)
+        AddHandler oTimer.Tick, Sub()
+                                    For Each oForm As Form In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
+                                        If colAnswers.ContainsKey(oForm.GetType()) AndAlso oForm.Visible AndAlso colBusy.Add(oForm) Then
+                                            oForm.BeginInvoke(Sub()
+                                                                  colAnswers(oForm.GetType())(oForm)
+                                                                  colBusy.Remove(oForm)
+                                                              End Sub)
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        oTimer.Start()
+        Return oTimer
+    End Function
+
+    <Fact>
+    Public Sub DataSettingsAndPeriodsEditedAreKeptWithTheProfile()
+        OpenNewProfile("EOD")
+        Dim oTimer As Timer = AnswerDialogs(New Dictionary(Of Type, Action(Of Form)) From {
+            {GetType(frmDataSettings), Sub(f)
+                                           f.Controls.OfType(Of TextBox)().ElementAt(1).Text = "123"
+                                           DirectCast(f.AcceptButton, Button).PerformClick()
+                                       End Sub},
+            {GetType(frmDataPeriodsAdd), Sub(f)
+                                             DirectCast(f.Controls.Find("optWeekly", True)(0), RadioButton).Checked = True
+                                             DirectCast(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                                         End Sub},
+            {GetType(frmDataPeriods), Sub(f)
+                                          If f.Controls.OfType(Of ListBox)().First().Items.Count = 0 Then
+                                              f.Controls.OfType(Of Button)().First().PerformClick()
+                                          Else
+                                              DirectCast(f.AcceptButton, Button).PerformClick()
+                                          End If
+                                      End Sub}})
+        Try
+            RunCommand(enuCommandId.cmdEdDataSettings, Nothing)
+            moCallback.ViewDataPeriod()
+            oTimer.Stop()
+
+            RunCommand(enuCommandId.enuSelectProfile, msProfile)
+            Assert.Equal(123, OTProcess2008.modMain.goDataServer.MaxBarsSaved)
+            Dim rs As dao.Recordset = modMain.goGlobals.gdbProfile.OpenRecordset("SELECT * FROM PeriodSettings", dao.RecordsetTypeEnum.dbOpenDynaset)
+            Assert.Equal(CInt(enuPeriodicity.Weekly), CInt(rs.Fields("Periodicity").Value))
+            Assert.Equal(50, CInt(rs.Fields("Bars").Value))
+            rs.Close()
+        Finally
+            oTimer.Stop()
+            CloseProfile()
         End Try
     End Sub
 End Class
