@@ -6,7 +6,7 @@ Imports OTUtility2008
 ''' with their sessions and holidays, the default country and exchange, and a CTradePeriod per
 ''' exchange, periodicity and compression.
 ''' </summary>
-Public Class CTradePeriodMgr
+Partial Public Class CTradePeriodMgr
     Implements ITradePeriodMgr
 
     Friend Const BASE_TBO_OFFSET As Integer = 1000
@@ -55,6 +55,7 @@ Public Class CTradePeriodMgr
         msDefaultCountry = sDefaultCountry
         msDefaultExchange = sDefaultExchange
         mcolDefaultTPs.Clear()
+        Call SaveSettings()
     End Sub
 
     Default Public ReadOnly Property Item(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC Implements ITradePeriodMgr.Item

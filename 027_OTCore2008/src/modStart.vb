@@ -84,7 +84,10 @@ Module modStart
             goSecurity.Initialize()
             Dim oProcessLib As New OTProcess2008.CProcessLib
             oProcessLib.Init()
-            goTradePeriodMgr = New OTExchangeMgr2008.CTradePeriodMgr
+            Dim oTradePeriodMgr As New OTExchangeMgr2008.CTradePeriodMgr
+            ' The exchanges, holidays and defaults kept by Edit > Exchange Info and Holiday Info.
+            oTradePeriodMgr.LoadSettings(goGlobals.goIni)
+            goTradePeriodMgr = oTradePeriodMgr
             OTProcess2008.modMain.goDataServer = New OTProcess2008.CDataServer
             OTProcess2008.modMain.goAnalyzeServer = New OTProcess2008.CAnalyzeServer
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)

@@ -135,4 +135,39 @@ Public Class PriceDataTests
             CloseProfile()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub AddedExchangeAndHolidayAreReadAgainAtStart()
+        Dim sIni As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".otd")
+        Dim oMgr As New OTExchangeMgr2008.CTradePeriodMgr
+        oMgr.LoadSettings(New CIni(sIni, "INI"))
+        Dim oTimer As Timer = AnswerDialogs(New Dictionary(Of Type, Action(Of Form)) From {
+            {GetType(OTExchangeMgr2008.CTradePeriodMgr).Assembly.GetType("OTExchangeMgr2008.frmExchangeSettings"), Sub(f)
+                Dim oButtons As List(Of Button) = f.Controls.OfType(Of Button)().ToList()
+                If f.Text = "Exchange Info" Then
+                    f.Controls.OfType(Of TextBox)().ElementAt(0).Text = "DE"
+                    f.Controls.OfType(Of TextBox)().ElementAt(1).Text = "XETRA"
+                    oButtons.First(Function(b) b.Text.StartsWith("Add")).PerformClick()
+                Else
+                    Dim lstExchanges As ListBox = f.Controls.OfType(Of ListBox)().First()
+                    lstExchanges.SelectedIndex = lstExchanges.Items.IndexOf("DE / XETRA")
+                    f.Controls.OfType(Of DateTimePicker)().First().Value = #12/24/2026#
+                    oButtons.First(Function(b) b.Text = "Add").PerformClick()
+                End If
+                DirectCast(f.AcceptButton, Button).PerformClick()
+            End Sub}})
+        Try
+            oMgr.DoExchangeSettings(False)
+            oMgr.DoHolidaySettings()
+            oTimer.Stop()
+
+            Dim oRestarted As New OTExchangeMgr2008.CTradePeriodMgr
+            oRestarted.LoadSettings(New CIni(sIni, "INI"))
+            Dim oTP As INSTradePeriodPC = oRestarted.GetReference("SAP", "DE", "XETRA", enuPeriodicity.Dailys, 1, enuNSTimeZone.None, Nothing)
+            Assert.Equal(#12/25/2026#, oTP.NextTradeDate(#12/23/2026#))
+        Finally
+            oTimer.Stop()
+            IO.File.Delete(sIni)
+        End Try
+    End Sub
 End Class
