@@ -77,8 +77,8 @@ Public Enum enuPCDChartZone
     enuMainChart = enuChartZonePricePlot
     enuPCDCharZoneMinPricePixels = 69
     enuPCDChartPrice = enuChartZonePricePlot
-    enuPCDChartSystem = 71
-    enuPCDChartSystemEnd = 72
+    enuPCDChartSystem = enuChartZonePlot1
+    enuPCDChartSystemEnd = enuChartZonePlot16
     enuPCDChartZoneChevronArea = 73
     enuPCDChartZoneDeHilite = 74
     enuPCDChartZoneFullPlotPriceScale = 75

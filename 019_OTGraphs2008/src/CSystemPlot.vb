@@ -23,6 +23,9 @@ Public Class CSystemPlot
     Private mbSelected As Boolean
     Private msName As String = String.Empty
     Private ReadOnly moGraphs As New List(Of IOTGraph)
+    Private mbRange As Boolean
+    Private mfRangeMin As Single
+    Private mfRangeMax As Single
 
     ''' <summary>Set by the chart's speed tests.</summary>
     Public Property Testing() As Boolean
@@ -78,6 +81,60 @@ Public Class CSystemPlot
         AddFigure(CSystemPlotObj.enuPlotObjKind.Histogram, nZone, oRecords.ToArray(), oValues.ToArray(), nColor, nLineStyle, nLineWidth, "", fLevel)
     End Sub
 
+    ''' <summary>
+    ''' Line i of a multi-polyline: its anNumPoints(i) points (records afX(i, j), values afY(i, j)), closed
+    ''' when anBox(i) is set, in the colour, style and width of entry anStyleIndex(i).
+    ''' </summary>
+    Private Sub AddMultiPolyLine(ByVal nZone As AlbeTix.enuPCDChartZone, ByVal afX(,) As Single, ByVal afY(,) As Single, ByVal anBox() As Integer, ByVal anNumPoints() As Integer, ByVal anStyleIndex() As Short, ByVal nNumLines As Integer, ByVal alLineColor() As Integer, ByVal anLineStyle() As AlbeTix.enuLineStyle, ByVal anLineWidth() As Short)
+        For i As Integer = 0 To nNumLines - 1
+            Dim oRecords As New List(Of Integer), oValues As New List(Of Single)
+            For j As Integer = 0 To anNumPoints(i) - 1
+                oRecords.Add(CInt(afX(i, j))) : oValues.Add(afY(i, j))
+            Next
+            If anBox(i) <> 0 And oRecords.Count > 0 Then oRecords.Add(oRecords(0)) : oValues.Add(oValues(0))
+            Dim k As Integer = anStyleIndex(i)
+            AddFigure(CSystemPlotObj.enuPlotObjKind.PolyLine, nZone, oRecords.ToArray(), oValues.ToArray(), alLineColor(k), anLineStyle(k), anLineWidth(k))
+        Next
+    End Sub
+
+    ''' <summary>Gives the plot's figures in its pane one value range (theirs and afExtra's); False when they have no values.</summary>
+    Private Function ScaleFigures(ByRef fMin As Single, ByRef fMax As Single, ByVal afExtra() As Single) As Boolean
+        Dim bAny As Boolean
+        Dim colFigures As New List(Of CSystemPlotObj)
+        For Each oGraph As IOTGraph In moGraphs
+            Dim oFigure As CSystemPlotObj = TryCast(oGraph, CSystemPlotObj)
+            Dim fLow As Single, fHigh As Single
+            If oFigure Is Nothing OrElse oFigure.Zone <> mnPlotArea OrElse Not oFigure.GetValueRange(fLow, fHigh) Then Continue For
+            colFigures.Add(oFigure)
+            If Not bAny Then fMin = fLow : fMax = fHigh : bAny = True
+            fMin = Math.Min(fMin, fLow) : fMax = Math.Max(fMax, fHigh)
+        Next
+        If Not afExtra Is Nothing Then
+            For Each fValue As Single In afExtra
+                If Not bAny Then fMin = fValue : fMax = fValue : bAny = True
+                fMin = Math.Min(fMin, fValue) : fMax = Math.Max(fMax, fValue)
+            Next
+        End If
+        If Not bAny Then Return False
+        For Each oFigure As CSystemPlotObj In colFigures
+            oFigure.SetRange(fMin, fMax)
+        Next
+        mbRange = True : mfRangeMin = fMin : mfRangeMax = fMax
+        Return True
+    End Function
+
+    ''' <summary>The labels of the pane's scale strip (the PlotScale zone of the pane) at afTicks.</summary>
+    Private Sub AddScale(ByVal afTicks() As Single, ByVal asLabels() As String, ByVal nColor As Integer)
+        If mnPlotArea < enuPCDChartZone.enuChartZonePlot1 Or mnPlotArea > enuPCDChartZone.enuChartZonePlot16 Or mbDisablePlotting Then Exit Sub
+        Dim anRecords(afTicks.Length - 1) As Integer
+        Dim oFigure As New CSystemPlotObj(CSystemPlotObj.enuPlotObjKind.Scale, mnPlotArea + (enuPCDChartZone.enuChartZonePlotScale1 - enuPCDChartZone.enuChartZonePlot1), anRecords, afTicks, nColor, 0, 1)
+        oFigure.Labels = asLabels
+        If nColor = 0 AndAlso TypeOf moManager Is IOTPicture Then nColor = DirectCast(moManager, IOTPicture).Palette(enuPCDPalette.ePPCDPAL_TEXT)
+        oFigure.SetRange(mfRangeMin, mfRangeMax)
+        If Not moManager Is Nothing Then oFigure.Initialize(moManager.OTPicture, moManager, TryCast(moDP, COTDPBase))
+        AddGraph(oFigure, oFigure.Zone)
+    End Sub
+
     Public Overrides Sub PlotPriceLine(ByVal lStartRecord As Integer, ByVal fStartValue As Single, ByVal lEndRecord As Integer, ByVal fEndValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As AlbeTix.enuLineStyle, ByVal lLineWidth As Short)
         AddFigure(CSystemPlotObj.enuPlotObjKind.PolyLine, enuPCDChartZone.enuChartZonePricePlot, New Integer() {lStartRecord, lEndRecord}, New Single() {fStartValue, fEndValue}, lLineColor, nLineStyle, lLineWidth)
     End Sub
@@ -99,7 +156,7 @@ Public Class CSystemPlot
     End Sub
 
     Public Overrides Sub PlotPriceMultiPolyLine(ByRef afX(,) As Single, ByRef afY(,) As Single, ByRef anBox() As Integer, ByRef anNumPoints() As Integer, ByRef anStyleIndex() As Short, ByVal nNumLines As Integer, ByRef alLineColor() As Integer, ByRef anLineStyle() As AlbeTix.enuLineStyle, ByRef anLineWidth() As Short)
-        Throw New NotImplementedException()
+        AddMultiPolyLine(enuPCDChartZone.enuChartZonePricePlot, afX, afY, anBox, anNumPoints, anStyleIndex, nNumLines, alLineColor, anLineStyle, anLineWidth)
     End Sub
 
     Public Overrides Sub PlotPriceVerticalMarker(ByVal lRecords As Integer, ByVal fHigh As Single, ByVal fLow As Single, ByVal lLineColor As Integer, ByVal nLineStyle As AlbeTix.enuLineStyle, ByVal lLineWidth As Short)
@@ -163,15 +220,35 @@ Public Class CSystemPlot
     End Sub
 
     Public Overrides Sub PlotFullScaleAuto(ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single)
-        Throw New NotImplementedException()
+        ' The pane spans the values of the plot's figures in it; its scale strip shows the lowest, the
+        ' highest and zero between them.
+        Dim fMin As Single, fMax As Single
+        If Not ScaleFigures(fMin, fMax, Nothing) Then Exit Sub
+        afScaleMinValue = New Single() {fMin}
+        afScaleMaxValue = New Single() {fMax}
+        Dim colTicks As New List(Of Single) From {fMin, fMax}
+        If fMin < 0 And fMax > 0 Then colTicks.Add(0)
+        AddScale(colTicks.ToArray(), New String() {}, 0)
     End Sub
 
     Public Overrides Sub PlotFullScaleCustom(ByVal nNumTicks As Short, ByRef afValues() As Single, ByRef asText() As String, ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single, ByVal bDefaultLabels As Boolean, ByVal lScaleColor As Integer)
-        Throw New NotImplementedException()
+        ' The pane spans the plot's figures and the nNumTicks tick values; the strip labels each tick
+        ' with its text (or its value with bDefaultLabels).
+        Dim nTicks As Integer = Math.Min(nNumTicks, If(afValues Is Nothing, 0, afValues.Length))
+        Dim afTicks(nTicks - 1) As Single, asLabels(nTicks - 1) As String
+        For i As Integer = 0 To nTicks - 1
+            afTicks(i) = afValues(i)
+            If Not bDefaultLabels AndAlso Not asText Is Nothing AndAlso i < asText.Length Then asLabels(i) = asText(i)
+        Next
+        Dim fMin As Single, fMax As Single
+        If Not ScaleFigures(fMin, fMax, afTicks) Then Exit Sub
+        afScaleMinValue = New Single() {fMin}
+        afScaleMaxValue = New Single() {fMax}
+        AddScale(afTicks, asLabels, lScaleColor)
     End Sub
 
     Public Overrides Sub PlotFullMultiPolyLine(ByRef afX(,) As Single, ByRef afY(,) As Single, ByRef anBox() As Integer, ByRef anNumPoints() As Integer, ByRef anStyleIndex() As Short, ByVal nNumLines As Integer, ByRef alLineColor() As Integer, ByRef anLineStyle() As AlbeTix.enuLineStyle, ByRef anLineWidth() As Short, ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single)
-        Throw New NotImplementedException()
+        AddMultiPolyLine(mnPlotArea, afX, afY, anBox, anNumPoints, anStyleIndex, nNumLines, alLineColor, anLineStyle, anLineWidth)
     End Sub
 
     Public Overrides Sub PlotPriceEngulfRect(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal fHighValue As Single, ByVal fLowValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As AlbeTix.enuLineStyle, ByVal nLineWidth As Short)

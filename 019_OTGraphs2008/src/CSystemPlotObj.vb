@@ -17,6 +17,7 @@ Public Class CSystemPlotObj
         Rectangle = 3
         Histogram = 4
         Signal = 5
+        Scale = 6
     End Enum
 
     Private moPicture As IOTPicture
@@ -32,6 +33,10 @@ Public Class CSystemPlotObj
     Private mnColor As Integer
     Private mnLineStyle As enuLineStyle
     Private mnLineWidth As Short = 1
+    Private mbRange As Boolean
+    Private mfRangeMin As Single
+    Private mfRangeMax As Single
+    Private masLabels() As String = New String() {}
 
     ''' <summary>
     ''' A figure of kind nKind on zone nZone: records anRecords with values afValues (for a
@@ -41,6 +46,7 @@ Public Class CSystemPlotObj
     Public Sub New(ByVal nKind As enuPlotObjKind, ByVal nZone As enuPCDChartZone, ByVal anRecords() As Integer, ByVal afValues() As Single, ByVal nColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short)
         mnKind = nKind
         mnZone = nZone
+        mnScale = nZone
         manRecords = anRecords
         mafValues = afValues
         mnColor = nColor
@@ -66,58 +72,122 @@ Public Class CSystemPlotObj
         End Set
     End Property
 
+    ''' <summary>
+    ''' The figure draws in user units (bars and values) through the chart it is put on: the graph
+    ''' manager when it is a picture itself (the chart, whose zones are its scales), else oPicture.
+    ''' </summary>
     Public Overrides Sub Initialize(ByVal oPicture As IOTPicture, ByVal oGraphManager As IOTGraphManager, ByVal oDP As COTDPBase)
-        moPicture = oPicture
+        moPicture = TryCast(oGraphManager, IOTPicture)
+        If moPicture Is Nothing Then moPicture = oPicture
         moDP = oDP
-        If Not moPicture Is Nothing Then mnScale = moPicture.GetScale(mnZone)
     End Sub
+
+    ''' <summary>The values fMin..fMax span the height of the figure's pane (set for all figures of a plot by its scale).</summary>
+    Public Sub SetRange(ByVal fMin As Single, ByVal fMax As Single)
+        mbRange = True
+        mfRangeMin = fMin
+        mfRangeMax = fMax
+    End Sub
+
+    ''' <summary>The lowest and highest value of the figure (False when it has none).</summary>
+    Public Function GetValueRange(ByRef fMin As Single, ByRef fMax As Single) As Boolean
+        Dim bAny As Boolean
+        For Each fValue As Single In mafValues
+            If Single.IsNaN(fValue) Or Math.Abs(fValue) >= 3.0E+38F Then Continue For
+            If Not bAny Then fMin = fValue : fMax = fValue : bAny = True
+            fMin = Math.Min(fMin, fValue) : fMax = Math.Max(fMax, fValue)
+        Next
+        Return bAny
+    End Function
+
+    ''' <summary>For a scale figure: the labels at its values (empty labels show the values).</summary>
+    Public Property Labels() As String()
+        Get
+            Return masLabels
+        End Get
+        Set(ByVal Value As String())
+            masLabels = Value
+        End Set
+    End Property
+
+    Public ReadOnly Property Kind() As enuPlotObjKind
+        Get
+            Return mnKind
+        End Get
+    End Property
+
+    Public ReadOnly Property Zone() As enuPCDChartZone
+        Get
+            Return mnZone
+        End Get
+    End Property
 
     Public Overrides Sub Terminate()
         moPicture = Nothing
         moDP = Nothing
     End Sub
 
-    Private Function DevX(ByVal nRec As Integer) As Single
+    ''' <summary>The bar position (TBO) of a record (past the data, the record number).</summary>
+    Private Function BarX(ByVal nRec As Integer) As Single
         Dim oDP As CNSDPBase = TryCast(moDP, CNSDPBase)
-        Dim fTBO As Single = nRec
-        If Not oDP Is Nothing AndAlso nRec >= 0 AndAlso nRec < oDP.NumRec Then fTBO = oDP.TBO(nRec)
-        Return moPicture.XUserToDev(fTBO, mnScale)
+        If Not oDP Is Nothing AndAlso nRec >= 0 AndAlso nRec < oDP.NumRec Then Return oDP.TBO(nRec)
+        Return nRec
     End Function
 
-    Private Function DevY(ByVal fValue As Single) As Single
-        Return moPicture.YUserToDev(fValue, mnScale)
-    End Function
+    ''' <summary>
+    ''' A pane of its own (not price or volume) gets the figure's value range as its user scale, over the
+    ''' bars of the price pane; a scale strip gets it from 0 to 1 across.
+    ''' </summary>
+    Private Sub ScalePane(ByVal nScale As Integer)
+        If mnZone = enuPCDChartZone.enuChartZonePricePlot Or mnZone = enuPCDChartZone.enuChartZoneVolumePlot Then Exit Sub
+        Dim fMin As Single = mfRangeMin, fMax As Single = mfRangeMax
+        If Not mbRange AndAlso Not GetValueRange(fMin, fMax) Then Exit Sub
+        If fMax = fMin Then fMin = fMin - 1 : fMax = fMax + 1
+        Dim fMargin As Single = (fMax - fMin) * 0.05F
+        Dim fOriX As Single = 0, fOriY As Single, fWidth As Single = 1, fHeight As Single
+        If mnKind <> enuPlotObjKind.Scale Then moPicture.GetScaleInfo(moPicture.GetScale(enuPCDChartZone.enuChartZonePricePlot), True, fOriX, fOriY, fWidth, fHeight)
+        Dim nOwn As Integer = moPicture.CreateScale(mnZone, fOriX, fMin - fMargin, fWidth, fMax - fMin + 2 * fMargin)
+        moPicture.SetChartAreaUserScaleFrom(mnZone, nOwn)
+        moPicture.DestroyScale(nOwn)
+    End Sub
 
     Public Overrides Sub Draw(ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer)
         Dim nCount As Integer = Math.Min(manRecords.Length, mafValues.Length)
         If moPicture Is Nothing OrElse nCount = 0 Then Exit Sub
+        Dim nScale As Integer = moPicture.GetScale(mnZone)
+        Dim nDrawScale As Integer = moPicture.DrawScale
+        Call ScalePane(nScale)
+        moPicture.DrawScale = nScale
         moPicture.LineStyle = mnLineStyle
         moPicture.LineWidth = mnLineWidth
         Select Case mnKind
             Case enuPlotObjKind.PolyLine
                 Dim afX(nCount - 1) As Single, afY(nCount - 1) As Single
                 For i As Integer = 0 To nCount - 1
-                    afX(i) = DevX(manRecords(i)) : afY(i) = DevY(mafValues(i))
+                    afX(i) = BarX(manRecords(i)) : afY(i) = mafValues(i)
                 Next
                 moPicture.PolyLine(afX, afY, nCount, mnColor)
             Case enuPlotObjKind.Text
-                moPicture.Text(msText, DevX(manRecords(0)), DevY(mafValues(0)), moPicture.TextWidth(msText), moPicture.TextHeight(msText), mnColor, Nothing, 0)
+                moPicture.Text(msText, BarX(manRecords(0)), mafValues(0), 0, 0, mnColor, Nothing, 0)
             Case enuPlotObjKind.VerticalMarker
-                moPicture.Line(0, DevX(manRecords(0)), DevY(mafValues(0)), DevX(manRecords(0)), DevY(mafValues(nCount - 1)), mnColor)
+                moPicture.VerticalMarker(0, BarX(manRecords(0)), mafValues(0), BarX(manRecords(0)), mafValues(nCount - 1), mnColor)
             Case enuPlotObjKind.Rectangle
-                Dim fX1 As Single = DevX(manRecords(0)), fX2 As Single = DevX(manRecords(nCount - 1))
-                Dim fY1 As Single = DevY(mafValues(0)), fY2 As Single = DevY(mafValues(nCount - 1))
-                moPicture.Line(0, fX1, fY1, fX2, fY1, mnColor)
-                moPicture.Line(0, fX2, fY1, fX2, fY2, mnColor)
-                moPicture.Line(0, fX2, fY2, fX1, fY2, mnColor)
-                moPicture.Line(0, fX1, fY2, fX1, fY1, mnColor)
+                moPicture.Line(enuLineFlags.B, BarX(manRecords(0)), mafValues(0), BarX(manRecords(nCount - 1)), mafValues(nCount - 1), mnColor)
             Case enuPlotObjKind.Signal
-                moPicture.DrawSignal(CType(CInt(mfLevel), enuSignals), DevX(manRecords(0)), DevY(mafValues(0)))
+                moPicture.DrawSignal(CType(CInt(mfLevel), enuSignals), BarX(manRecords(0)), mafValues(0))
             Case enuPlotObjKind.Histogram
                 For i As Integer = 0 To nCount - 1
-                    moPicture.Line(0, DevX(manRecords(i)), DevY(mfLevel), DevX(manRecords(i)), DevY(mafValues(i)), mnColor)
+                    moPicture.Line(0, BarX(manRecords(i)), mfLevel, BarX(manRecords(i)), mafValues(i), mnColor)
+                Next
+            Case enuPlotObjKind.Scale
+                For i As Integer = 0 To nCount - 1
+                    Dim sLabel As String = IIf(i < masLabels.Length AndAlso Len(masLabels(i)) > 0, masLabels(i), mafValues(i).ToString("0.##"))
+                    moPicture.Text(sLabel, 0.1F, mafValues(i), 0, 0, mnColor, Nothing, enuTextFormat.enuTextFormatVCenter)
                 Next
         End Select
+        moPicture.LineStyle = enuLineStyle.enuLineStyleSolid
+        moPicture.LineWidth = 1
+        moPicture.DrawScale = nDrawScale
     End Sub
 
     Public Overrides Function MouseDown(ByVal nButton As enuMouseButtons, ByVal Shift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
@@ -134,14 +204,14 @@ Public Class CSystemPlotObj
 
     Public Overrides Function GetProperties(ByVal nPropID As Short) As Object
         Select Case nPropID
-            Case enuGraphProp.enuGraphPropChartZone : Return mnScale
+            Case enuGraphProp.enuGraphPropChartZone : Return mnZone
             Case enuGraphProp.enuGraphType : Return Type
             Case Else : Return Nothing
         End Select
     End Function
 
     Public Overrides Sub SetProperties(ByVal nPropID As Short, ByVal Value As Object)
-        If nPropID = enuGraphProp.enuGraphPropChartZone Then mnScale = CInt(Value)
+        If nPropID = enuGraphProp.enuGraphPropChartZone Then mnZone = CInt(Value)
     End Sub
 
     Public Overrides ReadOnly Property Type() As enuGraphType

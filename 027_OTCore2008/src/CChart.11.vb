@@ -7,70 +7,74 @@ Option Explicit On
 Partial Public Class CChart
 
     ''' <summary>
-    ''' The areas of a chart, in the order the code loops over them (enuChartAreaPrice To enuChartAreaZMin): price and
-    ''' volume panes with their scales, the 16 indicator panes (Plot1-16) and the 16 full panes (Full01-16), then the
-    ''' fixed areas; enuChartAreaZMin stands for "no area".
+    ''' The areas of a chart (matScales and matPlotInfo are indexed by them). Area 0 is the whole chart. The
+    ''' panes and strips a plot or graph can be put in run as the chart zones (enuPCDChartZone) of the same
+    ''' number: price 1, its scale 2, volume 3, its scale 4, stops 5, the 16 indicator panes 17-32 (Plot1-16,
+    ''' also named Full01-16) with their scale strips 33-48, the Fibonacci strips 49-51 and the chevrons 52.
+    ''' The chart's own areas fill the numbers between (the window buttons before the title row they sit in,
+    ''' since AreaFromPoint takes the lowest area under a point), the lock buttons from the leftmost (57) to
+    ''' the scale lock (59), and enuChartAreaZMin, the last, is the whole chart in pixels ("no area").
     ''' </summary>
     Public Enum enuChartArea
-        enuChartAreaPrice = 0
-        enuChartAreaVolume = 1
+        enuChartAreaPrice = 1
         enuChartAreaPriceScale = 2
-        enuChartAreaVolumeScale = 3
-        enuChartAreaPlot1 = 4
-        enuChartAreaPlot2 = 5
-        enuChartAreaPlot3 = 6
-        enuChartAreaPlot4 = 7
-        enuChartAreaPlot5 = 8
-        enuChartAreaPlot6 = 9
-        enuChartAreaPlot7 = 10
-        enuChartAreaPlot8 = 11
-        enuChartAreaPlot9 = 12
-        enuChartAreaPlot10 = 13
-        enuChartAreaPlot11 = 14
-        enuChartAreaPlot12 = 15
-        enuChartAreaPlot13 = 16
-        enuChartAreaPlot14 = 17
-        enuChartAreaPlot15 = 18
-        enuChartAreaPlot16 = 19
-        enuChartAreaFull01 = 20
-        enuChartAreaFull02 = 21
-        enuChartAreaFull03 = 22
-        enuChartAreaFull04 = 23
-        enuChartAreaFull05 = 24
-        enuChartAreaFull06 = 25
-        enuChartAreaFull07 = 26
-        enuChartAreaFull08 = 27
-        enuChartAreaFull09 = 28
-        enuChartAreaFull10 = 29
-        enuChartAreaFull11 = 30
-        enuChartAreaFull12 = 31
-        enuChartAreaFull13 = 32
-        enuChartAreaFull14 = 33
-        enuChartAreaFull15 = 34
-        enuChartAreaFull16 = 35
-        enuChartAreaFullPlot = 36
-        enuChartAreaFullPlotScale = 37
-        enuChartAreaDates = 38
-        enuChartAreaTitle = 39
-        enuChartAreaTitlePure = 40
-        enuChartAreaSignals = 41
-        enuChartAreaStops = 42
-        enuChartAreaChevron = 43
-        enuChartAreaBidAsk = 44
-        enuChartAreaFibST = 45
-        enuChartAreaFibMT = 46
-        enuChartAreaFibLT = 47
-        enuChartAreaLockAutoScale = 48
-        enuChartAreaLockGroup = 49
-        enuChartAreaLockSymbol = 50
-        enuChartAreaLockSynchronization = 51
-        enuChartAreaLockTimeFrame = 52
-        enuChartAreaControlsClose = 53
-        enuChartAreaControlsMaximize = 54
-        enuChartAreaControlsMinimize = 55
-        enuChartAreaControlsRestore = 56
-        enuChartAreaTemplate = 57
-        enuChartAreaZMin = 58
+        enuChartAreaVolume = 3
+        enuChartAreaVolumeScale = 4
+        enuChartAreaStops = 5
+        enuChartAreaControlsClose = 6
+        enuChartAreaControlsMaximize = 7
+        enuChartAreaDates = 8
+        enuChartAreaControlsMinimize = 9
+        enuChartAreaControlsRestore = 10
+        enuChartAreaTitlePure = 11
+        enuChartAreaTitle = 12
+        enuChartAreaSignals = 13
+        enuChartAreaFullPlot = 14
+        enuChartAreaFullPlotScale = 15
+        enuChartAreaBidAsk = 16
+        enuChartAreaPlot1 = 17
+        enuChartAreaPlot2
+        enuChartAreaPlot3
+        enuChartAreaPlot4
+        enuChartAreaPlot5
+        enuChartAreaPlot6
+        enuChartAreaPlot7
+        enuChartAreaPlot8
+        enuChartAreaPlot9
+        enuChartAreaPlot10
+        enuChartAreaPlot11
+        enuChartAreaPlot12
+        enuChartAreaPlot13
+        enuChartAreaPlot14
+        enuChartAreaPlot15
+        enuChartAreaPlot16
+        enuChartAreaFull01 = enuChartAreaPlot1
+        enuChartAreaFull02 = enuChartAreaPlot2
+        enuChartAreaFull03 = enuChartAreaPlot3
+        enuChartAreaFull04 = enuChartAreaPlot4
+        enuChartAreaFull05 = enuChartAreaPlot5
+        enuChartAreaFull06 = enuChartAreaPlot6
+        enuChartAreaFull07 = enuChartAreaPlot7
+        enuChartAreaFull08 = enuChartAreaPlot8
+        enuChartAreaFull09 = enuChartAreaPlot9
+        enuChartAreaFull10 = enuChartAreaPlot10
+        enuChartAreaFull11 = enuChartAreaPlot11
+        enuChartAreaFull12 = enuChartAreaPlot12
+        enuChartAreaFull13 = enuChartAreaPlot13
+        enuChartAreaFull14 = enuChartAreaPlot14
+        enuChartAreaFull15 = enuChartAreaPlot15
+        enuChartAreaFull16 = enuChartAreaPlot16
+        enuChartAreaFibST = 49
+        enuChartAreaFibMT = 50
+        enuChartAreaFibLT = 51
+        enuChartAreaChevron = 52
+        enuChartAreaTemplate = 53
+        enuChartAreaLockSymbol = 55
+        enuChartAreaLockSynchronization = 56
+        enuChartAreaLockTimeFrame = 57
+        enuChartAreaLockGroup = 58
+        enuChartAreaLockAutoScale = 59
+        enuChartAreaZMin = 60
         enuChartAreaOsc6 = enuChartAreaFull06
         nChartAreaClose = enuChartAreaControlsClose
         nChartAreaVolume = enuChartAreaVolume

@@ -392,47 +392,87 @@ Partial Public Class CChart
 
     Public Property IOTPicture_PlotCaption(ByVal nPlotArea As enuPCDChartZone) As String Implements AlbeTix.IOTPicture.PlotCaption
         Get
-            Throw New NotImplementedException()
+            If nPlotArea < 0 Or nPlotArea > UBound(matPlotInfo) Then Return String.Empty
+            Return matPlotInfo(nPlotArea).sCaption
         End Get
         Set(ByVal Value As String)
-            Throw New NotImplementedException()
+            If nPlotArea >= 0 And nPlotArea <= UBound(matPlotInfo) Then matPlotInfo(nPlotArea).sCaption = Value
         End Set
     End Property
 
     Public Function IOTPicture_Clip(ByVal nChartZone As enuPCDChartZone, ByVal fUserX As Single, ByVal fUserY As Single, ByVal fDevWidth As Single, ByVal fDevHeight As Single, ByVal fHPixelOffset As Single, ByVal fVPixelOffset As Single) As Boolean Implements AlbeTix.IOTPicture.Clip
-        Throw New NotImplementedException()
+        ' True when a box of fDevWidth x fDevHeight pixels at the user point (offset by the pixel offsets)
+        ' lies wholly inside the zone's area, so it can be drawn unclipped.
+        Dim nArea As Integer = IOTPicture_GetScale(nChartZone)
+        Dim fX As Single, fY As Single
+        ConvertCoordinates(nArea, True, fUserX, fUserY, fX, fY)
+        fX = fX + fHPixelOffset : fY = fY + fVPixelOffset
+        Return WithinArea(nArea, fX, fY, True) And WithinArea(nArea, fX + fDevWidth, fY + fDevHeight, True)
     End Function
 
     Public Function IOTPicture_Create3DIdentityScale() As Integer Implements AlbeTix.IOTPicture.Create3DIdentityScale
-        Throw New NotImplementedException()
+        ' Drawing under enuChartAreaZMin takes pixels as they are.
+        Return enuChartArea.enuChartAreaZMin
     End Function
 
     Public Function IOTPicture_CreateBuffer(ByVal oGraph As IOTGraph, ByVal lZOrder As enuZOrder, ByVal sDescription As String) As Integer Implements AlbeTix.IOTPicture.CreateBuffer
-        Throw New NotImplementedException()
+        Return moPicture.CreateBuffer(oGraph, lZOrder, sDescription)
     End Function
 
     Public Function IOTPicture_CreateScale(ByVal nGraphZone As enuPCDChartZone, ByVal fOriX As Single, ByVal fOriY As Single, ByVal fExtX As Single, ByVal fExtY As Single) As Integer Implements AlbeTix.IOTPicture.CreateScale
-        Throw New NotImplementedException()
+        ' A user scale of its own over the zone's area: fExtX 0 takes the bars of the price area.
+        Dim nArea As Integer = IOTPicture_GetScale(nGraphZone)
+        Dim nScale As Integer = NewChartScale()
+        matScales(nScale).tDevScale = matScales(nArea).tDevScale
+        If fExtX = 0 Then
+            fOriX = matScales(enuChartArea.enuChartAreaPrice).tUserScale.fOriginX
+            fExtX = matScales(enuChartArea.enuChartAreaPrice).tUserScale.fWidth
+        End If
+        SetChartScale(nScale, True, False, fOriX, fOriY, fExtX, fExtY)
+        Return nScale
     End Function
 
     Public Function IOTPicture_CreateUserDevScale(ByVal fDevX As Single, ByVal fDevY As Single, ByVal fDevWidth As Single, ByVal fDevHeight As Single, ByVal fUserX As Single, ByVal fUserY As Single, ByVal fUserWidth As Single, ByVal fUserHeight As Single) As Integer Implements AlbeTix.IOTPicture.CreateUserDevScale
-        Throw New NotImplementedException()
+        Return IOTPicture_CreateUserDevScaleEx(False, fDevX, fDevY, fDevWidth, fDevHeight, fUserX, fUserY, fUserWidth, fUserHeight)
     End Function
 
     Public Function IOTPicture_CreateUserDevScaleEx(ByVal bLog As Boolean, ByVal fDevX As Single, ByVal fDevY As Single, ByVal fDevWidth As Single, ByVal fDevHeight As Single, ByVal fUserX As Single, ByVal fUserY As Single, ByVal fUserWidth As Single, ByVal fUserHeight As Single) As Integer Implements AlbeTix.IOTPicture.CreateUserDevScaleEx
-        Throw New NotImplementedException()
+        ' The device rectangle comes top down (as the picture takes it); the chart keeps its areas from
+        ' their bottom edge up, so that user Y grows upward.
+        Dim nScale As Integer = NewChartScale()
+        SetChartScale(nScale, False, False, fDevX, fDevY + fDevHeight, fDevWidth, -fDevHeight)
+        SetChartScale(nScale, True, bLog, fUserX, fUserY, fUserWidth, fUserHeight)
+        Return nScale
     End Function
 
     Public Function IOTPicture_GetPlotArea(ByVal sCaption As String, ByVal nPlotType As enuPlotType) As enuPCDChartZone Implements AlbeTix.IOTPicture.GetPlotArea
-        Throw New NotImplementedException()
+        ' The indicator pane already holding the caption, else the first free one (which then holds it).
+        Dim nArea As Integer
+        For nArea = enuChartArea.enuChartAreaPlot1 To enuChartArea.enuChartAreaPlot16
+            If matPlotInfo(nArea).bVisible And StrComp(matPlotInfo(nArea).sCaption, sCaption, CompareMethod.Text) = 0 Then Return CType(nArea, enuPCDChartZone)
+        Next
+        For nArea = enuChartArea.enuChartAreaPlot1 To enuChartArea.enuChartAreaPlot16
+            If Not matPlotInfo(nArea).bVisible Then
+                matPlotInfo(nArea).bVisible = True
+                matPlotInfo(nArea).sCaption = sCaption
+                Return CType(nArea, enuPCDChartZone)
+            End If
+        Next
+        Return enuPCDChartZone.enuChartZoneNone
     End Function
 
     Public Function IOTPicture_GetScale(ByVal nGraphZone As enuPCDChartZone) As Integer Implements AlbeTix.IOTPicture.GetScale
-        Throw New NotImplementedException()
+        ' The chart's areas are its scales; zones 1-52 are the areas of the same number.
+        If nGraphZone >= enuPCDChartZone.enuChartZonePricePlot And nGraphZone <= enuPCDChartZone.enuChartZoneChevron Then Return nGraphZone
+        Return CovnertPCDChartZoneToChartArea(nGraphZone)
     End Function
 
     Public Function IOTPicture_SetChartAreaUserScaleFrom(ByVal nGraphZone As enuPCDChartZone, ByVal nFromScale As Integer) As Boolean Implements AlbeTix.IOTPicture.SetChartAreaUserScaleFrom
-        Throw New NotImplementedException()
+        Dim nArea As Integer = IOTPicture_GetScale(nGraphZone)
+        If nFromScale < 0 Or nFromScale > UBound(matScales) Then Return False
+        matScales(nArea).tUserScale = matScales(nFromScale).tUserScale
+        matScales(nArea).bLogScale = matScales(nFromScale).bLogScale
+        Return True
     End Function
 
     Public Function IOTPicture_WithinArea(ByVal nScale As Integer, ByVal fX As Single, ByVal fY As Single, ByVal bIncludeBorder As Boolean) As Boolean Implements AlbeTix.IOTPicture.WithinArea
@@ -531,10 +571,10 @@ Partial Public Class CChart
 
     Public Property IOTPicture_Palette(ByVal nPaletteIndex As enuPCDPalette) As Integer Implements AlbeTix.IOTPicture.Palette
         Get
-            Throw New NotImplementedException()
+            Return IOTPicture_Color(nPaletteIndex)
         End Get
         Set(ByVal Value As Integer)
-            Throw New NotImplementedException()
+            ' As with Color, the palette follows the chart's colours; a value set is not kept.
         End Set
     End Property
 
@@ -567,7 +607,8 @@ Partial Public Class CChart
 
     Public ReadOnly Property IOTPicture_API() As Boolean Implements AlbeTix.IOTPicture.API
         Get
-            Throw New NotImplementedException()
+            If moPicture Is Nothing Then Return False
+            Return moPicture.API
         End Get
     End Property
 
@@ -585,64 +626,118 @@ Partial Public Class CChart
 
     Public ReadOnly Property IOTPicture_UserScales(ByVal nScale As Integer) As TypeUserScale Implements AlbeTix.IOTPicture.UserScales
         Get
-            Throw New NotImplementedException()
+            Dim tScale As TypeUserScale
+            tScale.tDevScale = matScales(nScale).tDevScale
+            tScale.tUserScale = matScales(nScale).tUserScale
+            tScale.bLogScale = matScales(nScale).bLogScale
+            tScale.bUsed = True
+            tScale.nChartZone = CType(nScale, enuPCDChartZone)
+            Return tScale
         End Get
     End Property
 
     Public Sub IOTPicture_AsyncSetFocus(ByVal lWndLostFocus As Integer) Implements AlbeTix.IOTPicture.AsyncSetFocus
-        Throw New NotImplementedException()
+        moPicture.AsyncSetFocus(lWndLostFocus)
     End Sub
 
     Public Sub IOTPicture_CancelGraph(ByVal oGraph As IOTGraph) Implements AlbeTix.IOTPicture.CancelGraph
-        Throw New NotImplementedException()
+        ' A graph given up while it was being drawn leaves the chart.
+        If mcolGraphs.Contains(oGraph) Then Call DeleteGraphObj(oGraph)
+        If moActiveGraph Is oGraph Then moActiveGraph = Nothing
+        Call SetDirty("CancelGraph")
     End Sub
 
     Public Sub IOTPicture_ClearBuffer(ByVal lHandle As Integer) Implements AlbeTix.IOTPicture.ClearBuffer
-        Throw New NotImplementedException()
+        moPicture.ClearBuffer(lHandle)
     End Sub
 
     Public Sub IOTPicture_DestroyBuffer(ByVal lHandle As Integer) Implements AlbeTix.IOTPicture.DestroyBuffer
-        Throw New NotImplementedException()
+        moPicture.DestroyBuffer(lHandle)
     End Sub
 
     Public Sub IOTPicture_DestroyScale(ByVal nScale As Integer) Implements AlbeTix.IOTPicture.DestroyScale
-        Throw New NotImplementedException()
+        ' The chart's own areas stay; a scale made by CreateScale is freed.
+        If nScale > enuChartArea.enuChartAreaZMin And nScale <= UBound(matScales) Then matScales(nScale) = New TypeChartScale
     End Sub
 
     Public Sub IOTPicture_DrawBitmap(ByVal oPicture As Object, ByVal fX As Single, ByVal fY As Single, ByVal Width As Single, ByVal Height As Single, ByVal TransparentColor As Object) Implements AlbeTix.IOTPicture.DrawBitmap
-        Throw New NotImplementedException()
+        Dim fDevX As Single = fX, fDevY As Single = fY
+        If mlDrawScale <> enuChartArea.enuChartAreaZMin Then ConvertCoordinates(mlDrawScale, True, fX, fY, fDevX, fDevY)
+        moPicture.DrawBitmap(oPicture, fDevX, fDevY, Width, Height, TransparentColor)
     End Sub
 
     Public Sub IOTPicture_DrawBuffer(ByVal lHandle As Integer) Implements AlbeTix.IOTPicture.DrawBuffer
-        Throw New NotImplementedException()
+        moPicture.DrawBuffer(lHandle)
     End Sub
 
     Public Sub IOTPicture_DrawBufferEx(ByVal lHandle As Integer, ByVal lDrawStartVertex As Integer, ByVal lDrawNumVertices As Integer, ByVal lDrawStartLine As Integer, ByVal lDrawNumLines As Integer) Implements AlbeTix.IOTPicture.DrawBufferEx
-        Throw New NotImplementedException()
+        moPicture.DrawBufferEx(lHandle, lDrawStartVertex, lDrawNumVertices, lDrawStartLine, lDrawNumLines)
     End Sub
 
     Public Sub IOTPicture_Ellipse(ByVal fLeft As Single, ByVal fTop As Single, ByVal fRight As Single, ByVal fBottom As Single, ByVal lLineColor As Integer, ByVal lFillColor As Integer, ByVal fXOnePixelInUserScale As Single, ByVal fYOnePixelInUserScale As Single, ByRef nCount As Integer) Implements AlbeTix.IOTPicture.Ellipse
-        Throw New NotImplementedException()
+        Dim fX1 As Single = fLeft, fY1 As Single = fTop, fX2 As Single = fRight, fY2 As Single = fBottom
+        If mlDrawScale <> enuChartArea.enuChartAreaZMin Then
+            ConvertCoordinates(mlDrawScale, True, fLeft, fTop, fX1, fY1)
+            ConvertCoordinates(mlDrawScale, True, fRight, fBottom, fX2, fY2)
+        End If
+        moPicture.Ellipse(fX1, fY1, fX2, fY2, lLineColor, lFillColor, mfOnePixelSizeX, mfOnePixelSizeY, nCount)
     End Sub
 
     Public Sub IOTPicture_EnableBuffer(ByVal lHandle As Integer, ByVal bEnable As Boolean, Optional ByVal lScale As Integer = 0) Implements AlbeTix.IOTPicture.EnableBuffer
-        Throw New NotImplementedException()
+        ' The chart's areas draw into buffers through the picture's scales made for them (CreatePictureScales).
+        Dim nScale As Integer
+        Select Case lScale
+            Case enuChartArea.enuChartAreaPrice : nScale = mlBarScale
+            Case enuChartArea.enuChartAreaVolume : nScale = mlVolumeScale
+            Case enuChartArea.enuChartAreaPriceScale : nScale = mlPriceScale
+            Case enuChartArea.enuChartAreaSignals : nScale = mlSignalsScale
+            Case enuChartArea.enuChartAreaFullPlot : nScale = mlPlotScale
+        End Select
+        moPicture.EnableBuffer(lHandle, bEnable, nScale)
     End Sub
 
     Public Sub IOTPicture_GetScaleInfo(ByVal nScale As Integer, ByVal bUserScale As Boolean, ByRef fOriginX As Single, ByRef fOriginY As Single, ByRef fWidth As Single, ByRef fHeight As Single) Implements AlbeTix.IOTPicture.GetScaleInfo
-        Throw New NotImplementedException()
+        Dim tScale As tScale = IIf(bUserScale, matScales(nScale).tUserScale, matScales(nScale).tDevScale)
+        fOriginX = tScale.fOriginX
+        fOriginY = tScale.fOriginY
+        fWidth = tScale.fWidth
+        fHeight = tScale.fHeight
     End Sub
 
     Public Sub IOTPicture_Line(ByVal nFlags As Short, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single, ByVal lColor As Integer) Implements AlbeTix.IOTPicture.Line
-        Throw New NotImplementedException()
+        ' A line (or with the box flags, the rectangle) in the draw scale's user units, or in pixels
+        ' under enuChartAreaZMin, clipped to the area drawn in.
+        Dim eArea As enuChartArea
+        Dim fDevX1 As Single = fX1, fDevY1 As Single = fY1, fDevX2 As Single = fX2, fDevY2 As Single = fY2
+        If mlDrawScale <> enuChartArea.enuChartAreaZMin Then
+            eArea = mlDrawScale
+            ConvertCoordinates(mlDrawScale, True, fX1, fY1, fDevX1, fDevY1)
+            ConvertCoordinates(mlDrawScale, True, fX2, fY2, fDevX2, fDevY2)
+        Else
+            eArea = mlGraphScale
+        End If
+        If (nFlags And enuLineFlags.B) = enuLineFlags.B Or (nFlags And enuLineFlags.BF) = enuLineFlags.BF Then
+            ValidateCoordinates(eArea, fDevX1, fDevY1)
+            ValidateCoordinates(eArea, fDevX2, fDevY2)
+            moPicture.LineStyle = mnLineStyle
+            moPicture.Line(nFlags, fDevX1, fDevY1, fDevX2, fDevY2, lColor Or mlEXITCOLOR)
+            moPicture.LineStyle = enuLineStyle.enuLineStyleSolid
+        ElseIf mnLineWidth > 1 Then
+            DrawLineWidth(fDevX1, fDevY1, fDevX2, fDevY2, lColor Or mlEXITCOLOR, eArea, mnLineStyle)
+        Else
+            DrawClipLine(fDevX1, fDevY1, fDevX2, fDevY2, lColor Or mlEXITCOLOR, eArea, mnLineStyle)
+        End If
     End Sub
 
     Public Sub IOTPicture_ReleasePlotArea(ByVal nPlotArea As enuPCDChartZone) Implements AlbeTix.IOTPicture.ReleasePlotArea
-        Throw New NotImplementedException()
+        If nPlotArea >= enuChartArea.enuChartAreaPlot1 And nPlotArea <= enuChartArea.enuChartAreaPlot16 Then
+            If matPlotInfo(nPlotArea).nNumPlots = 0 Then matPlotInfo(nPlotArea).bVisible = False
+            matPlotInfo(nPlotArea).sCaption = String.Empty
+        End If
     End Sub
 
     Public Sub IOTPicture_SetCrossHairs(ByVal bVisible As Boolean, ByVal lX As Integer) Implements AlbeTix.IOTPicture.SetCrossHairs
-        Throw New NotImplementedException()
+        moPicture.SetCrossHairs(bVisible, lX)
     End Sub
 
 End Class

@@ -100,7 +100,7 @@ Partial Public Class CChart
     Private mbShowReinforcedSignals As Boolean
     Private mbSignalsVisible As Boolean
     Private mbSizingPanes As Boolean
-    Private mbTitlebarVisible As Boolean
+    Private mbTitlebarVisible As Boolean = True
     Private mbWasDeleteGraph As Boolean
     Private mcolFilterPlots As New SortedList(Of String, IOTSystemPlotEx)
     Private mcolGraphs As New List(Of IOTGraph)
@@ -220,7 +220,7 @@ Partial Public Class CChart
     Private mtSymbolInfoPure As tSymbol
     Private Const nFULLPLOT As Integer = enuChartArea.enuChartAreaFull01
     Private Const nFULLPLOT15 As Integer = enuChartArea.enuChartAreaFull16
-    Private Const nFULLPLOTSCALE As Integer = enuChartArea.enuChartAreaPlot1
+    Private Const nFULLPLOTSCALE As Integer = enuChartArea.enuChartAreaPlot16 + 1
     Private Const nPRICEPLOT As Integer = enuChartArea.enuChartAreaPrice
     Private Const nVOLUMEPLOT As Integer = enuChartArea.enuChartAreaVolume
 
