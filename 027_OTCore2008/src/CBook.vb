@@ -2,6 +2,8 @@ Option Strict Off
 Option Explicit On
 
 Imports AlbeTix
+Imports OTToolbars2008.modMain
+Imports OTUtility2008.modMain
 
 ''' <summary>
 ''' The chart book (goChartBook): the chart windows of the open profile on pages (CPage), one tab each, and the keys
@@ -10,6 +12,8 @@ Imports AlbeTix
 Public Class CBook
 
     Private mbGroupPageSelected As Boolean
+    Private ReadOnly mcolPages As New List(Of CPage)
+    Private mnCurrentTab As Integer
 
     ''' <summary>Whether the page shown is a group page (the charts of a group's members).</summary>
     Public ReadOnly Property IsGroupPageSelected() As Boolean
@@ -23,9 +27,110 @@ Public Class CBook
         Return UCase(sSymbol) & ";" & UCase(sExchange) & ";" & CInt(nPeriodicity) & ";" & nCompression
     End Function
 
-    ''' <summary>Records that the chart window shows sSymbol (the page's list of symbols).</summary>
+    ''' <summary>The chart window shows sSymbol: its symbol object is made and set, which loads its bars.</summary>
     Public Sub SetChartSymbol(ByVal fChart As frmChart, ByVal sSymbol As String)
-        Throw New NotImplementedException()
+        Dim oSymbol As New OTProcess2008.CSymbol
+        If fChart Is Nothing OrElse Len(Trim(sSymbol)) = 0 Then Exit Sub
+        oSymbol.Symbol = sSymbol
+        fChart.SymbolObject = oSymbol
+    End Sub
+
+    ''' <summary>The number of tabs (there is always one).</summary>
+    Public ReadOnly Property NumTabs() As Integer
+        Get
+            Call EnsurePage()
+            Return mcolPages.Count
+        End Get
+    End Property
+
+    ''' <summary>The tab shown (0 is the first).</summary>
+    Public ReadOnly Property CurrentTab() As Integer
+        Get
+            Return mnCurrentTab
+        End Get
+    End Property
+
+    Public ReadOnly Property Page(ByVal nTab As Integer) As CPage
+        Get
+            Call EnsurePage()
+            Return mcolPages(nTab)
+        End Get
+    End Property
+
+    ''' <summary>A new tab at the end, shown (the charts of the tab left are hidden with it).</summary>
+    Public Sub NewTab(ByVal sCaption As String)
+        Call AddTab(NumTabs, sCaption)
+    End Sub
+
+    ''' <summary>A new tab before the current one, shown.</summary>
+    Public Sub InsertTab(ByVal sCaption As String)
+        Call AddTab(CurrentTab, sCaption)
+    End Sub
+
+    ''' <summary>Shows tab nTab: the current tab's charts are hidden, nTab's shown.</summary>
+    Public Sub SelectTab(ByVal nTab As Integer)
+        If nTab < 0 OrElse nTab >= NumTabs OrElse nTab = mnCurrentTab Then Exit Sub
+        mcolPages(mnCurrentTab).Hide()
+        mnCurrentTab = nTab
+        mcolPages(nTab).Show()
+        Call UpdateToolbar()
+    End Sub
+
+    Public Sub LabelTab(ByVal sCaption As String)
+        Page(mnCurrentTab).TabCaption = sCaption
+        Call UpdateToolbar()
+    End Sub
+
+    ''' <summary>Closes the current tab's charts and removes it (the last tab stays, emptied).</summary>
+    Public Sub RemoveTab()
+        Call EnsurePage()
+        mcolPages(mnCurrentTab).CloseCharts()
+        If mcolPages.Count = 1 Then
+            Call UpdateToolbar()
+            Exit Sub
+        End If
+        mcolPages.RemoveAt(mnCurrentTab)
+        mnCurrentTab = System.Math.Min(mnCurrentTab, mcolPages.Count - 1)
+        mcolPages(mnCurrentTab).Show()
+        Call UpdateToolbar()
+    End Sub
+
+    ''' <summary>Closes every chart and leaves one empty tab.</summary>
+    Public Sub Reset()
+        If Not goOTProcessCallback Is Nothing Then goOTProcessCallback.CloseAllCharts()
+        mcolPages.Clear()
+        mnCurrentTab = 0
+        Call EnsurePage()
+        Call UpdateToolbar()
+    End Sub
+
+    Private Sub AddTab(ByVal nTab As Integer, ByVal sCaption As String)
+        Dim oPage As New CPage
+        Call EnsurePage()
+        mcolPages(mnCurrentTab).Hide()
+        If Len(sCaption) = 0 Then sCaption = TL("Page %1", CStr(mcolPages.Count + 1))
+        oPage.TabCaption = sCaption
+        mcolPages.Insert(nTab, oPage)
+        mnCurrentTab = nTab
+        oPage.Show()
+        Call UpdateToolbar()
+    End Sub
+
+    Private Sub EnsurePage()
+        If mcolPages.Count > 0 Then Exit Sub
+        mcolPages.Add(New CPage)
+        mcolPages(0).TabCaption = TL("Page %1", "1")
+        mnCurrentTab = 0
+    End Sub
+
+    ''' <summary>The chart-book toolbar lists the tabs.</summary>
+    Private Sub UpdateToolbar()
+        If goToolBars Is Nothing Then Exit Sub
+        goToolBars.TB.ChartBookClear()
+        goToolBars.TB.ChartBookSetNumTabs(mcolPages.Count)
+        For nTab As Integer = 0 To mcolPages.Count - 1
+            goToolBars.TB.ChartBookSetTab(nTab, mcolPages(nTab).TabCaption)
+        Next nTab
     End Sub
 
 End Class

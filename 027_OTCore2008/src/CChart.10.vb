@@ -239,7 +239,7 @@ Public Function RemoveTemplatePlot( _
         Next
 
         ' if no indicators selected or we are in drawing annotation mode delete selected annotation TTP 3108
-        If bFoundGraph = False AndAlso moActiveGraph IsNot Nothing AndAlso IsPersistentGraph(moActiveGraph.Type) Then
+        If bFoundGraph = False AndAlso moActiveGraph IsNot Nothing AndAlso IsPCValidGraph(moActiveGraph) Then
             DeleteGraphObj(moActiveGraph)
             bFoundGraph = True
         End If

@@ -41,28 +41,28 @@ Partial Public Class CChart
 
     Public Property INSChart_AutoScaleLockVisible() As Boolean Implements AlbeTix.INSChart.AutoScaleLockVisible
         Get
-            Throw New NotImplementedException()
+            Return LocksVisible
         End Get
         Set(ByVal Value As Boolean)
-            Throw New NotImplementedException()
+            LocksVisible = Value
         End Set
     End Property
 
     Public Property INSChart_BTEndDate() As Date Implements AlbeTix.INSChart.BTEndDate
         Get
-            Throw New NotImplementedException()
+            Return BacktestEnd
         End Get
         Set(ByVal Value As Date)
-            Throw New NotImplementedException()
+            BacktestEnd = Value
         End Set
     End Property
 
     Public Property INSChart_BTStartDate() As Date Implements AlbeTix.INSChart.BTStartDate
         Get
-            Throw New NotImplementedException()
+            Return BacktestStart
         End Get
         Set(ByVal Value As Date)
-            Throw New NotImplementedException()
+            BacktestStart = Value
         End Set
     End Property
 
@@ -95,7 +95,7 @@ Partial Public Class CChart
 
     Public Default ReadOnly Property DPEx(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As IOTDP Implements AlbeTix.INSChart.DPEx
         Get
-            Throw New NotImplementedException()
+            Return ChartDP(nPeriodicity, nCompression)
         End Get
     End Property
 
@@ -112,7 +112,7 @@ Partial Public Class CChart
     End Property
 
     Public Sub INSChart_PeriodicityCompression(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements AlbeTix.INSChart.PeriodicityCompression
-        Throw New NotImplementedException()
+        Call SetPeriodicityCompression(nPeriodicity, nCompression)
     End Sub
 
     Public Sub INSChart_SetDirty(ByVal sReason As String) Implements AlbeTix.INSChart.SetDirty
@@ -120,7 +120,7 @@ Partial Public Class CChart
     End Sub
 
     Public Sub INSChart_SetMenuEvent(ByVal oEvent As INSChartMenuEvents) Implements AlbeTix.INSChart.SetMenuEvent
-        Throw New NotImplementedException()
+        moMenuEvent = oEvent
     End Sub
 
     Public ReadOnly Property IOTAnalyzeNotify_Name() As String Implements AlbeTix.IOTAnalyzeNotify.Name
@@ -130,11 +130,11 @@ Partial Public Class CChart
     End Property
 
     Public Sub IOTAnalyzeNotify_NotifyChange(ByVal oAnalysis As IAnalyze, ByVal nMessage As IOTAnalyzeNotify.enuAnalysisChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements AlbeTix.IOTAnalyzeNotify.NotifyChange
-        Throw New NotImplementedException()
+        Call AnalysisChanged(oAnalysis, nMessage <> IOTAnalyzeNotify.enuAnalysisChangedType.enuResolution, nPeriodicity, nCompression)
     End Sub
 
     Public Sub IOTAnalyzeNotify_NotifyVote(ByVal oAnalysis As IAnalyze, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements AlbeTix.IOTAnalyzeNotify.NotifyVote
-        Throw New NotImplementedException()
+        Call AnalysisChanged(oAnalysis, True, nPeriodicity, nCompression)
     End Sub
 
     Public ReadOnly Property IOTDataNotify_IsChart() As Boolean Implements AlbeTix.IOTDataNotify.IsChart
@@ -150,35 +150,43 @@ Partial Public Class CChart
     End Property
 
     Public Sub IOTDataNotify_NotifyBars(ByVal oRTData As IOTRTData, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nNumBars As Integer) Implements AlbeTix.IOTDataNotify.NotifyBars
-        Throw New NotImplementedException()
+        Call DataChanged(nPeriodicity, nCompression, True)
     End Sub
 
     Public Sub IOTDataNotify_NotifyChange(ByVal oRTData As IOTRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements AlbeTix.IOTDataNotify.NotifyChange
-        Throw New NotImplementedException()
+        Call DataChanged(nPeriodicity, nCompression, nMessage = enuDataChangedType.enuDataUpdated Or nMessage = enuDataChangedType.enuRealtimeUpdated)
     End Sub
 
     Public Sub IOTDataNotify_NotifyTick(ByVal oRTData As IOTRTData, ByVal bTrade As Boolean, ByVal bLastTick As Boolean) Implements AlbeTix.IOTDataNotify.NotifyTick
-        Throw New NotImplementedException()
+        If bLastTick Then Call DataChanged(mnPeriodicity, mnCompression, False)
     End Sub
 
     Public Function IOTGraph_DblClick(ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements AlbeTix.IOTGraph.DblClick
-        Throw New NotImplementedException()
+        Return ChartDoubleClick(fX, fY)
     End Function
 
     Public Function IOTGraph_Delete(ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements AlbeTix.IOTGraph.Delete
-        Throw New NotImplementedException()
+        Return DeleteGraphAt(fX, fY)
     End Function
 
     Public Function IOTGraph_DoSettings(ByVal oParent As Object) As Boolean Implements AlbeTix.IOTGraph.DoSettings
-        Throw New NotImplementedException()
+        ' The chart's settings are its template.
+        modMain.goChartTemplateMgr.EditTemplate(moTemplate, OTUtility2008.modAppUtils.AppPath() & OTMDB, CChartTemplateMgr.enuTemplateCategory.enuChart, OTUtility2008.modMain.goGlobals.Mode)
+        Return True
     End Function
 
     Public Function IOTGraph_GetProperties(ByVal nPropId As Short) As Object Implements AlbeTix.IOTGraph.GetProperties
-        Throw New NotImplementedException()
+        Select Case nPropId
+            Case enuGraphProp.enuGraphPropChartZone : Return mnGraphScale
+            Case enuGraphProp.enuGraphType : Return enuGraphType.enuGraphTypeChart
+            Case modPropertyIDs.mnPOSTPeriodType : Return mnPeriodicity
+            Case modPropertyIDs.mnPOSTTimeFrameCompression : Return mnCompression
+            Case Else : Return Nothing
+        End Select
     End Function
 
     Public Function IOTGraph_GetSettings() As Object Implements AlbeTix.IOTGraph.GetSettings
-        Throw New NotImplementedException()
+        Return moTemplate
     End Function
 
     Public Function IOTGraph_GetTag() As Object Implements AlbeTix.IOTGraph.GetTag
@@ -186,27 +194,28 @@ Partial Public Class CChart
     End Function
 
     Public Function IOTGraph_IsOutdated(ByVal oDP As IOTDP, ByVal dMinX As Date, ByVal dMaxX As Date, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fYy As Single) As Boolean Implements AlbeTix.IOTGraph.IsOutdated
-        Throw New NotImplementedException()
+        ' The chart holds the data it draws: it is out of date only without it.
+        Return moDP Is Nothing
     End Function
 
     Public Function IOTGraph_KeyDown(ByVal nKeyCode As Short, ByVal nShift As enuKeyMasks) As Boolean Implements AlbeTix.IOTGraph.KeyDown
-        Throw New NotImplementedException()
+        Return ChartKeyDown(nKeyCode, nShift)
     End Function
 
     Public Function IOTGraph_MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements AlbeTix.IOTGraph.MouseDown
-        Throw New NotImplementedException()
+        Return ChartMouseDown(nButton, nShift, fX, fY)
     End Function
 
     Public Function IOTGraph_MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements AlbeTix.IOTGraph.MouseMove
-        Throw New NotImplementedException()
+        Return ChartMouseMove(nButton, nShift, fX, fY)
     End Function
 
     Public Function IOTGraph_MouseScroll(ByVal bScrollUp As Boolean, ByVal nKey As Short, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single) As Boolean Implements AlbeTix.IOTGraph.MouseScroll
-        Throw New NotImplementedException()
+        Return ChartMouseScroll(bScrollUp)
     End Function
 
     Public Function IOTGraph_MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements AlbeTix.IOTGraph.MouseUp
-        Throw New NotImplementedException()
+        Return ChartMouseUp(nButton, nShift, fX, fY)
     End Function
 
     Public Property IOTGraph_DataObject() As IOTDP Implements AlbeTix.IOTGraph.DataObject
@@ -244,7 +253,7 @@ Partial Public Class CChart
 
     Public ReadOnly Property IOTGraph_IsEmpty() As Boolean Implements AlbeTix.IOTGraph.IsEmpty
         Get
-            Throw New NotImplementedException()
+            Return moDP Is Nothing OrElse moDP.NumRec = 0
         End Get
     End Property
 
@@ -262,7 +271,7 @@ Partial Public Class CChart
 
     Public ReadOnly Property IOTGraph_Type() As enuGraphType Implements AlbeTix.IOTGraph.Type
         Get
-            Throw New NotImplementedException()
+            Return enuGraphType.enuGraphTypeChart
         End Get
     End Property
 
@@ -281,15 +290,19 @@ Partial Public Class CChart
     End Sub
 
     Public Sub IOTGraph_Refresh() Implements AlbeTix.IOTGraph.Refresh
-        Throw New NotImplementedException()
+        Call RefreshChart("IOTGraph_Refresh")
     End Sub
 
     Public Sub IOTGraph_SetProperties(ByVal nPropId As Short, ByVal oValue As Object) Implements AlbeTix.IOTGraph.SetProperties
-        Throw New NotImplementedException()
+        Select Case nPropId
+            Case enuGraphProp.enuGraphPropChartZone : mnGraphScale = CInt(oValue)
+            Case modPropertyIDs.mnPOSTPeriodType : Call SetPeriodicityCompression(CType(oValue, enuPeriodicity), mnCompression)
+            Case modPropertyIDs.mnPOSTTimeFrameCompression : Call SetPeriodicityCompression(mnPeriodicity, CShort(oValue))
+        End Select
     End Sub
 
     Public Sub IOTGraph_SetSettings(ByVal oValue As Object) Implements AlbeTix.IOTGraph.SetSettings
-        Throw New NotImplementedException()
+        If TypeOf oValue Is CChartTemplate Then Template = DirectCast(oValue, CChartTemplate)
     End Sub
 
     Public Sub IOTGraph_SetTag(ByVal oValue As Object) Implements AlbeTix.IOTGraph.SetTag
@@ -301,27 +314,31 @@ Partial Public Class CChart
     End Sub
 
     Public Function IOTGraphManager_CreateSystemPlot(ByVal oDP As IOTDP, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sCaption As String, ByVal sName As String, ByVal nPlotType As enuPlotType, ByVal sProgId As String, ByVal oChild As Object) As IOTSystemPlotEx Implements AlbeTix.IOTGraphManager.CreateSystemPlot
-        Throw New NotImplementedException()
+        Dim oPlot As IOTSystemPlotEx = SetupSystemPlot(oChild, sProgId, sCaption, nPlotType, sName, enuPCDChartZone.enuChartZoneSystemPlot)
+        If Not oDP Is Nothing Then oPlot.DP = oDP
+        mcolPlots.Add(oPlot)
+        Call SetDirty("CreateSystemPlot")
+        Return oPlot
     End Function
 
     Public Function IOTGraphManager_DoubleClick(ByVal fX As Single, ByVal fY As Single) As Boolean Implements AlbeTix.IOTGraphManager.DoubleClick
-        Throw New NotImplementedException()
+        Return ChartDoubleClick(fX, fY)
     End Function
 
     Public Function IOTGraphManager_KeyDown(ByVal nKeyCode As Short, ByVal nShift As enuKeyMasks) As Boolean Implements AlbeTix.IOTGraphManager.KeyDown
-        Throw New NotImplementedException()
+        Return ChartKeyDown(nKeyCode, nShift)
     End Function
 
     Public Function IOTGraphManager_MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements AlbeTix.IOTGraphManager.MouseDown
-        Throw New NotImplementedException()
+        Return ChartMouseDown(nButton, nShift, fX, fY)
     End Function
 
     Public Function IOTGraphManager_MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements AlbeTix.IOTGraphManager.MouseMove
-        Throw New NotImplementedException()
+        Return ChartMouseMove(nButton, nShift, fX, fY)
     End Function
 
     Public Function IOTGraphManager_MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements AlbeTix.IOTGraphManager.MouseUp
-        Throw New NotImplementedException()
+        Return ChartMouseUp(nButton, nShift, fX, fY)
     End Function
 
     Public Property IOTGraphManager_GraphMode() As enuPCDGraphMode Implements AlbeTix.IOTGraphManager.GraphMode
@@ -359,11 +376,14 @@ Partial Public Class CChart
     End Sub
 
     Public Sub IOTGraphManager_DeleteSystemPlot(ByVal oSystemPlot As IOTSystemPlotEx) Implements AlbeTix.IOTGraphManager.DeleteSystemPlot
-        Throw New NotImplementedException()
+        If oSystemPlot Is Nothing Then Exit Sub
+        mcolPlots.Remove(oSystemPlot)
+        oSystemPlot.Terminate(False)
+        Call SetDirty("DeleteSystemPlot")
     End Sub
 
     Public Function IOTGraphNotify_GraphData() As Byte() Implements AlbeTix.IOTGraphNotify.GraphData
-        Throw New NotImplementedException()
+        Return GetGOsBBlob(False)
     End Function
 
     Public Property IOTGraphNotify_Tag() As Integer Implements AlbeTix.IOTGraphNotify.Tag

@@ -14,7 +14,7 @@ Imports OTProcess2008.modMain
 ''' that the menus, toolbars and libraries fill (CmdRequest) and the main window's timers empty (ProcessCommands), the
 ''' symbol/analysis queue, the profiles (open, select, copy, import, delete, recent), registration and exit.
 ''' </summary>
-Public Class COTProcessCallback
+Partial Public Class COTProcessCallback
     Implements IOTProcessCallback
 
     Private Const PRODUCT_NAME As String = "OmniTrader"
@@ -155,6 +155,10 @@ Public Class COTProcessCallback
                 Call goBrokerManager.UpdatePortfolio()
             Case enuCommandId.enuReloadAllData
                 Call ChartBookReload(True, "")
+            Case enuCommandId.enuFL_SetQuickChart
+                Call OpenChart(CStr(vtData))
+            Case enuCommandId.enuSymbolReloadData
+                Call ChartBookReload(False, CStr(vtData))
             Case Else
                 Throw New NotImplementedException()
         End Select
@@ -468,10 +472,6 @@ Public Class COTProcessCallback
         Call AddSymbolItem(oItem)
     End Sub
 
-    Public Function NeedToRunSignalOnSymbol(ByVal oSymbol As INSSymbol, ByVal nSubSet As enumRunType, ByVal dtSettings As Date) As Boolean Implements IOTProcessCallback.NeedToRunSignalOnSymbol
-        Throw New NotImplementedException()
-    End Function
-
     Public Function LoadOTData(ByVal oSymbol As INSSymbol, ByVal dMarketDate As Date, ByVal nDataType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer Implements IOTProcessCallback.LoadOTData
         Throw New NotImplementedException()
     End Function
@@ -550,10 +550,6 @@ Public Class COTProcessCallback
         If bMainProductOnly Then Return PRODUCT_NAME
         Return PRODUCT_NAME & " " & goGlobals.DISPLAY_VER
     End Function
-
-    Public Sub SetupChartControls() Implements IOTProcessCallback.SetupChartControls
-        Throw New NotImplementedException()
-    End Sub
 
     Public Sub UpdateChartDate() Implements IOTProcessCallback.UpdateChartDate
         If gmdiMain Is Nothing Then Exit Sub
@@ -675,10 +671,6 @@ Public Class COTProcessCallback
     End Sub
 
     Public Sub UpdateAllStrategyTables() Implements IOTProcessCallback.UpdateAllStrategyTables
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub PreventShadows(ByVal bReRender As Boolean) Implements IOTProcessCallback.PreventShadows
         Throw New NotImplementedException()
     End Sub
 

@@ -10,12 +10,8 @@ Imports OTToolbars2008
 ''' The program's side of OTToolbars2008.INSToolbarExecute (OTToolbars2008.modMain.goToolbarExecute): what the toolbar
 ''' buttons and the View menu run.
 ''' </summary>
-Friend Class CToolbarExecute
+Partial Friend Class CToolbarExecute
     Implements INSToolbarExecute
-
-    Public Sub AdvanceDate() Implements INSToolbarExecute.AdvanceDate
-        Throw New NotImplementedException()
-    End Sub
 
     Public Sub BrokerageEnterLong() Implements INSToolbarExecute.BrokerageEnterLong
         Throw New NotImplementedException()
@@ -56,58 +52,6 @@ Friend Class CToolbarExecute
 
     Private mbSelectingBroker As Boolean
 
-    Public Sub ChartBookNewTab(ByVal sCaption As String) Implements INSToolbarExecute.ChartBookNewTab
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub ChartbookCurrentTab(ByVal nTab As Integer) Implements INSToolbarExecute.ChartbookCurrentTab
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub ChartBookInsertTab() Implements INSToolbarExecute.ChartBookInsertTab
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub ChartBookLabelTab() Implements INSToolbarExecute.ChartBookLabelTab
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub ChartBookPrint() Implements INSToolbarExecute.ChartBookPrint
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub ChartBookRemoveTab() Implements INSToolbarExecute.ChartBookRemoveTab
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub ChartBookReset() Implements INSToolbarExecute.ChartBookReset
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub ChartDateSetTBO(ByVal nTBO As Integer, ByVal bLastBar As Boolean) Implements INSToolbarExecute.ChartDateSetTBO
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub ChartDateSetDate(ByVal dDate As Date, ByVal nCurrentTBO As Integer, ByVal nMinTBO As Integer, ByVal nMaxTBO As Integer) Implements INSToolbarExecute.ChartDateSetDate
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub ChartMonths(ByVal nMonths As Integer) Implements INSToolbarExecute.ChartMonths
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub ChartPeriodsSetPeriods(ByVal nPeriods As Integer) Implements INSToolbarExecute.ChartPeriodsSetPeriods
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub DrawCommand(ByVal nCommand As enuDrawCommand) Implements INSToolbarExecute.DrawCommand
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub FastCharting(ByVal bChartFast As Boolean) Implements INSToolbarExecute.FastCharting
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub FOLIOfnDisplay() Implements INSToolbarExecute.FOLIOfnDisplay
         Throw New NotImplementedException()
     End Sub
@@ -125,10 +69,6 @@ Friend Class CToolbarExecute
         goGlobals.MainPeriodicity = nPeriodicity
         goGlobals.MainCompression = nCompression
         goOTProcessCallback.ChartBookReload(True, String.Empty)
-    End Sub
-
-    Public Sub QuickChartChartSymbol(ByVal sSymbol As String) Implements INSToolbarExecute.QuickChartChartSymbol
-        Throw New NotImplementedException()
     End Sub
 
     Public Sub RemoteChangeMode(ByVal nMode As enuMode) Implements INSToolbarExecute.RemoteChangeMode
@@ -290,8 +230,9 @@ Friend Class CToolbarsInfo
         End Set
     End Property
 
+    ''' <summary>The current chart-book page's charts are shown or hidden.</summary>
     Public Sub ShowChartBookCharts(ByVal bVisible As Boolean) Implements INSToolbarsInfo.ShowChartBookCharts
-        Throw New NotImplementedException()
+        If bVisible Then goChartBook.Page(goChartBook.CurrentTab).Show() Else goChartBook.Page(goChartBook.CurrentTab).Hide()
     End Sub
 
     Public ReadOnly Property Mode() As enuMode Implements INSToolbarsInfo.Mode

@@ -634,6 +634,7 @@ Partial Public Class ctlChart
     Private Sub moChart_RightClick(ByVal nMenu As AlbeTix.INSChartMenuEvents.enuChartRightClick, ByVal fX As Single, ByVal fY As Single) Handles moChart.RightClick
         Dim sNativeInfo As String = String.Empty
         Try
+            Call ShowChartMenu(fX, fY)
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
@@ -743,6 +744,7 @@ Partial Public Class ctlChart
     Public Sub moChartMenu_Click(ByVal sParentId As String, ByVal sItemId As String) Handles moChartMenu.Click
         Dim sNativeInfo As String = String.Empty
         Try
+            Call ChartMenuClick(sParentId, sItemId)
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
@@ -1807,6 +1809,7 @@ Partial Public Class ctlChart
     Public Sub PrintChart(ByVal bDisplayUI As Boolean)
         Dim sNativeInfo As String = String.Empty
         Try
+            Call PrintChartPage(bDisplayUI)
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try

@@ -155,9 +155,10 @@ Public Class ctlSID
         malVoteTBO = Nothing
     End Sub
 
-    ''' <summary>Drops the rows of plots that were deleted from the chart (right-click > delete).</summary>
+    ''' <summary>The chart deleted the plots of the rows clicked (right-click > delete): no row stays chosen.</summary>
     Public Sub RemoveDeletedRCGraph()
-        Throw New NotImplementedException()
+        moTree.SelectedNode = Nothing
+        Me.Invalidate()
     End Sub
 
     Public Sub ElapseAllNodes()
@@ -175,18 +176,57 @@ Public Class ctlSID
 
     ''' <summary>Draws the signal marks of every row under the chart's bars.</summary>
     Public Sub RefreshSID()
-        Throw New NotImplementedException()
+        Me.Invalidate(True)
     End Sub
 
-    ''' <summary>Hands the rows to the chart, which plots them as a graph.</summary>
+    ''' <summary>The vote row heads the rows once the chart's data is set (a click on it is a vote click).</summary>
     Public Sub AddSIDToGraph()
-        Throw New NotImplementedException()
+        If moDP Is Nothing OrElse moTree.Nodes.ContainsKey(VOTE_KEY) Then Exit Sub
+        moTree.Nodes.Insert(0, VOTE_KEY, TL("Vote"))
     End Sub
 
-    ''' <summary>Draws the chart's crosshair line through the tree at x = lX.</summary>
+    ''' <summary>Draws the chart's crosshair line through the rows at x = lX.</summary>
     Public Sub UpdateCrossHairs(ByVal bVisible As Boolean, ByVal lX As Integer)
-        Throw New NotImplementedException()
+        If bVisible = mbCrossHairs AndAlso lX = mnCrossHairsX Then Exit Sub
+        mbCrossHairs = bVisible
+        mnCrossHairsX = lX
+        Me.Invalidate()
     End Sub
+
+    ''' <summary>
+    ''' Each row's signals beside it, one column a bar of the chart (the last column is RightTBO): green up for long,
+    ''' red down for short; then the crosshair.
+    ''' </summary>
+    Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
+        Dim fLeft As Single = moTree.Right + mfLeftMargin
+        Dim fBar As Single = (Me.Width - fLeft - mfRightMargin) / System.Math.Max(mnNumDays + 1, 1)
+        MyBase.OnPaint(e)
+        For Each oNode As System.Windows.Forms.TreeNode In moTree.Nodes
+            If oNode.Name = VOTE_KEY Then
+                DrawMarks(e.Graphics, oNode.Bounds, mnNumVotes, malVoteSig, malVoteTBO, fLeft, fBar)
+            ElseIf TypeOf oNode.Tag Is TypeRow Then
+                With DirectCast(oNode.Tag, TypeRow)
+                    DrawMarks(e.Graphics, oNode.Bounds, .nNumSignals, .alSig, .alTBO, fLeft, fBar)
+                End With
+            End If
+        Next oNode
+        If mbCrossHairs Then e.Graphics.DrawLine(System.Drawing.Pens.Gray, mnCrossHairsX, 0, mnCrossHairsX, Me.Height)
+    End Sub
+
+    Private Sub DrawMarks(ByVal oGraphics As System.Drawing.Graphics, ByVal oRow As System.Drawing.Rectangle, ByVal nNumSignals As Integer, ByVal alSig() As Integer, ByVal alTBO() As Integer, ByVal fLeft As Single, ByVal fBar As Single)
+        Dim fX As Single
+        If alSig Is Nothing OrElse alTBO Is Nothing OrElse oRow.Height = 0 Then Exit Sub
+        For nIndex As Integer = 0 To System.Math.Min(nNumSignals, System.Math.Min(alSig.Length, alTBO.Length)) - 1
+            If alSig(nIndex) = 0 Then Continue For
+            fX = fLeft + (alTBO(nIndex) - (mnRightTBO - mnNumDays)) * fBar
+            If fX < fLeft OrElse fX > Me.Width Then Continue For
+            oGraphics.FillRectangle(If(alSig(nIndex) > 0, System.Drawing.Brushes.Green, System.Drawing.Brushes.Red), fX, oRow.Top + 2, System.Math.Max(fBar - 1, 1), oRow.Height - 4)
+        Next nIndex
+    End Sub
+
+    Private Const VOTE_KEY As String = "Vote"
+    Private mbCrossHairs As Boolean
+    Private mnCrossHairsX As Integer
 
     Public Sub SetSIDSize(ByVal nLeft As Integer, ByVal nTop As Integer, ByVal nWidth As Integer, ByVal nHeight As Integer)
         Me.SetBounds(nLeft, nTop, nWidth, nHeight)

@@ -158,8 +158,42 @@ Module modMain
     End Property
 
 #End Region
+    ''' <summary>
+    ''' A drawing tool on the chart: the pointer and delete tools set the chart's graph mode; a line tool gives the chart
+    ''' a new graph of its kind, which the next press and release of the mouse draw. Tools without a graph class here do
+    ''' nothing.
+    ''' </summary>
     Public Sub DrawCommand(ByVal oChartCtl As ctlChart, ByVal oChart As CChart, ByVal nCommand As AlbeTix.enuDrawCommand)
-
+        Dim oGraph As OTGraphs2008.CDrawTrendline = Nothing
+        Dim nMode As AlbeTix.enuPCDGraphMode = AlbeTix.enuPCDGraphMode.enuPointerMode
+        Dim nType As AlbeTix.enuGraphType = AlbeTix.enuGraphType.enuTrendline
+        If oChart Is Nothing Then Exit Sub
+        Select Case nCommand
+            Case AlbeTix.enuDrawCommand.enuDrawDelete
+                nMode = AlbeTix.enuPCDGraphMode.enuTrendlineDelete
+            Case AlbeTix.enuDrawCommand.enuDrawSegment
+                oGraph = New OTGraphs2008.CDrawTrendline : nMode = AlbeTix.enuPCDGraphMode.enuSegmentMode
+            Case AlbeTix.enuDrawCommand.enuDrawLine
+                oGraph = New OTGraphs2008.CDrawTrendline : nMode = AlbeTix.enuPCDGraphMode.enuLineMode : nType = AlbeTix.enuGraphType.enuExtendedLine
+            Case AlbeTix.enuDrawCommand.enuDrawRay
+                oGraph = New OTGraphs2008.CDrawTrendline : nMode = AlbeTix.enuPCDGraphMode.enuRayMode : nType = AlbeTix.enuGraphType.enuRay
+            Case AlbeTix.enuDrawCommand.enuDrawSupport
+                oGraph = New OTGraphs2008.CDrawTrendline : nMode = AlbeTix.enuPCDGraphMode.enuGraphModeSupport : nType = AlbeTix.enuGraphType.enuHorizontalLine
+            Case AlbeTix.enuDrawCommand.enuDrawEights
+                oGraph = New OTGraphs2008.CDrawEights : nMode = AlbeTix.enuPCDGraphMode.enuGraphModeEights
+            Case AlbeTix.enuDrawCommand.enuDrawRewardRisk
+                oGraph = New OTGraphs2008.CDrawRewardRisk : nMode = AlbeTix.enuPCDGraphMode.enuGraphModeRewardRisk
+            Case AlbeTix.enuDrawCommand.enuDrawAlert
+                oGraph = New OTGraphs2008.CDrawAlert : nMode = AlbeTix.enuPCDGraphMode.enuGraphModeAlert
+            Case AlbeTix.enuDrawCommand.enuDrawFulcrum
+                oGraph = New OTGraphs2008.CDrawFulcrum : nMode = AlbeTix.enuPCDGraphMode.enuGraphModeFulcrum
+            Case AlbeTix.enuDrawCommand.enuDrawLongSignal, AlbeTix.enuDrawCommand.enuDrawShortSignal, AlbeTix.enuDrawCommand.enuDrawReinforcingLongSignal, AlbeTix.enuDrawCommand.enuDrawReinforcingShortSignal
+                oGraph = New OTGraphs2008.CDrawSignal : nMode = AlbeTix.enuPCDGraphMode.enuGraphModeLongSignal
+        End Select
+        If oGraph IsNot Nothing AndAlso oGraph.GetType() Is GetType(OTGraphs2008.CDrawTrendline) Then oGraph.SetProperties(AlbeTix.enuGraphProp.enuGraphType, nType)
+        OTUtility2008.modMain.goGlobals.GraphMode = nMode
+        DirectCast(oChart, AlbeTix.IOTGraphManager).GraphMode = nMode
+        If oGraph IsNot Nothing Then oChart.AddNewGraph(oGraph)
     End Sub
 
     ''' <summary>
