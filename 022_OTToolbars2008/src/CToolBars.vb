@@ -18,6 +18,8 @@ Public Class CToolBars
     Private mcolForms As List(Of frmTBBase)
     Private mfrmStrategy As frmTBStrategy
     Private mfrmBrokerage As frmTBBrokerage
+    Private mfrmChartBook As frmTBChartBook
+    Private mfrmPeriodicity As frmTBPeriodicity
     Private mnMode As enuMode = enuMode.STARTUP_MODE
     Private mbModeChanged As Boolean = True
 
@@ -57,6 +59,8 @@ Public Class CToolBars
                 goPersist.Load(oForm.TBName, oForm.moToolBar)
                 If TypeOf oForm Is frmTBStrategy Then mfrmStrategy = CType(oForm, frmTBStrategy)
                 If TypeOf oForm Is frmTBBrokerage Then mfrmBrokerage = CType(oForm, frmTBBrokerage)
+                If TypeOf oForm Is frmTBChartBook Then mfrmChartBook = CType(oForm, frmTBChartBook)
+                If TypeOf oForm Is frmTBPeriodicity Then mfrmPeriodicity = CType(oForm, frmTBPeriodicity)
             Next
             goPersist.Load(FL_TOOLBAR_NAME, goFLToolBar)
 
@@ -331,6 +335,7 @@ Public Class CToolBars
     Public Sub ChartBookSetTab(ByVal nTab As Integer, ByVal sCaption As String) Implements INSToolbarUpdate.ChartBookSetTab
         If nTab >= masChartBookTabs.Length Then ReDim Preserve masChartBookTabs(nTab)
         masChartBookTabs(nTab) = sCaption
+        If mfrmChartBook IsNot Nothing Then mfrmChartBook.SetTabs(masChartBookTabs, nTab)
     End Sub
 
     Public Sub ChartBookSetNumTabs(ByVal nNumTabs As Integer) Implements INSToolbarUpdate.ChartBookSetNumTabs
@@ -390,6 +395,7 @@ Public Class CToolBars
     Public Sub PeriodicitySetPeriodicityCompression(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements INSToolbarUpdate.PeriodicitySetPeriodicityCompression
         mnPeriodicity = nPeriodicity
         mnCompression = nCompression
+        If mfrmPeriodicity IsNot Nothing Then mfrmPeriodicity.SetPeriodicity(nPeriodicity)
     End Sub
 
     Public Sub RemoteDisplay(ByVal nButtonSize As Integer) Implements INSToolbarUpdate.RemoteDisplay

@@ -19,6 +19,11 @@ Public Module modToolBars
         colForms.Add(New frmTBFulcrum)
         colForms.Add(New frmTBFOLIOfn)
         colForms.Add(New frmTBTutorials)
+        colForms.Add(New frmTBChartBook)
+        colForms.Add(New frmTBChartMonths)
+        colForms.Add(New frmTBPeriodicity)
+        colForms.Add(New frmTBQuickChart)
+        colForms.Add(New frmTBDrawing)
         Return colForms
     End Function
 

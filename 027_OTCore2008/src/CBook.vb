@@ -131,6 +131,8 @@ Public Class CBook
         For nTab As Integer = 0 To mcolPages.Count - 1
             goToolBars.TB.ChartBookSetTab(nTab, mcolPages(nTab).TabCaption)
         Next nTab
+        ' The tab set last is the one the toolbar shows chosen.
+        goToolBars.TB.ChartBookSetTab(mnCurrentTab, mcolPages(mnCurrentTab).TabCaption)
     End Sub
 
 End Class
