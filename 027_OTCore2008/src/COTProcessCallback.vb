@@ -150,6 +150,10 @@ Partial Public Class COTProcessCallback
                 Call goBrokerManager.UpdatePortfolio()
             Case enuCommandId.enuReloadAllData
                 Call ChartBookReload(True, "")
+            Case enuCommandId.enuFL_SetQuickChart
+                Call OpenChart(CStr(vtData))
+            Case enuCommandId.enuSymbolReloadData
+                Call ChartBookReload(False, CStr(vtData))
             Case Else
                 Throw New NotImplementedException()
         End Select
@@ -469,10 +473,6 @@ Partial Public Class COTProcessCallback
         Call AddSymbolItem(oItem)
     End Sub
 
-    Public Function NeedToRunSignalOnSymbol(ByVal oSymbol As INSSymbol, ByVal nSubSet As enumRunType, ByVal dtSettings As Date) As Boolean Implements IOTProcessCallback.NeedToRunSignalOnSymbol
-        Throw New NotImplementedException()
-    End Function
-
     Public Sub frmFocusListDataChanged() Implements IOTProcessCallback.frmFocusListDataChanged
         Throw New NotImplementedException()
     End Sub
@@ -547,10 +547,6 @@ Partial Public Class COTProcessCallback
         If bMainProductOnly Then Return PRODUCT_NAME
         Return PRODUCT_NAME & " " & goGlobals.DISPLAY_VER
     End Function
-
-    Public Sub SetupChartControls() Implements IOTProcessCallback.SetupChartControls
-        Throw New NotImplementedException()
-    End Sub
 
     Public Sub UpdateChartDate() Implements IOTProcessCallback.UpdateChartDate
         If gmdiMain Is Nothing Then Exit Sub
@@ -675,9 +671,6 @@ Partial Public Class COTProcessCallback
         Throw New NotImplementedException()
     End Sub
 
-    Public Sub PreventShadows(ByVal bReRender As Boolean) Implements IOTProcessCallback.PreventShadows
-        Throw New NotImplementedException()
-    End Sub
 
     Public Sub GetLoginInfo(ByRef sService As String, ByRef sUserName As String, ByRef sPassword As String, ByRef sProgID As String, ByRef sDatafeedName As String, ByRef sHostName As String, ByRef nTimeout As Short) Implements IOTProcessCallback.GetLoginInfo
         ' The last login is kept in the application INI (section Login); the password is not kept.
