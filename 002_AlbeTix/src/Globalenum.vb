@@ -111,14 +111,14 @@ Public Enum enumVBAScriptType
     [Boolean] = 15
     BooleanTS = 16
     CIS_Script = 17
-    Command = 18
-    Condition = 19
+    Command = 26
+    Condition = 25
     Dialogue = 20
     Display = 21
     Flag = 22
     FlagTS = 23
     Formula = 24
-    Graph = 25
+    Graph = enuSystem
     Indicator = enuIndicator
     Indicator_Script = enuIndicator
     List = 27
@@ -129,7 +129,7 @@ Public Enum enumVBAScriptType
     Pricer = 31
     Signal = 32
     StopLongLoss = 33
-    StopRule = 34
+    StopRule = enuStop
     StopShortLoss = 35
     Strategy = 36
     TargetFormula = 37

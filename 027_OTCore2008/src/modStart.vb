@@ -16,7 +16,7 @@ Imports OTUtility2008.modAppUtils
 Module modStart
 
     ''' <summary>Folders under the program's folder that the program reads and writes (made on first start).</summary>
-    Private ReadOnly masFOLDERS() As String = {PROFILE_DIR, STRATEGY_DIR, "\Database", CHARTTEMPLATE_DIR, TRADEPLANS_DIR, VBA_DIR, RESULTS_DIR, "\Lists\US", "\Logs"}
+    Private ReadOnly masFOLDERS() As String = {PROFILE_DIR, STRATEGY_DIR, "\Database", CHARTTEMPLATE_DIR, TRADEPLANS_DIR, VBA_DIR, VBA_DIR & "\Indicators", VBA_DIR & "\Systems", VBA_DIR & "\Stops", RESULTS_DIR, "\Lists\US", "\Logs"}
 
     Public Sub Main()
         Dim sStack As String = String.Empty

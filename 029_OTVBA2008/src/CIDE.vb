@@ -1671,6 +1671,12 @@ Public Class CIDE
                     Return VBA_COLORCHARTS & CStr(IIf(sProject = "", "", "\" & sProject))
                 Case enumVBAScriptType.enuTradePlan
                     Return VBA_TRADEPLANS & CStr(IIf(sProject = "", "", "\" & sProject))
+                Case enumVBAScriptType.Formula
+                    Return "\Formulas"
+                Case enumVBAScriptType.Condition
+                    Return "\Conditions"
+                Case enumVBAScriptType.Command
+                    Return "\Commands"
                 Case Else
                     Return "\"
             End Select

@@ -58,14 +58,19 @@ Public Class ctlFormulaBuildingBlocks
         menuUserType = enuUserType
         mcolBlocks.Clear()
         If String.IsNullOrEmpty(sCategory) AndAlso msIniPath.Length > 0 AndAlso IO.File.Exists(msIniPath) Then
-            sCategory = CIni.LoadStringFromIni(msIniPath, INI_SECTION, "Category", ALL_CATEGORY)
+            Dim oIni As New CIni(msIniPath, "INI")
+            sCategory = oIni.LoadData(INI_SECTION, "Category", ALL_CATEGORY)
+            oIni.Dispose()
         End If
         SetCategory(If(String.IsNullOrEmpty(sCategory), ALL_CATEGORY, sCategory))
     End Sub
 
     Public Sub SaveSettings(ByVal sIniPath As String)
         If String.IsNullOrEmpty(sIniPath) Then Return
-        CIni.SaveStringToIni(sIniPath, INI_SECTION, "Category", msCategory)
+        ' The settings database's INI table, as the IDE keeps its own settings (never INI text over the database).
+        Dim oIni As New CIni(sIniPath, "INI")
+        oIni.SaveData(INI_SECTION, "Category", msCategory)
+        oIni.Dispose()
     End Sub
 
     ''' <summary>Adds blocks: key = block name, value = its code (a String) or a CBuildingBlock.</summary>

@@ -86,7 +86,7 @@ Partial Public Class frmIDE
     Private moFilePathTable As SortedList
     Private msSelectedNode As String
     Private mbDirty As Boolean
-    Private msFileName As String
+    Private msFileName As String = ""
     Private msCode As String
 
     ''' <summary>
