@@ -261,6 +261,11 @@ Public Module modOTError
         LogErrorInternal(ErrorData(Assembly.GetCallingAssembly.FullName), oException, nError, sErrorDescription, oException.StackTrace, bTopRoutine, bSilent)
     End Sub
 
+    '' Write an error to the log file (with its stack, not a top routine).
+    '
+    Public Sub LogError(ByVal oException As Exception, ByVal nError As Integer, ByVal sErrorDescription As String, ByVal sStack As String)
+        LogErrorInternal(ErrorData(Assembly.GetCallingAssembly.FullName), oException, nError, sErrorDescription, sStack, False, mbSilentReport)
+    End Sub
     '' Write an error to the log file.
     '
     Public Sub LogError(ByVal oException As Exception, ByVal nError As Integer, ByVal sErrorDescription As String, ByVal sStack As String, ByVal bTopRoutine As Boolean)

@@ -64,7 +64,8 @@ Partial Public Class CBrokerManager
     End Function
 
     Private Function INSBrokerage_Connected(ByVal sBroker As String) As Boolean Implements INSBrokerage.Connected
-        Throw New NotImplementedException()
+        Dim oClient As IBrokerClient = BrokerageClient(sBroker)
+        Return Not oClient Is Nothing AndAlso oClient.Connected
     End Function
 
     ''' <summary>The connection name of the default broker ("" while none is connected).</summary>
@@ -77,7 +78,9 @@ Partial Public Class CBrokerManager
     End Property
 
     Private Function INSBrokerage_DefaultRoute(ByVal sBroker As String) As String Implements INSBrokerage.DefaultRoute
-        Throw New NotImplementedException()
+        Dim oClient As IBrokerClient = BrokerageClient(sBroker)
+        If oClient Is Nothing OrElse oClient.DefaultRoute Is Nothing Then Return ""
+        Return oClient.DefaultRoute.Name
     End Function
 
     Private Sub INSBrokerage_ShowPositions(ByVal sBroker As String) Implements INSBrokerage.ShowPositions
@@ -185,23 +188,33 @@ Partial Public Class CBrokerManager
     End Function
 
     Private Function INSBrokerage_NumOpenOrders(ByVal sBroker As String, ByVal sAccountName As String) As Integer Implements INSBrokerage.NumOpenOrders
-        Throw New NotImplementedException()
+        Dim oClient As IBrokerClient = BrokerageClient(sBroker)
+        If oClient Is Nothing Then Return 0
+        Return oClient.OpenOrderCollection.NumOrdersByAccount(sAccountName)
     End Function
 
     Private Function INSBrokerage_NumOpenPositions(ByVal sBroker As String, ByVal sAccountName As String) As Integer Implements INSBrokerage.NumOpenPositions
-        Throw New NotImplementedException()
+        Dim oClient As IBrokerClient = BrokerageClient(sBroker)
+        If oClient Is Nothing Then Return 0
+        Return oClient.OpenPositionCollection.NumPositionsByAccount(sAccountName)
     End Function
 
     Private Function INSBrokerage_NumPositionsLong(ByVal sBroker As String, ByVal sAccountName As String) As Integer Implements INSBrokerage.NumPositionsLong
-        Throw New NotImplementedException()
+        Dim oClient As IBrokerClient = BrokerageClient(sBroker)
+        If oClient Is Nothing Then Return 0
+        Return oClient.OpenPositionCollection.NumLong(sAccountName)
     End Function
 
     Private Function INSBrokerage_NumPositionsActive(ByVal sBroker As String, ByVal sAccountName As String) As Integer Implements INSBrokerage.NumPositionsActive
-        Throw New NotImplementedException()
+        Dim oClient As IBrokerClient = BrokerageClient(sBroker)
+        If oClient Is Nothing Then Return 0
+        Return oClient.OpenPositionCollection.NumActive(sAccountName)
     End Function
 
     Private Function INSBrokerage_NumPositionsPending(ByVal sBroker As String, ByVal sAccountName As String) As Integer Implements INSBrokerage.NumPositionsPending
-        Throw New NotImplementedException()
+        Dim oClient As IBrokerClient = BrokerageClient(sBroker)
+        If oClient Is Nothing Then Return 0
+        Return oClient.OpenPositionCollection.NumPending(sAccountName)
     End Function
 
 #End Region
@@ -257,7 +270,18 @@ Partial Public Class CBrokerManager
     End Function
 
     Private Function INSBrokerage_CloseAllTradePlans(ByRef sError As String) As Boolean Implements INSBrokerage.CloseAllTradePlans
-        Throw New NotImplementedException()
+        Dim sNativeFilter As String = String.Empty
+        Try
+            Dim oPlanMgr As ITradePlanManager = CurrentTradePlanManager(True)
+            If oPlanMgr Is Nothing Then
+                sError = TL("No broker is connected.")
+                Return False
+            End If
+            Return oPlanMgr.CloseAllTradePlans(sError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeFilter)
+            LogBrokerageError(ex, sNativeFilter)
+            sError = ex.Message
+        End Try
     End Function
 
     Private Function INSBrokerage_ActiveTradeplan(ByVal sBroker As String, ByVal sAccountName As String, _
@@ -276,7 +300,9 @@ Partial Public Class CBrokerManager
     End Function
 
     Private Function INSBrokerage_NumActiveTradeplans(ByVal sBroker As String, ByVal sAccountName As String) As Integer Implements INSBrokerage.NumActiveTradeplans
-        Throw New NotImplementedException()
+        Dim oClient As IBrokerClient = BrokerageClient(sBroker)
+        If oClient Is Nothing Then Return 0
+        Return oClient.TradePlanManager.NumActiveTradeplans(sAccountName)
     End Function
 
     ''' <summary>The state of the symbol's trade plan on its bars of the given periodicity and compression.</summary>

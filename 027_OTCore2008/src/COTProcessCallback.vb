@@ -14,7 +14,7 @@ Imports OTProcess2008.modMain
 ''' that the menus, toolbars and libraries fill (CmdRequest) and the main window's timers empty (ProcessCommands), the
 ''' symbol/analysis queue, the profiles (open, select, copy, import, delete, recent), registration and exit.
 ''' </summary>
-Public Class COTProcessCallback
+Partial Public Class COTProcessCallback
     Implements IOTProcessCallback
 
     Private Const PRODUCT_NAME As String = "OmniTrader"
@@ -169,10 +169,6 @@ Public Class COTProcessCallback
     End Sub
 
     Private Sub EditDataSettings()
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub EditBrokerageSettings()
         Throw New NotImplementedException()
     End Sub
 
@@ -517,10 +513,6 @@ Public Class COTProcessCallback
     End Sub
 
     Public Sub ViewDataPeriod() Implements IOTProcessCallback.ViewDataPeriod
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub EditTradeplans() Implements IOTProcessCallback.EditTradeplans
         Throw New NotImplementedException()
     End Sub
 

@@ -10,34 +10,10 @@ Imports OTToolbars2008
 ''' The program's side of OTToolbars2008.INSToolbarExecute (OTToolbars2008.modMain.goToolbarExecute): what the toolbar
 ''' buttons and the View menu run.
 ''' </summary>
-Friend Class CToolbarExecute
+Partial Friend Class CToolbarExecute
     Implements INSToolbarExecute
 
     Public Sub AdvanceDate() Implements INSToolbarExecute.AdvanceDate
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub BrokerageEnterLong() Implements INSToolbarExecute.BrokerageEnterLong
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub BrokerageEnterShort() Implements INSToolbarExecute.BrokerageEnterShort
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub BrokerageClosePosition() Implements INSToolbarExecute.BrokerageClosePosition
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub BrokerageViewNotifications() Implements INSToolbarExecute.BrokerageViewNotifications
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub BrokerageViewPortfolio() Implements INSToolbarExecute.BrokerageViewPortfolio
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub BrokerageViewAlerts() Implements INSToolbarExecute.BrokerageViewAlerts
         Throw New NotImplementedException()
     End Sub
 
@@ -108,10 +84,6 @@ Friend Class CToolbarExecute
         Throw New NotImplementedException()
     End Sub
 
-    Public Sub FOLIOfnDisplay() Implements INSToolbarExecute.FOLIOfnDisplay
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub PatternsEdit() Implements INSToolbarExecute.PatternsEdit
         Throw New NotImplementedException()
     End Sub
@@ -163,10 +135,6 @@ Friend Class CToolbarExecute
 
     Public Sub ViewToDo() Implements INSToolbarExecute.ViewToDo
         goOTProcessCallback.CmdRequest(enuCommandId.enuViewTODOList, False, enuProcessRequire.AllowOnlyOnce)
-    End Sub
-
-    Public Sub ViewFulcrumList() Implements INSToolbarExecute.ViewFulcrumList
-        Throw New NotImplementedException()
     End Sub
 
     Public Sub WindowsTile(ByVal nTile As Integer) Implements INSToolbarExecute.WindowsTile
