@@ -114,6 +114,7 @@ Module modStart
             ' The brokerage engine reports its alerts, fulcrums, orders, positions and broker events to the signal-watch control's subscribers.
             Dim oSignalWatch As New PelriTia.CCTRLSignalWatch
             goBrokerManager.Initialize(oSignalWatch, New OTProcess2008.CDPMgr, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, goSecurity.CustomerNumber)
+            OTUtility2008.modMain.goAlertManager = goBrokerManager.AlertManager
             goChartTemplateMgr = New CChartTemplateMgr
             OTUtility2008.modMain.goChartTemplateMgr = goChartTemplateMgr
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
