@@ -171,10 +171,6 @@ Partial Public Class COTProcessCallback
         Throw New NotImplementedException()
     End Sub
 
-    Private Sub EditBrokerageSettings()
-        Throw New NotImplementedException()
-    End Sub
-
     Private Sub PrintReports()
         Throw New NotImplementedException()
     End Sub
@@ -514,10 +510,6 @@ Partial Public Class COTProcessCallback
     End Sub
 
     Public Sub ViewDataPeriod() Implements IOTProcessCallback.ViewDataPeriod
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub EditTradeplans() Implements IOTProcessCallback.EditTradeplans
         Throw New NotImplementedException()
     End Sub
 
