@@ -150,6 +150,10 @@ Partial Public Class COTProcessCallback
                 Call goBrokerManager.UpdatePortfolio()
             Case enuCommandId.enuReloadAllData
                 Call ChartBookReload(True, "")
+            Case enuCommandId.enuFL_SetQuickChart
+                Call OpenChart(CStr(vtData))
+            Case enuCommandId.enuSymbolReloadData
+                Call ChartBookReload(False, CStr(vtData))
             Case Else
                 Throw New NotImplementedException()
         End Select
@@ -160,10 +164,6 @@ Partial Public Class COTProcessCallback
     End Sub
 
     Private Sub EditStrategy(ByVal bStrategy As Boolean)
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub EditBrokerageSettings()
         Throw New NotImplementedException()
     End Sub
 
@@ -465,10 +465,6 @@ Partial Public Class COTProcessCallback
         Call AddSymbolItem(oItem)
     End Sub
 
-    Public Function NeedToRunSignalOnSymbol(ByVal oSymbol As INSSymbol, ByVal nSubSet As enumRunType, ByVal dtSettings As Date) As Boolean Implements IOTProcessCallback.NeedToRunSignalOnSymbol
-        Throw New NotImplementedException()
-    End Function
-
     Public Sub frmFocusListDataChanged() Implements IOTProcessCallback.frmFocusListDataChanged
         Throw New NotImplementedException()
     End Sub
@@ -509,10 +505,6 @@ Partial Public Class COTProcessCallback
         goChartTemplateMgr.EditTemplate(goChartTemplateMgr.DefaultTemplateObj, AppPath() & OTMDB, CChartTemplateMgr.enuTemplateCategory.enuDefault, goGlobals.Mode)
     End Sub
 
-    Public Sub EditTradeplans() Implements IOTProcessCallback.EditTradeplans
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub ImportPriorSettings(ByVal bOnStartup As Boolean) Implements IOTProcessCallback.ImportPriorSettings
         Throw New NotImplementedException()
     End Sub
@@ -539,10 +531,6 @@ Partial Public Class COTProcessCallback
         If bMainProductOnly Then Return PRODUCT_NAME
         Return PRODUCT_NAME & " " & goGlobals.DISPLAY_VER
     End Function
-
-    Public Sub SetupChartControls() Implements IOTProcessCallback.SetupChartControls
-        Throw New NotImplementedException()
-    End Sub
 
     Public Sub UpdateChartDate() Implements IOTProcessCallback.UpdateChartDate
         If gmdiMain Is Nothing Then Exit Sub
@@ -667,9 +655,6 @@ Partial Public Class COTProcessCallback
         Throw New NotImplementedException()
     End Sub
 
-    Public Sub PreventShadows(ByVal bReRender As Boolean) Implements IOTProcessCallback.PreventShadows
-        Throw New NotImplementedException()
-    End Sub
 
     Public Sub GetLoginInfo(ByRef sService As String, ByRef sUserName As String, ByRef sPassword As String, ByRef sProgID As String, ByRef sDatafeedName As String, ByRef sHostName As String, ByRef nTimeout As Short) Implements IOTProcessCallback.GetLoginInfo
         ' The last login is kept in the application INI (section Login); the password is not kept.
