@@ -118,4 +118,25 @@ Partial Public Class COTProcessCallback
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Starts the real-time data feed of the last login (the provider its ProgID names, e.g. stubs/RTProvider's tick
+    ''' replay) when the licence covers real time; a start for RT profiles only when an RT profile is open. The data
+    ''' server logs in and asks to try again while the login fails and the user wants to retry.
+    ''' </summary>
+    Public Sub StartupRealtime(ByVal nStartupType As enuRTStartup) Implements IOTProcessCallback.StartupRealtime
+        Dim sService As String = "", sUserName As String = "", sPassword As String = "", sProgID As String = ""
+        Dim sDatafeedName As String = "", sHostName As String = "", nTimeout As Short = 30
+
+        If goDataServer Is Nothing Then Exit Sub
+        If goSecurity Is Nothing OrElse Not goSecurity.AuthorizedRT() Then
+            If nStartupType = enuRTStartup.StartupRTFromMenu Then MsgBox(TL("This copy is not licensed for real-time data."), MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
+        If nStartupType = enuRTStartup.enuRTProfile AndAlso (goProfile Is Nothing OrElse Not goProfile.IsRTProfile) Then Exit Sub
+        Call GetLoginInfo(sService, sUserName, sPassword, sProgID, sDatafeedName, sHostName, nTimeout)
+        Do While goDataServer.InitializeRealtime(sService, sDatafeedName, sProgID, sHostName, sUserName, sPassword, nTimeout)
+        Loop
+        If goDataServer.RTInitialized Then goDataServer.StartRTProcessing(True)
+    End Sub
+
 End Class

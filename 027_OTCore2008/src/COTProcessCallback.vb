@@ -497,10 +497,6 @@ Partial Public Class COTProcessCallback
         Throw New NotImplementedException()
     End Sub
 
-    Public Sub StartupRealtime(ByVal nStartupType As enuRTStartup) Implements IOTProcessCallback.StartupRealtime
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub ManageTemplates() Implements IOTProcessCallback.ManageTemplates
         goChartTemplateMgr.EditTemplate(goChartTemplateMgr.DefaultTemplateObj, AppPath() & OTMDB, CChartTemplateMgr.enuTemplateCategory.enuDefault, goGlobals.Mode)
     End Sub

@@ -170,4 +170,23 @@ Public Class PriceDataTests
             IO.File.Delete(sIni)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub RealTimeOfAnRTProfileStaysBehindItsLicence()
+        Dim sTicks As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
+        IO.File.WriteAllLines(sTicks, {"2026-12-01 09:30:00,MSFT,100.5,200"})
+        OpenNewProfile("RT")
+        Try
+            ' The last login names the tick-replay provider (stubs/RTProvider) on this machine.
+            modMain.goGlobals.goIni.SaveData("Login", "Service", "Replay")
+            modMain.goGlobals.goIni.SaveData("Login", "DatafeedName", "Replay")
+            modMain.goGlobals.goIni.SaveData("Login", "ProgID", "OTRTReplay.Provider")
+            modMain.goGlobals.goIni.SaveData("Login", "HostName", sTicks)
+            moCallback.StartupRealtime(enuRTStartup.enuRTProfile)
+            Assert.False(OTProcess2008.modMain.goDataServer.RTInitialized)
+        Finally
+            CloseProfile()
+            IO.File.Delete(sTicks)
+        End Try
+    End Sub
 End Class
