@@ -379,11 +379,11 @@ Public Class CGDIPlus
             Paint(oGraphics, oBuffer)
         End Sub
 
-        ''' <summary>An OLE colour (red in the low byte) with its alpha byte; an alpha of 0 or 1 (a flag bit) is opaque.</summary>
+        ''' <summary>A colour as the chart keeps it (ARGB, see CChart.UpdateChartSettings); an alpha of 0 or 1 (a flag bit) is opaque.</summary>
         Private Shared Function ToColor(ByVal nColor As Integer) As System.Drawing.Color
             Dim nAlpha As Integer = (nColor >> 24) And &HFF
             If nAlpha <= 1 Then nAlpha = 255
-            Return System.Drawing.Color.FromArgb(nAlpha, nColor And &HFF, (nColor >> 8) And &HFF, (nColor >> 16) And &HFF)
+            Return System.Drawing.Color.FromArgb(nAlpha, System.Drawing.Color.FromArgb(nColor))
         End Function
 
         Private Function NewPen(ByVal nColor As Integer) As Pen

@@ -210,7 +210,7 @@ Partial Public Class CChart
     Private moActiveGraph As IOTGraph
     Private moAnalyze As CAnalyze
     Private moDP As COTDPBase
-    Private moFont As Object
+    Private moFont As Object = New stdole.StdFont
     Private moGraphFont As Object
     Private moRTData As CRTData
     Private msChartID As String

@@ -396,23 +396,34 @@ Partial Public Class CChart
         End Try
     End Sub
 
-    ''' <summary>The highest of af() over the bars lStart..lEnd that exist (0..nNumRec-1); 0 when none.</summary>
+    ''' <summary>The highest of af() over the bars at positions (TBOs) lStart..lEnd that exist (records 0..nNumRec-1); 0 when none.</summary>
     Private Overloads Function Max(ByVal lStart As Integer, ByVal lEnd As Integer, ByVal nNumRec As Integer, ByVal af() As Single) As Single
         Dim fMax As Single = Single.MinValue
-        For i As Integer = Math.Max(lStart, 0) To Math.Min(lEnd, Math.Min(nNumRec, af.Length) - 1)
+        Dim nFirst As Integer, nLast As Integer
+        RecordRange(lStart, lEnd, nNumRec, af, nFirst, nLast)
+        For i As Integer = nFirst To nLast
             If af(i) > fMax Then fMax = af(i)
         Next i
         Return IIf(fMax = Single.MinValue, 0.0F, fMax)
     End Function
 
-    ''' <summary>The lowest of af() over the bars lStart..lEnd that exist (0..nNumRec-1); 0 when none.</summary>
+    ''' <summary>The lowest of af() over the bars at positions (TBOs) lStart..lEnd that exist (records 0..nNumRec-1); 0 when none.</summary>
     Private Overloads Function Min(ByVal lStart As Integer, ByVal lEnd As Integer, ByVal nNumRec As Integer, ByVal af() As Single) As Single
         Dim fMin As Single = Single.MaxValue
-        For i As Integer = Math.Max(lStart, 0) To Math.Min(lEnd, Math.Min(nNumRec, af.Length) - 1)
+        Dim nFirst As Integer, nLast As Integer
+        RecordRange(lStart, lEnd, nNumRec, af, nFirst, nLast)
+        For i As Integer = nFirst To nLast
             If af(i) < fMin Then fMin = af(i)
         Next i
         Return IIf(fMin = Single.MaxValue, 0.0F, fMin)
     End Function
+
+    ''' <summary>The records of the bars at positions lStart..lEnd (a left edge before the first bar starts at record 0).</summary>
+    Private Sub RecordRange(ByVal lStart As Integer, ByVal lEnd As Integer, ByVal nNumRec As Integer, ByVal af() As Single, ByRef nFirst As Integer, ByRef nLast As Integer)
+        nLast = Math.Min(moDP.FindRecordByTBO(lEnd), Math.Min(nNumRec, af.Length) - 1)
+        nFirst = moDP.FindRecordByTBO(lStart)
+        If nFirst < 0 OrElse moDP.TBO(nFirst) < lStart Then nFirst = nFirst + 1
+    End Sub
 
     ' ---- The renderer: scales, coordinate conversion and the drawing of the chart's parts (a large job of its own). ----
 
@@ -827,9 +838,9 @@ Partial Public Class CChart
         Dim anTerms() As enuTerm = {enuTerm.enuShortTerm, enuTerm.enuMediumTerm, enuTerm.enuLongTerm}
         For i As Integer = 0 To 2
             If Not goPatternMgr.FibonacciEnabled(anTerms(i)) Then Continue For
-            Dim nFirst As Integer = nRight - (nRight - nLeft) * (i + 1) \ 3
-            Dim fHigh As Single = Max(nFirst, nRight, DirectCast(moDP, CNSDPBase).NumRec, DirectCast(moDP, CNSDPBase).ArrHigh())
-            Dim fLow As Single = Min(nFirst, nRight, DirectCast(moDP, CNSDPBase).NumRec, DirectCast(moDP, CNSDPBase).ArrLow())
+            Dim nFirst As Integer = moDP.TBO(nRight - (nRight - nLeft) * (i + 1) \ 3)
+            Dim fHigh As Single = Max(nFirst, moDP.TBO(nRight), DirectCast(moDP, CNSDPBase).NumRec, DirectCast(moDP, CNSDPBase).ArrHigh())
+            Dim fLow As Single = Min(nFirst, moDP.TBO(nRight), DirectCast(moDP, CNSDPBase).NumRec, DirectCast(moDP, CNSDPBase).ArrLow())
             For Each fLevel As Single In New Single() {0, 0.236F, 0.382F, 0.5F, 0.618F, 1}
                 Dim fPrice As Single = fLow + (fHigh - fLow) * fLevel
                 RenderLine(anAreas(i), 0, fPrice, 1, fPrice, mlColorText, False, 0)
@@ -973,14 +984,14 @@ Partial Public Class CChart
     End Property
 
     ''' <summary>
-    ''' Places the chart on its picture at (fX, fY), fWidth x fHeight pixels: area 0 and enuChartAreaZMin
-    ''' become that rectangle, and the chart's buffers are made on the picture the first time.
+    ''' Places the chart on its picture at (fX, fY), fWidth x fHeight pixels: area 0 becomes that rectangle
+    ''' (top down, the size the drawing checks), enuChartAreaZMin the same from its bottom edge, and the chart's buffers are made on the picture the first time.
     ''' </summary>
     Public Sub Move(ByVal fX As Single, ByVal fY As Single, ByVal fWidth As Single, ByVal fHeight As Single)
         mfOnePixelSizeX = 1
         mfOnePixelSizeY = 1
-        If matScales(0).tDevScale.fWidth <> fWidth Or matScales(0).tDevScale.fHeight <> -fHeight Then Call SetDirty("Move")
-        SetChartScale(0, False, False, fX, fY + fHeight, fWidth, -fHeight)
+        If matScales(0).tDevScale.fWidth <> fWidth Or matScales(0).tDevScale.fHeight <> fHeight Then Call SetDirty("Move")
+        SetChartScale(0, False, False, fX, fY, fWidth, fHeight)
         SetChartScale(0, True, False, fX, fY, fWidth, fHeight)
         SetChartScale(enuChartArea.enuChartAreaZMin, False, False, fX, fY + fHeight, fWidth, -fHeight)
         If mlBackBuffer = 0 And Not moPicture Is Nothing Then Call CreateBuffers()

@@ -120,8 +120,10 @@ Partial Public Class CChartTemplate
         End Set
     End Property
 
+    ''' <summary>The chart's font; a template that has none chosen (Reset) draws in the standard font.</summary>
     Public Property Font() As stdole.Font
         Get
+            If moFont Is Nothing Then Return New stdole.StdFont
             Return moFont
         End Get
         Set(ByVal Value As stdole.Font)
@@ -833,7 +835,15 @@ Partial Public Class CChartTemplate
     End Function
 
     ''' <summary>The colours the colour chart's rules give the bars lStartRec..lEndRec of an area; False when no rule applies.</summary>
+    ''' <summary>
+    ''' The colours the colour chart's rules give the records lStartRec..lEndRec of the zone's area (-1:
+    ''' none); False when no rule colours that area, so the chart's own colours hold.
+    ''' </summary>
     Public Function GetColorArray(ByVal oDP As Object, ByVal nChartZone As AlbeTix.enuPCDChartZone, ByVal sArea As String, ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByRef alColor() As Integer) As Boolean
+        Dim nPane As Integer = moColorChart.GetPaneIndex(nChartZone)
+        If nPane < 0 Then Return False
+        Dim nArea As Integer = moColorChart.Item(nPane).GetAreaIndex(sArea)
+        If nArea < 0 OrElse moColorChart.Item(nPane).Item(nArea).NumCriteriaRules = 0 Then Return False
         Throw New NotImplementedException()
     End Function
 
