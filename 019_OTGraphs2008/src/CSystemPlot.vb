@@ -126,10 +126,10 @@ Public Class CSystemPlot
     ''' <summary>The labels of the pane's scale strip (the PlotScale zone of the pane) at afTicks.</summary>
     Private Sub AddScale(ByVal afTicks() As Single, ByVal asLabels() As String, ByVal nColor As Integer)
         If mnPlotArea < enuPCDChartZone.enuChartZonePlot1 Or mnPlotArea > enuPCDChartZone.enuChartZonePlot16 Or mbDisablePlotting Then Exit Sub
+        If nColor = 0 AndAlso TypeOf moManager Is IOTPicture Then nColor = DirectCast(moManager, IOTPicture).Palette(enuPCDPalette.ePPCDPAL_TEXT)
         Dim anRecords(afTicks.Length - 1) As Integer
         Dim oFigure As New CSystemPlotObj(CSystemPlotObj.enuPlotObjKind.Scale, mnPlotArea + (enuPCDChartZone.enuChartZonePlotScale1 - enuPCDChartZone.enuChartZonePlot1), anRecords, afTicks, nColor, 0, 1)
         oFigure.Labels = asLabels
-        If nColor = 0 AndAlso TypeOf moManager Is IOTPicture Then nColor = DirectCast(moManager, IOTPicture).Palette(enuPCDPalette.ePPCDPAL_TEXT)
         oFigure.SetRange(mfRangeMin, mfRangeMax)
         If Not moManager Is Nothing Then oFigure.Initialize(moManager.OTPicture, moManager, TryCast(moDP, COTDPBase))
         AddGraph(oFigure, oFigure.Zone)

@@ -181,8 +181,12 @@ Public Class CSystemPlotObj
                 Next
             Case enuPlotObjKind.Scale
                 For i As Integer = 0 To nCount - 1
-                    Dim sLabel As String = IIf(i < masLabels.Length AndAlso Len(masLabels(i)) > 0, masLabels(i), mafValues(i).ToString("0.##"))
-                    moPicture.Text(sLabel, 0.1F, mafValues(i), 0, 0, mnColor, Nothing, enuTextFormat.enuTextFormatVCenter)
+                    Dim sLabel As String = If(i < masLabels.Length AndAlso Len(masLabels(i)) > 0, masLabels(i), mafValues(i).ToString("0.##"))
+                    ' The highest label hangs below its mark and the lowest stands on it, so both stay in the strip.
+                    Dim nFormat As enuTextFormat = enuTextFormat.enuTextFormatVCenter
+                    If mbRange AndAlso mafValues(i) >= mfRangeMax Then nFormat = enuTextFormat.enuTextFormatTop
+                    If mbRange AndAlso mafValues(i) <= mfRangeMin Then nFormat = enuTextFormat.enuTextFormatBottom
+                    moPicture.Text(sLabel, 0.1F, mafValues(i), 0, 0, mnColor, Nothing, nFormat)
                 Next
         End Select
         moPicture.LineStyle = enuLineStyle.enuLineStyleSolid

@@ -479,8 +479,9 @@ Public Class CGDIPlus
             If String.IsNullOrEmpty(sText) Then Exit Sub
             Dim oFont As Font = ToFont(Font)
             Dim oBrush As New SolidBrush(ToColor(IIf(Color Is Nothing, mnForeColor, Color)))
+            ' A box cuts the text at its edges (no whole-line limit: a line partly in the box shows partly).
             Dim oFormat As New StringFormat(StringFormat.GenericTypographic)
-            oFormat.FormatFlags = oFormat.FormatFlags Or StringFormatFlags.NoWrap
+            oFormat.FormatFlags = StringFormatFlags.NoWrap
             If (Format And enuTextFormat.enuTextFormatRight) <> 0 Then oFormat.Alignment = StringAlignment.Far
             If (Format And enuTextFormat.enuTextFormatHCenter) <> 0 Then oFormat.Alignment = StringAlignment.Center
             If (Format And enuTextFormat.enuTextFormatBottom) <> 0 Then oFormat.LineAlignment = StringAlignment.Far

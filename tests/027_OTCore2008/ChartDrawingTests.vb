@@ -39,6 +39,10 @@ Public Class ChartDrawingTests
         oChart.RightDate = oDP.Date(19)
         oChart.NumRec = 20
         CType(oGDI, IOTGraphManager).AddGraph(oChart, enuPCDChartZone.enuChartZone_Unknown)
+        ' A 5-bar Chande momentum oscillator in the first indicator pane (as a template's plot is added).
+        Dim oIndicator As New OTIndi2008.CChandeMomentum
+        oIndicator.ParameterValue(0) = 5
+        oChart.AddPlottable2(oIndicator, "OTIndi2008.CChandeMomentum", 0, True, enuPCDChartZone.enuChartZonePlot1, True)
         oGDI.Render()
         Return oGDI
     End Function
@@ -79,6 +83,13 @@ Public Class ChartDrawingTests
             oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPriceScale, True, 0, 20, fStripX, fScaleY)
             Assert.Equal(fY, fScaleY, 1)
             Assert.True(ColorNear(oFrame, fStripX + 2, fScaleY, oText))
+
+            ' The oscillator of the rising bars reaches 100 from bar 5 on, in its own pane below the prices.
+            Dim oLine As Drawing.Color = Drawing.Color.FromArgb(255, Drawing.Color.FromArgb(New OTIndi2008.CChandeMomentum().LineColorDefault(0)))
+            Dim fPaneY As Single
+            oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPlot1, True, oDP.TBO(12), 100, fX, fPaneY)
+            Assert.True(fPaneY > fY)
+            Assert.True(ColorNear(oFrame, fX, fPaneY, oLine))
         End Using
     End Sub
 
