@@ -16,7 +16,7 @@ Imports OTUtility2008.modAppUtils
 Module modStart
 
     ''' <summary>Folders under the program's folder that the program reads and writes (made on first start).</summary>
-    Private ReadOnly masFOLDERS() As String = {PROFILE_DIR, STRATEGY_DIR, "\Database", CHARTTEMPLATE_DIR, TRADEPLANS_DIR, VBA_DIR, RESULTS_DIR, "\Lists\US", "\Logs"}
+    Private ReadOnly masFOLDERS() As String = {PROFILE_DIR, STRATEGY_DIR, "\Database", CHARTTEMPLATE_DIR, TRADEPLANS_DIR, VBA_DIR, VBA_DIR & "\Indicators", VBA_DIR & "\Systems", VBA_DIR & "\Stops", RESULTS_DIR, "\Lists\US", "\Logs"}
 
     Public Sub Main()
         Dim sStack As String = String.Empty
@@ -114,6 +114,7 @@ Module modStart
             ' The brokerage engine reports its alerts, fulcrums, orders, positions and broker events to the signal-watch control's subscribers.
             Dim oSignalWatch As New PelriTia.CCTRLSignalWatch
             goBrokerManager.Initialize(oSignalWatch, New OTProcess2008.CDPMgr, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, goSecurity.CustomerNumber)
+            OTUtility2008.modMain.goAlertManager = goBrokerManager.AlertManager
             goChartTemplateMgr = New CChartTemplateMgr
             OTUtility2008.modMain.goChartTemplateMgr = goChartTemplateMgr
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
