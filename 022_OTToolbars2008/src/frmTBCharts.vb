@@ -13,7 +13,7 @@ Friend MustInherit Class frmTBChartBase
 
     ''' <summary>The modes in which charts show, on the top and bottom pads.</summary>
     Protected Sub AllowChartModes()
-        For Each nMode As enuMode In New enuMode() {enuMode.STARTUP_MODE, enuMode.REAL_MODE, enuMode.LAB_MODE, enuMode.GAME_MODE, enuMode.AUTO_MODE, enuMode.REMOTE_MODE, enuMode.SIMULATION_MODE}
+        For Each nMode As enuMode In New enuMode() {enuMode.STARTUP_MODE, enuMode.WELCOME_MODE, enuMode.REAL_MODE, enuMode.LAB_MODE, enuMode.GAME_MODE, enuMode.AUTO_MODE, enuMode.REMOTE_MODE, enuMode.SIMULATION_MODE}
             moToolBar.Allow(nMode, "TB")
         Next nMode
     End Sub

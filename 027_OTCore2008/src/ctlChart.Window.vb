@@ -4,8 +4,18 @@ Option Explicit On
 Imports AlbeTix
 Imports OTUtility2008
 
-''' <summary>The chart control's right-click menu (built by CChart.CreateChartMenus) and its printing.</summary>
+''' <summary>The chart control's start (its chart, graph manager and renderer), its right-click menu (built by
+''' CChart.CreateChartMenus) and its printing.</summary>
 Partial Public Class ctlChart
+
+    ''' <summary>The chart and its renderer exist before the controls are laid out (the signal rows' width reaches the chart).</summary>
+    Public Sub New()
+        MyBase.New()
+        moChart = New CChart
+        moGraphMgr = moChart
+        moGDI = New CGDIPlus
+        InitializeComponent()
+    End Sub
 
     ''' <summary>The chart's menu at (fX, fY), its items enabled for what is selected.</summary>
     Private Sub ShowChartMenu(ByVal fX As Single, ByVal fY As Single)
