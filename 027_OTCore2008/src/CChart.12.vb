@@ -276,7 +276,12 @@ Partial Public Class CChart
     End Property
 
     Public Sub IOTGraph_Draw(ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer) Implements AlbeTix.IOTGraph.Draw
-        Call DrawChart(Ori_X, Ori_Y, Width, Height)
+        ' A chart without bars (its symbol's data not loaded yet) draws its empty frame.
+        If moDP Is Nothing OrElse moDP.NumRec = 0 Then
+            Call DrawChartNoData(Ori_X, Ori_Y, Width, Height)
+        Else
+            Call DrawChart(Ori_X, Ori_Y, Width, Height)
+        End If
     End Sub
 
     Public Sub IOTGraph_Initialize(ByVal oPicture As IOTPicture, ByVal oGraphManager As IOTGraphManager, ByVal oDP As IOTDP) Implements AlbeTix.IOTGraph.Initialize

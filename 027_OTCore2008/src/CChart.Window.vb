@@ -12,6 +12,12 @@ Partial Public Class CChart
     ''' <summary>Who else hears the chart's right clicks (INSChart.SetMenuEvent).</summary>
     Private moMenuEvent As INSChartMenuEvents
 
+    ''' <summary>A new chart has the default font until its template gives it one (ApplyTemplate compares the two).</summary>
+    Public Sub New()
+        MyBase.New()
+        moFont = New stdole.StdFont
+    End Sub
+
     ''' <summary>The chart's data in another periodicity (its own when it has no data server object).</summary>
     Private Function ChartDP(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As IOTDP
         If Not moRTData Is Nothing Then Return moRTData.DPObject(nPeriodicity, nCompression)

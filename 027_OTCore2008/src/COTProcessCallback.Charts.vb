@@ -4,6 +4,7 @@ Option Explicit On
 Imports AlbeTix
 Imports OTUtility2008.modMain
 Imports OTToolbars2008.modMain
+Imports OTProcess2008.modMain
 
 ''' <summary>
 ''' The chart windows' side of the callback: a chart opened for a symbol (the focus list's request, the quick-chart
@@ -31,6 +32,8 @@ Partial Public Class COTProcessCallback
         Next oChild
         If mnChartDays <= 0 Then mnChartDays = DEFAULT_CHART_DAYS
         If mdChartDate = Date.MinValue Then mdChartDate = OTProcess2008.CProcessUtils.GetMarketDateTP(goTradePeriodMgr.DefaultTP(goGlobals.MainPeriodicity, goGlobals.MainCompression))
+        ' The data server loads the chart's timeframe for every symbol it serves.
+        If Not goDataServer Is Nothing Then goDataServer.AddPCToLoad(goGlobals.MainPeriodicity, goGlobals.MainCompression, 0, False)
         fChart = New frmChart
         fChart.MdiParent = gmdiMain
         fChart.Show()

@@ -68,6 +68,11 @@ Partial Friend Class CToolbarExecute
     Public Sub PeriodicitySetPeriodicityCompression(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements INSToolbarExecute.PeriodicitySetPeriodicityCompression
         goGlobals.MainPeriodicity = nPeriodicity
         goGlobals.MainCompression = nCompression
+        If Not gmdiMain Is Nothing Then
+            For Each oChild As System.Windows.Forms.Form In gmdiMain.MdiChildren
+                If TypeOf oChild Is frmChart AndAlso Not DirectCast(oChild, frmChart).Chart.LockTimeFrame Then DirectCast(oChild, frmChart).PeriodicityCompression(nPeriodicity, nCompression)
+            Next oChild
+        End If
         goOTProcessCallback.ChartBookReload(True, String.Empty)
     End Sub
 
