@@ -16,17 +16,18 @@ Public Enum enuMode
     REMOTE_MODE = 9
     SIMULATION_MODE = 10
     HOT_STRATEGY_FINDER_MODE = 11
-    ' Further names that callers use (added for the callers; see albetix notes).
-    ANALYSIS = 12
+    ' Further names that callers use (added for the callers; see albetix notes). The toolbars name the modes they
+    ' are allowed in (022 frmTB*: Allow) in groups of four, in the order Real, Lab, Game, Auto.
+    ANALYSIS = REAL_MODE
     AutoMode = AUTO_MODE
     BACKTEST = 13
-    BackOffice = 14
+    BackOffice = AUTO_MODE
     CECIS = 15
     Chart = 16
     Compare = 17
-    DECISIONMAKING = 18
+    DECISIONMAKING = LAB_MODE
     Demo = 19
-    EXCEL = 20
+    EXCEL = REAL_MODE
     GameMode = GAME_MODE
     GoLive = 21
     LabMode = LAB_MODE
@@ -38,19 +39,19 @@ Public Enum enuMode
     NewLab = 24
     NoQuotes = 25
     OTLiteLE = 26
-    OUTLOOK = 27
+    OUTLOOK = LAB_MODE
     Optimize = 28
-    PLAN = 29
-    POWERPOINT = 30
-    PaperBased = 31
+    PLAN = GAME_MODE
+    POWERPOINT = AUTO_MODE
+    PaperBased = GAME_MODE
     Playback = 32
     PrintCenter = 33
     Production = 34
     Quote = 35
-    RESULTS = 36
+    RESULTS = AUTO_MODE
     RT_SIM = 37
     RealTime = REAL_MODE
-    Realtime_UK = 39
+    Realtime_UK = LAB_MODE
     Remote = REMOTE_MODE
     SBuilder1 = 41
     SBuilder2 = 42
@@ -58,7 +59,7 @@ Public Enum enuMode
     Simulation = SIMULATION_MODE
     SimulationMode = SIMULATION_MODE
     VolumeWatch = 45
-    WORD = 46
+    WORD = GAME_MODE
     about = 47
     eBuild = 48
     eMultiAnnotation = 49
@@ -90,5 +91,5 @@ Public Enum enuMode
     modeStrategy = 73
     openQCharts = 74
     enuModeConfig = 75
-    enuModeAnalyze = ANALYSIS
+    enuModeAnalyze = 12
 End Enum

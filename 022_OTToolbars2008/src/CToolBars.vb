@@ -154,6 +154,7 @@ Public Class CToolBars
             nSize = ButtonSize
             bMenuEnabled = CallbackMenuEnabled()
 
+            If mbModeChanged Then gfrmTBRemote.ModeChange(nMode)
             For Each oForm As frmTBBase In mcolForms
                 If mbModeChanged Then oForm.ModeChange(nMode)
                 oForm.SyncMenuEnabled(bMenuEnabled)

@@ -14,7 +14,7 @@ Imports OTProcess2008.modMain
 ''' that the menus, toolbars and libraries fill (CmdRequest) and the main window's timers empty (ProcessCommands), the
 ''' symbol/analysis queue, the profiles (open, select, copy, import, delete, recent), registration and exit.
 ''' </summary>
-Public Class COTProcessCallback
+Partial Public Class COTProcessCallback
     Implements IOTProcessCallback
 
     Private Const PRODUCT_NAME As String = "OmniTrader"
@@ -158,10 +158,6 @@ Public Class COTProcessCallback
             Case Else
                 Throw New NotImplementedException()
         End Select
-    End Sub
-
-    Private Sub ChangeMode(ByVal nMode As enuMode)
-        Throw New NotImplementedException()
     End Sub
 
     Private Sub EditStrategy(ByVal bStrategy As Boolean)

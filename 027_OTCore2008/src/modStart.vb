@@ -46,6 +46,7 @@ Module modStart
 
             frmMain = New mdiMain
             AlbeTix.modMain.goProcess = frmMain
+            OTUtility2008.modMain.goMainWindow = frmMain
             frmMain.Initialize()
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
