@@ -100,10 +100,27 @@ Public MustInherit Class CSimulationMethodBase
     End Sub
 
     ''' <summary>
-    ''' Lists a run's statistics in the statistics box.
+    ''' Lists a run's statistics in the statistics box: the method, the statistics of the summary grid, then the
+    ''' rest of the run's results.
     ''' </summary>
     Public Overridable Sub DisplayStatistics(ByVal ctlStatistics As IOTListBoxOwnerDrawn, ByVal oDP As CNSDPBase, ByVal oCalc As CCalculationsBase, ByVal oStats As CEquityStatistics)
-        Throw New NotImplementedException()
+        ctlStatistics.BeginUpdate()
+        ctlStatistics.Clear()
+        ctlStatistics.Add(Name, "", System.Drawing.FontStyle.Bold, System.Drawing.SystemColors.WindowText)
+        ctlStatistics.Add(IOTListBoxOwnerDrawn.enuOwnerDrawn.enuLine)
+        If Not oStats Is Nothing Then
+            For eStat As enuSimulationStat = enuSimulationStat.ssEndingEquity To enuSimulationStat.ssWinPercent
+                ctlStatistics.Add(GetStatName(eStat), CStr(GetStatValue(oStats, eStat)))
+            Next eStat
+            ctlStatistics.Add(IOTListBoxOwnerDrawn.enuOwnerDrawn.enuEmptyHalf)
+            ctlStatistics.Add(modLocalize.TL("Starting Equity"), Format(oStats.dblStartingEquity, "#,##0.00"))
+            ctlStatistics.Add(modLocalize.TL("Average Win"), Format(oStats.dblAvgWinDollar, "#,##0.00"))
+            ctlStatistics.Add(modLocalize.TL("Average Loss"), Format(oStats.dblAveLossDollar, "#,##0.00"))
+            ctlStatistics.Add(modLocalize.TL("Average Gain %"), Format(oStats.fAvgGainPercent, "0.00"))
+            ctlStatistics.Add(modLocalize.TL("Gain Standard Deviation %"), Format(oStats.fGainStandardDeviation, "0.00"))
+            ctlStatistics.Add(modLocalize.TL("Maximum Drawdown %"), Format(oStats.fMaxDrawDownPercent, "0.00"))
+        End If
+        ctlStatistics.EndUpdate()
     End Sub
 
     Public Shared Function GetStatName(ByVal eStat As enuSimulationStat) As String
@@ -121,7 +138,18 @@ Public MustInherit Class CSimulationMethodBase
         End Select
     End Function
 
+    ''' <summary>A statistic of a run as the summary grid and the print show it (text; empty for a statistic the run does not report).</summary>
     Public Shared Function GetStatValue(ByVal oStats As CEquityStatistics, ByVal eStat As enuSimulationStat) As Object
-        Throw New NotImplementedException()
+        If oStats Is Nothing Then Return ""
+        Select Case eStat
+            Case enuSimulationStat.ssMethodName : Return oStats.sMethodName
+            Case enuSimulationStat.ssEndingEquity : Return Format(oStats.dblEndingEquity, "#,##0.00")
+            Case enuSimulationStat.ssTotalReturnPerc : Return Format(oStats.fROI, "0.00")
+            Case enuSimulationStat.ssReturnDrawdownRatio : Return Format(oStats.fReturnDrawDownRatio, "0.00")
+            Case enuSimulationStat.ssTotalOrders : Return CStr(oStats.nNumberOfTrades)
+            Case enuSimulationStat.ssWinningOrders : Return CStr(CInt(Math.Round(oStats.nNumberOfTrades * oStats.dblHR / 100)))
+            Case enuSimulationStat.ssWinPercent : Return Format(oStats.dblHR, "0.00")
+            Case Else : Return ""
+        End Select
     End Function
 End Class

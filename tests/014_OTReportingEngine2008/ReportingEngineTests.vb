@@ -78,6 +78,15 @@ Public Class ReportingEngineTests
             Assert.Equal(50.0, .dblHR, 3)
             Assert.Equal(CSng(300 / 100200 * 100), .fMaxDrawDownPercent, 3)
         End With
+        ' The statistics as the simulation window lists them (the method's statistics box).
+        Dim colLines As New List(Of String)
+        Dim oBox As IOTListBoxOwnerDrawn = CFake.Make(Of IOTListBoxOwnerDrawn)(Function(sName, aoArgs)
+                                                                                  If sName = "Add" AndAlso aoArgs.Length >= 2 Then colLines.Add(aoArgs(0) & "=" & aoArgs(1))
+                                                                                  Return Nothing
+                                                                              End Function)
+        oEquity.SimulationMethods(nMethod).DisplayStatistics(oBox, Nothing, Nothing, aoStats(nMethod))
+        Assert.Contains("Total Orders=2", colLines)
+        Assert.Contains("Winning Orders=1", colLines)
         oEquity.ViewTradeReport(nMethod, oParams, True, oData)
         Dim oTrades As DataTable = oData.Tables("Fixed Trade Size")
         Assert.Equal(200.0, CDbl(oTrades.Rows(0)("Profit")), 3)
