@@ -426,6 +426,7 @@ Public Enum enuCommandId
     enuOpenHandle
     enuCloseHandle
     enuRequestData
+    enuCloseProfile
     ' Further names that callers use (added for the callers; see albetix notes).
     PROC_SHUTDOWN = enuExit
     RTAddDataItem = 42

@@ -65,7 +65,7 @@ namespace PelriTia {
         global::System.String global::AlbeTix.IOTSignalWatch.FLList { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
         void global::AlbeTix.IOTSignalWatch.PeriodicityCompression(global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.OpenProfile(global::System.String @sProfileName, global::System.Boolean @bBypassQueue) { return CCTRLWalkForward.OpenProfileByName(@sProfileName, @bBypassQueue); }
-        void global::AlbeTix.IOTSignalWatch.CloseProfile() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.CloseProfile() { var oCallback = CCTRLWalkForward.RequireCallback(); oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuCloseProfile, null, global::AlbeTix.enuProcessRequire.PROCESS_APPMESSAGE); oCallback.ProcessCommands(true, false); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.SymbolExists(global::System.String @sSymbol) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.AddSymbol(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { throw new NotImplementedException(); }
         global::System.DateTime global::AlbeTix.IOTSignalWatch.MakeTradeDate(global::System.DateTime @dDate) { throw new NotImplementedException(); }
@@ -127,14 +127,15 @@ namespace PelriTia {
         global::AlbeTix.INSPlottable global::AlbeTix.IOTSignalWatch.CreatePlottable(global::System.String @sProgID) { throw new NotImplementedException(); }
         global::AlbeTix.INSIndicatorLib global::AlbeTix.IOTSignalWatch.IndicatorLib() { throw new NotImplementedException(); }
         global::System.Int32 global::AlbeTix.IOTSignalWatch.GetAllStops(ref global::System.String[] @SasNames, ref global::System.String[] @asProgIDs) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.CancelProcess() { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.ProcessIsCancellable() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTSignalWatch.CancelProcess() { if (global::AlbeTix.modMain.goProcess != null) global::AlbeTix.modMain.goProcess.CancelProcess(); }
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.ProcessIsCancellable() { return global::AlbeTix.modMain.goProcess != null && global::AlbeTix.modMain.goProcess.ProcessIsCancelable; }
         void global::AlbeTix.IOTSignalWatch.RefreshChart(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { CCTRLWalkForward.RequireCallback().ChartBookReload(false, @sSymbol); }
         void global::AlbeTix.IOTSignalWatch.RefreshCharts() { CCTRLWalkForward.RequireCallback().ChartBookReload(true, ""); }
         global::System.String global::AlbeTix.IOTSignalWatch.Symbol() { throw new NotImplementedException(); }
         global::System.String global::AlbeTix.IOTSignalWatch.SymbolName() { throw new NotImplementedException(); }
         global::AlbeTix.INSSymbol global::AlbeTix.IOTSignalWatch.GetSymbol(global::System.String @sSymbol, global::System.String @sCountry) { throw new NotImplementedException(); }
-        global::System.DateTime global::AlbeTix.IOTSignalWatch.GetMarketDate(global::AlbeTix.INSTradePeriodPC @oTP) { throw new NotImplementedException(); }
+        /// <summary>The program's market date (lab, game, fixed profile date or now), as a trade date of oTP when one is given.</summary>
+        global::System.DateTime global::AlbeTix.IOTSignalWatch.GetMarketDate(global::AlbeTix.INSTradePeriodPC @oTP) { var dNow = global::OTUtility2008.modMain.goGlobals.OT_Now(); return @oTP == null ? dNow : @oTP.MakeTradeDate(dNow); }
         void global::AlbeTix.IOTSignalWatch.EnableTrendlineAlert(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lAlertID, global::System.Boolean @bEnable, global::System.Int16 @nAlertLine) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.RemoveTrendlineAlert(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lAlertID, global::System.Boolean @bRemoveChart) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.RemoveFulcrum(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lFulcrumID) { throw new NotImplementedException(); }
@@ -173,7 +174,8 @@ namespace PelriTia {
         global::System.Int32 global::AlbeTix.IOTSignalWatch.MainHandle() { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.DeleteListSymbolsTable(global::System.String @sTableName) { throw new NotImplementedException(); }
         global::System.Int32 global::AlbeTix.IOTSignalWatch.GetSimulationOrdersFromPortfolio(global::System.String @sAccountName, ref global::AlbeTix.CEquityOrder[] @aoOrders) { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.GetAnalyzeSettings(global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, ref global::AlbeTix.TypeAnalyzeSettings @tSettings) { throw new NotImplementedException(); }
+        /// <summary>The open profile's analysis settings (test periods) for the time frame; False without a profile.</summary>
+        global::System.Boolean global::AlbeTix.IOTSignalWatch.GetAnalyzeSettings(global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, ref global::AlbeTix.TypeAnalyzeSettings @tSettings) { var oProfile = global::OTUtility2008.modMain.goProfile; return oProfile != null && oProfile.GetAnalyzeSettings(@nPeriodicity, @nCompression, ref @tSettings); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.ResetOpenPositions() { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.RefreshList(global::System.String @sListID) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.SetFieldLong(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sField, global::System.Int32 @nValue) { throw new NotImplementedException(); }

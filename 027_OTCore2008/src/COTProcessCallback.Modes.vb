@@ -26,7 +26,14 @@ Partial Public Class COTProcessCallback
             Case enuMode.REMOTE_MODE, enuMode.AUTO_MODE
                 ' Remote and automatic trading send orders to a broker.
                 If Not goSecurity.AuthorizedBrokerage Then
-                    MsgBox(TL("You are not authorized to use the %1 mode.  Please contact Nirvana for assistance.", ModeName(nMode)), MsgBoxStyle.Exclamation, TL("Mode"))
+                    MsgBox(TL("You are not authorized to use the %1 mode: it needs the brokerage licence.", ModeName(nMode)), MsgBoxStyle.Exclamation, TL("Mode"))
+                    Call ShowMode()
+                    Exit Sub
+                End If
+            Case enuMode.SIMULATION_MODE
+                ' The simulation runs over the open profile's strategy orders.
+                If goProfile Is Nothing Then
+                    MsgBox(TL("Open a profile to run the portfolio simulation."), MsgBoxStyle.Information, TL("Mode"))
                     Call ShowMode()
                     Exit Sub
                 End If

@@ -20,10 +20,6 @@ Partial Public Class COTProcessCallback
         Dim aoPeriods() As CPeriod
         Dim aoChart() As IOTGraph
 
-        If goProfile Is Nothing Then
-            MsgBox(AlbeTix.modLocalize.TL("Open a profile to run the portfolio simulation."), MsgBoxStyle.Information)
-            Exit Sub
-        End If
         Call ClosePortfolioSimulation()
         goSimulation = New CPortfolioSimulation
         ReDim aoChart(goSimulation.NumSimulationMethods())
@@ -35,7 +31,7 @@ Partial Public Class COTProcessCallback
         asStrategies = goProfile.GetEnabledStrategies()
         If asStrategies Is Nothing Then asStrategies = New String() {}
         aoPeriods = New CPeriod() {New CPeriod(goProfile.MinPeriodicity, goProfile.MinCompression)}
-        goSimulation.Initialize(ProfilePath(goProfile.Name), goProfile.Name, asAccounts, asStrategies, asLists, atSymbols, aoPeriods, New OTProcess2008.CDPMgr, New PelriTia.CCTRLSignalWatch, aoChart, Nothing, gmdiMain, If(gmdiMain Is Nothing, IntPtr.Zero, gmdiMain.Handle), 0, 0, 640, 480, False)
+        goSimulation.Initialize(goGlobals.gdbProfile.Name, goProfile.Name, asAccounts, asStrategies, asLists, atSymbols, aoPeriods, New OTProcess2008.CDPMgr, New PelriTia.CCTRLSignalWatch, aoChart, Nothing, gmdiMain, If(gmdiMain Is Nothing, IntPtr.Zero, gmdiMain.Handle), 0, 0, 640, 480, False)
     End Sub
 
     Private Sub ClosePortfolioSimulation()

@@ -155,6 +155,8 @@ Partial Public Class COTProcessCallback
                 Call goBrokerManager.UpdatePortfolio()
             Case enuCommandId.enuReloadAllData
                 Call ChartBookReload(True, "")
+            Case enuCommandId.enuCloseProfile
+                Call CloseProfile()
             Case Else
                 Throw New NotImplementedException()
         End Select

@@ -38,4 +38,32 @@ Public Class PelriTiaTests
         Assert.DoesNotContain(oNotifee, PelriTia.CCTRLSignalWatch.Subscribers(Of INSAnalyzeNotify)())
     End Sub
 
+    <Fact>
+    Public Sub SignalWatchOpensReadsAndClosesTheProfileOfTheMainProgram()
+        ' The main program's command queue and trade periods, as its start makes them; a new profile of its own.
+        Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim oSavedIni As OTUtility2008.CIni = OTUtility2008.modMain.goGlobals.goIni
+        OTUtility2008.modMain.goGlobals.goIni = New OTUtility2008.CIni(IO.Path.Combine(IO.Path.GetTempPath(), sProfile & ".otd"), "INI")
+        AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "PelriTiaTests.log")
+        Dim oCallback As New OTCore2008.COTProcessCallback
+        OTUtility2008.modMain.goOTProcessCallback = oCallback
+        OTUtility2008.modMain.goTradePeriodMgr = New OTExchangeMgr2008.CTradePeriodMgr
+        Dim oSignalWatch As IOTSignalWatch = New PelriTia.CCTRLSignalWatch
+        Try
+            Assert.True(oCallback.CreateProfile(sProfile))
+            Assert.True(oSignalWatch.OpenProfile(sProfile, True))
+            Dim tSettings As New TypeAnalyzeSettings
+            oSignalWatch.GetAnalyzeSettings(enuPeriodicity.enuPeriodDaily, 1, tSettings)
+            Dim oDaily As INSTradePeriodPC = OTUtility2008.modMain.goTradePeriodMgr.DefaultTP(enuPeriodicity.enuPeriodDaily, 1)
+            Assert.Equal(oSignalWatch.GetMarketDate(oDaily), tSettings.dMarketDate)
+            oSignalWatch.CloseProfile()
+            Assert.Null(OTUtility2008.modMain.goProfile)
+            Assert.Null(OTUtility2008.modMain.goGlobals.gdbProfile)
+        Finally
+            IO.File.Delete(IO.Path.Combine(OTUtility2008.modAppUtils.AppPath(), "Profiles", sProfile & ".otp"))
+            OTUtility2008.modMain.goOTProcessCallback = Nothing
+            OTUtility2008.modMain.goGlobals.goIni = oSavedIni
+        End Try
+    End Sub
+
 End Class
