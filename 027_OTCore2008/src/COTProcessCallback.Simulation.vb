@@ -11,27 +11,44 @@ Imports OTUtility2008.modMain
 ''' </summary>
 Partial Public Class COTProcessCallback
 
-    ''' <summary>Opens the portfolio simulation on the open profile (one equity chart per method and one for the summary).</summary>
+    Private Const SIMULATION_SYMBOL As String = "Equity"
+
+    ''' <summary>
+    ''' Opens the portfolio simulation on the open profile: the profile's time frames (the strategy manager's data
+    ''' periods), its strategies and the simulation accounts of the brokerage, and one equity chart per method and one
+    ''' for the summary, each over a data object of its own that the run fills with the method's equity.
+    ''' </summary>
     Private Sub OpenPortfolioSimulation()
         Dim asAccounts() As String = Nothing
-        Dim asStrategies() As String = Nothing
-        Dim asLists() As String = New String() {}
-        Dim atSymbols() As tSymbol = New tSymbol() {}
-        Dim aoPeriods() As CPeriod
+        Dim asStrategies() As String
+        Dim colPeriods As New List(Of CPeriod)
         Dim aoChart() As IOTGraph
+        Dim oDPMgr As IOTDPMgr = New OTProcess2008.CDPMgr
+        Dim tSymbol As New tSymbol
 
         Call ClosePortfolioSimulation()
-        goSimulation = New CPortfolioSimulation
-        ReDim aoChart(goSimulation.NumSimulationMethods())
-        For nChart As Integer = 0 To aoChart.Length - 1
-            aoChart(nChart) = New CChart
-        Next nChart
+        If Not goVote Is Nothing Then
+            For nPeriod As Integer = 0 To goVote.NumPeriods - 1
+                colPeriods.Add(goVote.Period(nPeriod))
+            Next nPeriod
+        End If
+        If colPeriods.Count = 0 Then colPeriods.Add(New CPeriod(enuPeriodicity.enuPeriodDaily, 1))
         If Not goBrokerManager Is Nothing Then goBrokerManager.GetSimulationAccounts(asAccounts)
         If asAccounts Is Nothing Then asAccounts = New String() {}
         asStrategies = goProfile.GetEnabledStrategies()
         If asStrategies Is Nothing Then asStrategies = New String() {}
-        aoPeriods = New CPeriod() {New CPeriod(goProfile.MinPeriodicity, goProfile.MinCompression)}
-        goSimulation.Initialize(goGlobals.gdbProfile.Name, goProfile.Name, asAccounts, asStrategies, asLists, atSymbols, aoPeriods, New OTProcess2008.CDPMgr, New PelriTia.CCTRLSignalWatch, aoChart, Nothing, gmdiMain, If(gmdiMain Is Nothing, IntPtr.Zero, gmdiMain.Handle), 0, 0, 640, 480, False)
+
+        goSimulation = New CPortfolioSimulation
+        tSymbol.sSymbol = SIMULATION_SYMBOL
+        ReDim aoChart(goSimulation.NumSimulationMethods())
+        For nChart As Integer = 0 To aoChart.Length - 1
+            Dim oChart As New CChart
+            Dim oDP As New OTVotingEngine2008.CDP
+            oDP.Initialize(SIMULATION_SYMBOL, "", "", enuSymbolType.Stock, 0.01, colPeriods(0).Periodicity, colPeriods(0).Compression, goTradePeriodMgr(colPeriods(0).Periodicity, colPeriods(0).Compression), oDPMgr, Nothing, Nothing)
+            oChart.Initialize(Nothing, oDP, Nothing, tSymbol, tSymbol, colPeriods(0).Periodicity, colPeriods(0).Compression)
+            aoChart(nChart) = oChart
+        Next nChart
+        goSimulation.Initialize(goGlobals.gdbProfile.Name, goProfile.Name, asAccounts, asStrategies, New String() {}, New tSymbol() {}, colPeriods.ToArray(), oDPMgr, New PelriTia.CCTRLSignalWatch, aoChart, Nothing, gmdiMain, If(gmdiMain Is Nothing, IntPtr.Zero, gmdiMain.Handle), 0, 0, 640, 480, False)
     End Sub
 
     Private Sub ClosePortfolioSimulation()
