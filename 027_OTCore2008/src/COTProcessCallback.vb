@@ -150,6 +150,8 @@ Partial Public Class COTProcessCallback
                 Call goBrokerManager.UpdatePortfolio()
             Case enuCommandId.enuReloadAllData
                 Call ChartBookReload(True, "")
+            Case enuCommandId.enuCloseProfile
+                Call CloseProfile()
             Case enuCommandId.enuFL_SetQuickChart
                 Call OpenChart(CStr(vtData))
             Case enuCommandId.enuSymbolReloadData
@@ -157,10 +159,6 @@ Partial Public Class COTProcessCallback
             Case Else
                 Throw New NotImplementedException()
         End Select
-    End Sub
-
-    Private Sub ChangeMode(ByVal nMode As enuMode)
-        Throw New NotImplementedException()
     End Sub
 
     Private Sub EditStrategy(ByVal bStrategy As Boolean)
