@@ -42,7 +42,7 @@ Implements OTUtility2008.IStrategyManager
             ' Errors are logged only when FilterNativeException returns True. In either case they
             ' are swallowed, and the default Date is returned.
             If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-               modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+               modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
             End If
          End Try
 
@@ -100,7 +100,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
 
@@ -124,7 +124,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
 
@@ -141,7 +141,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
 
@@ -271,7 +271,7 @@ Implements OTUtility2008.IStrategyManager
          frmProgress = Nothing
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
 
@@ -289,7 +289,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
 
@@ -363,7 +363,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
 
@@ -389,7 +389,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
 
@@ -415,7 +415,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
 
@@ -445,7 +445,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
 
@@ -471,7 +471,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
 
@@ -498,7 +498,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
    End Function
@@ -515,7 +515,7 @@ Implements OTUtility2008.IStrategyManager
 
          Catch oEx As Exception
             If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-               modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+               modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
             End If
          End Try
 
@@ -538,7 +538,7 @@ Implements OTUtility2008.IStrategyManager
 
          Catch oEx As Exception
             If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-               modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+               modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
             End If
          End Try
 
@@ -557,7 +557,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
    End Function
@@ -575,7 +575,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
    End Function
@@ -683,7 +683,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
 
@@ -704,7 +704,7 @@ Implements OTUtility2008.IStrategyManager
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBackTrace, False)
          End If
       End Try
 

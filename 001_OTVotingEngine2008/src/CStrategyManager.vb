@@ -24,13 +24,13 @@ Partial Public Class CStrategyManager
     ''' <summary>
     ''' Holds CStrategyMain objects keyed by strategy file path, kept in sorted key order.
     ''' </summary>
-    Private mcolStrategies As SortedList
+    Private mcolStrategies As New SortedList
 
-    Private mcolPeriods As SortedList
+    Private mcolPeriods As New SortedList
 
-    Private moVote As CBlockVoting
-    Private moRanking As CBlockSystemRanking
-    Private moStops As CBlockStops
+    Private moVote As New CBlockVoting
+    Private moRanking As New CBlockSystemRanking
+    Private moStops As New CBlockStops
 
     Private mdChangedBackTest As Date
 

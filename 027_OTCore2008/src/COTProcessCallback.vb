@@ -14,7 +14,7 @@ Imports OTProcess2008.modMain
 ''' that the menus, toolbars and libraries fill (CmdRequest) and the main window's timers empty (ProcessCommands), the
 ''' symbol/analysis queue, the profiles (open, select, copy, import, delete, recent), registration and exit.
 ''' </summary>
-Public Class COTProcessCallback
+Partial Public Class COTProcessCallback
     Implements IOTProcessCallback
 
     Private Const PRODUCT_NAME As String = "OmniTrader"
@@ -236,8 +236,8 @@ Public Class COTProcessCallback
         goProfile.SetProfileIni(goProfileIni)
         goGlobals.gcolProfiles.Item(sProfile) = goProfile
         goGlobals.gdbProfile = goDBEngine.OpenDatabase(ProfilePath(sProfile))
-        ' The symbol lists keep the profile's lists in its database (logged and skipped on failure). The strategy
-        ' manager (goVote) is not loaded here yet: nothing makes it, and its LoadStrategies fails on a new profile.
+        ' The symbol lists keep the profile's lists in its database (logged and skipped on failure).
+        Call LoadStrategyManager(sProfile)
         Try
             If Not DordaZa.modMain.goSymbolListManager Is Nothing Then DordaZa.modMain.goSymbolListManager.InitializeProfile(ProfilePath(sProfile))
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)

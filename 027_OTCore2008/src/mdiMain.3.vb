@@ -363,6 +363,7 @@ Partial Public Class mdiMain
             ' Set first so the global reference to this form is available to everything started
             ' after it.
             gmdiMain = Me
+            goMainWindow = Me
             mnProcessPercentDoneSteps = 1
 
             ' -1 means no status panel is assigned; every status-bar writer checks for >= 0 before

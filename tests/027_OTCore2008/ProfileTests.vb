@@ -12,6 +12,7 @@ Public Class ProfileTests
         Dim oSavedIni As CIni = modMain.goGlobals.goIni
         modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), sProfile & ".otd"), "INI")
         AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "ProfileTests.log")
+        StrategyTests.StartObjects()
         Dim oCallback As New COTProcessCallback
         Try
             Assert.True(oCallback.CreateProfile(sProfile))

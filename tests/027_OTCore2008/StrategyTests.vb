@@ -1,0 +1,67 @@
+Imports Xunit
+Imports AlbeTix
+Imports OTCore2008
+Imports OTUtility2008
+Imports modMain = OTUtility2008.modMain
+
+''' <summary>Strategies and analysis from the main program's side: the profile's strategy manager, Edit > Strategy and the analysis queue.</summary>
+Public Class StrategyTests
+
+    ''' <summary>The main window's place (goMainWindow) when no main window is open.</summary>
+    Private Class NoWindow
+        Implements IWindowInfo
+        Public ReadOnly Property Handle As Integer Implements IWindowInfo.Handle
+        Public ReadOnly Property Left As Integer Implements IWindowInfo.Left
+        Public ReadOnly Property Top As Integer Implements IWindowInfo.Top
+        Public ReadOnly Property Width As Integer Implements IWindowInfo.Width
+        Public ReadOnly Property Height As Integer Implements IWindowInfo.Height
+    End Class
+
+    ''' <summary>What the program's start makes and opening a profile needs: the trade periods, the main window's place and the voting engine's licence flags (all off).</summary>
+    Friend Shared Sub StartObjects()
+        If modMain.goTradePeriodMgr Is Nothing Then modMain.goTradePeriodMgr = New OTExchangeMgr2008.CTradePeriodMgr
+        If modMain.goMainWindow Is Nothing Then modMain.goMainWindow = New NoWindow
+        If OTVotingEngine2008.modMain.goSecurity Is Nothing Then OTVotingEngine2008.modMain.goSecurity = New OTVotingEngine2008.CSecurity
+    End Sub
+
+    ''' <summary>Makes and opens a new profile through the callback, runs the test, then closes and deletes it.</summary>
+    Private Shared Sub WithProfile(ByVal oTest As Action(Of COTProcessCallback, String))
+        Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim oSavedIni As CIni = modMain.goGlobals.goIni
+        modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), sProfile & ".otd"), "INI")
+        AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "StrategyTests.log")
+        StartObjects()
+        Dim oCallback As New COTProcessCallback
+        Try
+            Assert.True(oCallback.CreateProfile(sProfile))
+            oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
+            oCallback.ProcessCommands(True, False)
+            oTest(oCallback, sProfile)
+        Finally
+            If modMain.goGlobals.gdbProfile IsNot Nothing Then modMain.goGlobals.gdbProfile.Close()
+            modMain.goGlobals.gdbProfile = Nothing
+            If modMain.goProfile IsNot Nothing Then modMain.goProfile.Dispose()
+            If modMain.goVote IsNot Nothing Then modMain.goVote.Reset()
+            modMain.goVote = Nothing
+            IO.File.Delete(IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"))
+            modMain.goProfile = Nothing
+            modMain.goProfileIni = Nothing
+            modMain.goGlobals.goIni = oSavedIni
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OpeningAProfileLoadsItsStrategyManager()
+        WithProfile(Sub(oCallback, sProfile)
+                        Dim oVote As OTVotingEngine2008.CStrategyManager = Assert.IsType(Of OTVotingEngine2008.CStrategyManager)(modMain.goVote)
+                        ' A new profile's data periods: daily and weekly, both analyzed (written back to its PeriodSettings table).
+                        Assert.Equal(2, oVote.NumPeriods)
+                        Assert.True(oVote.Period(enuPeriodicity.Dailys, 1).Analyze)
+                        Assert.NotNull(oVote.Period(enuPeriodicity.weeklys, 1))
+                        Dim asNames() As String = Nothing
+                        Assert.Equal(0, oVote.GetStrategyNames(asNames))
+                        ' What Debug > Strategy Modified reads.
+                        Assert.True(oVote.SettingsDate <= Now)
+                    End Sub)
+    End Sub
+End Class
