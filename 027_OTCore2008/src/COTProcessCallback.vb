@@ -144,11 +144,6 @@ Partial Public Class COTProcessCallback
         Throw New NotImplementedException()
     End Sub
 
-    ''' <summary>A symbol to analyze or chart (CmdRequestAddSymbolToAnalyze(Ex)): the analyze server's job.</summary>
-    Private Sub AnalyzeSymbolItem(ByVal oItem As TypeSymbolItem)
-        Throw New NotImplementedException()
-    End Sub
-
     Private Sub ExecuteOtherCommand(ByVal nCmd As enuCommandId, ByVal vtData As Object)
         Select Case nCmd
             Case enuCommandId.enuUpdatePortfolio
@@ -161,10 +156,6 @@ Partial Public Class COTProcessCallback
     End Sub
 
     Private Sub ChangeMode(ByVal nMode As enuMode)
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub EditStrategy(ByVal bStrategy As Boolean)
         Throw New NotImplementedException()
     End Sub
 
@@ -361,10 +352,6 @@ Partial Public Class COTProcessCallback
     End Function
 
 #Region "IOTProcessCallback"
-
-    Public Sub CalculateGroupStatisticsPC(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nSymbolClass As enuSymbolClass, ByVal sCorrSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sStrategy As String, ByVal bUpdateFL As Boolean, ByRef tSettings As TypeGroupTraderSettings, ByRef stats As TSTATS) Implements IOTProcessCallback.CalculateGroupStatisticsPC
-        Throw New NotImplementedException()
-    End Sub
 
     Public Function IsGroupSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef nSymbolClass As enuSymbolClass, ByRef sCorrSymbol As String) As Boolean Implements IOTProcessCallback.IsGroupSymbol
         Throw New NotImplementedException()
@@ -666,18 +653,6 @@ Partial Public Class COTProcessCallback
         Return mcolSymbols.Count
     End Function
 
-    Public Function DetermineAnalysisPriority(ByVal oAnalyze As IAnalyze) As enuSymbolTestPriority Implements IOTProcessCallback.DetermineAnalysisPriority
-        Throw New NotImplementedException()
-    End Function
-
-    Public Sub RunTestsAndSignals(ByVal bDoTests As Boolean, ByVal bDoSignals As Boolean, ByVal dDateMarket As Date, ByVal dDateSignals As Date, ByVal nSubSet As Short, ByVal bLabMode As Boolean, ByVal nTrainingPass As enuNeuralNetworkPass, ByVal bGroupComponents As Boolean, ByVal bRunPortfolioSimulation As Boolean, ByVal bCacheData As Boolean) Implements IOTProcessCallback.RunTestsAndSignals
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub UpdateAllStrategyTables() Implements IOTProcessCallback.UpdateAllStrategyTables
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub PreventShadows(ByVal bReRender As Boolean) Implements IOTProcessCallback.PreventShadows
         Throw New NotImplementedException()
     End Sub
@@ -698,10 +673,6 @@ Partial Public Class COTProcessCallback
 
     Public Sub ClearDataQueue() Implements IOTProcessCallback.ClearDataQueue
         mcolSymbols.RemoveAll(Function(oItem As TypeSymbolItem) oItem.nDataCommand <> enuCommandId.enuNone)
-    End Sub
-
-    Public Sub UpdateProfile(ByVal sProfilePath As String) Implements IOTProcessCallback.UpdateProfile
-        Throw New NotImplementedException()
     End Sub
 
     Public Function GetLoadSaveDataSources() As String() Implements IOTProcessCallback.GetLoadSaveDataSources

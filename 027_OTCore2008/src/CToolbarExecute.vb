@@ -10,7 +10,7 @@ Imports OTToolbars2008
 ''' The program's side of OTToolbars2008.INSToolbarExecute (OTToolbars2008.modMain.goToolbarExecute): what the toolbar
 ''' buttons and the View menu run.
 ''' </summary>
-Friend Class CToolbarExecute
+Partial Friend Class CToolbarExecute
     Implements INSToolbarExecute
 
     Public Sub AdvanceDate() Implements INSToolbarExecute.AdvanceDate
@@ -133,14 +133,6 @@ Friend Class CToolbarExecute
 
     Public Sub RemoteChangeMode(ByVal nMode As enuMode) Implements INSToolbarExecute.RemoteChangeMode
         goOTProcessCallback.CmdRequest(enuCommandId.enuModeChange, nMode, enuProcessRequire.AllowOnlyOnce)
-    End Sub
-
-    Public Sub StrategiesEditStrategy(ByVal sStrategy As String) Implements INSToolbarExecute.StrategiesEditStrategy
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub StrategiesSwitchStrategy(ByVal sStrategy As String) Implements INSToolbarExecute.StrategiesSwitchStrategy
-        Throw New NotImplementedException()
     End Sub
 
     Public Sub SwitchMode(ByVal nMode As enuMode) Implements INSToolbarExecute.SwitchMode

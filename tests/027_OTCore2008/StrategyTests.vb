@@ -17,11 +17,12 @@ Public Class StrategyTests
         Public ReadOnly Property Height As Integer Implements IWindowInfo.Height
     End Class
 
-    ''' <summary>What the program's start makes and opening a profile needs: the trade periods, the main window's place and the voting engine's licence flags (all off).</summary>
+    ''' <summary>What the program's start makes and opening a profile needs: the trade periods, the main window's place, the voting engine's licence flags (all off) and its list of plug-in blocks (none here).</summary>
     Friend Shared Sub StartObjects()
         If modMain.goTradePeriodMgr Is Nothing Then modMain.goTradePeriodMgr = New OTExchangeMgr2008.CTradePeriodMgr
         If modMain.goMainWindow Is Nothing Then modMain.goMainWindow = New NoWindow
         If OTVotingEngine2008.modMain.goSecurity Is Nothing Then OTVotingEngine2008.modMain.goSecurity = New OTVotingEngine2008.CSecurity
+        If OTVotingEngine2008.modSDK.gcolAllStrategyBlocksPath Is Nothing Then OTVotingEngine2008.modSDK.gcolAllStrategyBlocksPath = New SortedList(Of String, String)
     End Sub
 
     ''' <summary>Makes and opens a new profile through the callback, runs the test, then closes and deletes it.</summary>
@@ -62,6 +63,34 @@ Public Class StrategyTests
                         Assert.Equal(0, oVote.GetStrategyNames(asNames))
                         ' What Debug > Strategy Modified reads.
                         Assert.True(oVote.SettingsDate <= Now)
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EditStrategyShowsTheStrategyManagerThenTheFlowchartOfANewStrategy()
+        WithProfile(Sub(oCallback, sProfile)
+                        Dim asShown As New List(Of String)
+                        ' Each dialog is noted and cancelled once it shows.
+                        Using oTimer As New System.Windows.Forms.Timer With {.Interval = 200}
+                            AddHandler oTimer.Tick, Sub()
+                                                        For Each oForm As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                                            If oForm.Modal Then
+                                                                asShown.Add(oForm.GetType().Name)
+                                                                oForm.DialogResult = System.Windows.Forms.DialogResult.Cancel
+                                                            End If
+                                                        Next
+                                                    End Sub
+                            oTimer.Start()
+                            oCallback.CmdRequest(enuCommandId.cmdEditStrategy, True, enuProcessRequire.None)
+                            oCallback.ProcessCommands(True, False)
+                        End Using
+                        Assert.Equal({"frmStrategyManager", "frmStrategyMain"}, asShown.ToArray())
+                        ' The profile had no strategy: a new one named after it is loaded and enabled.
+                        Dim asNames() As String = Nothing
+                        Assert.Equal(1, modMain.goVote.GetStrategyNames(asNames))
+                        Assert.Equal(sProfile, asNames(0))
+                        Assert.True(modMain.goVote.IsStrategyEnabled(sProfile))
+                        IO.File.Delete(IO.Path.Combine(modAppUtils.AppPath(), "Strategies", sProfile & ".ots"))
                     End Sub)
     End Sub
 End Class
