@@ -409,20 +409,64 @@ Option Explicit On
         End Get
     End Property
 
+    ''' <summary>The term's zigzag pivots of oDP (PivotLow in array 0, PivotHigh in array 1), or Nothing.</summary>
+    Private Function Pivots(ByVal oDP As INSDP) As INSCalculations
+        Dim afParam() As Single = New Single() {0}
+        If Not TypeOf oDP Is IOTDP Then Return Nothing
+        Return DirectCast(oDP, IOTDP).GetDPCalculation(enuDPCalculationType.DPCALC_ZIGZAGS, mnTerm, afParam)
+    End Function
+
+    ''' <summary>
+    ''' The first pivot after the entry that the bars confirm: a pivot high for a long trade, a pivot low for a short one.
+    ''' The trade exits on the bar that confirms it, at the pivot's price, when that comes before the exit it has
+    ''' (tExitInfo.nExitBar; none: the last bar).
+    ''' </summary>
     Public Overrides Sub CalculateExit(ByVal bLong As Boolean, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal fEntryValue As Single, ByVal bCloseThruStop As Boolean, ByRef anLongAdvisor() As Short, ByRef anShortAdvisor() As Short, ByRef tExitInfo As INSStops.TypeExitInfo)
-        Throw New NotImplementedException()
+        Dim oPivots As INSCalculations = Pivots(oDP)
+        Dim nPivot As Integer
+        Dim nLastRec As Integer = If(tExitInfo.nExitBar > lEntryRec, Math.Min(tExitInfo.nExitBar, oDP.NumRec - 1), oDP.NumRec - 1)
+        tExitInfo.bActive = mbActive
+        tExitInfo.nActiveBar = lEntryRec
+        tExitInfo.fThreshold = 0
+        If oPivots Is Nothing Then Exit Sub
+        For lRec As Integer = lEntryRec + 1 To nLastRec
+            nPivot = oPivots.IntegerData(If(bLong, 1S, 0S), lRec)
+            If nPivot > lEntryRec Then
+                tExitInfo.nExitBar = lRec
+                tExitInfo.nSigExit = enuStops.enuStopNextPivot
+                tExitInfo.fCurrentProfitLevel = If(bLong, oDP.High(nPivot), oDP.Low(nPivot))
+                tExitInfo.fNextProfitLevel = tExitInfo.fCurrentProfitLevel
+                Exit Sub
+            End If
+        Next lRec
     End Sub
 
-    Public Overrides Sub Plot(ByVal oDP As INSDP, ByVal oSignals As IOTSignals, ByVal oIndicators As INSIndicatorLib, ByVal oPlot As IOTSystemPlot, ByRef anLongAdvisor() As Short, ByRef anShortAdvisor() As Short)
-        Throw New NotImplementedException()
-    End Sub
-
+    ''' <summary>The level at lEndRec: the last pivot high (long) or low (short) confirmed by then; the entry value before the first.</summary>
     Public Overrides Sub CalculateParam(ByVal fEntryValue As Single, ByRef fStopLevel As Single, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean)
-        Throw New NotImplementedException()
+        Dim oPivots As INSCalculations = Pivots(oDP)
+        Dim nPivot As Integer = -1
+        If Not oPivots Is Nothing AndAlso lEndRec >= 0 AndAlso lEndRec < oDP.NumRec Then nPivot = oPivots.IntegerData(If(bLong, 1S, 0S), lEndRec)
+        fStopLevel = If(nPivot < 0, fEntryValue, If(bLong, oDP.High(nPivot), oDP.Low(nPivot)))
     End Sub
 
+    ''' <summary>The stop has no threshold.</summary>
     Public Overrides Sub CalculateThreshold(ByVal fEntryValue As Single, ByRef fThreshold As Single, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean)
-        Throw New NotImplementedException()
+        fThreshold = 0
+    End Sub
+
+    ''' <summary>Each trade of oSignals gets a line at its exit pivot's price, from its entry to the bar that exits it.</summary>
+    Public Overrides Sub Plot(ByVal oDP As INSDP, ByVal oSignals As IOTSignals, ByVal oIndicators As INSIndicatorLib, ByVal oPlot As IOTSystemPlot, ByRef anLongAdvisor() As Short, ByRef anShortAdvisor() As Short)
+        Dim lRec As Integer, lEntryRec As Integer, lExitRec As Integer, nNextEntryRec As Integer, nLastExitRec As Integer
+        Dim fEntryValue As Single
+        Dim bLong As Boolean
+        Dim tExit As INSStops.TypeExitInfo
+        Do While oSignals.GetNextTradeEx(lRec, lEntryRec, lExitRec, nNextEntryRec, nLastExitRec, fEntryValue, bLong)
+            tExit = New INSStops.TypeExitInfo With {.nExitBar = lExitRec}
+            CalculateExit(bLong, oDP, oIndicators, lEntryRec, fEntryValue, False, anLongAdvisor, anShortAdvisor, tExit)
+            If tExit.nSigExit = enuStops.enuStopNextPivot Then oPlot.PlotPriceLine(lEntryRec, tExit.fCurrentProfitLevel, tExit.nExitBar, tExit.fCurrentProfitLevel, mnLineColor, mnLineStyle, mnLineWidth)
+            If lEntryRec < lRec Then Exit Do
+            lRec = lEntryRec + 1
+        Loop
     End Sub
 
 #End Region

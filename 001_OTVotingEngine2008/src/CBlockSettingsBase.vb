@@ -33,7 +33,7 @@ Imports OTUtility2008
             oIni.Dispose()
             mbDirty = False
         Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
-            ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError)
+            ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Sub
 
@@ -51,7 +51,7 @@ Imports OTUtility2008
             mdSettingsDate = Now
             mbDirty = False
         Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
-            ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError)
+            ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Sub
 
@@ -66,7 +66,7 @@ Imports OTUtility2008
             oIni.DropTable()
             oIni.Dispose()
         Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sError)
-            ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError)
+            ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
     End Sub
 

@@ -3,6 +3,7 @@ Option Explicit On
 
 Imports AlbeTix
 Imports OTUtility2008
+Imports OTUtility2008.modSignals
 
 ''' <summary>The Orders block: turns the voted signals into orders with stop exits.</summary>
 <Serializable()> Public Class CBlockStops
@@ -50,10 +51,121 @@ Imports OTUtility2008
 
     ''' <summary>
     ''' Turns the voted signals on records nBeg to nEnd into orders with their stop exits; returns
-    ''' the number of orders in aoOrders.
+    ''' the number of orders in aoOrders. An order enters on the close of its signal's bar and exits at
+    ''' the first of: an opposite signal (ReversingSignals), an exit signal (anExitSig), the earliest
+    ''' active stop, or the end of the range (the order stays open, with its stops' levels). Entry and
+    ''' exit are marked in anSig, and the signals inside a trade are cleared.
     ''' </summary>
     Friend Function ApplyStops(ByVal oDP As CNSDPBase, ByVal anTBO() As Integer, ByVal afClose() As Single, ByVal nNumBarsPerYear As Integer, ByVal tCommissions As TypeTradeCommissions, ByVal anLongScore() As Short, ByVal anShortScore() As Short, ByRef anSig() As Integer, ByVal anExitSig() As Integer, ByVal nNumSig As Integer, ByRef aoOrders() As COrderStrategy, ByVal nBeg As Integer, ByVal nEnd As Integer, ByVal bUseReinforcingSignals As Boolean, ByVal bOptimize As Boolean, ByVal bMechanicalExits As Boolean, ByVal bOneOrderOnly As Boolean) As Integer
-        Throw New NotImplementedException()
+        Dim aoStops As List(Of CStopBase) = CreateStops(oDP)
+        Dim colOrders As New List(Of COrderStrategy)
+        Dim oOrder As COrderStrategy
+        Dim tExit As INSStops.TypeExitInfo
+        Dim tProfit As TypeProfit
+        Dim nRec As Integer, nExitRec As Integer, nExitCode As Integer, nOpposite As Integer
+        Dim fExitLevel As Single
+        Dim bLong As Boolean
+
+        nEnd = Math.Min(nEnd, Math.Min(nNumSig, oDP.NumRec) - 1)
+        nRec = Math.Max(nBeg, 0)
+        Do While nRec <= nEnd
+            bLong = (anSig(nRec) And SIG_LONG) <> 0
+            If bLong = ((anSig(nRec) And SIG_SHORT) <> 0) Then
+                nRec += 1
+                Continue Do
+            End If
+            nOpposite = If(bLong, SIG_SHORT, SIG_LONG)
+            nExitRec = nEnd
+            nExitCode = SIG_EXIT_ENDOFDATA
+            fExitLevel = 0
+            For nIndex As Integer = nRec + 1 To nEnd
+                If mbReversingSignals AndAlso (anSig(nIndex) And nOpposite) <> 0 Then
+                    nExitRec = nIndex : nExitCode = SIG_EXIT_REVERSING : Exit For
+                ElseIf Not anExitSig Is Nothing AndAlso nIndex < anExitSig.Length AndAlso anExitSig(nIndex) <> 0 Then
+                    nExitRec = nIndex : nExitCode = SIG_EXIT_SYSTEMDEFINED : Exit For
+                End If
+            Next nIndex
+            For Each oStop As CStopBase In aoStops
+                tExit = New INSStops.TypeExitInfo With {.nExitBar = nExitRec}
+                oStop.CalculateExit(bLong, oDP, goIndiLib, nRec, afClose(nRec), False, anLongScore, anShortScore, tExit)
+                If tExit.nExitBar > nRec AndAlso tExit.nExitBar < nExitRec OrElse (tExit.nExitBar = nExitRec AndAlso nExitCode = SIG_EXIT_ENDOFDATA AndAlso tExit.nSigExit <> 0) Then
+                    nExitRec = tExit.nExitBar
+                    nExitCode = tExit.nSigExit
+                    fExitLevel = If(tExit.fCurrentProfitLevel <> 0, tExit.fCurrentProfitLevel, tExit.fCurrentLossLevel)
+                End If
+            Next oStop
+
+            oOrder = New COrderStrategy
+            oOrder.bLong = bLong
+            oOrder.sSource = msUniqueID
+            oOrder.bMechanical = bMechanicalExits
+            oOrder.nSigEntryRec = nRec
+            oOrder.nEntryRec = nRec
+            oOrder.fEntryValue = afClose(nRec)
+            oOrder.nEntryExecution = SIG_ORDER_MARKETONCLOSE
+            oOrder.nADV = If(bLong, ScoreAt(anLongScore, nRec), ScoreAt(anShortScore, nRec))
+            oOrder.nSigExitRec = nExitRec
+            oOrder.nExitRec = nExitRec
+            If fExitLevel <> 0 Then
+                oOrder.fExitValue = fExitLevel
+                oOrder.nExitExecution = SIG_ORDER_STOPMARKET
+            ElseIf mnExitExecution = enumExitExecution.eExitOnNextOpen AndAlso nExitCode <> SIG_EXIT_ENDOFDATA AndAlso nExitRec + 1 < oDP.NumRec Then
+                oOrder.nExitRec = nExitRec + 1
+                oOrder.fExitValue = oDP.Open(nExitRec + 1)
+                oOrder.nExitExecution = SIG_ORDER_MARKETONOPEN
+            Else
+                oOrder.fExitValue = afClose(nExitRec)
+                oOrder.nExitExecution = SIG_ORDER_MARKETONCLOSE
+            End If
+            If nExitCode = SIG_EXIT_ENDOFDATA Then
+                ' Still open: the stops' levels at the last bar.
+                ReDim oOrder.asStops(aoStops.Count - 1), oOrder.afStopLevels(aoStops.Count - 1), oOrder.abStopActive(aoStops.Count - 1)
+                For nIndex As Integer = 0 To aoStops.Count - 1
+                    oOrder.asStops(nIndex) = aoStops(nIndex).ShortNameParam
+                    aoStops(nIndex).CalculateParam(oOrder.fEntryValue, oOrder.afStopLevels(nIndex), oDP, goIndiLib, nRec, nExitRec, bLong)
+                    oOrder.abStopActive(nIndex) = aoStops(nIndex).Active
+                Next nIndex
+            End If
+            tProfit.Calculate(anTBO, nNumBarsPerYear, oDP.ProfitData, tCommissions, oOrder)
+            colOrders.Add(oOrder)
+
+            anSig(nRec) = anSig(nRec) Or If(bLong, SIG_ORDER_ENTER_LONG, SIG_ORDER_ENTER_SHORT)
+            For nIndex As Integer = nRec + 1 To nExitRec - 1
+                anSig(nIndex) = 0
+            Next nIndex
+            If nExitCode <> SIG_EXIT_ENDOFDATA Then
+                If nExitCode <> SIG_EXIT_REVERSING Then anSig(nExitRec) = anSig(nExitRec) And Not (SIG_LONG Or SIG_SHORT)
+                anSig(nExitRec) = anSig(nExitRec) Or nExitCode Or If(bLong, SIG_ORDER_EXIT_LONG, SIG_ORDER_EXIT_SHORT)
+            End If
+            If bOneOrderOnly OrElse nExitCode = SIG_EXIT_ENDOFDATA Then Exit Do
+            ' A reversing signal opens the next order on the bar that exits this one.
+            nRec = If(nExitCode = SIG_EXIT_REVERSING, nExitRec, nExitRec + 1)
+        Loop
+        aoOrders = colOrders.ToArray()
+        Return colOrders.Count
+    End Function
+
+    Private Shared Function ScoreAt(ByVal anScore() As Short, ByVal nRec As Integer) As Integer
+        If anScore Is Nothing OrElse nRec >= anScore.Length Then Return 0
+        Return anScore(nRec)
+    End Function
+
+    ''' <summary>The block's active stops (Stops table) with their parameter values, set to oDP's symbol.</summary>
+    Private Function CreateStops(ByVal oDP As CNSDPBase) As List(Of CStopBase)
+        Dim aoStops As New List(Of CStopBase)
+        Dim oStop As CStopBase
+        If mdtStops Is Nothing Then NewStopTables()
+        For Each oRow As DataRow In mdtStops.Rows
+            If CBool(oRow("Active")) Then
+                oStop = CVotingEngineLib.CreateStopObject(CStr(oRow("ProgID")))
+                For Each oParam As DataRow In mdtParameters.Select("Number = " & CInt(oRow("Number")), "Parameter ASC")
+                    oStop.ParameterValue(CInt(oParam("Parameter"))) = CSng(oParam("Value"))
+                Next oParam
+                oStop.SetSymbol(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
+                aoStops.Add(oStop)
+            End If
+        Next oRow
+        Return aoStops
     End Function
 
     ''' <summary>Orders from the node's vote line through ApplyStops.</summary>
