@@ -3,13 +3,19 @@ Option Explicit On
 
 Imports AlbeTix
 
-''' <summary>The main window as the libraries' parent window (goMainWindow): the strategy manager's progress forms.</summary>
+''' <summary>The main window's place and handle (OTUtility2008's goMainWindow), which the libraries' windows open over.</summary>
 Partial Public Class mdiMain
     Implements IWindowInfo
 
     Private ReadOnly Property IWindowInfo_Handle() As Integer Implements IWindowInfo.Handle
         Get
             Return Me.Handle.ToInt32()
+        End Get
+    End Property
+
+    Private ReadOnly Property IWindowInfo_Height() As Integer Implements IWindowInfo.Height
+        Get
+            Return Me.Height
         End Get
     End Property
 
@@ -28,12 +34,6 @@ Partial Public Class mdiMain
     Private ReadOnly Property IWindowInfo_Width() As Integer Implements IWindowInfo.Width
         Get
             Return Me.Width
-        End Get
-    End Property
-
-    Private ReadOnly Property IWindowInfo_Height() As Integer Implements IWindowInfo.Height
-        Get
-            Return Me.Height
         End Get
     End Property
 
