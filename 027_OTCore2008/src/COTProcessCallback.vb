@@ -139,11 +139,6 @@ Partial Public Class COTProcessCallback
         End If
     End Sub
 
-    ''' <summary>A symbol to analyze or chart (CmdRequestAddSymbolToAnalyze(Ex)): the analyze server's job.</summary>
-    Private Sub AnalyzeSymbolItem(ByVal oItem As TypeSymbolItem)
-        Throw New NotImplementedException()
-    End Sub
-
     Private Sub ExecuteOtherCommand(ByVal nCmd As enuCommandId, ByVal vtData As Object)
         Select Case nCmd
             Case enuCommandId.enuUpdatePortfolio
@@ -159,10 +154,6 @@ Partial Public Class COTProcessCallback
             Case Else
                 Throw New NotImplementedException()
         End Select
-    End Sub
-
-    Private Sub EditStrategy(ByVal bStrategy As Boolean)
-        Throw New NotImplementedException()
     End Sub
 
     Private Sub PrintReports()
@@ -234,8 +225,8 @@ Partial Public Class COTProcessCallback
         goGlobals.gcolProfiles.Item(sProfile) = goProfile
         goGlobals.gdbProfile = goDBEngine.OpenDatabase(ProfilePath(sProfile))
         Call OpenProfileData(sProfile)
-        ' The symbol lists keep the profile's lists in its database (logged and skipped on failure). The strategy
-        ' manager (goVote) is not loaded here yet: nothing makes it, and its LoadStrategies fails on a new profile.
+        ' The symbol lists keep the profile's lists in its database (logged and skipped on failure).
+        Call LoadStrategyManager(sProfile)
         Try
             If Not DordaZa.modMain.goSymbolListManager Is Nothing Then DordaZa.modMain.goSymbolListManager.InitializeProfile(ProfilePath(sProfile))
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
@@ -361,10 +352,6 @@ Partial Public Class COTProcessCallback
     End Function
 
 #Region "IOTProcessCallback"
-
-    Public Sub CalculateGroupStatisticsPC(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nSymbolClass As enuSymbolClass, ByVal sCorrSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sStrategy As String, ByVal bUpdateFL As Boolean, ByRef tSettings As TypeGroupTraderSettings, ByRef stats As TSTATS) Implements IOTProcessCallback.CalculateGroupStatisticsPC
-        Throw New NotImplementedException()
-    End Sub
 
     Public Sub ProcessCommands(ByVal bProcessCommands As Boolean, ByVal bProcessSymbols As Boolean) Implements IOTProcessCallback.ProcessCommands
         Dim oCmd As TypeCommand
@@ -573,18 +560,6 @@ Partial Public Class COTProcessCallback
         Return mcolSymbols.Count
     End Function
 
-    Public Function DetermineAnalysisPriority(ByVal oAnalyze As IAnalyze) As enuSymbolTestPriority Implements IOTProcessCallback.DetermineAnalysisPriority
-        Throw New NotImplementedException()
-    End Function
-
-    Public Sub RunTestsAndSignals(ByVal bDoTests As Boolean, ByVal bDoSignals As Boolean, ByVal dDateMarket As Date, ByVal dDateSignals As Date, ByVal nSubSet As Short, ByVal bLabMode As Boolean, ByVal nTrainingPass As enuNeuralNetworkPass, ByVal bGroupComponents As Boolean, ByVal bRunPortfolioSimulation As Boolean, ByVal bCacheData As Boolean) Implements IOTProcessCallback.RunTestsAndSignals
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub UpdateAllStrategyTables() Implements IOTProcessCallback.UpdateAllStrategyTables
-        Throw New NotImplementedException()
-    End Sub
-
 
     Public Sub GetLoginInfo(ByRef sService As String, ByRef sUserName As String, ByRef sPassword As String, ByRef sProgID As String, ByRef sDatafeedName As String, ByRef sHostName As String, ByRef nTimeout As Short) Implements IOTProcessCallback.GetLoginInfo
         ' The last login is kept in the application INI (section Login); the password is not kept.
@@ -600,9 +575,6 @@ Partial Public Class COTProcessCallback
         mcolSymbols.RemoveAll(Function(oItem As TypeSymbolItem) oItem.nDataCommand <> enuCommandId.enuNone)
     End Sub
 
-    Public Sub UpdateProfile(ByVal sProfilePath As String) Implements IOTProcessCallback.UpdateProfile
-        Throw New NotImplementedException()
-    End Sub
 
     Public Sub SetActiveChart(ByVal oChart As INSChart) Implements IOTProcessCallback.SetActiveChart
         moActiveChart = oChart

@@ -52,14 +52,6 @@ Partial Friend Class CToolbarExecute
         goOTProcessCallback.CmdRequest(enuCommandId.enuModeChange, nMode, enuProcessRequire.AllowOnlyOnce)
     End Sub
 
-    Public Sub StrategiesEditStrategy(ByVal sStrategy As String) Implements INSToolbarExecute.StrategiesEditStrategy
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub StrategiesSwitchStrategy(ByVal sStrategy As String) Implements INSToolbarExecute.StrategiesSwitchStrategy
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub SwitchMode(ByVal nMode As enuMode) Implements INSToolbarExecute.SwitchMode
         goOTProcessCallback.CmdRequest(enuCommandId.enuModeChange, nMode, enuProcessRequire.AllowOnlyOnce)
     End Sub
