@@ -299,8 +299,9 @@ Public Class TextEditorControl
     End Property
 
     Private Sub mpnlLineNumbers_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles mpnlLineNumbers.Paint
-        Dim nFirst As Integer = mtxtText.GetLineFromCharIndex(mtxtText.GetCharIndexFromPosition(New Point(1, 1)))
         Dim nHeight As Integer = mtxtText.Font.Height
+        ' The first visible line, from how far the first character has scrolled up (Mono answers the position lookup one line late).
+        Dim nFirst As Integer = Math.Max(0, -mtxtText.GetPositionFromCharIndex(0).Y \ nHeight)
         Dim nLines As Integer = LineCount()
         For nIndex As Integer = nFirst To nLines - 1
             Dim nY As Integer = (nIndex - nFirst) * nHeight + 1

@@ -34,7 +34,7 @@ Public Enum enuVBACompileProject
     enuCompileTradePlans
     ' Further names that callers use (added for the callers; see albetix notes).
     [Global] = enuCompileGlobal
-    Project = enuCompileUserDefined
+    Project = enuRapidSettings
     TradePlanProject = enuCompileTradePlans
     User = enuCompileUserDefined
     VBAProjectOTFormula = enuCompileLists

@@ -204,8 +204,25 @@ Public Class CParser
         sCode &= sVBACode & vbCrLf & _
                  "End Module" & vbCrLf
 
-        Return sCode
+        sTokenized = TakeLineMarks(sTokenized, Nothing)
+        Return TakeLineMarks(sCode, colLineNumbers)
 
+    End Function
+
+    ''' <summary>
+    ''' Takes the script-line marks off the generated code; colLineNumbers (when given) gets each
+    ''' marked line: generated line -> script line, both counted from 1.
+    ''' </summary>
+    Private Shared Function TakeLineMarks(ByVal sCode As String, ByVal colLineNumbers As SortedList) As String
+        Dim asLines() As String = Split(sCode, vbCrLf)
+        For nLine As Integer = 0 To asLines.Length - 1
+            Dim nMark As Integer = asLines(nLine).IndexOf(CStatements.LINE_MARK)
+            If nMark < 0 Then Continue For
+            Dim nScriptLine As Integer = CInt(Val(asLines(nLine).Substring(nMark + CStatements.LINE_MARK.Length)))
+            If colLineNumbers IsNot Nothing Then colLineNumbers(nLine + 1) = nScriptLine + 1
+            asLines(nLine) = asLines(nLine).Substring(0, nMark)
+        Next
+        Return String.Join(vbCrLf, asLines)
     End Function
 
     ''' <summary>

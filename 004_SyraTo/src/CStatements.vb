@@ -5,6 +5,8 @@ Class CStatements
   Inherits CStatementBase
 
   Private maoStatements As Generic.List(Of CStatementBase)
+  ''' <summary>Ends a generated line with the script line (0-based) it comes from; CParser takes it off.</summary>
+  Friend Const LINE_MARK As String = " '#ScriptLine "
 
   Public Sub New()
     maoStatements = New Generic.List(Of CStatementBase)
@@ -38,6 +40,12 @@ Class CStatements
     Dim i As Integer
     For i = 0 To maoStatements.Count - 1
       sThisCode = maoStatements(i).GenerateCode(nIndent)
+      ' The first line of a statement's code carries its script line, for CParser's line table.
+      If maoStatements(i).nLine >= 0 AndAlso sThisCode.Trim().Length > 0 Then
+        Dim nEnd As Integer = sThisCode.IndexOf(vbCr)
+        If nEnd < 0 Then nEnd = sThisCode.TrimEnd().Length
+        If sThisCode.IndexOf(LINE_MARK, 0, nEnd) < 0 Then sThisCode = sThisCode.Insert(nEnd, LINE_MARK & maoStatements(i).nLine)
+      End If
       ' Children that return empty text add no blank line. Every other child is trimmed at the end
       ' and gets exactly one newline.
       If sThisCode.Length > 0 Then

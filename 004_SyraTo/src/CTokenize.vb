@@ -834,6 +834,8 @@ Friend Class CTokenize
             ' sComment is refilled for every line and attached to that line's statement.
             asWords = GetWords(asLines(i), sComment)
             oLine = Nothing
+            ' The script line the statement starts on (a block's tokenizer moves i to its end).
+            Dim nFirstLine As Integer = i
 
             Select Case anStatements(i)
                 Case enuVBStatements.enuDeclaration
@@ -916,6 +918,7 @@ Friend Class CTokenize
             End Select
 
             oLine.Comment = sComment
+            If oLine.nLine < 0 Then oLine.nLine = nFirstLine
             oVBA.Add(oLine)
         Next
 

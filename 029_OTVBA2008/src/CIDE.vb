@@ -1941,7 +1941,7 @@ Public Class CIDE
             asDirs = Directory.GetDirectories(AppPath & VBA_DIRECTORY)
             For nIndex = 0 To asDirs.Length - 1
                 ' Temp holds parsed copies and is skipped.
-                If StrComp(asDirs(nIndex), AppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then
+                If StrComp(asDirs(nIndex).Replace("/", "\"), (AppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY).Replace("/", "\"), CompareMethod.Text) = 0 Then
                     Continue For
                 End If
                 ' Only files directly in each VBA subfolder are read here. List and strategy
@@ -2191,13 +2191,13 @@ Public Class CIDE
             End If
         Next nScriptType
 
-        If StrComp(sDirectory, AppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then
+        If StrComp(sDirectory.Replace("/", "\"), (AppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY).Replace("/", "\"), CompareMethod.Text) = 0 Then
             Return True
         End If
-        If StrComp(sDirectory, sRoot & VBA_STRATEGIES, CompareMethod.Text) = 0 Then
+        If StrComp(sDirectory.Replace("/", "\"), (sRoot & VBA_STRATEGIES).Replace("/", "\"), CompareMethod.Text) = 0 Then
             Return True
         End If
-        If StrComp(sDirectory, sRoot & VBA_LISTS, CompareMethod.Text) = 0 Then
+        If StrComp(sDirectory.Replace("/", "\"), (sRoot & VBA_LISTS).Replace("/", "\"), CompareMethod.Text) = 0 Then
             Return True
         End If
 

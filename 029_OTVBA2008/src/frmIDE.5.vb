@@ -174,13 +174,14 @@ Partial Public Class frmIDE
         TreeView1.Nodes.Add((CIDE.GetScriptDirectory(enumVBAScriptType.Condition, "").Substring(1)))
         TreeView1.Nodes.Add((CIDE.GetScriptDirectory(enumVBAScriptType.Command, "").Substring(1)))
 
-        Dim sRoot As String = AppPath & "\VBA"
+        Dim sRoot As String = (AppPath & "\VBA").Replace("/", "\")
         sPaths = System.IO.Directory.GetDirectories(sRoot)
 
         ' Every folder under VBA gets a top-level node except Temp, the script-type folders
         ' themselves, and any folder that contains one of them. The inner loop assumes the enum
         ' values from Formula to UnmatchedCriterias are contiguous.
         For index = 0 To sPaths.Length - 1
+            sPaths(index) = sPaths(index).Replace("/", "\")
             bExcludeFolder = False
             For nScriptType = enumVBAScriptType.Formula To enumVBAScriptType.UnmatchedCriterias
                 If StrComp(sPaths(index), sRoot & CIDE.GetScriptDirectory(nScriptType, ""), CompareMethod.Text) = 0 OrElse

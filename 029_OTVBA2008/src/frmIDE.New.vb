@@ -4,6 +4,7 @@ Partial Public Class frmIDE
 
     Public Sub New()
         msDebugMsg = New System.Text.StringBuilder
+        moFilePathTable = New SortedList
         InitializeComponent()
         InitializeEditorControl()
     End Sub
