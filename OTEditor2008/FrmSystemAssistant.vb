@@ -24,8 +24,21 @@ Public Class FrmSystemAssistant
         mnSystemClass = nSystemClass
     End Sub
 
+    ''' <summary>Shows the block the assistant was opened for, with its context, and a Close button.</summary>
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
-        Throw New NotImplementedException()
+        Dim lblBlock As New Label
+        lblBlock.Dock = DockStyle.Fill
+        lblBlock.Padding = New Padding(8)
+        lblBlock.Text = msUniqueID & vbCrLf & String.Join(vbCrLf, Array.FindAll(masContext, Function(s) Not String.IsNullOrEmpty(s)))
+        Dim cmdClose As New Button
+        cmdClose.Text = "Close"
+        cmdClose.Dock = DockStyle.Bottom
+        cmdClose.DialogResult = DialogResult.Cancel
+        Me.Controls.Add(lblBlock)
+        Me.Controls.Add(cmdClose)
+        Me.CancelButton = cmdClose
+        Me.StartPosition = FormStartPosition.CenterParent
+        MyBase.OnLoad(e)
     End Sub
 
 End Class

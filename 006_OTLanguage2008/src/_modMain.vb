@@ -51,13 +51,56 @@ Public Module _modMain
     End Function
 
     ''' <summary>The series of a plug-in indicator by its title, with its parameter values.</summary>
+    ''' <remarks>New plug-ins are the indicator dlls of the program's Plugins folder; the others are loaded already.</remarks>
     Public Function PluginData(ByVal sTitle As String, ByVal bNewPlugin As Boolean, ByVal afParams() As Single) As Single()
-        Throw New NotImplementedException()
+        Dim colAssemblies As New List(Of Reflection.Assembly)(AppDomain.CurrentDomain.GetAssemblies())
+        Dim sPlugins As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(_modMain).Assembly.Location), "Plugins")
+        If bNewPlugin AndAlso IO.Directory.Exists(sPlugins) Then
+            For Each sFile As String In IO.Directory.GetFiles(sPlugins, "*.dll")
+                colAssemblies.Add(Reflection.Assembly.LoadFrom(sFile))
+            Next
+        End If
+        For Each oAssembly As Reflection.Assembly In colAssemblies
+            Dim atTypes() As Type
+            Try
+                atTypes = oAssembly.GetTypes()
+            Catch ex As Reflection.ReflectionTypeLoadException
+                Continue For
+            End Try
+            For Each tType As Type In atTypes
+                If tType.IsAbstract OrElse Not GetType(CIndicatorBase).IsAssignableFrom(tType) OrElse tType.GetConstructor(System.Type.EmptyTypes) Is Nothing Then Continue For
+                Dim oIndicator As CIndicatorBase = DirectCast(Activator.CreateInstance(tType), CIndicatorBase)
+                If String.Equals(oIndicator.Name, sTitle, StringComparison.OrdinalIgnoreCase) Then Return IndicatorSeries(oIndicator, afParams)
+            Next
+        Next
+        _SetVBAFailure(True)
+        Return Nothing
     End Function
 
     ''' <summary>The series of an indicator class of the library by its class name, with its parameter values.</summary>
     Public Function IndicatorData(ByVal sClassName As String, ByVal bNewPlugin As Boolean, ByVal afParams() As Single) As Single()
-        Throw New NotImplementedException()
+        Dim tType As Type = GetType(OTIndi2008.CIndicatorLib).Assembly.GetType(sClassName)
+        If tType Is Nothing Then
+            _SetVBAFailure(True)
+            Return Nothing
+        End If
+        Return IndicatorSeries(DirectCast(Activator.CreateInstance(tType), CIndicatorBase), afParams)
+    End Function
+
+    ''' <summary>
+    ''' The indicator's (first) line on the current symbol, its parameters set from afParams in
+    ''' order (values past its parameter count are not its own and are left out).
+    ''' </summary>
+    Private Function IndicatorSeries(ByVal oIndicator As CIndicatorBase, ByVal afParams() As Single) As Single()
+        For nIndex As Integer = 0 To Math.Min(oIndicator.NumParameters, If(afParams Is Nothing, 0, afParams.Length)) - 1
+            oIndicator.ParameterValue(nIndex) = afParams(nIndex)
+        Next
+        Dim afLong() As Single = Nothing, afShort() As Single = Nothing, bSeparate As Boolean
+        If Not oIndicator.GetEntryFilterData(TryCast(moSymbolData, INSDP), New OTIndi2008.CIndicatorLib, afLong, afShort, bSeparate) Then
+            _SetVBAFailure(True)
+            Return Nothing
+        End If
+        Return afLong
     End Function
 
     ''' <summary>The generated procedures push their plot flag on entry and pop it on exit.</summary>

@@ -71,8 +71,9 @@ Public Class CIndicatorLib
         Return True
     End Function
 
+    ''' <summary>The commodity channel index under the program's own name: the same calculation as indCCI.</summary>
     Public Overrides Function indCCINirvana(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByVal nPeriods As Integer, ByRef afCCI() As Single) As Boolean
-        Throw New NotImplementedException()
+        Return indCCI(lStartRec, lNumRec, afHigh, afLow, afClose, nPeriods, afCCI)
     End Function
 
     Public Overrides Function indChaikinOsc(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afChaikinOsc() As Single) As Boolean

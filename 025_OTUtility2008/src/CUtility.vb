@@ -198,8 +198,30 @@ Public Class CUtility
     End Sub
 
     ''' <summary>Replaces installed script files by newer ones when the version key in sDatabase says so, and tells the user which.</summary>
+    ''' <remarks>
+    ''' The newer files are the sExtension files of the folder sReplacedDir under sStartDir. They
+    ''' are copied over sStartDir's once for each program version: the version is kept under
+    ''' [VBA] sVersionKey in table sTable of sDatabase. Files that are already the same are left.
+    ''' </remarks>
     Public Sub ReplaceFiles(ByVal sStartDir As String, ByVal sReplacedDir As String, ByVal sExtension As String, ByVal sDatabase As String, ByVal sTable As String, ByVal sVersionKey As String, ByVal sMessage As String, ByVal sCaption As String)
-        Throw New NotImplementedException()
+        Dim sSource As String = sStartDir & sReplacedDir
+        If Not Directory.Exists(sSource) Then Return
+        Dim sVersion As String = GetEXEVersion()
+        Dim oIni As New CIni(sDatabase, sTable)
+        Try
+            If oIni.LoadData("VBA", sVersionKey, "") = sVersion Then Return
+            Dim colReplaced As New List(Of String)
+            For Each sFile As String In Directory.GetFiles(sSource, "*" & sExtension)
+                Dim sTarget As String = sStartDir & Path.GetFileName(sFile)
+                If File.Exists(sTarget) AndAlso File.ReadAllText(sTarget) = File.ReadAllText(sFile) Then Continue For
+                File.Copy(sFile, sTarget, True)
+                colReplaced.Add(Path.GetFileNameWithoutExtension(sFile))
+            Next
+            oIni.SaveData("VBA", sVersionKey, sVersion)
+            If colReplaced.Count > 0 Then MsgBox(sMessage & vbCrLf & vbCrLf & String.Join(vbCrLf, colReplaced.ToArray()), MsgBoxStyle.Information, sCaption)
+        Finally
+            oIni.Dispose()
+        End Try
     End Sub
 
 #End Region
