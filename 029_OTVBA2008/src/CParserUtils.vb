@@ -20,6 +20,7 @@ Public Class CParserUtils
 
     Private moErrors As New ArrayList
     Private moOriFile As New Hashtable
+    Private masScriptLines() As String = {}
     Private moFunctionVariable As SortedList
     Private moKeyWordPairTable As SortedList
     Private moReverseTable As New SortedList(New CaseInsensitiveComparer)
@@ -109,7 +110,8 @@ Public Class CParserUtils
                 moOriFile.Add(sLine, CStr(nIndex + 1))
             End If
         Next
-        For Each sLine As String In Split(If(sScript, "").Replace(vbCrLf, vbLf).Replace(vbCr, vbLf), vbLf)
+        masScriptLines = Split(If(sScript, "").Replace(vbCrLf, vbLf).Replace(vbCr, vbLf), vbLf)
+        For Each sLine As String In masScriptLines
             If IsBeginKeyword(sLine.Trim(), "Return", 0) Then Return True
         Next
         Return False
@@ -824,70 +826,167 @@ Public Class CParserUtils
         Return Nothing
     End Function
 
-#Region " Translator rules still to be written"
+#Region " Translator rules"
+    ''' <summary>
+    ''' The script line (counted as nLineCounter counts) where the block that sKeyword ("if", "for",
+    ''' "do") opens on line nLineCounter ends: its End If, Next or Loop. A one-line If ends on its
+    ''' own line. An unclosed block is an error, and its own line is returned.
+    ''' </summary>
     Friend Function GetEndLineForInequation(ByVal sKeyword As String, ByVal sOriLine As String, ByVal nLineCounter As Integer, _
             ByVal sVarName As String, ByVal nLine As Integer) As Integer
-        Throw New NotImplementedException()
+        Dim sEnd As String = If(String.Compare(sKeyword, "for", True) = 0, "Next", If(String.Compare(sKeyword, "do", True) = 0, "Loop", "End If"))
+        If String.Compare(sKeyword, "if", True) = 0 AndAlso Regex.IsMatch(If(sOriLine, ""), "\bThen\s*[^\s']", RegexOptions.IgnoreCase) Then Return nLineCounter
+        Dim nDepth As Integer
+        For nIndex As Integer = Math.Max(nLineCounter, 0) To masScriptLines.Length - 1
+            Dim sLine As String = masScriptLines(nIndex).Trim()
+            If IsBeginKeyword(sLine, sEnd, nLine) Then
+                If nDepth = 0 Then Return nIndex + 1
+                nDepth -= 1
+            ElseIf IsBeginKeyword(sLine, sKeyword, nLine) AndAlso Not (String.Compare(sKeyword, "if", True) = 0 AndAlso Regex.IsMatch(sLine, "\bThen\s*[^\s']", RegexOptions.IgnoreCase)) Then
+                nDepth += 1
+            End If
+        Next
+        AddToErrors(sOriLine, "'" & sEnd & "' is missing", nLine)
+        Return nLineCounter
     End Function
 
+    ''' <summary>The script line numbers ("3" or "3|9") of the script line sLine, Nothing when it is none.</summary>
     Friend Function FindOriLineNum(ByVal sLine As String, ByVal sVar As String) As String
-        Throw New NotImplementedException()
+        If sLine Is Nothing OrElse Not moOriFile.ContainsKey(sLine.Trim()) Then Return Nothing
+        Return CStr(moOriFile(sLine.Trim()))
     End Function
 
+    ''' <summary>True when the expression uses one of the variables of the loop's condition.</summary>
     Friend Function CompareVariableToLoopCondition(ByVal sExp As String) As Boolean
-        Throw New NotImplementedException()
+        If sExp Is Nothing Then Return False
+        For Each sVar As String In moLoopConditionVariables
+            If Regex.IsMatch(sExp, "(?<![A-Za-z0-9_])" & VarPatterns(sVar) & "(?![A-Za-z0-9_])", RegexOptions.IgnoreCase) Then Return True
+        Next
+        Return False
     End Function
 
+    ''' <summary>The index in atArgs of the argument named sBarNums (an array one when bArray), -1 when there is none.</summary>
     Friend Function ContainsArgName(ByVal sBarNums As String, ByVal sOriName As String, ByVal atArgs() As ArgumentsSet, ByVal bArray As Boolean) As Integer
-        Throw New NotImplementedException()
+        If sBarNums Is Nothing OrElse atArgs Is Nothing Then Return -1
+        For nIndex As Integer = 0 To atArgs.Length - 1
+            If String.Compare(atArgs(nIndex).sArgumentName, sBarNums.Trim(), True) = 0 AndAlso (atArgs(nIndex).bIsArray OrElse Not bArray) Then Return nIndex
+        Next
+        Return -1
     End Function
 
+    ''' <summary>The generated statement that gives sTarget a copy of the array sSource.</summary>
     Friend Function CopyArray(ByVal sTarget As String, ByVal sSource As String) As String
-        Throw New NotImplementedException()
+        Return sTarget & " = " & sSource & ".Clone()"
     End Function
 
+    ''' <summary>The bar offset written in "X[n]": "n"; Nothing when the name has none. An unclosed "[" is an error.</summary>
     Friend Function GetBarNum(ByVal sName As String, ByVal sLoopVar As String, ByVal nLine As Integer) As String
-        Throw New NotImplementedException()
+        If sName Is Nothing Then Return Nothing
+        Dim nOpen As Integer = sName.IndexOf("["c)
+        If nOpen < 0 Then Return Nothing
+        Dim nClose As Integer = FindClosingPosition(sName, nOpen, enumBracketType.enumSquare)
+        If nClose < 0 OrElse sName.Substring(nOpen + 1, nClose - nOpen - 1).Trim().Length = 0 Then
+            AddToErrors(sName, "Invalid bar offset", nLine)
+            Return Nothing
+        End If
+        Return sName.Substring(nOpen + 1, nClose - nOpen - 1).Trim()
     End Function
 
+    ''' <summary>
+    ''' True when the line's "=" compares rather than assigns: a condition line (If, ElseIf,
+    ''' While, Until, Do, Loop, Case), or a first "=" that belongs to "&lt;=", "&gt;=" or "&lt;&gt;".
+    ''' </summary>
     Friend Function IsEquationInComparison(ByVal sLine As String) As Boolean
-        Throw New NotImplementedException()
+        If sLine Is Nothing Then Return False
+        For Each sKeyword As String In New String() {"If", "ElseIf", "While", "Until", "Do", "Loop", "Case"}
+            If IsBeginKeyword(sLine, sKeyword, 0) Then Return True
+        Next
+        Dim bInQuote As Boolean
+        For nIndex As Integer = 0 To sLine.Length - 1
+            If sLine(nIndex) = """"c Then bInQuote = Not bInQuote
+            If bInQuote OrElse sLine(nIndex) <> "="c Then Continue For
+            Return (nIndex > 0 AndAlso "<>".IndexOf(sLine(nIndex - 1)) >= 0) OrElse (nIndex < sLine.Length - 1 AndAlso "<>".IndexOf(sLine(nIndex + 1)) >= 0)
+        Next
+        Return False
     End Function
 
+    ''' <summary>True when a script line holds sExp; sLine gets that line (its OriFile key).</summary>
     Friend Function IsExpInOriFile(ByVal sExp As String, ByRef sLine As String) As Boolean
-        Throw New NotImplementedException()
+        If String.IsNullOrEmpty(sExp) Then Return False
+        For Each sKey As String In moOriFile.Keys
+            If sKey.IndexOf(sExp.Trim(), StringComparison.OrdinalIgnoreCase) >= 0 Then
+                sLine = sKey
+                Return True
+            End If
+        Next
+        Return False
     End Function
 
+    ''' <summary>True when sName is a named formula: a script of the NamedFormulas folder of the script's VBA folder.</summary>
     Friend Function IsNamedFormula(ByVal sName As String, ByVal sScriptPath As String) As Boolean
-        Throw New NotImplementedException()
+        If String.IsNullOrEmpty(sName) Then Return False
+        Dim sRoot As String = OTUtility2008.modAppUtils.AppPath & CIDE.VBA_DIRECTORY
+        Dim nIndex As Integer = If(sScriptPath, "").Replace("/", "\").LastIndexOf(CIDE.VBA_DIRECTORY & "\", StringComparison.OrdinalIgnoreCase)
+        If nIndex >= 0 Then sRoot = sScriptPath.Substring(0, nIndex + CIDE.VBA_DIRECTORY.Length)
+        Return File.Exists(sRoot & CIDE.GetScriptDirectory(enumVBAScriptType.enumNamedFormula, "") & "\" & sName.Trim() & CIDE.VBA_EXTENSION)
     End Function
 
+    ''' <summary>
+    ''' Balanced brackets and quotes, and no operator where an operand belongs (two in a row, at
+    ''' the end). An invalid expression is an error (with bCheck) on sOriExp.
+    ''' </summary>
     Friend Function IsValidExpression(ByVal sExp As String, ByVal bCheck As Boolean, ByVal nLine As Integer, ByVal sOriExp As String) As Boolean
-        Throw New NotImplementedException()
+        Dim bValid As Boolean = sExp IsNot Nothing AndAlso sExp.Trim().Length > 0
+        If bValid Then
+            Dim sText As String = Regex.Replace(sExp, """[^""]*""", "0")
+            bValid = sText.IndexOf(""""c) < 0 AndAlso sText.Split("("c).Length = sText.Split(")"c).Length AndAlso sText.Split("["c).Length = sText.Split("]"c).Length AndAlso _
+                Not Regex.IsMatch(sText, "[\*/\^&]\s*[\*/\^&\)]|[\+\-\*/\^&=<>]\s*$|^\s*[\*/\^&=]")
+        End If
+        If Not bValid AndAlso bCheck Then AddToErrors(If(sOriExp, sExp), "Invalid expression", nLine)
+        Return bValid
     End Function
 
+    ''' <summary>A number, a literal, a valid name or a placeholder ("$"); another operand is an error (with bCheck).</summary>
     Friend Function IsValidOperand(ByVal sOperand As String, ByVal bCheck As Boolean, ByVal nLine As Integer) As Boolean
-        Throw New NotImplementedException()
+        Dim sText As String = If(sOperand, "").Trim()
+        Dim bValid As Boolean = sText = "$" OrElse IsNumericOrLiteral(sText, True) OrElse IsAValidFnAndVarName(sText)
+        If Not bValid AndAlso bCheck Then AddToErrors(sOperand, "Invalid operand", nLine)
+        Return bValid
     End Function
 
+    ''' <summary>The names with a bar offset ("X[n]") first, each group in its order. Nothing for Nothing.</summary>
     Friend Function MoveNBarFront(ByVal asNames() As String) As String()
-        Throw New NotImplementedException()
+        If asNames Is Nothing Then Return Nothing
+        Dim colNames As New List(Of String)(Array.FindAll(asNames, Function(s) s IsNot Nothing AndAlso s.IndexOf("["c) >= 0))
+        colNames.AddRange(Array.FindAll(asNames, Function(s) s Is Nothing OrElse s.IndexOf("["c) < 0))
+        Return colNames.ToArray()
     End Function
 
+    ''' <summary>The element sIndex of the array: "X(i)".</summary>
     Friend Function ReplaceArrayVariable(ByVal sVar As String, ByVal sIndex As String) As String
-        Throw New NotImplementedException()
+        Return sVar.Trim() & "(" & sIndex & ")"
     End Function
 
+    ''' <summary>The element sOffset before sIndex: "X(i - n)".</summary>
     Friend Function ReplaceArrayVariable(ByVal sVar As String, ByVal sIndex As String, ByVal sOffset As String) As String
-        Throw New NotImplementedException()
+        Return sVar.Trim() & "(" & sIndex & " - " & sOffset & ")"
     End Function
 
+    ''' <summary>A combined assignment written out: "a += b" -> "a = a + (b)", ":=" -> "=".</summary>
     Friend Function ReplaceCombinedOperators(ByVal sExp As String) As String
-        Throw New NotImplementedException()
+        If sExp Is Nothing Then Return Nothing
+        Dim oMatch As Match = Regex.Match(sExp, "^(\s*)([^=]+?)\s*([\+\-\*/\\\^&])=\s*(.+)$")
+        If oMatch.Success Then Return oMatch.Groups(1).Value & oMatch.Groups(2).Value & " = " & oMatch.Groups(2).Value & " " & oMatch.Groups(3).Value & " (" & oMatch.Groups(4).Value.Trim() & ")"
+        Return sExp.Replace(":=", "=")
     End Function
 
+    ''' <summary>The lines that replaced sOldText in the converted script keep its script line numbers (OriFile).</summary>
     Friend Sub UpdateConvertedFile(ByVal sNewText As String, ByVal sOldText As String)
-        Throw New NotImplementedException()
+        If sOldText Is Nothing OrElse sNewText Is Nothing OrElse Not moOriFile.ContainsKey(sOldText.Trim()) Then Return
+        Dim sLines As String = CStr(moOriFile(sOldText.Trim()))
+        For Each sLine As String In Split(sNewText.Replace(vbCrLf, vbLf), vbLf)
+            If sLine.Trim().Length > 0 AndAlso Not moOriFile.ContainsKey(sLine.Trim()) Then moOriFile.Add(sLine.Trim(), sLines)
+        Next
     End Sub
 #End Region
 
