@@ -346,7 +346,14 @@ Public Class TextEditorControl
             If mcolLoaded.Contains(sFull.ToLowerInvariant()) Then Return
             mcolLoaded.Add(sFull.ToLowerInvariant())
         End SyncLock
-        AddLanguageAssembly(Assembly.LoadFrom(sFull))
+        ' The copy the program itself binds to, where it has one, so that scripts and the catalogue share one assembly.
+        Dim oAssembly As Assembly
+        Try
+            oAssembly = Assembly.Load(AssemblyName.GetAssemblyName(sFull))
+        Catch ex As IOException
+            oAssembly = Assembly.LoadFrom(sFull)
+        End Try
+        AddLanguageAssembly(oAssembly)
     End Sub
 
     Public Shared Sub AddLanguageAssembly(ByVal oAssembly As Assembly)
