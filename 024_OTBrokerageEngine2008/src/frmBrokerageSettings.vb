@@ -17,7 +17,9 @@ Friend Class frmBrokerageSettings
     Private chkIgnorePaperWarnings As New CheckBox
     Private WithEvents cmdOK As New Button
     Private WithEvents cmdCancel As New Button
+    Private WithEvents cmdAccounts As New Button
     Private mdtBrokers As DataTable
+    Private mcolBrokers As AlbeTix.IBrokerClientCollection
 
     Public Sub New()
         MyBase.New()
@@ -31,7 +33,8 @@ Friend Class frmBrokerageSettings
         chkIgnorePaperWarnings.SetBounds(320, 258, 300, 20)
         cmdOK.SetBounds(472, 324, 76, 26)
         cmdCancel.SetBounds(556, 324, 76, 26)
-        Me.Controls.AddRange(New Control() {grdBrokers, chkStopMarketConvert, chkAutoEnter, chkAutoConnect, chkIgnorePaperWarnings, cmdOK, cmdCancel})
+        cmdAccounts.SetBounds(8, 324, 96, 26)
+        Me.Controls.AddRange(New Control() {grdBrokers, chkStopMarketConvert, chkAutoEnter, chkAutoConnect, chkIgnorePaperWarnings, cmdOK, cmdCancel, cmdAccounts})
         Me.AcceptButton = cmdOK
         Me.CancelButton = cmdCancel
     End Sub
@@ -44,6 +47,7 @@ Friend Class frmBrokerageSettings
         chkIgnorePaperWarnings.Text = TL("Ignore paper broker warnings")
         cmdOK.Text = TL("&OK")
         cmdCancel.Text = TL("&Cancel")
+        cmdAccounts.Text = TL("&Accounts...")
     End Sub
 
     Private Sub AddColumn(ByVal oColumn As DataGridViewColumn, ByVal sField As String, ByVal sCaption As String)
@@ -84,6 +88,7 @@ Friend Class frmBrokerageSettings
         AddColumn(ChoiceColumn(If(colForexSpotCodes IsNot Nothing, colForexSpotCodes.Keys, New ArrayList)), "ForexSpotCode", "Forex Spot Code")
         AddColumn(ChoiceColumn(If(colForexContributors IsNot Nothing, colForexContributors.Keys, New ArrayList)), "ForexContributor", "Forex Contributor")
 
+        mcolBrokers = colBrokers
         mdtBrokers = dtBrokers
         grdBrokers.DataSource = mdtBrokers
         chkStopMarketConvert.Checked = bStopMarketConvert
@@ -121,6 +126,14 @@ Friend Class frmBrokerageSettings
             Exit Sub
         End If
         Me.DialogResult = DialogResult.OK
+    End Sub
+
+    ''' <summary>The accounts of the chosen broker (the paper broker when none is chosen): its broker manager window, where they are added and edited.</summary>
+    Private Sub cmdAccounts_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdAccounts.Click
+        Dim sBroker As String = "Paper"
+        Dim oRow As DataRowView = If(grdBrokers.CurrentRow Is Nothing, Nothing, TryCast(grdBrokers.CurrentRow.DataBoundItem, DataRowView))
+        If oRow IsNot Nothing AndAlso Not IsDBNull(oRow("Broker")) AndAlso mcolBrokers.ContainsClient(CStr(oRow("Broker"))) Then sBroker = CStr(oRow("Broker"))
+        mcolBrokers.Client(sBroker).ShowAccountInfo()
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click
