@@ -99,39 +99,166 @@ Partial Module modDBUpdates
     End Sub
 
     Private Sub TradeConditionToBinary2A(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+        ' The layout TradeConditionFromBinary3G (the next step that reads the plans) reads.
+        ConditionToBinary(oTradeCondition, oWriter, False, enuOrderLayout.NoTimeLimit, False, enuConditionTail.NextStep, False)
     End Sub
 
     Private Sub TradeConditionToBinary3G(ByVal oWriter As IO.BinaryWriter, ByVal oTradeCondition As AlbeTix.ITradeCondition)
-        Throw New NotImplementedException()
+        ' The layout TradeConditionFromBinary5D (the next step that reads the plans) reads.
+        ConditionToBinary(oTradeCondition, oWriter, False, enuOrderLayout.WithTimeLimit, False, enuConditionTail.NextStep, False)
     End Sub
 
     Private Sub TradeConditionToBinary5D(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+        ' The layout TradeConditionFromBinary5K (the next step) reads.
+        ConditionToBinary(oTradeCondition, oWriter, False, enuOrderLayout.WithTimeLimit, False, enuConditionTail.NextStep, False)
     End Sub
 
     Private Sub TradeConditionToBinary5K(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+        ' The layout TradeConditionFromBinary2007PR2C (the next step) reads.
+        ConditionToBinary(oTradeCondition, oWriter, False, enuOrderLayout.WithTimeLimit, False, enuConditionTail.VBARule, True)
     End Sub
 
     Private Sub TradeConditionToBinary2007PR2C(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+        ' The layout TradeConditionFromBinary2007PR3A (the next step) reads.
+        ConditionToBinary(oTradeCondition, oWriter, False, enuOrderLayout.WithTimeLimit, False, enuConditionTail.VBARule, True)
     End Sub
 
     Private Sub TradeConditionToBinary2007PR3A(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+        ' The layout TradeConditionFromBinary2007PR3E (the next step) reads.
+        ConditionToBinary(oTradeCondition, oWriter, True, enuOrderLayout.WithTimeLimit, False, enuConditionTail.VBARule, True)
     End Sub
 
     Private Sub TradeConditionToBinary2007PR3E(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+        ' The layout TradeConditionFromBinary2007PR3I (the next step that reads the plans) reads.
+        ConditionToBinary(oTradeCondition, oWriter, True, enuOrderLayout.WithATRAndOffsets, False, enuConditionTail.StopAlwaysActive, True)
     End Sub
 
     Private Sub TradeConditionToBinary2007PR3I(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+        ' The layout TradeConditionFromBinary2007PR3K (the next step) reads.
+        ConditionToBinary(oTradeCondition, oWriter, True, enuOrderLayout.WithATRAndOffsets, True, enuConditionTail.StopAlwaysActive, False)
     End Sub
 
     Private Sub TradeConditionToBinary2007PR3K(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+        ' From 2007 PR3K on no step rewrites the plans: the condition goes in the layout the engine reads.
+        oTradeCondition.ToBinary(oWriter)
+    End Sub
+    ''' <summary>How an order's details were laid out: before 2006 PR5D without the time limit; from 2007 PR3I with the ATR periods and the limit and discretionary offsets' direction and unit.</summary>
+    Private Enum enuOrderLayout
+        NoTimeLimit
+        WithTimeLimit
+        WithATRAndOffsets
+    End Enum
+
+    ''' <summary>Where a condition's record ended: at its next step; from 2007 PR2C with its rule; from 2007 PR3I with the stop-always-active flag.</summary>
+    Private Enum enuConditionTail
+        NextStep
+        VBARule
+        StopAlwaysActive
+    End Enum
+
+    ''' <summary>
+    ''' A condition in an earlier layout, as the reader of the step that consumes it reads it: the condition and virtual type,
+    ''' (bInitialOrderLevel) the initial-order-level flag, the order's details when the type has an order, the stop when the
+    ''' type has one, then the common tail. Readers up to 2006 PR5K and from 2007 PR3K take a stop with a stop virtual type;
+    ''' those between (bStopWithoutVirtual) take it from a stop condition, or from an order-and-stop one without a virtual type.
+    ''' </summary>
+    Private Sub ConditionToBinary(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter, ByVal bInitialOrderLevel As Boolean, _
+                                  ByVal nOrderLayout As enuOrderLayout, ByVal bEntryCalcOption As Boolean, ByVal nTail As enuConditionTail, ByVal bStopWithoutVirtual As Boolean)
+        Dim nType As AlbeTix.ITradeCondition.enuConditionType = oTradeCondition.ConditionType
+        Dim bHasStop As Boolean
+        oWriter.Write(CShort(nType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+        If bInitialOrderLevel Then oWriter.Write(oTradeCondition.UseInitialOrderLevel)
+        If nType = ITradeCondition.enuConditionType.enuOrder Or nType = ITradeCondition.enuConditionType.enuBoth Then
+            OrderDetailsToBinary(CType(oTradeCondition, ITradePlanOrder), oWriter, nOrderLayout)
+        End If
+        If bStopWithoutVirtual Then
+            bHasStop = nType = ITradeCondition.enuConditionType.enuVirtual Or _
+                (nType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuNone)
+        Else
+            bHasStop = (nType = ITradeCondition.enuConditionType.enuVirtual Or nType = ITradeCondition.enuConditionType.enuBoth) AndAlso _
+                oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop
+        End If
+        If bHasStop Then StopToBinary(oTradeCondition.Stop, oWriter, bEntryCalcOption)
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        If nTail >= enuConditionTail.VBARule Then oWriter.Write(If(oTradeCondition.VBARule, ""))
+        If nTail >= enuConditionTail.StopAlwaysActive Then oWriter.Write(oTradeCondition.StopAlwaysActive)
+    End Sub
+
+    ''' <summary>A condition's stop: its name and parameters (a length byte and the characters, the value), (bEntryCalcOption) its entry calculation, its close price and unit.</summary>
+    Private Sub StopToBinary(ByVal oStop As AlbeTix.CStopBase, ByVal oWriter As IO.BinaryWriter, ByVal bEntryCalcOption As Boolean)
+        Dim nParams As Integer = If(oStop Is Nothing, 0, oStop.NumParameters)
+        NameToBinary(If(oStop Is Nothing, "", oStop.Name), oWriter)
+        oWriter.Write(nParams)
+        For nIndex As Integer = 0 To nParams - 1
+            NameToBinary(oStop.ParameterName(nIndex), oWriter)
+            oWriter.Write(CSng(oStop.ParameterValue(nIndex)))
+        Next
+        If bEntryCalcOption Then oWriter.Write(If(oStop Is Nothing, 0I, CInt(oStop.EntryCalcOption)))
+        oWriter.Write(oStop IsNot Nothing AndAlso oStop.UseClosePrice)
+        oWriter.Write(If(oStop Is Nothing, 0S, CShort(oStop.Unit)))
+    End Sub
+
+    Private Sub NameToBinary(ByVal sName As String, ByVal oWriter As IO.BinaryWriter)
+        If sName Is Nothing Then sName = ""
+        If sName.Length > 255 Then sName = sName.Substring(0, 255)
+        oWriter.Write(CByte(sName.Length))
+        oWriter.Write(sName.ToCharArray)
+    End Sub
+
+    ''' <summary>An order's details in the given layout (the two unused doubles, and from 2007 PR3I the four unused shorts, as zero).</summary>
+    Private Sub OrderDetailsToBinary(ByVal oOrder As AlbeTix.ITradePlanOrder, ByVal oWriter As IO.BinaryWriter, ByVal nLayout As enuOrderLayout)
+        OrderStateToBinary(oOrder, oWriter)
+        oWriter.Write(CShort(oOrder.OrderEvent))
+        oWriter.Write(CShort(oOrder.OrderAction))
+        oWriter.Write(CShort(oOrder.OrderType))
+        oWriter.Write(CShort(oOrder.OrderTIF))
+        If nLayout = enuOrderLayout.WithATRAndOffsets Then oWriter.Write(oOrder.ATRPeriods)
+        If nLayout <> enuOrderLayout.NoTimeLimit Then oWriter.Write(oOrder.TimeLimit)
+        oWriter.Write(oOrder.Quantity)
+        oWriter.Write(oOrder.QuantityPercent)
+        oWriter.Write(oOrder.ShowQuantity)
+        oWriter.Write(oOrder.LimitOffset)
+        oWriter.Write(oOrder.DiscOffset)
+        oWriter.Write(oOrder.StopOffset)
+        oWriter.Write(oOrder.TrailOffset)
+        oWriter.Write(0.0R)
+        oWriter.Write(0.0R)
+        oWriter.Write(CShort(oOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oOrder.StopOffsetUnit))
+        If nLayout = enuOrderLayout.WithATRAndOffsets Then
+            oWriter.Write(CShort(oOrder.LimitOffsetDirection))
+            oWriter.Write(CShort(oOrder.LimitOffsetUnit))
+            For nUnused As Integer = 1 To 4
+                oWriter.Write(0S)
+            Next
+            oWriter.Write(CShort(oOrder.DiscOffsetDirection))
+            oWriter.Write(CShort(oOrder.DiscOffsetUnit))
+        End If
+        OrderFillToBinary(oOrder, oWriter)
+    End Sub
+
+    ''' <summary>An order's submitted, filled and error flags, then its route, token and number.</summary>
+    Private Sub OrderStateToBinary(ByVal oOrder As AlbeTix.ITradePlanOrder, ByVal oWriter As IO.BinaryWriter)
+        oWriter.Write(oOrder.OrderSubmitted)
+        oWriter.Write(oOrder.OrderFilled)
+        oWriter.Write(oOrder.OrderError)
+        OTBrokerageUtility2008.CBinaryUtils.StringToBinary(oOrder.OrderRoute, oWriter)
+        OTBrokerageUtility2008.CBinaryUtils.StringToBinary(oOrder.OrderToken, oWriter)
+        OTBrokerageUtility2008.CBinaryUtils.StringToBinary(oOrder.OrderNumber, oWriter)
+    End Sub
+
+    ''' <summary>An order's submission and execution dates and prices.</summary>
+    Private Sub OrderFillToBinary(ByVal oOrder As AlbeTix.ITradePlanOrder, ByVal oWriter As IO.BinaryWriter)
+        oWriter.Write(oOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oOrder.DateExecuted.ToOADate)
+        oWriter.Write(oOrder.SubmittedPrice)
+        oWriter.Write(oOrder.ExecutedPrice)
     End Sub
 #End Region
 

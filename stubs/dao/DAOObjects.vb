@@ -375,6 +375,11 @@ Namespace dao
             Return moRows(mnPos)(nCol)
         End Function
 
+        ''' <summary>Whether the field was set since Edit or AddNew.</summary>
+        Friend Function IsChanged(ByVal nCol As Integer) As Boolean
+            Return mnEdit <> 0 AndAlso mabChanged(nCol)
+        End Function
+
         Friend Sub SetValue(ByVal nCol As Integer, ByVal oValue As Object)
             If mnEdit = 0 Then Throw CJetError.Make(3020, "Update or CancelUpdate without AddNew or Edit.")
             Dim oCol As CCol = moCols(nCol)
@@ -850,9 +855,9 @@ Namespace dao
             Return abChunk
         End Function
 
-        ''' <summary>Appends to what the field holds in the edit buffer.</summary>
+        ''' <summary>Appends to what the field holds in the edit buffer; the first chunk after Edit or AddNew replaces the stored data.</summary>
         Public Sub AppendChunk(ByVal Val As Object)
-            Dim oOld As Object = Value
+            Dim oOld As Object = If(moRs IsNot Nothing AndAlso Not moRs.IsChanged(mnCol), DBNull.Value, Value)
             If TypeOf Val Is String OrElse (CJetTypes.IsText(Type) AndAlso Not TypeOf Val Is Byte()) Then
                 Value = If(TypeOf oOld Is DBNull, "", CStr(oOld)) & CStr(Val)
             Else
