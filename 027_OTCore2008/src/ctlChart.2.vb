@@ -4,13 +4,6 @@ Option Explicit On
 ''' <summary>The mouse capture calls of ctlChart (user32 SetCapture/ReleaseCapture) in managed form, and the click command it sends.</summary>
 Partial Public Class ctlChart
 
-    ''' <summary>The control starts with its chart (the graph it will draw), which a symbol is then set on (Initialize keeps it).</summary>
-    Public Sub New()
-        moChart = New CChart
-        moGraphMgr = moChart
-        InitializeComponent()
-    End Sub
-
     ''' <summary>What a click on a strategy's track in the signal tree asks of the strategy (ClickTrack's nButton).</summary>
     Friend Enum enuSigClickCommand As Short
         OSIG_CLICK_DOWN = 1
