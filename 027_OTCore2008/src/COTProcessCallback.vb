@@ -139,41 +139,21 @@ Partial Public Class COTProcessCallback
         End If
     End Sub
 
-    ''' <summary>A data item (CmdRequestAddDataItem): the data server's job.</summary>
-    Private Sub ExecuteDataItem(ByVal oItem As TypeSymbolItem)
-        Throw New NotImplementedException()
-    End Sub
-
-    ''' <summary>A symbol to analyze or chart (CmdRequestAddSymbolToAnalyze(Ex)): the analyze server's job.</summary>
-    Private Sub AnalyzeSymbolItem(ByVal oItem As TypeSymbolItem)
-        Throw New NotImplementedException()
-    End Sub
-
     Private Sub ExecuteOtherCommand(ByVal nCmd As enuCommandId, ByVal vtData As Object)
         Select Case nCmd
             Case enuCommandId.enuUpdatePortfolio
                 Call goBrokerManager.UpdatePortfolio()
             Case enuCommandId.enuReloadAllData
                 Call ChartBookReload(True, "")
+            Case enuCommandId.enuCloseProfile
+                Call CloseProfile()
+            Case enuCommandId.enuFL_SetQuickChart
+                Call OpenChart(CStr(vtData))
+            Case enuCommandId.enuSymbolReloadData
+                Call ChartBookReload(False, CStr(vtData))
             Case Else
                 Throw New NotImplementedException()
         End Select
-    End Sub
-
-    Private Sub ChangeMode(ByVal nMode As enuMode)
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub EditStrategy(ByVal bStrategy As Boolean)
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub EditDataSettings()
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub EditBrokerageSettings()
-        Throw New NotImplementedException()
     End Sub
 
     Private Sub PrintReports()
@@ -194,7 +174,10 @@ Partial Public Class COTProcessCallback
 
     ''' <summary>Creates a new profile (its database, strategy and settings) and opens it.</summary>
     Private Sub NewProfile()
-        Dim sProfile As String = Trim(InputBox(TL("Name of the new profile:"), TL("New Profile")))
+        Dim sProfile As String = "", sType As String = "", sMode As String = ""
+        Using oDialog As New frmProfileNew
+            If Not oDialog.DisplayForm(sProfile, sType, sMode) Then Exit Sub
+        End Using
         If Len(sProfile) = 0 Then Exit Sub
         If Len(sProfile) > MAX_PROFILE_LEN OrElse sProfile.IndexOfAny(System.IO.Path.GetInvalidFileNameChars()) >= 0 Then
             MsgBox(TL("The name %1 is not a valid profile name.", sProfile), MsgBoxStyle.Exclamation)
@@ -204,18 +187,23 @@ Partial Public Class COTProcessCallback
             MsgBox(TL("The profile %1 already exists.", sProfile), MsgBoxStyle.Exclamation)
             Exit Sub
         End If
-        If CreateProfile(sProfile) Then Call SelectProfile(sProfile)
+        ' The licence decides which types and modes a profile may have.
+        If Not goSecurity.AuthorizedProfile(CType(Array.IndexOf(frmProfileNew.PROFILE_TYPES, sType), enuProfileType), CType(Array.IndexOf(frmProfileNew.PROFILE_MODES, sMode), enuProfileMode)) Then
+            MsgBox(TL("This copy is not licensed for %1 %2 profiles.", sMode, sType), MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
+        If CreateProfile(sProfile, sType, sMode) Then Call SelectProfile(sProfile)
     End Sub
 
-    ''' <summary>Makes the profile's database (.otp) with the settings CProfile reads: a stock, end-of-day profile.</summary>
-    Public Function CreateProfile(ByVal sProfile As String) As Boolean
+    ''' <summary>Makes the profile's database (.otp) with the settings CProfile reads: its type (Stocks, Futures, Funds) and mode (EOD, RT, TEST).</summary>
+    Public Function CreateProfile(ByVal sProfile As String, Optional ByVal sType As String = "Stocks", Optional ByVal sMode As String = "EOD") As Boolean
         Dim sStack As String = String.Empty
         Try
             System.IO.Directory.CreateDirectory(ProfileFolder())
             ' CIni creates the database and its Ini table when the file is missing.
             Dim oIni As New CIni(ProfilePath(sProfile), "Ini")
-            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_TYPE, "Stocks")
-            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_MODE, "EOD")
+            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_TYPE, sType)
+            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_MODE, sMode)
             oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_DESC, sProfile)
             oIni.Dispose()
             Return True
@@ -236,8 +224,9 @@ Partial Public Class COTProcessCallback
         goProfile.SetProfileIni(goProfileIni)
         goGlobals.gcolProfiles.Item(sProfile) = goProfile
         goGlobals.gdbProfile = goDBEngine.OpenDatabase(ProfilePath(sProfile))
-        ' The symbol lists keep the profile's lists in its database (logged and skipped on failure). The strategy
-        ' manager (goVote) is not loaded here yet: nothing makes it, and its LoadStrategies fails on a new profile.
+        Call OpenProfileData(sProfile)
+        ' The symbol lists keep the profile's lists in its database (logged and skipped on failure).
+        Call LoadStrategyManager(sProfile)
         Try
             If Not DordaZa.modMain.goSymbolListManager Is Nothing Then DordaZa.modMain.goSymbolListManager.InitializeProfile(ProfilePath(sProfile))
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
@@ -249,6 +238,7 @@ Partial Public Class COTProcessCallback
 
     ''' <summary>Closes the open profile's database and settings.</summary>
     Private Sub CloseProfile()
+        Call CloseProfileData()
         If Not DordaZa.modMain.goSymbolListManager Is Nothing Then DordaZa.modMain.goSymbolListManager.TerminateProfile()
         If Not goGlobals.gdbProfile Is Nothing Then goGlobals.gdbProfile.Close()
         goGlobals.gdbProfile = Nothing
@@ -363,14 +353,6 @@ Partial Public Class COTProcessCallback
 
 #Region "IOTProcessCallback"
 
-    Public Sub CalculateGroupStatisticsPC(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nSymbolClass As enuSymbolClass, ByVal sCorrSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sStrategy As String, ByVal bUpdateFL As Boolean, ByRef tSettings As TypeGroupTraderSettings, ByRef stats As TSTATS) Implements IOTProcessCallback.CalculateGroupStatisticsPC
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Function ResolveSymbolEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tDPSymbol As tSymbol, ByRef tSymbol As tSymbol) As Boolean Implements IOTProcessCallback.ResolveSymbolEx
-        Throw New NotImplementedException()
-    End Function
-
     Public Sub ProcessCommands(ByVal bProcessCommands As Boolean, ByVal bProcessSymbols As Boolean) Implements IOTProcessCallback.ProcessCommands
         Dim oCmd As TypeCommand
         Dim oItem As TypeSymbolItem
@@ -465,28 +447,8 @@ Partial Public Class COTProcessCallback
         Call AddSymbolItem(oItem)
     End Sub
 
-    Public Function NeedToRunSignalOnSymbol(ByVal oSymbol As INSSymbol, ByVal nSubSet As enumRunType, ByVal dtSettings As Date) As Boolean Implements IOTProcessCallback.NeedToRunSignalOnSymbol
-        Throw New NotImplementedException()
-    End Function
-
-    Public Function LoadOTData(ByVal oSymbol As INSSymbol, ByVal dMarketDate As Date, ByVal nDataType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer Implements IOTProcessCallback.LoadOTData
-        Throw New NotImplementedException()
-    End Function
-
-    Public Sub StartupRealtime(ByVal nStartupType As enuRTStartup) Implements IOTProcessCallback.StartupRealtime
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub ManageTemplates() Implements IOTProcessCallback.ManageTemplates
         goChartTemplateMgr.EditTemplate(goChartTemplateMgr.DefaultTemplateObj, AppPath() & OTMDB, CChartTemplateMgr.enuTemplateCategory.enuDefault, goGlobals.Mode)
-    End Sub
-
-    Public Sub ViewDataPeriod() Implements IOTProcessCallback.ViewDataPeriod
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub EditTradeplans() Implements IOTProcessCallback.EditTradeplans
-        Throw New NotImplementedException()
     End Sub
 
     Public Sub ImportPriorSettings(ByVal bOnStartup As Boolean) Implements IOTProcessCallback.ImportPriorSettings
@@ -515,10 +477,6 @@ Partial Public Class COTProcessCallback
         If bMainProductOnly Then Return PRODUCT_NAME
         Return PRODUCT_NAME & " " & goGlobals.DISPLAY_VER
     End Function
-
-    Public Sub SetupChartControls() Implements IOTProcessCallback.SetupChartControls
-        Throw New NotImplementedException()
-    End Sub
 
     Public Sub UpdateChartDate() Implements IOTProcessCallback.UpdateChartDate
         If gmdiMain Is Nothing Then Exit Sub
@@ -602,25 +560,6 @@ Partial Public Class COTProcessCallback
         Return mcolSymbols.Count
     End Function
 
-    Public Function DetermineAnalysisPriority(ByVal oAnalyze As IAnalyze) As enuSymbolTestPriority Implements IOTProcessCallback.DetermineAnalysisPriority
-        Throw New NotImplementedException()
-    End Function
-
-    Public Sub RunTestsAndSignals(ByVal bDoTests As Boolean, ByVal bDoSignals As Boolean, ByVal dDateMarket As Date, ByVal dDateSignals As Date, ByVal nSubSet As Short, ByVal bLabMode As Boolean, ByVal nTrainingPass As enuNeuralNetworkPass, ByVal bGroupComponents As Boolean, ByVal bRunPortfolioSimulation As Boolean, ByVal bCacheData As Boolean) Implements IOTProcessCallback.RunTestsAndSignals
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub UpdateAllStrategyTables() Implements IOTProcessCallback.UpdateAllStrategyTables
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub PreventShadows(ByVal bReRender As Boolean) Implements IOTProcessCallback.PreventShadows
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Function GetLoadSave(ByVal sDataSource As String, ByVal sDataPath As String) As INSLoadSave Implements IOTProcessCallback.GetLoadSave
-        Throw New NotImplementedException()
-    End Function
 
     Public Sub GetLoginInfo(ByRef sService As String, ByRef sUserName As String, ByRef sPassword As String, ByRef sProgID As String, ByRef sDatafeedName As String, ByRef sHostName As String, ByRef nTimeout As Short) Implements IOTProcessCallback.GetLoginInfo
         ' The last login is kept in the application INI (section Login); the password is not kept.
@@ -636,13 +575,6 @@ Partial Public Class COTProcessCallback
         mcolSymbols.RemoveAll(Function(oItem As TypeSymbolItem) oItem.nDataCommand <> enuCommandId.enuNone)
     End Sub
 
-    Public Sub UpdateProfile(ByVal sProfilePath As String) Implements IOTProcessCallback.UpdateProfile
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Function GetLoadSaveDataSources() As String() Implements IOTProcessCallback.GetLoadSaveDataSources
-        Throw New NotImplementedException()
-    End Function
 
     Public Sub SetActiveChart(ByVal oChart As INSChart) Implements IOTProcessCallback.SetActiveChart
         moActiveChart = oChart

@@ -16,7 +16,7 @@ Imports OTUtility2008.modAppUtils
 Module modStart
 
     ''' <summary>Folders under the program's folder that the program reads and writes (made on first start).</summary>
-    Private ReadOnly masFOLDERS() As String = {PROFILE_DIR, STRATEGY_DIR, "\Database", CHARTTEMPLATE_DIR, TRADEPLANS_DIR, VBA_DIR, RESULTS_DIR, "\Lists\US", "\Logs"}
+    Private ReadOnly masFOLDERS() As String = {PROFILE_DIR, STRATEGY_DIR, "\Database", CHARTTEMPLATE_DIR, TRADEPLANS_DIR, VBA_DIR, VBA_DIR & "\Indicators", VBA_DIR & "\Systems", VBA_DIR & "\Stops", RESULTS_DIR, "\Lists\US", "\Logs"}
 
     Public Sub Main()
         Dim sStack As String = String.Empty
@@ -84,7 +84,10 @@ Module modStart
             goSecurity.Initialize()
             Dim oProcessLib As New OTProcess2008.CProcessLib
             oProcessLib.Init()
-            goTradePeriodMgr = New OTExchangeMgr2008.CTradePeriodMgr
+            Dim oTradePeriodMgr As New OTExchangeMgr2008.CTradePeriodMgr
+            ' The exchanges, holidays and defaults kept by Edit > Exchange Info and Holiday Info.
+            oTradePeriodMgr.LoadSettings(goGlobals.goIni)
+            goTradePeriodMgr = oTradePeriodMgr
             OTProcess2008.modMain.goDataServer = New OTProcess2008.CDataServer
             OTProcess2008.modMain.goAnalyzeServer = New OTProcess2008.CAnalyzeServer
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
@@ -114,6 +117,7 @@ Module modStart
             ' The brokerage engine reports its alerts, fulcrums, orders, positions and broker events to the signal-watch control's subscribers.
             Dim oSignalWatch As New PelriTia.CCTRLSignalWatch
             goBrokerManager.Initialize(oSignalWatch, New OTProcess2008.CDPMgr, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, goSecurity.CustomerNumber)
+            OTUtility2008.modMain.goAlertManager = goBrokerManager.AlertManager
             goChartTemplateMgr = New CChartTemplateMgr
             OTUtility2008.modMain.goChartTemplateMgr = goChartTemplateMgr
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
