@@ -189,4 +189,36 @@ Public Class PriceDataTests
             IO.File.Delete(sTicks)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub AnEODProfilesDataServerLoadsTheDailyBarsOfItsStore()
+        Dim oSavedCallback As IOTProcessCallback = modMain.goOTProcessCallback
+        Dim oSavedTradePeriodMgr As ITradePeriodMgr = modMain.goTradePeriodMgr
+        Dim n As Integer = 60, d As Date = #9/1/2026#
+        Dim ad(n - 1) As Date, o(n - 1) As Single, h(n - 1) As Single, l(n - 1) As Single, c(n - 1) As Single, v(n - 1) As Single, oi(n - 1) As Single
+        For i As Integer = 0 To n - 1
+            ' Trading days only: a weekend day is a bar of the Friday.
+            Do While d.DayOfWeek = DayOfWeek.Saturday OrElse d.DayOfWeek = DayOfWeek.Sunday
+                d = d.AddDays(1)
+            Loop
+            ad(i) = d : o(i) = 10 + i : h(i) = 12 + i : l(i) = 9 + i : c(i) = 11 + i : v(i) = 1000
+            d = d.AddDays(1)
+        Next
+        OpenNewProfile("EOD")
+        modMain.goOTProcessCallback = moCallback
+        modMain.goTradePeriodMgr = New OTExchangeMgr2008.CTradePeriodMgr
+        Try
+            moCallback.GetLoadSave("Nirvana", "").SaveData("IBM", "US", "", enuSymbolType.Stock, "IBM", "", enuProfileMode.PROFMODE_EOD, enuPeriodicity.Dailys, 1, False, n, ad, o, h, l, c, v, oi, 0)
+            Dim oRT As OTProcess2008.CRTData = OTProcess2008.modMain.goDataServer.GetReference("IBM", "US", "", enuSymbolType.Stock, Nothing)
+            OTProcess2008.modMain.goDataServer.AddPCToLoad(enuPeriodicity.Dailys, 1, 500, False)
+            oRT.LoadData("", 0)
+            Dim oDP As IOTDP = oRT.DPObject(enuPeriodicity.Dailys, 1)
+            Assert.Equal(n, oDP.NumRec)
+            Assert.Equal(c(n - 1), oDP.Close(n - 1))
+        Finally
+            CloseProfile()
+            modMain.goOTProcessCallback = oSavedCallback
+            modMain.goTradePeriodMgr = oSavedTradePeriodMgr
+        End Try
+    End Sub
 End Class
