@@ -26,11 +26,6 @@ Partial Public Class COTProcessCallback
     ''' </summary>
     Private Sub OpenProfileData(ByVal sProfile As String)
         goWorld = goProfile
-        Dim bPeriods As Boolean
-        For Each td As dao.TableDef In goGlobals.gdbProfile.TableDefs
-            If StrComp(td.Name, PERIODSETTINGS_TABLE, CompareMethod.Text) = 0 Then bPeriods = True : Exit For
-        Next
-        If Not bPeriods Then goGlobals.gdbProfile.Execute("CREATE TABLE " & PERIODSETTINGS_TABLE & " (Periodicity LONG, Compression SHORT, AdvisorThresholdPct SINGLE, votingTolerance SINGLE, enableGoodSys LONG, maxGoodSys LONG, MinSigForGoodSys LONG, [Use] LONG, Bars LONG, LastBars LONG, Description TEXT(50))")
         moProfileData = New DordaZa.CFileDatabase
         moProfileData.Initialize(ProfileDataFolder(sProfile), False, True, False)
         If goDataServer Is Nothing Then Exit Sub

@@ -15,11 +15,16 @@ Public Class PriceDataTests
     Private moSavedIni As CIni
     Private moSavedServer As OTProcess2008.CDataServer
     Private moCallback As COTProcessCallback
+    ' The dialogs the commands open and how they are answered; a message box (the program's notices) is closed.
+    Private ReadOnly mcolAnswers As New Dictionary(Of Type, Action(Of Form)) From {{GetType(Form), Sub(f) f.Close()}}
+    Private moTimer As Timer
 
     Private Sub OpenNewProfile(ByVal sMode As String)
+        moTimer = AnswerDialogs(mcolAnswers)
         msProfile = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
         moSavedIni = modMain.goGlobals.goIni
         moSavedServer = OTProcess2008.modMain.goDataServer
+        StrategyTests.StartObjects()
         modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), msProfile & ".otd"), "INI")
         AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "PriceDataTests.log")
         OTProcess2008.modMain.goDataServer = New OTProcess2008.CDataServer
@@ -43,7 +48,10 @@ Public Class PriceDataTests
         IO.File.Delete(IO.Path.Combine(modAppUtils.AppPath(), "Profiles", msProfile & ".otp"))
         If IO.Directory.Exists(moCallback.ProfileDataFolder(msProfile)) Then IO.Directory.Delete(moCallback.ProfileDataFolder(msProfile), True)
         OTProcess2008.modMain.goDataServer = moSavedServer
+        If modMain.goVote IsNot Nothing Then modMain.goVote.Reset()
+        modMain.goVote = Nothing
         modMain.goGlobals.goIni = moSavedIni
+        moTimer.Stop()
     End Sub
 
     <Fact>
@@ -87,9 +95,10 @@ Public Class PriceDataTests
         Dim colBusy As New HashSet(Of Form)
         AddHandler oTimer.Tick, Sub()
                                     For Each oForm As Form In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
-                                        If colAnswers.ContainsKey(oForm.GetType()) AndAlso oForm.Visible AndAlso colBusy.Add(oForm) Then
+                                        Dim oType As Type = If(oForm.GetType().Name = "MessageBoxForm", GetType(Form), oForm.GetType())
+                                        If colAnswers.ContainsKey(oType) AndAlso oForm.Visible AndAlso colBusy.Add(oForm) Then
                                             oForm.BeginInvoke(Sub()
-                                                                  colAnswers(oForm.GetType())(oForm)
+                                                                  colAnswers(oType)(oForm)
                                                                   colBusy.Remove(oForm)
                                                               End Sub)
                                             Exit For
@@ -102,36 +111,35 @@ Public Class PriceDataTests
 
     <Fact>
     Public Sub DataSettingsAndPeriodsEditedAreKeptWithTheProfile()
+        Dim bAdded As Boolean
+        mcolAnswers.Add(GetType(frmDataSettings), Sub(f)
+                                                      f.Controls.OfType(Of TextBox)().ElementAt(1).Text = "123"
+                                                      DirectCast(f.AcceptButton, Button).PerformClick()
+                                                  End Sub)
+        mcolAnswers.Add(GetType(frmDataPeriodsAdd), Sub(f)
+                                                        f.Controls.Find("txtCompression", True)(0).Text = "15"
+                                                        bAdded = True
+                                                        DirectCast(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                                                    End Sub)
+        mcolAnswers.Add(GetType(frmDataPeriods), Sub(f)
+                                                     If bAdded Then
+                                                         DirectCast(f.AcceptButton, Button).PerformClick()
+                                                     Else
+                                                         f.Controls.OfType(Of Button)().First().PerformClick()
+                                                     End If
+                                                 End Sub)
         OpenNewProfile("EOD")
-        Dim oTimer As Timer = AnswerDialogs(New Dictionary(Of Type, Action(Of Form)) From {
-            {GetType(frmDataSettings), Sub(f)
-                                           f.Controls.OfType(Of TextBox)().ElementAt(1).Text = "123"
-                                           DirectCast(f.AcceptButton, Button).PerformClick()
-                                       End Sub},
-            {GetType(frmDataPeriodsAdd), Sub(f)
-                                             DirectCast(f.Controls.Find("optWeekly", True)(0), RadioButton).Checked = True
-                                             DirectCast(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
-                                         End Sub},
-            {GetType(frmDataPeriods), Sub(f)
-                                          If f.Controls.OfType(Of ListBox)().First().Items.Count = 0 Then
-                                              f.Controls.OfType(Of Button)().First().PerformClick()
-                                          Else
-                                              DirectCast(f.AcceptButton, Button).PerformClick()
-                                          End If
-                                      End Sub}})
         Try
             RunCommand(enuCommandId.cmdEdDataSettings, Nothing)
             moCallback.ViewDataPeriod()
-            oTimer.Stop()
 
             RunCommand(enuCommandId.enuSelectProfile, msProfile)
             Assert.Equal(123, OTProcess2008.modMain.goDataServer.MaxBarsSaved)
-            Dim rs As dao.Recordset = modMain.goGlobals.gdbProfile.OpenRecordset("SELECT * FROM PeriodSettings", dao.RecordsetTypeEnum.dbOpenDynaset)
-            Assert.Equal(CInt(enuPeriodicity.Weekly), CInt(rs.Fields("Periodicity").Value))
-            Assert.Equal(50, CInt(rs.Fields("Bars").Value))
+            Dim rs As dao.Recordset = modMain.goGlobals.gdbProfile.OpenRecordset("SELECT * FROM PeriodSettings WHERE Compression = 15", dao.RecordsetTypeEnum.dbOpenDynaset)
+            Assert.Equal(CInt(enuPeriodicity.Minute), CInt(rs.Fields("Periodicity").Value))
+            Assert.Equal(500, CInt(rs.Fields("Bars").Value))
             rs.Close()
         Finally
-            oTimer.Stop()
             CloseProfile()
         End Try
     End Sub
@@ -193,7 +201,6 @@ Public Class PriceDataTests
     <Fact>
     Public Sub AnEODProfilesDataServerLoadsTheDailyBarsOfItsStore()
         Dim oSavedCallback As IOTProcessCallback = modMain.goOTProcessCallback
-        Dim oSavedTradePeriodMgr As ITradePeriodMgr = modMain.goTradePeriodMgr
         Dim n As Integer = 60, d As Date = #9/1/2026#
         Dim ad(n - 1) As Date, o(n - 1) As Single, h(n - 1) As Single, l(n - 1) As Single, c(n - 1) As Single, v(n - 1) As Single, oi(n - 1) As Single
         For i As Integer = 0 To n - 1
@@ -206,7 +213,6 @@ Public Class PriceDataTests
         Next
         OpenNewProfile("EOD")
         modMain.goOTProcessCallback = moCallback
-        modMain.goTradePeriodMgr = New OTExchangeMgr2008.CTradePeriodMgr
         Try
             moCallback.GetLoadSave("Nirvana", "").SaveData("IBM", "US", "", enuSymbolType.Stock, "IBM", "", enuProfileMode.PROFMODE_EOD, enuPeriodicity.Dailys, 1, False, n, ad, o, h, l, c, v, oi, 0)
             Dim oRT As OTProcess2008.CRTData = OTProcess2008.modMain.goDataServer.GetReference("IBM", "US", "", enuSymbolType.Stock, Nothing)
@@ -218,7 +224,6 @@ Public Class PriceDataTests
         Finally
             CloseProfile()
             modMain.goOTProcessCallback = oSavedCallback
-            modMain.goTradePeriodMgr = oSavedTradePeriodMgr
         End Try
     End Sub
 End Class
