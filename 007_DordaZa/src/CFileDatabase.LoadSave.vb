@@ -127,12 +127,13 @@ Partial Public Class CFileDatabase
         lNumSymbols = 0
     End Sub
 
-    ''' <summary>The dates and last bar of the symbol's daily bars; False when it has none.</summary>
+    ''' <summary>The symbol (its name), the dates and last bar of its daily bars; False when it has none.</summary>
     Private Function INSLoadSave_GetSymbolInfo(ByVal sPath As String, ByVal sSymbol As String, ByRef tSymbolInfo As TypeSymbolInfo) As Boolean Implements INSLoadSave.GetSymbolInfo
         Dim atBars() As TypeBar = Nothing
         Dim nNumBars As Integer
 
         If Not LoadHistory(StoreSymbol(sSymbol, enuPeriodicity.enuPeriodDaily, 1), atBars, nNumBars) Then Return False
+        tSymbolInfo.sName = UCase(Trim(sSymbol))
         tSymbolInfo.dStartDate = atBars(0).dDate
         tSymbolInfo.dEndDate = atBars(nNumBars - 1).dDate
         With atBars(nNumBars - 1).tQuote

@@ -31,10 +31,17 @@ Partial Public Class COTProcessCallback
         If goDataServer Is Nothing Then Exit Sub
         goDataServer.LoadSettings(goProfileIni)
         If goProfile.IsUsingRTLoadSave Then goDataServer.goRTLoadSave = moProfileData
+        Call SetSymbolsDataSource()
+    End Sub
+
+    ''' <summary>The data layer that symbols look themselves up in (CSymbol.InDatabase): the profile's data source.</summary>
+    Private Sub SetSymbolsDataSource()
+        goGlobals.goLSNSData = GetLoadSave(goDataServer.DataSource, goDataServer.DataPath)
     End Sub
 
     Private Sub CloseProfileData()
         If Not goDataServer Is Nothing Then goDataServer.goRTLoadSave = Nothing
+        goGlobals.goLSNSData = Nothing
         If Not moProfileData Is Nothing Then moProfileData.Terminate()
         moProfileData = Nothing
         goWorld = Nothing
@@ -101,7 +108,7 @@ Partial Public Class COTProcessCallback
     Private Sub EditDataSettings()
         If goProfile Is Nothing OrElse goDataServer Is Nothing Then Exit Sub
         Using oDialog As New frmDataSettings
-            oDialog.DisplayForm(GetLoadSaveDataSources(), goProfileIni)
+            If oDialog.DisplayForm(GetLoadSaveDataSources(), goProfileIni) Then Call SetSymbolsDataSource()
         End Using
     End Sub
 

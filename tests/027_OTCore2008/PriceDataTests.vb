@@ -80,6 +80,10 @@ Public Class PriceDataTests
             Assert.Equal(2, oStore.LoadData(sSymbol, "US", "", enuSymbolType.Stock, "", enuProfileMode.PROFMODE_TEST, -1, #12/2/2026#, enuPeriodicity.Dailys, 1, adDate, afO, afH, afL, afC, afV, afOI, dUpdated))
             Assert.Equal({#12/1/2026#, #12/2/2026#}, adDate)
             Assert.Equal({11.0F, 12.0F}, afC)
+            ' A symbol with bars is in the profile's data: a chart may show it.
+            Dim oSymbol As New OTProcess2008.CSymbol
+            oSymbol.Symbol = sSymbol
+            Assert.True(oSymbol.InDatabase)
         Finally
             CloseProfile()
             IO.File.Delete(sCsv)
