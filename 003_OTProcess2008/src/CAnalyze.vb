@@ -46,7 +46,7 @@ Partial Public Class CAnalyze
     Private matPCS() As TypePCRecord
     Private mnPCCount As Integer
 
-    Private mcolNotify As Collection
+    Private mcolNotify As New Collection
     Private mbBacktestOutOfDate As Boolean
 
     ''' <summary>

@@ -276,6 +276,11 @@ Partial Public Class CChart
     End Property
 
     Public Sub IOTGraph_Draw(ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer) Implements AlbeTix.IOTGraph.Draw
+        ' A chart without bars (no symbol set yet, or none loaded) shows its frame and the no-data message.
+        If moDP Is Nothing OrElse DirectCast(moDP, CNSDPBase).NumRec = 0 Then
+            Call DrawChartNoData(Ori_X, Ori_Y, Width, Height)
+            Exit Sub
+        End If
         Call DrawChart(Ori_X, Ori_Y, Width, Height)
     End Sub
 

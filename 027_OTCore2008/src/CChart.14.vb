@@ -723,7 +723,7 @@ Partial Public Class CChart
         If tButton.fWidth <= 1 Then Exit Sub
         If bPressed Then moPicture.Line(enuLineFlags.BF, tButton.fOriginX, tButton.fOriginY, tButton.fOriginX + tButton.fWidth, tButton.fOriginY + tButton.fHeight, mlColorGrid)
         moPicture.Line(enuLineFlags.B, tButton.fOriginX, tButton.fOriginY, tButton.fOriginX + tButton.fWidth, tButton.fOriginY + tButton.fHeight, mlColorDivider)
-        moPicture.ClipText(tButton.fOriginX + 2 * mfOnePixelSizeX, tButton.fOriginY + mfOnePixelSizeY, 0, tButton.fOriginX, tButton.fOriginX + tButton.fWidth, tButton.fOriginY, tButton.fOriginY + tButton.fHeight, sText, mlColorText, moFont)
+        moPicture.ClipText(tButton.fOriginX + 2 * mfOnePixelSizeX, tButton.fOriginY + mfOnePixelSizeY, 0, tButton.fOriginX, tButton.fOriginX + tButton.fWidth, tButton.fOriginY, tButton.fOriginY + tButton.fHeight, sText, IIf(bPressed, mlColorBackground And &HFFFFFF, mlColorText), moFont)
     End Sub
 
     ''' <summary>The lock buttons of the control row (the scale lock always, the others when the locks show), in their own buffer.</summary>

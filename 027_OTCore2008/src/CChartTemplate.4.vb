@@ -745,8 +745,9 @@ Partial Public Class CChartTemplate
         For nStat As Integer = 0 To mnNumRTStats - 1
             manRTStats(nStat) = CType(oIni.LoadData(INI_SECT_CHART, "RTStat" & nStat, 0), AlbeTix.enuChartField)
         Next nStat
-        moFont = oIni.LoadData(INI_SECT_CHART, "Font", moFont)
-        moChevronFont = oIni.LoadData(INI_SECT_CHART, "ChevronFont", moChevronFont)
+        ' A template saved without a font chosen reads back the standard font (Font's default).
+        moFont = oIni.LoadData(INI_SECT_CHART, "Font", Font)
+        moChevronFont = oIni.LoadData(INI_SECT_CHART, "ChevronFont", If(moChevronFont, Font))
         Call LoadColorPanes(oIni)
         mcolPlots.Clear()
         If oIni.LoadData(INI_SECT_PLOTS, "NumPlots", 0) > 0 Then Call LoadPlots(oIni)
