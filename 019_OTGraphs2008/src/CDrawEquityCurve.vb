@@ -24,8 +24,10 @@ Public Class CDrawEquityCurve
         If moSettings Is Nothing Then moSettings = New CDrawSettingsEquityCurve(nNumMethods)
     End Sub
 
+    ''' <summary>The curve draws in bars and values through the chart it is put on (the graph manager when it is a picture itself).</summary>
     Public Overrides Sub Initialize(ByVal oPicture As IOTPicture, ByVal oGraphManager As IOTGraphManager, ByVal oDP As COTDPBase)
-        moPicture = oPicture
+        moPicture = TryCast(oGraphManager, IOTPicture)
+        If moPicture Is Nothing Then moPicture = oPicture
         moDP = oDP
         If mnScale = 0 AndAlso Not moPicture Is Nothing Then mnScale = moPicture.GetScale(enuPCDChartZone.enuChartZonePricePlot)
     End Sub
@@ -45,11 +47,15 @@ Public Class CDrawEquityCurve
         nCount = nLast - nFirst + 1
         Dim afX(nCount - 1) As Single, afY(nCount - 1) As Single
         For i As Integer = 0 To nCount - 1
-            afX(i) = moPicture.XUserToDev(oDP.TBO(nFirst + i), mnScale)
-            afY(i) = moPicture.YUserToDev(oDP.Close(nFirst + i), mnScale)
+            afX(i) = oDP.TBO(nFirst + i)
+            afY(i) = oDP.Close(nFirst + i)
         Next
+        Dim nDrawScale As Integer = moPicture.DrawScale
+        moPicture.DrawScale = mnScale
         moPicture.LineWidth = CShort(IIf(mbSelected, moSettings.LineWidth + 1, moSettings.LineWidth))
         moPicture.PolyLine(afX, afY, nCount, moSettings.Color(Math.Min(mnMethod, moSettings.NumMethods)))
+        moPicture.LineWidth = 1
+        moPicture.DrawScale = nDrawScale
     End Sub
 
     Public Overrides Function MouseDown(ByVal nButton As enuMouseButtons, ByVal Shift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
