@@ -343,6 +343,8 @@ Public Class CGDIPlus
             End If
             If Not moFrameGraphics Is Nothing Then moFrameGraphics.Dispose()
             moFrameGraphics = Nothing
+            ' Between renders (the crosshairs) drawing goes straight to the surface, not into the last buffer enabled.
+            moCurrent = Nothing
         End Sub
 
         Private Sub Paint(ByVal oGraphics As Graphics, ByVal oBuffer As CBuffer)
