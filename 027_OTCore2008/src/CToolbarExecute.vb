@@ -40,19 +40,16 @@ Partial Friend Class CToolbarExecute
     Public Sub PeriodicitySetPeriodicityCompression(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements INSToolbarExecute.PeriodicitySetPeriodicityCompression
         goGlobals.MainPeriodicity = nPeriodicity
         goGlobals.MainCompression = nCompression
+        If Not gmdiMain Is Nothing Then
+            For Each oChild As System.Windows.Forms.Form In gmdiMain.MdiChildren
+                If TypeOf oChild Is frmChart AndAlso Not DirectCast(oChild, frmChart).Chart.LockTimeFrame Then DirectCast(oChild, frmChart).PeriodicityCompression(nPeriodicity, nCompression)
+            Next oChild
+        End If
         goOTProcessCallback.ChartBookReload(True, String.Empty)
     End Sub
 
     Public Sub RemoteChangeMode(ByVal nMode As enuMode) Implements INSToolbarExecute.RemoteChangeMode
         goOTProcessCallback.CmdRequest(enuCommandId.enuModeChange, nMode, enuProcessRequire.AllowOnlyOnce)
-    End Sub
-
-    Public Sub StrategiesEditStrategy(ByVal sStrategy As String) Implements INSToolbarExecute.StrategiesEditStrategy
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub StrategiesSwitchStrategy(ByVal sStrategy As String) Implements INSToolbarExecute.StrategiesSwitchStrategy
-        Throw New NotImplementedException()
     End Sub
 
     Public Sub SwitchMode(ByVal nMode As enuMode) Implements INSToolbarExecute.SwitchMode
@@ -97,7 +94,7 @@ Friend Class CToolbarsInfo
     Implements INSToolbarsInfo
 
     Public Sub FLMove(ByVal fLeft As Single, ByVal fTop As Single) Implements INSToolbarsInfo.FLMove
-        Throw New NotImplementedException()
+        DirectCast(goOTProcessCallback, COTProcessCallback).FLMove(fLeft, fTop)
     End Sub
 
     Public Property FLVisible() As Boolean Implements INSToolbarsInfo.FLVisible
