@@ -60,7 +60,7 @@ Partial Public Class CChart
                 moTemplate.UpdateTemplate(CType(oSystemPlot.GetChild, AlbeTix.INSPlottable))
 
                 'Remove the old plottable from the collection
-                mcolPlots.Remove(CType(oPlottable, AlbeTix.IOTSystemPlotEx))
+                mcolPlots.Remove(TryCast(oPlottable, AlbeTix.IOTSystemPlotEx))
 
                 'Now add the new oSystemPlot
                 mcolPlots.Add(oSystemPlot)

@@ -73,8 +73,19 @@ Partial Public Class ctlChart
     ''' <summary>A new plot of the indicator or system oModel (a new object of its kind, with its defaults) on the chart.</summary>
     Private Sub AddMenuPlottable(ByVal oModel As Object, ByVal sProgID As String)
         Dim oPlottable As INSPlottable = CType(Activator.CreateInstance(oModel.GetType()), INSPlottable)
+        Dim nZone As enuPCDChartZone = enuPCDChartZone.enuChartZonePricePlot
         oPlottable.SetSymbol(msSymbol, msCountry, msExchange, mnSymbolType)
-        moChart.AddPlottable(oPlottable, sProgID, True, enuPCDChartZone.enuChartZoneSystemPlot, True)
+        ' Indicators drawn in prices go on the price pane, volume ones on the volume pane, the others on a pane of their own.
+        If TypeOf oPlottable Is INSIndicator Then
+            Select Case DirectCast(oPlottable, INSIndicator).IndicatorType
+                Case enuIndicatorType.enuIndicatorTypePriceBased, enuIndicatorType.enuIndicatorTypePriceEnvelope, enuIndicatorType.enuIndicatorTypeLevel
+                Case enuIndicatorType.enuIndicatorTypeVolumeBased
+                    nZone = enuPCDChartZone.enuChartZoneVolumePlot
+                Case Else
+                    nZone = DirectCast(moChart, IOTPicture).GetPlotArea(oPlottable.ShortNameParam, oPlottable.PlotType)
+            End Select
+        End If
+        moChart.AddPlottable(oPlottable, sProgID, True, nZone, True)
         moChart.SetDirty("AddPlottable")
     End Sub
 
