@@ -14,7 +14,7 @@ Imports System.Drawing.Drawing2D
 ''' buffers; the buffers a graph asks to be shown (DrawBuffer) are painted once all graphs have
 ''' drawn, back to front by the z-order each buffer was created with.
 ''' </remarks>
-Public Class CGDIPlus
+Partial Public Class CGDIPlus
     Implements IOTGraphManager
 
     Public Event RenderComplete()
