@@ -241,7 +241,7 @@ Public Class CEquity
     End Function
 
     ''' <summary>
-    ''' Runs every enabled method over the strategy's orders of the test period (or over aoOrders
+    ''' Runs every enabled method over the orders of the trade source (or over aoOrders
     ''' when given, pairs of entry and exit orders), fills each method's calculation (dates in array
     ''' 0, equity in array 1, amount invested in array 2; BooleanValue(1) = the run met the
     ''' parameters' limits) and statistics, keeps the trade lists for the reports and stores the
@@ -251,7 +251,7 @@ Public Class CEquity
         Dim nMethod As Integer
 
         moParameters = oParams
-        If aoOrders Is Nothing Then aoOrders = GetStrategyOrders(oParams)
+        If aoOrders Is Nothing Then aoOrders = GetTradeSourceOrders(oParams, oSignalWatch)
 
         ReDim aoStats(moSimulationMethods.Count - 1)
         ReDim maoRunDetails(moSimulationMethods.Count - 1)
@@ -456,6 +456,23 @@ Public Class CEquity
         oTable.Columns.Add("Long", GetType(Boolean))
         oTable.Columns.Add("Profit", GetType(Double))
         Return oTable
+    End Function
+
+    ''' <summary>
+    ''' The orders of the run's trade source: a portfolio account's positions and cash (through the signal watch), or the
+    ''' strategy's orders, of one symbol or of all.
+    ''' </summary>
+    Private Function GetTradeSourceOrders(ByVal oParams As CEquityParameters, ByVal oSignalWatch As IOTSignalWatch) As CEquityOrder()
+        Dim aoOrders() As CEquityOrder = Nothing
+        Select Case oParams.nTradeSource
+            Case enuSymbolSource.eAccount
+                If oSignalWatch Is Nothing OrElse oSignalWatch.GetSimulationOrdersFromPortfolio(oParams.sAccount, aoOrders) = 0 Then Return New CEquityOrder() {}
+                Return aoOrders
+            Case enuSymbolSource.eSingleStock
+                Return Array.FindAll(GetStrategyOrders(oParams), Function(oOrder As CEquityOrder) StrComp(oOrder.sSymbol, oParams.sSymbol, CompareMethod.Text) = 0)
+            Case Else
+                Return GetStrategyOrders(oParams)
+        End Select
     End Function
 
     ''' <summary>

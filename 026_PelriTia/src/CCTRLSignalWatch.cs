@@ -173,7 +173,8 @@ namespace PelriTia {
         void global::AlbeTix.IOTSignalWatch.SaveChart(global::System.String @sPageName, global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.String @sPath) { throw new NotImplementedException(); }
         global::System.Int32 global::AlbeTix.IOTSignalWatch.MainHandle() { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.DeleteListSymbolsTable(global::System.String @sTableName) { throw new NotImplementedException(); }
-        global::System.Int32 global::AlbeTix.IOTSignalWatch.GetSimulationOrdersFromPortfolio(global::System.String @sAccountName, ref global::AlbeTix.CEquityOrder[] @aoOrders) { throw new NotImplementedException(); }
+        /// <summary>A portfolio account's positions and cash as the portfolio simulation's orders (the brokerage's paper accounts).</summary>
+        global::System.Int32 global::AlbeTix.IOTSignalWatch.GetSimulationOrdersFromPortfolio(global::System.String @sAccountName, ref global::AlbeTix.CEquityOrder[] @aoOrders) { return global::OTUtility2008.modMain.goBrokerManager.GetSimulationOrdersFromPortfolio(@sAccountName, ref @aoOrders); }
         /// <summary>The open profile's analysis settings (test periods) for the time frame; False without a profile.</summary>
         global::System.Boolean global::AlbeTix.IOTSignalWatch.GetAnalyzeSettings(global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, ref global::AlbeTix.TypeAnalyzeSettings @tSettings) { var oProfile = global::OTUtility2008.modMain.goProfile; return oProfile != null && oProfile.GetAnalyzeSettings(@nPeriodicity, @nCompression, ref @tSettings); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.ResetOpenPositions() { throw new NotImplementedException(); }

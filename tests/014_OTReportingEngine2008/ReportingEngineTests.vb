@@ -93,4 +93,44 @@ Public Class ReportingEngineTests
         Assert.Equal(-300.0, CDbl(oTrades.Rows(1)("Profit")), 3)
     End Sub
 
+    ''' <summary>A closed position of a paper account: bought at fEntry, sold at fExit.</summary>
+    Private Shared Function ClosedPosition(ByVal sSymbol As String, ByVal fEntry As Double, ByVal fExit As Double, ByVal dEntry As Date, ByVal dExit As Date) As IPosition
+        Dim oPosition As IPosition = New OTBrokerageUtility2008.CPosition()
+        oPosition.AccountName = "Sim" : oPosition.Symbol = sSymbol : oPosition.Country = "US" : oPosition.Exchange = "NYSE"
+        oPosition.EntryDate = dEntry : oPosition.ExitDate = dExit
+        oPosition.AddTransaction(dEntry, IOrder.enuOrderAction.enuBuy, IOrder.enuOrderType.enuMarket, 100, fEntry, 0, 100 * fEntry)
+        oPosition.AddTransaction(dExit, IOrder.enuOrderAction.enuSell, IOrder.enuOrderType.enuMarket, -100, fExit, 0, 100 * fExit)
+        Return oPosition
+    End Function
+
+    <Fact>
+    Public Sub EquityCurve_PortfolioAccountThroughTheSignalWatch()
+        ' The simulation's default trade source: a paper account's positions, which the signal watch takes from the brokerage.
+        Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"), "Brokerage", "Brokerage.otd")
+        Call New OTBrokerageEngine2008.CBrokerSettings(sPath).Dispose()
+        Dim oDB As dao.Database = OTUtility2008.goDBEngine.OpenDatabase(sPath)
+        Dim oPositions As New OTBrokerageUtility2008.CPositionData("Paper", oDB)
+        oPositions.Insert(ClosedPosition("AAA", 10, 12, #1/5/2026#, #1/8/2026#), True)
+        oPositions.Insert(ClosedPosition("BBB", 20, 19, #1/12/2026#, #1/15/2026#), True)
+        Dim oManager As IBrokerManager = New OTBrokerageEngine2008.CBrokerManager
+        Dim oClient As IBrokerClient = New MelneRex.CPaperClient(Nothing, Nothing, Nothing, Nothing, oDB, "", enuMode.LiveUpdateMode)
+        oManager.BrokerClients.AddClient("Paper", oClient)
+        oClient.AddAccount("Sim", "Sim", 100000, New IAccount.TypeAccountCommission, 0.5, True, "")
+        OTUtility2008.modMain.goBrokerManager = oManager
+        Try
+            Dim oEquity As New CEquity
+            Dim nMethod As Integer = oEquity.SimulationMethods.FindIndex(Function(m) m.Name = "Fixed Trade Size")
+            oEquity.SimulationMethods(nMethod).ParameterValue(0) = 100
+            Dim oParams As New CEquityParameters With {.dblStartingBalance = 100000, .nTradeSource = enuSymbolSource.eAccount, .sAccount = "Sim"}
+            Dim aoStats() As CEquityStatistics = Nothing
+            Assert.True(oEquity.CalculateEquityCurve(oParams, Nothing, Nothing, New PelriTia.CCTRLSignalWatch, Nothing, Nothing, aoStats, False))
+            Assert.Equal(2, aoStats(nMethod).nNumberOfTrades)
+            Assert.Equal(100100.0, aoStats(nMethod).dblEndingEquity, 3)
+        Finally
+            OTUtility2008.modMain.goBrokerManager = Nothing
+            oClient.Dispose()
+            oDB.Close()
+        End Try
+    End Sub
+
 End Class
