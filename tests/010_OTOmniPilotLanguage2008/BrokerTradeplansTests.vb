@@ -10,6 +10,7 @@ Public Class BrokerTradeplansTests
 
     <Fact>
     Public Sub TradeplansReturnsTheActivePlansAndLogsAFailureAsItself()
+        AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "BrokerTradeplansTests.log")
         Dim oHost As New System.Windows.Forms.Control
         oHost.CreateControl()
         Dim oPlan As ITradePlan = New OTTradePlanEngine2008.CTradePlan
