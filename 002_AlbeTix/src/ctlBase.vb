@@ -19,11 +19,13 @@ Public Class ctlBase
     End Sub
 
     ''' <summary>
-    ''' Places the control where the designer's placeholder label stands, with its size and anchors.
+    ''' Places the control where the designer's placeholder label stands (in the label's container), with its size and
+    ''' anchors.
     ''' </summary>
     Public Sub SetControlSize(ByVal lblPlaceHolder As System.Windows.Forms.Control)
         Dim sNativeInfo As String = String.Empty
         Try
+            If Not lblPlaceHolder.Parent Is Nothing Then lblPlaceHolder.Parent.Controls.Add(Me)
             Me.Bounds = lblPlaceHolder.Bounds
             Me.Anchor = lblPlaceHolder.Anchor
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
