@@ -117,6 +117,9 @@ Public Class CEquity
             .nLeverage = oIni.LoadData(sSection, "Leverage", 1)
             .nTestPeriod = oIni.LoadData(sSection, "TestPeriod", CInt(enuSimulationPeriod.enuBackTest))
             .nTradeSource = oIni.LoadData(sSection, "TradeSource", 0)
+            .sAccount = oIni.LoadData(sSection, "Account", String.Empty)
+            .sList = oIni.LoadData(sSection, "List", String.Empty)
+            .sSymbol = oIni.LoadData(sSection, "Symbol", String.Empty)
             .sProfile = oIni.LoadData(sSection, "Profile", String.Empty)
             .sStrategy = oIni.LoadData(sSection, "Strategy", String.Empty)
             .nPeriodicity = CType(oIni.LoadData(sSection, "Periodicity", CInt(enuPeriodicity.ePeriodDaily)), enuPeriodicity)
@@ -195,6 +198,9 @@ Public Class CEquity
             oIni.SaveData(sSection, "Leverage", .nLeverage)
             oIni.SaveData(sSection, "TestPeriod", .nTestPeriod)
             oIni.SaveData(sSection, "TradeSource", .nTradeSource)
+            oIni.SaveData(sSection, "Account", .sAccount)
+            oIni.SaveData(sSection, "List", .sList)
+            oIni.SaveData(sSection, "Symbol", .sSymbol)
             oIni.SaveData(sSection, "Profile", .sProfile & "")
             oIni.SaveData(sSection, "Strategy", .sStrategy & "")
             oIni.SaveData(sSection, "Periodicity", CInt(.nPeriodicity))
@@ -466,7 +472,7 @@ Public Class CEquity
         Dim aoOrders() As CEquityOrder = Nothing
         Select Case oParams.nTradeSource
             Case enuSymbolSource.eAccount
-                If oSignalWatch Is Nothing OrElse oSignalWatch.GetSimulationOrdersFromPortfolio(oParams.sAccount, aoOrders) = 0 Then Return New CEquityOrder() {}
+                If oSignalWatch Is Nothing OrElse Len(oParams.sAccount) = 0 OrElse oSignalWatch.GetSimulationOrdersFromPortfolio(oParams.sAccount, aoOrders) = 0 Then Return New CEquityOrder() {}
                 Return aoOrders
             Case enuSymbolSource.eSingleStock
                 Return Array.FindAll(GetStrategyOrders(oParams), Function(oOrder As CEquityOrder) StrComp(oOrder.sSymbol, oParams.sSymbol, CompareMethod.Text) = 0)

@@ -16,7 +16,8 @@ Partial Public Class COTProcessCallback
     ''' <summary>
     ''' Opens the portfolio simulation on the open profile: the profile's time frames (the strategy manager's data
     ''' periods), its strategies and the simulation accounts of the brokerage, and one equity chart per method and one
-    ''' for the summary, each over a data object of its own that the run fills with the method's equity.
+    ''' for the summary, each with the template a new chart takes and over a data object of its own that the run fills with
+    ''' the method's equity.
     ''' </summary>
     Private Sub OpenPortfolioSimulation()
         Dim asAccounts() As String = Nothing
@@ -45,6 +46,7 @@ Partial Public Class COTProcessCallback
             Dim oChart As New CChart
             Dim oDP As New OTVotingEngine2008.CDP
             oDP.Initialize(SIMULATION_SYMBOL, "", "", enuSymbolType.Stock, 0.01, colPeriods(0).Periodicity, colPeriods(0).Compression, goTradePeriodMgr(colPeriods(0).Periodicity, colPeriods(0).Compression), oDPMgr, Nothing, Nothing)
+            oChart.Template = CChartTemplateMgr.GetChartTemplate()
             oChart.Initialize(Nothing, oDP, Nothing, tSymbol, tSymbol, colPeriods(0).Periodicity, colPeriods(0).Compression)
             aoChart(nChart) = oChart
         Next nChart

@@ -275,16 +275,16 @@ Partial Public Class mdiMain
         If bRedraw Then Me.Refresh()
     End Sub
 
-    ''' <summary>In simulation mode the portfolio simulation fills the main window's client area.</summary>
+    ''' <summary>In simulation mode the portfolio simulation (a child window of the MDI area) fills that area.</summary>
     Private Sub SimulationModeResize()
         Dim oClient As System.Drawing.Rectangle
         If goSimulation Is Nothing Then Exit Sub
         If Me.WindowState = System.Windows.Forms.FormWindowState.Minimized Then Exit Sub
-        oClient = Me.ClientRectangle
-        oClient.Y = oClient.Y + MenuStripMain.Height
-        oClient.Height = oClient.Height - MenuStripMain.Height - IIf(sbStatus.Visible, sbStatus.Height, 0)
-        goSimulation.Move(oClient.X, oClient.Y)
-        goSimulation.Size(oClient.Width, Math.Max(oClient.Height, 0))
+        For Each oControl As System.Windows.Forms.Control In Me.Controls
+            If TypeOf oControl Is System.Windows.Forms.MdiClient Then oClient = oControl.ClientRectangle
+        Next oControl
+        goSimulation.Move(0, 0)
+        goSimulation.Size(oClient.Width, oClient.Height)
     End Sub
 
     ''' <summary>Redraws the toolbars and every chart window.</summary>
