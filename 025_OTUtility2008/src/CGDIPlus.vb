@@ -379,11 +379,11 @@ Partial Public Class CGDIPlus
             Paint(oGraphics, oBuffer)
         End Sub
 
-        ''' <summary>An OLE colour (red in the low byte) with its alpha byte; an alpha of 0 or 1 (a flag bit) is opaque.</summary>
+        ''' <summary>A colour as the chart keeps it (ARGB, see CChart.UpdateChartSettings); an alpha of 0 or 1 (a flag bit) is opaque.</summary>
         Private Shared Function ToColor(ByVal nColor As Integer) As System.Drawing.Color
             Dim nAlpha As Integer = (nColor >> 24) And &HFF
             If nAlpha <= 1 Then nAlpha = 255
-            Return System.Drawing.Color.FromArgb(nAlpha, nColor And &HFF, (nColor >> 8) And &HFF, (nColor >> 16) And &HFF)
+            Return System.Drawing.Color.FromArgb(nAlpha, System.Drawing.Color.FromArgb(nColor))
         End Function
 
         Private Function NewPen(ByVal nColor As Integer) As Pen
@@ -479,8 +479,9 @@ Partial Public Class CGDIPlus
             If String.IsNullOrEmpty(sText) Then Exit Sub
             Dim oFont As Font = ToFont(Font)
             Dim oBrush As New SolidBrush(ToColor(IIf(Color Is Nothing, mnForeColor, Color)))
+            ' A box cuts the text at its edges (no whole-line limit: a line partly in the box shows partly).
             Dim oFormat As New StringFormat(StringFormat.GenericTypographic)
-            oFormat.FormatFlags = oFormat.FormatFlags Or StringFormatFlags.NoWrap
+            oFormat.FormatFlags = StringFormatFlags.NoWrap
             If (Format And enuTextFormat.enuTextFormatRight) <> 0 Then oFormat.Alignment = StringAlignment.Far
             If (Format And enuTextFormat.enuTextFormatHCenter) <> 0 Then oFormat.Alignment = StringAlignment.Center
             If (Format And enuTextFormat.enuTextFormatBottom) <> 0 Then oFormat.LineAlignment = StringAlignment.Far

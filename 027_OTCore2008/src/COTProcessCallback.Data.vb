@@ -26,6 +26,11 @@ Partial Public Class COTProcessCallback
     ''' </summary>
     Private Sub OpenProfileData(ByVal sProfile As String)
         goWorld = goProfile
+        Dim bPeriods As Boolean
+        For Each td As dao.TableDef In goGlobals.gdbProfile.TableDefs
+            If StrComp(td.Name, PERIODSETTINGS_TABLE, CompareMethod.Text) = 0 Then bPeriods = True : Exit For
+        Next
+        If Not bPeriods Then goGlobals.gdbProfile.Execute("CREATE TABLE " & PERIODSETTINGS_TABLE & " (Periodicity LONG, Compression SHORT, AdvisorThresholdPct SINGLE, votingTolerance SINGLE, enableGoodSys LONG, maxGoodSys LONG, MinSigForGoodSys LONG, [Use] LONG, Bars LONG, LastBars LONG, Description TEXT(50))")
         moProfileData = New DordaZa.CFileDatabase
         moProfileData.Initialize(ProfileDataFolder(sProfile), False, True, False)
         If goDataServer Is Nothing Then Exit Sub
@@ -95,6 +100,43 @@ Partial Public Class COTProcessCallback
         Else
             goDataServer.RequestData(oData, oItem.dStartDate, oItem.dEndDate, oItem.nNumRecs, oItem.nPeriodicity, oItem.nCompression)
         End If
+    End Sub
+
+    ''' <summary>Edit > Data Settings: the open profile's data settings, kept in its INI.</summary>
+    Private Sub EditDataSettings()
+        If goProfile Is Nothing OrElse goDataServer Is Nothing Then Exit Sub
+        Using oDialog As New frmDataSettings
+            oDialog.DisplayForm(GetLoadSaveDataSources(), goProfileIni)
+        End Using
+    End Sub
+
+    ''' <summary>Edit > Data Periods: the open profile's data periods; the strategy manager reads them again once they change.</summary>
+    Public Sub ViewDataPeriod() Implements IOTProcessCallback.ViewDataPeriod
+        If goProfile Is Nothing Then Exit Sub
+        Using oDialog As New frmDataPeriods
+            If oDialog.DisplayForm(goGlobals.gdbProfile) AndAlso Not goVote Is Nothing Then goProfile.LoadPeriods()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Starts the real-time data feed of the last login (the provider its ProgID names, e.g. stubs/RTProvider's tick
+    ''' replay) when the licence covers real time; a start for RT profiles only when an RT profile is open. The data
+    ''' server logs in and asks to try again while the login fails and the user wants to retry.
+    ''' </summary>
+    Public Sub StartupRealtime(ByVal nStartupType As enuRTStartup) Implements IOTProcessCallback.StartupRealtime
+        Dim sService As String = "", sUserName As String = "", sPassword As String = "", sProgID As String = ""
+        Dim sDatafeedName As String = "", sHostName As String = "", nTimeout As Short = 30
+
+        If goDataServer Is Nothing Then Exit Sub
+        If goSecurity Is Nothing OrElse Not goSecurity.AuthorizedRT() Then
+            If nStartupType = enuRTStartup.StartupRTFromMenu Then MsgBox(TL("This copy is not licensed for real-time data."), MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
+        If nStartupType = enuRTStartup.enuRTProfile AndAlso (goProfile Is Nothing OrElse Not goProfile.IsRTProfile) Then Exit Sub
+        Call GetLoginInfo(sService, sUserName, sPassword, sProgID, sDatafeedName, sHostName, nTimeout)
+        Do While goDataServer.InitializeRealtime(sService, sDatafeedName, sProgID, sHostName, sUserName, sPassword, nTimeout)
+        Loop
+        If goDataServer.RTInitialized Then goDataServer.StartRTProcessing(True)
     End Sub
 
 End Class

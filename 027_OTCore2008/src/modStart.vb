@@ -84,7 +84,10 @@ Module modStart
             goSecurity.Initialize()
             Dim oProcessLib As New OTProcess2008.CProcessLib
             oProcessLib.Init()
-            goTradePeriodMgr = New OTExchangeMgr2008.CTradePeriodMgr
+            Dim oTradePeriodMgr As New OTExchangeMgr2008.CTradePeriodMgr
+            ' The exchanges, holidays and defaults kept by Edit > Exchange Info and Holiday Info.
+            oTradePeriodMgr.LoadSettings(goGlobals.goIni)
+            goTradePeriodMgr = oTradePeriodMgr
             OTProcess2008.modMain.goDataServer = New OTProcess2008.CDataServer
             OTProcess2008.modMain.goAnalyzeServer = New OTProcess2008.CAnalyzeServer
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
@@ -119,6 +122,13 @@ Module modStart
             OTUtility2008.modMain.goChartTemplateMgr = goChartTemplateMgr
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
+        End Try
+
+        Try
+            ' The data library and the OmniScan symbol lists that the focus list shows.
+            Call StartSymbolLists()
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
+            Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
         End Try
     End Sub
 
