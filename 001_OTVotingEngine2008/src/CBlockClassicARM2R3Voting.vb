@@ -47,7 +47,10 @@ Imports OTUtility2008
     Public Overrides Sub Analyze(ByVal oDP As CNSDPBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal bOptimize As Boolean, ByRef tSettings As TypeAnalyzeSettings, ByVal oSymbol As INSSymbol, ByVal oResult As CVotingResultBase, ByRef oSignals As CVotingSignalsBase)
         ' Without an ARM3 licence for this symbol type nothing is analysed.
         If Not goSecurity.AuthorizedARM3(oDP.SymbolType) Then Exit Sub
-        Throw New NotImplementedException()
+        ' The majority vote of the connected signals, filtered as ARM2R2 does (within no tolerance).
+        Dim oVote As New CBlockVoting With {.UniqueID = msUniqueID}
+        oVote.Analyze(oDP, nPeriodicity, nCompression, lStartRec, lNumRec, bOptimize, tSettings, oSymbol, oResult, oSignals)
+        CBlockARM2R2.FilterVoteLine(oSignals, nPeriodicity, nCompression, lStartRec, lNumRec, 0)
     End Sub
 
 

@@ -74,9 +74,44 @@ Imports OTUtility2008
         Return EditSettingsEx(sProfileName, sPath, Nothing)
     End Function
 
+    ''' <summary>
+    ''' The block's settings in a dialog (its SettingsControl; a block without one shows its description) with OK and
+    ''' Cancel; on OK the control's values are taken over (SettingsFromControl) and saved to sPath.
+    ''' </summary>
     Public Overrides Function EditSettingsEx(ByVal sProfileName As String, ByVal sPath As String, ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter) As Boolean
-        Throw New NotImplementedException()
+        Dim oCtl As System.Windows.Forms.Control
+        Dim oOK As New System.Windows.Forms.Button With {.Text = TL("OK"), .DialogResult = System.Windows.Forms.DialogResult.OK}
+        Dim oCancel As New System.Windows.Forms.Button With {.Text = TL("Cancel"), .DialogResult = System.Windows.Forms.DialogResult.Cancel}
+        If delAddParam IsNot Nothing Then
+            MsgBox(TL("This block does not have any parameters which can be added to a Strategy Wizard experiment."), MsgBoxStyle.Information, TL("Strategy Wizard"))
+            Return False
+        End If
+        oCtl = SettingsControl()
+        If oCtl Is Nothing Then oCtl = New System.Windows.Forms.Label With {.Text = LongDescription(), .Size = New System.Drawing.Size(280, 40)}
+        Using oForm As New System.Windows.Forms.Form
+            oForm.Text = Description()
+            oCtl.Location = New System.Drawing.Point(8, 8)
+            oOK.SetBounds(Math.Max(oCtl.Right - 160, 8), oCtl.Bottom + 8, 75, 23)
+            oCancel.SetBounds(oOK.Right + 8, oOK.Top, 75, 23)
+            oForm.Controls.AddRange(New System.Windows.Forms.Control() {oCtl, oOK, oCancel})
+            oForm.AcceptButton = oOK
+            oForm.CancelButton = oCancel
+            oForm.ClientSize = New System.Drawing.Size(Math.Max(oCtl.Right, oCancel.Right) + 8, oOK.Bottom + 8)
+            If oForm.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Return False
+            SettingsFromControl(oCtl)
+        End Using
+        SaveSettings(sPath, True)
+        Return True
     End Function
+
+    ''' <summary>The control that shows the block's settings, or Nothing when it has none to edit.</summary>
+    Protected Overridable Function SettingsControl() As System.Windows.Forms.Control
+        Return Nothing
+    End Function
+
+    ''' <summary>Takes the values of the settings control over.</summary>
+    Protected Overridable Sub SettingsFromControl(ByVal oCtl As System.Windows.Forms.Control)
+    End Sub
 
     Public Overrides Sub Plot(ByVal sUniqueId As String, ByVal sName As String, ByVal oDP As CNSDPBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal oSymbol As INSSymbol, ByVal oResult As CVotingResultBase, ByVal oSignals As CVotingSignalsBase, ByVal oPlot As CSystemPlotExBase, ByVal oDisplaySettings As INSDisplaySettings)
     End Sub

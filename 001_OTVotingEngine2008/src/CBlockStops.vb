@@ -57,7 +57,7 @@ Imports OTUtility2008.modSignals
     ''' exit are marked in anSig, and the signals inside a trade are cleared.
     ''' </summary>
     Friend Function ApplyStops(ByVal oDP As CNSDPBase, ByVal anTBO() As Integer, ByVal afClose() As Single, ByVal nNumBarsPerYear As Integer, ByVal tCommissions As TypeTradeCommissions, ByVal anLongScore() As Short, ByVal anShortScore() As Short, ByRef anSig() As Integer, ByVal anExitSig() As Integer, ByVal nNumSig As Integer, ByRef aoOrders() As COrderStrategy, ByVal nBeg As Integer, ByVal nEnd As Integer, ByVal bUseReinforcingSignals As Boolean, ByVal bOptimize As Boolean, ByVal bMechanicalExits As Boolean, ByVal bOneOrderOnly As Boolean) As Integer
-        Dim aoStops As List(Of CStopBase) = CreateStops(oDP)
+        Dim aoStops As List(Of CStopBase)
         Dim colOrders As New List(Of COrderStrategy)
         Dim oOrder As COrderStrategy
         Dim tExit As INSStops.TypeExitInfo
@@ -66,6 +66,8 @@ Imports OTUtility2008.modSignals
         Dim fExitLevel As Single
         Dim bLong As Boolean
 
+        If mdtStops Is Nothing Then NewStopTables()
+        aoStops = CreateStops(mdtStops, mdtParameters, oDP)
         nEnd = Math.Min(nEnd, Math.Min(nNumSig, oDP.NumRec) - 1)
         nRec = Math.Max(nBeg, 0)
         Do While nRec <= nEnd
@@ -150,15 +152,15 @@ Imports OTUtility2008.modSignals
         Return anScore(nRec)
     End Function
 
-    ''' <summary>The block's active stops (Stops table) with their parameter values, set to oDP's symbol.</summary>
-    Private Function CreateStops(ByVal oDP As CNSDPBase) As List(Of CStopBase)
+    ''' <summary>The active stops of a stops table (Number, ProgID, Active) with their parameter values, set to oDP's symbol.</summary>
+    Friend Shared Function CreateStops(ByVal dtStops As DataTable, ByVal dtParameters As DataTable, ByVal oDP As INSDP) As List(Of CStopBase)
         Dim aoStops As New List(Of CStopBase)
         Dim oStop As CStopBase
-        If mdtStops Is Nothing Then NewStopTables()
-        For Each oRow As DataRow In mdtStops.Rows
+        If dtStops Is Nothing Then Return aoStops
+        For Each oRow As DataRow In dtStops.Rows
             If CBool(oRow("Active")) Then
                 oStop = CVotingEngineLib.CreateStopObject(CStr(oRow("ProgID")))
-                For Each oParam As DataRow In mdtParameters.Select("Number = " & CInt(oRow("Number")), "Parameter ASC")
+                For Each oParam As DataRow In dtParameters.Select("Number = " & CInt(oRow("Number")), "Parameter ASC")
                     oStop.ParameterValue(CInt(oParam("Parameter"))) = CSng(oParam("Value"))
                 Next oParam
                 oStop.SetSymbol(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)

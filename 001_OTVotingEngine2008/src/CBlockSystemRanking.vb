@@ -7,7 +7,8 @@ Imports OTUtility2008
 ''' <summary>
 ''' The "Performance" block: ranks the lines that reach it (child vote lines, or the system tracks
 ''' of its own node) best first and lets only the NumBest best pass (0 = all). The criterion
-''' RateSystemsBy 5 is "most samples": the line with the most signals in the range ranks first.
+''' RateSystemsBy 5 is "most samples": the line with the most signals in the range ranks first; the others
+''' (enuCalculationType) rank by the performance of the line's signals.
 ''' </summary>
 <Serializable()> Public Class CBlockSystemRanking
     Inherits AlbeTix.CStrategyBlockBase
@@ -167,6 +168,28 @@ Imports OTUtility2008
         Return nCount
     End Function
 
+    ''' <summary>
+    ''' Rank of a line by RateSystemsBy: most samples, or the hit rate, APR, net profit or average per trade
+    ''' (enuCalculationType) of its signals traded one after the other on the closes of oDP.
+    ''' </summary>
+    Private Function Rate(ByVal oDP As CNSDPBase, ByVal anSig() As Integer, ByVal nStartRec As Integer, ByVal nNumRec As Integer) As Single
+        Dim tStats As TypeProfitStats
+        Dim anRecSig As New List(Of Integer), anRec As New List(Of Integer)
+        Dim oOTDP As COTDPBase = CType(oDP, COTDPBase)
+        If mnRateSystemsBy = RATE_BY_MAX_SAMPLES Then Return Samples(anSig, nStartRec, nNumRec)
+        If anSig Is Nothing Then Return Single.MinValue
+        For nRec As Integer = nStartRec To Math.Min(nStartRec + nNumRec, anSig.Length) - 1
+            If anSig(nRec) <> 0 Then anRecSig.Add(anSig(nRec)) : anRec.Add(nRec)
+        Next
+        tStats.Calculate(anRecSig.ToArray(), anRec.ToArray(), anRec.Count, oOTDP.ArrClose, oOTDP.ArrTBO, oOTDP.TradePeriodPC.NumBarsPerYear, oDP.ProfitData, nStartRec, nNumRec)
+        Select Case CType(mnRateSystemsBy, enuCalculationType)
+            Case enuCalculationType.enuCalculationTypeHitRate : Return tStats.nHitRate
+            Case enuCalculationType.enuCalculationTypeAPR : Return tStats.fAPR
+            Case enuCalculationType.enuCalculationTypeNetProfit : Return tStats.fTotalNet
+            Case Else : Return tStats.fAvgPerTrade
+        End Select
+    End Function
+
     Private Function AnyChildVoted(ByVal oSignals As CVotingSignalsBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean
         For i As Integer = 0 To oSignals.NumChildSignals - 1
             If oSignals.ChildSignals(i).NumVotedSignals(nPeriodicity, nCompression) > 0 Then Return True
@@ -175,9 +198,9 @@ Imports OTUtility2008
     End Function
 
     ''' <summary>Orders the tracks of oSignals best first; only the NumBest best stay passed.</summary>
-    Private Sub RankTracks(ByVal oSignals As CVotingSignalsBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer)
+    Private Sub RankTracks(ByVal oDP As CNSDPBase, ByVal oSignals As CVotingSignalsBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer)
         Dim nCount As Integer = oSignals.NumTracks(nPeriodicity, nCompression)
-        Dim anScore(nCount - 1) As Integer
+        Dim anScore(nCount - 1) As Single
         Dim asName(nCount - 1) As String
         Dim anSig() As Integer
         Dim sName As String = Nothing
@@ -189,9 +212,9 @@ Imports OTUtility2008
             anSig = Nothing
             oSignals.TrackSignalsRange(nPeriodicity, nCompression, i, lStartRec, lNumRec, sName, bPassed, bForced, nSysP, nSysC, anSig, nColor)
             asName(i) = sName
-            anScore(i) = Samples(anSig, lStartRec, lNumRec)
+            anScore(i) = Rate(oDP, anSig, lStartRec, lNumRec)
         Next
-        Array.Sort(Array.ConvertAll(anScore, Function(n As Integer) -n), asName)
+        Array.Sort(Array.ConvertAll(anScore, Function(n As Single) -n), asName)
         For i = 0 To nCount - 1
             oSignals.UpdateTrackIndex(nPeriodicity, nCompression, asName(i), i, (mnNumBest <= 0 Or i < mnNumBest), False)
         Next
@@ -201,11 +224,9 @@ Imports OTUtility2008
         Dim sError As String = String.Empty
         Try
             Dim anSig() As Integer
-            Dim anScore() As Integer
+            Dim anScore() As Single
             Dim aoChild() As CVotingSignalsBase
             Dim i, nCount As Integer
-
-            If mnRateSystemsBy <> RATE_BY_MAX_SAMPLES Then Throw New NotImplementedException()
 
             If oSignals.NumChildSignals > 0 AndAlso AnyChildVoted(oSignals, nPeriodicity, nCompression) Then
                 nCount = oSignals.NumChildSignals
@@ -213,9 +234,9 @@ Imports OTUtility2008
                 For i = 0 To nCount - 1
                     aoChild(i) = oSignals.ChildSignals(i)
                     anSig = Nothing
-                    If aoChild(i).VotedSignalsRange(nPeriodicity, nCompression, lStartRec, lNumRec, anSig, Nothing, Nothing) > 0 Then anScore(i) = Samples(anSig, lStartRec, lNumRec)
+                    If aoChild(i).VotedSignalsRange(nPeriodicity, nCompression, lStartRec, lNumRec, anSig, Nothing, Nothing) > 0 Then anScore(i) = Rate(oDP, anSig, lStartRec, lNumRec)
                 Next
-                Array.Sort(Array.ConvertAll(anScore, Function(n As Integer) -n), aoChild)
+                Array.Sort(Array.ConvertAll(anScore, Function(n As Single) -n), aoChild)
                 For i = 0 To nCount - 1
                     oSignals.ChildSignals(i) = aoChild(i)
                     aoChild(i).VotedPassed = (mnNumBest <= 0 Or i < mnNumBest)
@@ -223,10 +244,10 @@ Imports OTUtility2008
             ElseIf oSignals.NumChildSignals > 0 Then
                 ' Children without vote lines (Systems blocks): their system tracks are ranked.
                 For i = 0 To oSignals.NumChildSignals - 1
-                    RankTracks(oSignals.ChildSignals(i), nPeriodicity, nCompression, lStartRec, lNumRec)
+                    RankTracks(oDP, oSignals.ChildSignals(i), nPeriodicity, nCompression, lStartRec, lNumRec)
                 Next
             Else
-                RankTracks(oSignals, nPeriodicity, nCompression, lStartRec, lNumRec)
+                RankTracks(oDP, oSignals, nPeriodicity, nCompression, lStartRec, lNumRec)
             End If
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)

@@ -27,6 +27,11 @@ Public Class CSignalWithStops
     Private mdtParameters As DataTable
     Private mfX As Single
     Private mfY As Single
+    Private mbPlaced As Boolean
+    Private mbDragging As Boolean
+
+    ''' <summary>How near (pixels) a click must come to the signal to take it.</summary>
+    Private Const HIT_PIXELS As Single = 5
 
     ''' <summary>Takes over the stops edited in frmSignalWithStopsSettings.</summary>
     Friend Sub SetStopsData(ByVal dtStops As DataTable, ByVal dtParameters As DataTable, ByVal dsData As DataSet)
@@ -48,36 +53,114 @@ Public Class CSignalWithStops
         moDP = Nothing
     End Sub
 
+    Private Function ToDevX(ByVal fUserX As Single) As Single
+        Return moPicture.XUserToDev(fUserX, mnGraphScale)
+    End Function
+
+    Private Function ToDevY(ByVal fUserY As Single) As Single
+        Return moPicture.YUserToDev(fUserY, mnGraphScale)
+    End Function
+
+    ''' <summary>The record of the signal's bar (its x is the bar's TBO), or -1.</summary>
+    Private Function SignalRec(ByVal oDP As COTDPBase) As Integer
+        Dim nRec As Integer
+        If oDP Is Nothing OrElse oDP.NumRec = 0 Then Return -1
+        nRec = Array.BinarySearch(oDP.ArrTBO, 0, oDP.NumRec, CInt(Math.Round(mfX)))
+        If nRec < 0 Then nRec = (Not nRec) - 1
+        Return nRec
+    End Function
+
+    ''' <summary>
+    ''' Where the stops take the signal on nRec out: the earliest stop exit (its price, else the close there); -1 when no
+    ''' stop exits before the last bar.
+    ''' </summary>
+    Private Function StopExit(ByVal oDP As COTDPBase, ByVal nRec As Integer, ByVal bLong As Boolean, ByRef fExitValue As Single) As Integer
+        Dim nExitRec As Integer = -1
+        Dim tExit As INSStops.TypeExitInfo
+        For Each oStop As CStopBase In CBlockStops.CreateStops(mdtStops, mdtParameters, oDP)
+            tExit = New INSStops.TypeExitInfo With {.nExitBar = If(nExitRec < 0, oDP.NumRec - 1, nExitRec)}
+            oStop.CalculateExit(bLong, oDP, goIndiLib, nRec, oDP.Close(nRec), False, Nothing, Nothing, tExit)
+            If tExit.nSigExit <> 0 AndAlso tExit.nExitBar > nRec AndAlso (nExitRec < 0 OrElse tExit.nExitBar < nExitRec) Then
+                nExitRec = tExit.nExitBar
+                fExitValue = If(tExit.fCurrentProfitLevel <> 0, tExit.fCurrentProfitLevel, If(tExit.fCurrentLossLevel <> 0, tExit.fCurrentLossLevel, oDP.Close(nExitRec)))
+            End If
+        Next
+        Return nExitRec
+    End Function
+
+    ''' <summary>
+    ''' The signal at its bar and price (long when placed at or below the bar's close), and, when a stop takes it out, a
+    ''' line from its entry on the close to the exit with the exit's marker.
+    ''' </summary>
     Public Sub Draw(ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer) Implements IOTGraph.Draw
-        Throw New NotImplementedException()
+        Dim oDP As COTDPBase = TryCast(moDP, COTDPBase)
+        Dim nRec As Integer = SignalRec(oDP)
+        Dim nExitRec As Integer
+        Dim fExitValue As Single
+        Dim bLong As Boolean
+        If Not mbPlaced OrElse moPicture Is Nothing OrElse nRec < 0 Then Exit Sub
+        bLong = mfY <= oDP.Close(nRec)
+        moPicture.LineWidth = CShort(If(mbSelected, 2, 1))
+        moPicture.DrawSignal(If(bLong, enuSignals.enuSignalsLong, enuSignals.enuSignalsShort), ToDevX(mfX), ToDevY(mfY))
+        nExitRec = StopExit(oDP, nRec, bLong, fExitValue)
+        If nExitRec < 0 Then Exit Sub
+        moPicture.Line(0, ToDevX(mfX), ToDevY(oDP.Close(nRec)), ToDevX(oDP.ArrTBO(nExitRec)), ToDevY(fExitValue), &HFF)
+        moPicture.DrawSignal(enuSignals.enuSignalsExit, ToDevX(oDP.ArrTBO(nExitRec)), ToDevY(fExitValue))
     End Sub
 
+    ''' <summary>True when the device point (fX, fY) is within HIT_PIXELS of the signal.</summary>
+    Private Function Hit(ByVal fX As Single, ByVal fY As Single) As Boolean
+        Dim fPixelX As Single = Math.Max(Math.Abs(moPicture.OnePixelSizeX), 0.0001!)
+        Dim fPixelY As Single = Math.Max(Math.Abs(moPicture.OnePixelSizeY), 0.0001!)
+        Return mbPlaced AndAlso Math.Abs(fX - ToDevX(mfX)) <= HIT_PIXELS * fPixelX AndAlso Math.Abs(fY - ToDevY(mfY)) <= HIT_PIXELS * fPixelY
+    End Function
+
+    ''' <summary>The first left click places the signal; later a click on it selects it and starts moving it.</summary>
     Public Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements IOTGraph.MouseDown
-        Throw New NotImplementedException()
+        If (nButton And enuMouseButtons.enuLeftButton) = 0 OrElse moPicture Is Nothing Then Return False
+        If Not mbPlaced Then
+            Move(moPicture.XDevToUser(fX, mnGraphScale), moPicture.YDevToUser(fY, mnGraphScale), 0, 0)
+            mbPlaced = True
+            mbSelected = True
+            Return True
+        End If
+        mbSelected = Hit(fX, fY)
+        mbDragging = mbSelected
+        If mbSelected Then moPicture.GraphSelChange(Me)
+        Return mbSelected
     End Function
 
     Public Function MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements IOTGraph.MouseMove
-        Throw New NotImplementedException()
+        If Not mbDragging OrElse moPicture Is Nothing Then Return False
+        Move(moPicture.XDevToUser(fX, mnGraphScale), moPicture.YDevToUser(fY, mnGraphScale), 0, 0)
+        Return True
     End Function
 
     Public Function MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements IOTGraph.MouseUp
-        Throw New NotImplementedException()
+        If Not mbDragging Then Return False
+        mbDragging = False
+        If moPicture IsNot Nothing Then moPicture.GraphChange(Me)
+        Return True
     End Function
 
     Public Function MouseScroll(ByVal bScrollUp As Boolean, ByVal nKey As Short, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single) As Boolean Implements IOTGraph.MouseScroll
         Return False
     End Function
 
+    ''' <summary>A double click on the signal opens its settings.</summary>
     Public Function DblClick(ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements IOTGraph.DblClick
-        Throw New NotImplementedException()
+        If moPicture Is Nothing OrElse Not Hit(fX, fY) Then Return False
+        DoSettings(Nothing)
+        Return True
     End Function
 
     Public Function KeyDown(ByVal nKeyCode As Short, ByVal nShift As enuKeyMasks) As Boolean Implements IOTGraph.KeyDown
         Return False
     End Function
 
+    ''' <summary>True (delete it) when the point is on the signal.</summary>
     Public Function Delete(ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements IOTGraph.Delete
-        Throw New NotImplementedException()
+        Return moPicture IsNot Nothing AndAlso Hit(fX, fY)
     End Function
 
     ''' <summary>Opens the settings dialog of the signal and its stops.</summary>
@@ -171,6 +254,7 @@ Public Class CSignalWithStops
         mnOptimizeExitsBy = CType(oData(4), enuCalculationType)
         mdtStops = CType(oData(5), DataTable)
         mdtParameters = CType(oData(6), DataTable)
+        mbPlaced = True
         mbDirty = False
     End Sub
 

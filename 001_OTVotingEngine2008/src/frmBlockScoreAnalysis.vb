@@ -455,13 +455,10 @@ Friend Class frmBlockScoreAnalysis
             Dim nValue As Integer
             Dim sValue As String
 
-            If TypeOf sender Is TextBox Then
-                nIndex = CType(sender, TextBox).Tag
-                nParamIndex = manRangeParam(nIndex)
-                sValue = CType(sender, TextBox).Text
-            Else
-                Throw New NotImplementedException("Parameter type not implemeneted.")
-            End If
+            ' Only the range text boxes are given this handler.
+            nIndex = CType(sender, TextBox).Tag
+            nParamIndex = manRangeParam(nIndex)
+            sValue = CType(sender, TextBox).Text
 
             If IsNumeric(sValue) = False Then
                 MsgBox(TL("Please enter a valid number for '%1'.", asParamName(nParamIndex)), MsgBoxStyle.Exclamation, "NN Post-Training Analysis")

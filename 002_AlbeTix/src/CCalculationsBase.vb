@@ -39,11 +39,7 @@ Public MustInherit Class CCalculationsBase
 	''' <summary>
 	''' The value a parameter starts with (each calculation names its own).
 	''' </summary>
-	Public Overridable ReadOnly Property ParameterValueDefault(ByVal nIndex As Integer) As Single
-		Get
-			Throw New NotImplementedException()
-		End Get
-	End Property
+	Public MustOverride ReadOnly Property ParameterValueDefault(ByVal nIndex As Integer) As Single
 
 	''' <summary>
 	''' 0 when both calculations hold the same results: the same name, arrays and values over each
