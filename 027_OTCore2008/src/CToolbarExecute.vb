@@ -40,6 +40,11 @@ Partial Friend Class CToolbarExecute
     Public Sub PeriodicitySetPeriodicityCompression(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements INSToolbarExecute.PeriodicitySetPeriodicityCompression
         goGlobals.MainPeriodicity = nPeriodicity
         goGlobals.MainCompression = nCompression
+        If Not gmdiMain Is Nothing Then
+            For Each oChild As System.Windows.Forms.Form In gmdiMain.MdiChildren
+                If TypeOf oChild Is frmChart AndAlso Not DirectCast(oChild, frmChart).Chart.LockTimeFrame Then DirectCast(oChild, frmChart).PeriodicityCompression(nPeriodicity, nCompression)
+            Next oChild
+        End If
         goOTProcessCallback.ChartBookReload(True, String.Empty)
     End Sub
 
@@ -89,7 +94,7 @@ Friend Class CToolbarsInfo
     Implements INSToolbarsInfo
 
     Public Sub FLMove(ByVal fLeft As Single, ByVal fTop As Single) Implements INSToolbarsInfo.FLMove
-        Throw New NotImplementedException()
+        DirectCast(goOTProcessCallback, COTProcessCallback).FLMove(fLeft, fTop)
     End Sub
 
     Public Property FLVisible() As Boolean Implements INSToolbarsInfo.FLVisible
