@@ -361,7 +361,7 @@ Partial Public Class ctlTradePlanEditor
 
 #Region "Formula Builder"
 
-    Private Sub cmdFormulaBuilder_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmdFormulaBuilder_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdFormulaBuilder.Click
         '------------------------------------------------------------------------------- 
         ' PURPOSE: Open the formula builder
         '------------------------------------------------------------------------------- 

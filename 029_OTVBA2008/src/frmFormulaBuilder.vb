@@ -258,6 +258,7 @@ Public Class frmFormulaBuilder
 
             'initialize formula building blocks
             ctlBuildingBlocks.Initialize(sCategory, chkLongNames.Checked, chkInsertParams.Checked, msINI_PATH, True, True, True, True, enuUserType)
+            CFormulaBuildingBlockOmniLanguage.AddOmniLanguage(ctlBuildingBlocks)
 
             ' This must follow ctlBuildingBlocks.Initialize because it reads the control's current
             ' Category.

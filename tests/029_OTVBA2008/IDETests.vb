@@ -60,6 +60,24 @@ Public Class IDETests
     End Sub
 
     <Fact>
+    Public Sub FormulaBuilderInsertsTheChosenBlock()
+        Dim frmBuilder As New OTVBA2008.frmFormulaBuilder
+        frmBuilder.Initialize("Edit", "Return ", False)
+        Dim sFormula As String = Nothing
+        AddHandler frmBuilder.OKButtonClick, Sub(sender As Object, e As OTVBA2008.FormulaBuilderEventArgs) sFormula = e.FormulaText
+        frmBuilder.Show()
+        Dim lstBlocks As Windows.Forms.ListBox = DirectCast(GetType(OTVBA2008.ctlFormulaBuildingBlocks).GetField("_mlstBlocks", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frmBuilder.ctlBuildingBlocks), Windows.Forms.ListBox)
+        For nIndex As Integer = 0 To lstBlocks.Items.Count - 1
+            If CType(lstBlocks.Items(nIndex), KeyValuePair(Of String, OTVBA2008.ctlFormulaBuildingBlocks.CBuildingBlock)).Key = "SMA" Then lstBlocks.SelectedIndex = nIndex
+        Next
+        frmBuilder.cmdInsertBlock.PerformClick()
+        frmBuilder.cmdOK.PerformClick()
+        frmBuilder.Close()
+        Assert.Contains("Return", sFormula)
+        Assert.Contains("SMA", sFormula)
+    End Sub
+
+    <Fact>
     Public Sub TranslatorBlockAndOperatorRules()
         Dim oUtils As OTVBA2008.CParserUtils = OTVBA2008.CParserUtils.GetInstance()
         oUtils.InitLineNumberAndCheckReturn("If C > O Then" & vbCrLf & "For i = 1 To 3" & vbCrLf & "Next" & vbCrLf & "End If" & vbCrLf & "Return 1", "")
