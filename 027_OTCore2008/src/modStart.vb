@@ -107,6 +107,8 @@ Module modStart
         Try
             OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
             OTUtility2008.modMain.goIDE = OTVBA2008.modGlobals.goIDE
+            ' The scripts' global project and user projects are built at start (the IDE recompiles only what changed).
+            OTVBA2008.modGlobals.goIDE.InitCompileGlobals()
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
