@@ -4,8 +4,8 @@ Option Explicit On
 Imports dao
 
 ' The piece of modDBUpdates that creates Brokerage\Brokerage.otd when it is absent, at the latest schema
-' ("2008 PR3M"), so that no upgrade step runs on it; and the steps and converters that only older shipped
-' databases (before "2006 PR5A") need, which are not written (see the notes).
+' ("2008 PR3M"), so that no upgrade step runs on it; and the steps and converters of older databases: each writer
+' writes the layout that the next step's reader (or, at the end, the engine) reads.
 Partial Module modDBUpdates
 
     Friend Const LATEST_DB_VERSION As String = "2008 PR3M"
@@ -53,212 +53,266 @@ Partial Module modDBUpdates
         oDB.Close()
     End Sub
 
-#Region " Steps and converters of databases older than 2006 PR5A (not written) "
+#Region " Steps and converters of older databases "
     Private Sub UpdateTo2006PR4B(ByVal oDatabase As dao.Database, ByRef sVersion As String)
-        Throw New NotImplementedException()
+                ' The order counter and the confirmations that the paper broker keeps from here on, which no other step makes.
+        sVersion = "2006 PR4B"
+        Dim sKeys As String = " [Brokerage] TEXT(255) NOT NULL, [AccountName] TEXT(255) NOT NULL, [Symbol] TEXT(50) NOT NULL, [Country] TEXT(50) NOT NULL, [Exchange] TEXT(50) NOT NULL, [SymbolType] Int NOT NULL, [Periodicity] Int NOT NULL, [Compression] Int NOT NULL, "
+        If Not TableExists(oDatabase, "LastNums") Then
+            oDatabase.Execute("CREATE TABLE [LastNums] ([OrderNumber] Long)")
+            oDatabase.Execute("INSERT INTO [LastNums] ([OrderNumber]) VALUES (0)")
+        End If
+        For Each sTable As String In New String() {"OpenConfirmations", "HistoricalConfirmations"}
+            If Not TableExists(oDatabase, sTable) Then oDatabase.Execute("CREATE TABLE [" & sTable & "] (" & sKeys & "[OrderNumber] TEXT(50) NOT NULL, [Date] Date, [OrderData] LONGBINARY)")
+        Next
+        SetVersion(oDatabase, sVersion)
     End Sub
 
     Private Sub UpdateTo2006PR4C(ByVal oDatabase As dao.Database, ByRef sVersion As String)
-        Throw New NotImplementedException()
+                sVersion = "2006 PR4C"
+        SetVersion(oDatabase, sVersion)
     End Sub
 
     Private Sub UpdateTo2006PR4G(ByVal oDatabase As dao.Database, ByRef sVersion As String)
-        Throw New NotImplementedException()
+                sVersion = "2006 PR4G"
+        SetVersion(oDatabase, sVersion)
     End Sub
 
     Private Sub UpdateTo2006PR5A(ByVal oDatabase As dao.Database, ByVal oOTUtility As AlbeTix.IOTUtility, ByRef sVersion As String)
-        Throw New NotImplementedException()
+                ' The accounts go from the 2006 PR4A layout to the one every later step reads (CBinaryUtils.AccountToBinary).
+        goProcess.ProcessMajor = TL("Updating Accounts Structure.")
+        sVersion = "2006 PR5A"
+        Dim oRS As dao.Recordset = oDatabase.OpenRecordset("Select [AccountNumber], [AccountData] From [Accounts]", dao.RecordsetTypeEnum.dbOpenDynaset)
+        Do Until oRS.EOF
+            Dim oReader As IO.BinaryReader = OTBrokerageUtility2008.CDBUtils.ReadBinaryData(oRS.Fields("AccountData"))
+            If oReader IsNot Nothing Then
+                Dim oAccount As AlbeTix.IAccount = AccountFromBinary4A(CStr(oRS.Fields("AccountNumber").Value), oReader, False)
+                oReader.Close()
+                Dim oStream As New IO.MemoryStream
+                Dim oWriter As New IO.BinaryWriter(oStream)
+                OTBrokerageUtility2008.CBinaryUtils.AccountToBinary(oAccount, oWriter)
+                oRS.Edit()
+                OTBrokerageUtility2008.CDBUtils.AppendBinaryData(oStream, oRS.Fields("AccountData"))
+                oRS.Update()
+                oWriter.Close()
+            End If
+            oRS.MoveNext()
+        Loop
+        oRS.Close()
+        SetVersion(oDatabase, sVersion)
+        goProcess.ProcessMajor = ""
     End Sub
 
     Private Sub AccountToBinary4A(ByVal oAccount As AlbeTix.IAccount, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+                ' The layout AccountFromBinary4A reads without the old leading strings: one stocks commission for buy, sell and default.
+        Dim tCommissions As AlbeTix.IAccount.TypeAccountCommission = oAccount.Commissions
+        For Each sText As String In New String() {oAccount.AccountName, oAccount.AccountNumber, oAccount.Bank, oAccount.Branch, oAccount.CustomerInfo}
+            OTBrokerageUtility2008.CBinaryUtils.StringToBinary(sText, oWriter)
+        Next
+        oWriter.Write(CShort(oAccount.AccountType))
+        oWriter.Write(CShort(tCommissions.nCommissionTypeStocks))
+        oWriter.Write(CBool(oAccount.DefaultAccount))
+        For nCommission As Integer = 1 To 3
+            oWriter.Write(tCommissions.dCommissionStocks)
+        Next
+        For Each dValue As Double In New Double() {oAccount.Credit, oAccount.CurrentCash, oAccount.CurrentBP, oAccount.CurrentEquity, oAccount.CurrentExcess, oAccount.RealizedPL, _
+                                                   oAccount.Margin, oAccount.MorningBP, oAccount.MorningCash, oAccount.MorningEquity, oAccount.MorningExcess, oAccount.MorningOvernightBP}
+            oWriter.Write(dValue)
+        Next
+        oWriter.Write(CSng(oAccount.QuantityToday))
+        oWriter.Write(CInt(oAccount.TradesToday))
+        oWriter.Write(CInt(oAccount.NumTransactions))
+        For nIndex As Integer = 0 To oAccount.NumTransactions - 1
+            Dim tTransaction As AlbeTix.IAccount.TypeAccountTransaction = oAccount.Transaction(nIndex)
+            oWriter.Write(tTransaction.dTransDate.ToOADate)
+            oWriter.Write(CShort(tTransaction.nTransType))
+            oWriter.Write(tTransaction.dAmount)
+        Next
     End Sub
 
     Private Sub OrderToBinary4A(ByVal oOrder As AlbeTix.IOrder, ByVal oAccount As AlbeTix.IAccount, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+                ' The layout OrderFromBinary5B (the next step that reads orders) reads.
+        OrderWithAccountToBinary(oOrder, oAccount, oWriter, False)
     End Sub
 
     Private Sub PositionToBinary4A(ByVal oPosition As AlbeTix.IPosition, ByVal oAccount As AlbeTix.IAccount, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+                ' The layout PositionFromBinary5B (the next step that reads positions) reads.
+        PositionWithAccountToBinary(oPosition, oAccount, oWriter, False)
     End Sub
 
     Private Function PositionFromBinary4A(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As AlbeTix.enuSymbolType, ByVal nPeriodicity As AlbeTix.enuPeriodicity, ByVal nCompression As Short, ByVal oReader As IO.BinaryReader) As AlbeTix.IPosition
-        Throw New NotImplementedException()
+                ' Reads what PositionToBinary3G wrote; the symbol comes from the row.
+        Dim oPosition As AlbeTix.IPosition = New OTBrokerageUtility2008.CPosition
+        oPosition.Symbol = sSymbol
+        oPosition.Country = sCountry
+        oPosition.Exchange = sExchange
+        oPosition.SymbolType = nSymbolType
+        oPosition.Periodicity = nPeriodicity
+        oPosition.Compression = nCompression
+        oPosition.EntryDate = Date.FromOADate(oReader.ReadDouble)
+        oPosition.ExitDate = Date.FromOADate(oReader.ReadDouble)
+        oPosition.CloseableQuantity = oReader.ReadSingle
+        oPosition.PendingBuyQuantity = oReader.ReadSingle
+        oPosition.PendingSellQuantity = oReader.ReadSingle
+        oPosition.PriceFactor = oReader.ReadDouble
+        oPosition.Margin = oReader.ReadDouble
+        oPosition.EntryPrice = oReader.ReadDouble
+        oPosition.ExitPrice = oReader.ReadDouble
+        oPosition.RealizedPL = oReader.ReadDouble
+        Dim nCount As Integer = oReader.ReadInt32
+        For nIndex As Integer = 0 To nCount - 1
+            oPosition.AddTransaction(Date.FromOADate(oReader.ReadDouble), CType(oReader.ReadInt16, AlbeTix.IOrder.enuOrderAction), CType(oReader.ReadInt16, AlbeTix.IOrder.enuOrderType), _
+                                     oReader.ReadSingle, oReader.ReadDouble, oReader.ReadDouble, oReader.ReadDouble)
+        Next
+        Return oPosition
     End Function
 
     Private Sub OrderToBinary5B(ByVal oOrder As AlbeTix.IOrder, ByVal oAccount As AlbeTix.IAccount, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+                ' The layout OrderFromBinary5H (the next step that reads orders) reads.
+        OrderWithAccountToBinary(oOrder, oAccount, oWriter, True)
     End Sub
 
     Private Sub PositionToBinary5B(ByVal oPosition As AlbeTix.IPosition, ByVal oAccount As AlbeTix.IAccount, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+                ' The layout PositionFromBinary5H (the next step that reads positions) reads.
+        PositionWithAccountToBinary(oPosition, oAccount, oWriter, True)
     End Sub
 
     Private Sub PositionToBinary3G(ByVal oPosition As AlbeTix.IPosition, ByVal oWriter As IO.BinaryWriter)
-        Throw New NotImplementedException()
+                ' The fields PositionFromBinary3G reads (without its two leading strings), each transaction now with its price and commission.
+        oWriter.Write(oPosition.EntryDate.ToOADate)
+        oWriter.Write(oPosition.ExitDate.ToOADate)
+        oWriter.Write(CSng(oPosition.CloseableQuantity))
+        oWriter.Write(CSng(oPosition.PendingBuyQuantity))
+        oWriter.Write(CSng(oPosition.PendingSellQuantity))
+        For Each dValue As Double In New Double() {oPosition.PriceFactor, oPosition.Margin, oPosition.EntryPrice, oPosition.ExitPrice, oPosition.RealizedPL}
+            oWriter.Write(dValue)
+        Next
+        PositionTransactionsToBinary(oPosition, oWriter)
     End Sub
 
     Private Sub TradeConditionToBinary2A(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
         ' The layout TradeConditionFromBinary3G (the next step that reads the plans) reads.
-        ConditionToBinary(oTradeCondition, oWriter, False, enuOrderLayout.NoTimeLimit, False, enuConditionTail.NextStep, False)
+        OTTradePlanEngine2008.modConditionLayouts.ConditionToBinary(oTradeCondition, oWriter, False, OTTradePlanEngine2008.modConditionLayouts.enuOrderLayout.NoTimeLimit, False, OTTradePlanEngine2008.modConditionLayouts.enuConditionTail.NextStep, False)
     End Sub
 
     Private Sub TradeConditionToBinary3G(ByVal oWriter As IO.BinaryWriter, ByVal oTradeCondition As AlbeTix.ITradeCondition)
         ' The layout TradeConditionFromBinary5D (the next step that reads the plans) reads.
-        ConditionToBinary(oTradeCondition, oWriter, False, enuOrderLayout.WithTimeLimit, False, enuConditionTail.NextStep, False)
+        OTTradePlanEngine2008.modConditionLayouts.ConditionToBinary(oTradeCondition, oWriter, False, OTTradePlanEngine2008.modConditionLayouts.enuOrderLayout.WithTimeLimit, False, OTTradePlanEngine2008.modConditionLayouts.enuConditionTail.NextStep, False)
     End Sub
 
     Private Sub TradeConditionToBinary5D(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
         ' The layout TradeConditionFromBinary5K (the next step) reads.
-        ConditionToBinary(oTradeCondition, oWriter, False, enuOrderLayout.WithTimeLimit, False, enuConditionTail.NextStep, False)
+        OTTradePlanEngine2008.modConditionLayouts.ConditionToBinary(oTradeCondition, oWriter, False, OTTradePlanEngine2008.modConditionLayouts.enuOrderLayout.WithTimeLimit, False, OTTradePlanEngine2008.modConditionLayouts.enuConditionTail.NextStep, False)
     End Sub
 
     Private Sub TradeConditionToBinary5K(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
         ' The layout TradeConditionFromBinary2007PR2C (the next step) reads.
-        ConditionToBinary(oTradeCondition, oWriter, False, enuOrderLayout.WithTimeLimit, False, enuConditionTail.VBARule, True)
+        OTTradePlanEngine2008.modConditionLayouts.ConditionToBinary(oTradeCondition, oWriter, False, OTTradePlanEngine2008.modConditionLayouts.enuOrderLayout.WithTimeLimit, False, OTTradePlanEngine2008.modConditionLayouts.enuConditionTail.VBARule, True)
     End Sub
 
     Private Sub TradeConditionToBinary2007PR2C(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
         ' The layout TradeConditionFromBinary2007PR3A (the next step) reads.
-        ConditionToBinary(oTradeCondition, oWriter, False, enuOrderLayout.WithTimeLimit, False, enuConditionTail.VBARule, True)
+        OTTradePlanEngine2008.modConditionLayouts.ConditionToBinary(oTradeCondition, oWriter, False, OTTradePlanEngine2008.modConditionLayouts.enuOrderLayout.WithTimeLimit, False, OTTradePlanEngine2008.modConditionLayouts.enuConditionTail.VBARule, True)
     End Sub
 
     Private Sub TradeConditionToBinary2007PR3A(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
         ' The layout TradeConditionFromBinary2007PR3E (the next step) reads.
-        ConditionToBinary(oTradeCondition, oWriter, True, enuOrderLayout.WithTimeLimit, False, enuConditionTail.VBARule, True)
+        OTTradePlanEngine2008.modConditionLayouts.ConditionToBinary(oTradeCondition, oWriter, True, OTTradePlanEngine2008.modConditionLayouts.enuOrderLayout.WithTimeLimit, False, OTTradePlanEngine2008.modConditionLayouts.enuConditionTail.VBARule, True)
     End Sub
 
     Private Sub TradeConditionToBinary2007PR3E(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
         ' The layout TradeConditionFromBinary2007PR3I (the next step that reads the plans) reads.
-        ConditionToBinary(oTradeCondition, oWriter, True, enuOrderLayout.WithATRAndOffsets, False, enuConditionTail.StopAlwaysActive, True)
+        OTTradePlanEngine2008.modConditionLayouts.ConditionToBinary(oTradeCondition, oWriter, True, OTTradePlanEngine2008.modConditionLayouts.enuOrderLayout.WithATRAndOffsets, False, OTTradePlanEngine2008.modConditionLayouts.enuConditionTail.StopAlwaysActive, True)
     End Sub
 
     Private Sub TradeConditionToBinary2007PR3I(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
         ' The layout TradeConditionFromBinary2007PR3K (the next step) reads.
-        ConditionToBinary(oTradeCondition, oWriter, True, enuOrderLayout.WithATRAndOffsets, True, enuConditionTail.StopAlwaysActive, False)
+        OTTradePlanEngine2008.modConditionLayouts.ConditionToBinary(oTradeCondition, oWriter, True, OTTradePlanEngine2008.modConditionLayouts.enuOrderLayout.WithATRAndOffsets, True, OTTradePlanEngine2008.modConditionLayouts.enuConditionTail.StopAlwaysActive, False)
     End Sub
 
     Private Sub TradeConditionToBinary2007PR3K(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter)
         ' From 2007 PR3K on no step rewrites the plans: the condition goes in the layout the engine reads.
         oTradeCondition.ToBinary(oWriter)
     End Sub
-    ''' <summary>How an order's details were laid out: before 2006 PR5D without the time limit; from 2007 PR3I with the ATR periods and the limit and discretionary offsets' direction and unit.</summary>
-    Private Enum enuOrderLayout
-        NoTimeLimit
-        WithTimeLimit
-        WithATRAndOffsets
-    End Enum
-
-    ''' <summary>Where a condition's record ended: at its next step; from 2007 PR2C with its rule; from 2007 PR3I with the stop-always-active flag.</summary>
-    Private Enum enuConditionTail
-        NextStep
-        VBARule
-        StopAlwaysActive
-    End Enum
-
-    ''' <summary>
-    ''' A condition in an earlier layout, as the reader of the step that consumes it reads it: the condition and virtual type,
-    ''' (bInitialOrderLevel) the initial-order-level flag, the order's details when the type has an order, the stop when the
-    ''' type has one, then the common tail. Readers up to 2006 PR5K and from 2007 PR3K take a stop with a stop virtual type;
-    ''' those between (bStopWithoutVirtual) take it from a stop condition, or from an order-and-stop one without a virtual type.
-    ''' </summary>
-    Private Sub ConditionToBinary(ByVal oTradeCondition As AlbeTix.ITradeCondition, ByVal oWriter As IO.BinaryWriter, ByVal bInitialOrderLevel As Boolean, _
-                                  ByVal nOrderLayout As enuOrderLayout, ByVal bEntryCalcOption As Boolean, ByVal nTail As enuConditionTail, ByVal bStopWithoutVirtual As Boolean)
-        Dim nType As AlbeTix.ITradeCondition.enuConditionType = oTradeCondition.ConditionType
-        Dim bHasStop As Boolean
-        oWriter.Write(CShort(nType))
-        oWriter.Write(CShort(oTradeCondition.VirtualType))
-        If bInitialOrderLevel Then oWriter.Write(oTradeCondition.UseInitialOrderLevel)
-        If nType = ITradeCondition.enuConditionType.enuOrder Or nType = ITradeCondition.enuConditionType.enuBoth Then
-            OrderDetailsToBinary(CType(oTradeCondition, ITradePlanOrder), oWriter, nOrderLayout)
-        End If
-        If bStopWithoutVirtual Then
-            bHasStop = nType = ITradeCondition.enuConditionType.enuVirtual Or _
-                (nType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuNone)
-        Else
-            bHasStop = (nType = ITradeCondition.enuConditionType.enuVirtual Or nType = ITradeCondition.enuConditionType.enuBoth) AndAlso _
-                oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop
-        End If
-        If bHasStop Then StopToBinary(oTradeCondition.Stop, oWriter, bEntryCalcOption)
-        oWriter.Write(oTradeCondition.CurrentLevel)
-        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
-        oWriter.Write(oTradeCondition.DateModified.ToOADate)
-        oWriter.Write(oTradeCondition.ConditionMet)
-        oWriter.Write(oTradeCondition.Satisfied)
-        oWriter.Write(oTradeCondition.NextStep)
-        If nTail >= enuConditionTail.VBARule Then oWriter.Write(If(oTradeCondition.VBARule, ""))
-        If nTail >= enuConditionTail.StopAlwaysActive Then oWriter.Write(oTradeCondition.StopAlwaysActive)
+    Private Sub SetVersion(ByVal oDatabase As dao.Database, ByVal sVersion As String)
+        Dim qd As dao.QueryDef = oDatabase.CreateQueryDef("", "PARAMETERS pVersion TEXT; UPDATE [Version] SET [Number] = pVersion")
+        qd.Parameters("pVersion").Value = sVersion
+        qd.Execute()
     End Sub
 
-    ''' <summary>A condition's stop: its name and parameters (a length byte and the characters, the value), (bEntryCalcOption) its entry calculation, its close price and unit.</summary>
-    Private Sub StopToBinary(ByVal oStop As AlbeTix.CStopBase, ByVal oWriter As IO.BinaryWriter, ByVal bEntryCalcOption As Boolean)
-        Dim nParams As Integer = If(oStop Is Nothing, 0, oStop.NumParameters)
-        NameToBinary(If(oStop Is Nothing, "", oStop.Name), oWriter)
-        oWriter.Write(nParams)
-        For nIndex As Integer = 0 To nParams - 1
-            NameToBinary(oStop.ParameterName(nIndex), oWriter)
-            oWriter.Write(CSng(oStop.ParameterValue(nIndex)))
+    ''' <summary>An order with its account at the head (as CBinaryUtils.AccountToBinary writes it); bBarDates: the bar dates and the execution price that 2006 PR5H's reader takes.</summary>
+    Private Sub OrderWithAccountToBinary(ByVal oOrder As AlbeTix.IOrder, ByVal oAccount As AlbeTix.IAccount, ByVal oWriter As IO.BinaryWriter, ByVal bBarDates As Boolean)
+        OTBrokerageUtility2008.CBinaryUtils.AccountToBinary(oAccount, oWriter)
+        For Each sText As String In New String() {oOrder.Symbol, oOrder.Country, oOrder.Exchange}
+            OTBrokerageUtility2008.CBinaryUtils.StringToBinary(sText, oWriter)
         Next
-        If bEntryCalcOption Then oWriter.Write(If(oStop Is Nothing, 0I, CInt(oStop.EntryCalcOption)))
-        oWriter.Write(oStop IsNot Nothing AndAlso oStop.UseClosePrice)
-        oWriter.Write(If(oStop Is Nothing, 0S, CShort(oStop.Unit)))
-    End Sub
-
-    Private Sub NameToBinary(ByVal sName As String, ByVal oWriter As IO.BinaryWriter)
-        If sName Is Nothing Then sName = ""
-        If sName.Length > 255 Then sName = sName.Substring(0, 255)
-        oWriter.Write(CByte(sName.Length))
-        oWriter.Write(sName.ToCharArray)
-    End Sub
-
-    ''' <summary>An order's details in the given layout (the two unused doubles, and from 2007 PR3I the four unused shorts, as zero).</summary>
-    Private Sub OrderDetailsToBinary(ByVal oOrder As AlbeTix.ITradePlanOrder, ByVal oWriter As IO.BinaryWriter, ByVal nLayout As enuOrderLayout)
-        OrderStateToBinary(oOrder, oWriter)
-        oWriter.Write(CShort(oOrder.OrderEvent))
-        oWriter.Write(CShort(oOrder.OrderAction))
-        oWriter.Write(CShort(oOrder.OrderType))
-        oWriter.Write(CShort(oOrder.OrderTIF))
-        If nLayout = enuOrderLayout.WithATRAndOffsets Then oWriter.Write(oOrder.ATRPeriods)
-        If nLayout <> enuOrderLayout.NoTimeLimit Then oWriter.Write(oOrder.TimeLimit)
-        oWriter.Write(oOrder.Quantity)
-        oWriter.Write(oOrder.QuantityPercent)
-        oWriter.Write(oOrder.ShowQuantity)
-        oWriter.Write(oOrder.LimitOffset)
-        oWriter.Write(oOrder.DiscOffset)
-        oWriter.Write(oOrder.StopOffset)
-        oWriter.Write(oOrder.TrailOffset)
-        oWriter.Write(0.0R)
-        oWriter.Write(0.0R)
-        oWriter.Write(CShort(oOrder.StopOffsetDirection))
-        oWriter.Write(CShort(oOrder.StopOffsetUnit))
-        If nLayout = enuOrderLayout.WithATRAndOffsets Then
-            oWriter.Write(CShort(oOrder.LimitOffsetDirection))
-            oWriter.Write(CShort(oOrder.LimitOffsetUnit))
-            For nUnused As Integer = 1 To 4
-                oWriter.Write(0S)
-            Next
-            oWriter.Write(CShort(oOrder.DiscOffsetDirection))
-            oWriter.Write(CShort(oOrder.DiscOffsetUnit))
+        oWriter.Write(CShort(oOrder.SymbolType))
+        oWriter.Write(CShort(oOrder.Periodicity))
+        oWriter.Write(CShort(oOrder.Compression))
+        For Each sText As String In New String() {oOrder.OrderNumber, oOrder.Token, oOrder.Message, oOrder.RemoteID, oOrder.TraderID, oOrder.OrigTraderID, oOrder.Route}
+            OTBrokerageUtility2008.CBinaryUtils.StringToBinary(sText, oWriter)
+        Next
+        For Each nValue As Integer In New Integer() {oOrder.OrderAction, oOrder.OrderType, oOrder.OrderEvent, oOrder.TimeInForce, oOrder.VolumeType}
+            oWriter.Write(CShort(nValue))
+        Next
+        oWriter.Write(CInt(oOrder.TimeLimit))
+        oWriter.Write(CBool(oOrder.Acknowledged))
+        If bBarDates Then
+            oWriter.Write(oOrder.BarExecutedDate.ToOADate)
+            oWriter.Write(oOrder.BarSubmittedDate.ToOADate)
         End If
-        OrderFillToBinary(oOrder, oWriter)
+        oWriter.Write(oOrder.OrderDate.ToOADate)
+        oWriter.Write(oOrder.ExecutionDate.ToOADate)
+        oWriter.Write(oOrder.OrderAtTime.ToOADate)
+        If bBarDates Then oWriter.Write(CDbl(oOrder.ExecutionPrice))
+        For Each dValue As Double In New Double() {oOrder.PriceFactor, oOrder.Margin, oOrder.LastPrice, oOrder.LimitPrice, oOrder.StopPrice}
+            oWriter.Write(dValue)
+        Next
+        oWriter.Write(CSng(oOrder.Quantity))
+        oWriter.Write(CSng(oOrder.QuantityFilled))
+        oWriter.Write(CDbl(oOrder.Commission))
+        oWriter.Write(CBool(oOrder.Submitted))
     End Sub
 
-    ''' <summary>An order's submitted, filled and error flags, then its route, token and number.</summary>
-    Private Sub OrderStateToBinary(ByVal oOrder As AlbeTix.ITradePlanOrder, ByVal oWriter As IO.BinaryWriter)
-        oWriter.Write(oOrder.OrderSubmitted)
-        oWriter.Write(oOrder.OrderFilled)
-        oWriter.Write(oOrder.OrderError)
-        OTBrokerageUtility2008.CBinaryUtils.StringToBinary(oOrder.OrderRoute, oWriter)
-        OTBrokerageUtility2008.CBinaryUtils.StringToBinary(oOrder.OrderToken, oWriter)
-        OTBrokerageUtility2008.CBinaryUtils.StringToBinary(oOrder.OrderNumber, oWriter)
+    ''' <summary>A position with its account at the head; bBarDates: the bar entry and exit dates that 2006 PR5H's reader takes.</summary>
+    Private Sub PositionWithAccountToBinary(ByVal oPosition As AlbeTix.IPosition, ByVal oAccount As AlbeTix.IAccount, ByVal oWriter As IO.BinaryWriter, ByVal bBarDates As Boolean)
+        OTBrokerageUtility2008.CBinaryUtils.AccountToBinary(oAccount, oWriter)
+        For Each sText As String In New String() {oPosition.Symbol, oPosition.Country, oPosition.Exchange}
+            OTBrokerageUtility2008.CBinaryUtils.StringToBinary(sText, oWriter)
+        Next
+        oWriter.Write(CShort(oPosition.SymbolType))
+        oWriter.Write(CShort(oPosition.Periodicity))
+        oWriter.Write(CShort(oPosition.Compression))
+        If bBarDates Then
+            oWriter.Write(oPosition.BarEntryDate.ToOADate)
+            oWriter.Write(oPosition.BarExitDate.ToOADate)
+        End If
+        oWriter.Write(oPosition.EntryDate.ToOADate)
+        oWriter.Write(oPosition.ExitDate.ToOADate)
+        oWriter.Write(CSng(oPosition.CloseableQuantity))
+        oWriter.Write(CSng(oPosition.PendingBuyQuantity))
+        oWriter.Write(CSng(oPosition.PendingSellQuantity))
+        For Each dValue As Double In New Double() {oPosition.PriceFactor, oPosition.Margin, oPosition.EntryPrice, oPosition.ExitPrice, oPosition.OrderPrice, _
+                                                   oPosition.CurrentPL, oPosition.RealizedPL, oPosition.CurrentCommission, oPosition.LastPrice}
+            oWriter.Write(dValue)
+        Next
+        OTBrokerageUtility2008.CBinaryUtils.StringToBinary(oPosition.Memo, oWriter)
+        PositionTransactionsToBinary(oPosition, oWriter)
     End Sub
 
-    ''' <summary>An order's submission and execution dates and prices.</summary>
-    Private Sub OrderFillToBinary(ByVal oOrder As AlbeTix.ITradePlanOrder, ByVal oWriter As IO.BinaryWriter)
-        oWriter.Write(oOrder.DateSubmitted.ToOADate)
-        oWriter.Write(oOrder.DateExecuted.ToOADate)
-        oWriter.Write(oOrder.SubmittedPrice)
-        oWriter.Write(oOrder.ExecutedPrice)
+    ''' <summary>The position's transactions: their count, then date, action, type, quantity, price, commission and amount each.</summary>
+    Private Sub PositionTransactionsToBinary(ByVal oPosition As AlbeTix.IPosition, ByVal oWriter As IO.BinaryWriter)
+        oWriter.Write(CInt(oPosition.NumTransactions))
+        For nIndex As Integer = 0 To oPosition.NumTransactions - 1
+            Dim tTransaction As AlbeTix.IPosition.TypePositionTransaction = oPosition.Transaction(nIndex)
+            oWriter.Write(tTransaction.dTransDate.ToOADate)
+            oWriter.Write(CShort(tTransaction.nOrderAction))
+            oWriter.Write(CShort(tTransaction.nOrderType))
+            oWriter.Write(tTransaction.fQuantity)
+            oWriter.Write(tTransaction.dPrice)
+            oWriter.Write(tTransaction.dCommission)
+            oWriter.Write(tTransaction.dAmount)
+        Next
     End Sub
 #End Region
 
