@@ -166,6 +166,28 @@ Public Class TradePlanEngineTests
 
 
 
+    ''' <summary>The pilot language's counts (INSBrokerage of the broker manager) follow the paper broker's plan, order and position.</summary>
+    <Fact>
+    Public Sub BrokerageCountsFollowThePlanItsOrderAndPosition()
+        Dim oManager As ITradePlanManager = moClient.TradePlanManager
+        Dim sTemplate As String = SaveTemplate(oManager)
+        Dim oBrokers As New OTBrokerageEngine2008.CBrokerManager
+        DirectCast(oBrokers, IBrokerManager).BrokerClients.AddClient("Paper", moClient)
+        Dim oBrokerage As INSBrokerage = DirectCast(oBrokers, INSBrokerage)
+        Dim sError As String = ""
+
+        Assert.True(oManager.CreateTradePlanAuto(moBars, 3, 12, "", sTemplate, "Acct", IOrder.enuOrderAction.enuOAAutoBuy, 100, False, sError), sError)
+        Assert.Equal(1, oBrokerage.NumActiveTradeplans("Paper", "Acct"))
+        Assert.Equal(1, oBrokerage.NumOpenOrders("Paper", "Acct"))
+        Assert.Equal(0, oBrokerage.NumOpenPositions("Paper", "Acct"))
+
+        Tick(11.4!, Now.AddSeconds(1))
+        Assert.Equal(1, oBrokerage.NumOpenPositions("Paper", "Acct"))
+        Assert.Equal(1, oBrokerage.NumPositionsLong("Paper", "Acct"))
+        Assert.Equal(0, oBrokerage.NumOpenPositions("Paper", "Other"))
+        Assert.Equal(0, oBrokerage.NumActiveTradeplans("Nobody", "Acct"))
+    End Sub
+
     ''' <summary>
     ''' A stored fulcrum (level 12 flat, break above, no cushions) activated on the 11.5 close arms at
     ''' once and fires on the first bar whose high reaches 12, starting its trade plan.
