@@ -112,6 +112,9 @@ Partial Public Class CChart
         End If
 
         mbMouseDown = True
+        ' A press with a drawing tool chosen and no drawing begun: the chart control makes the tool's drawing (LeftClick),
+        ' which this press then starts.
+        If IsLeftMouseDown(nButton) AndAlso Not IsDeleteGraph() AndAlso IsDrawingMode(mnGraphMode) AndAlso (moActiveGraph Is Nothing OrElse mcolGraphs.Contains(moActiveGraph)) Then RaiseEvent LeftClick()
         If IsDeleteGraph() Then
             bHandled = HandleDeleteGraph(mnMouseClickArea, nButton, nShift, fX, fY, tgScale)
         ElseIf HandleNewGraph(mnMouseClickArea, nButton, nShift, fX, fY, tgScale) Then
@@ -176,7 +179,6 @@ Partial Public Class CChart
                 If Not mcolGraphs.Contains(oGraph) Then mcolGraphs.Add(oGraph)
                 Call GraphAdded(oGraph)
                 RaiseEvent NewGraphAdded()
-                RaiseEvent LeftClick()
             End If
         End If
         If mbSizingPanes Then
@@ -192,6 +194,16 @@ Partial Public Class CChart
         mbMouseDragging = False
         Call RefreshChart("MouseUp")
         Return bHandled
+    End Function
+
+    ''' <summary>The graph modes of the drawing tools (not the pointer, zoom, delete or the chart's own daily mode).</summary>
+    Private Shared Function IsDrawingMode(ByVal nMode As enuPCDGraphMode) As Boolean
+        Select Case nMode
+            Case enuPCDGraphMode.enuPointerMode, enuPCDGraphMode.enuTrendlineDelete, enuPCDGraphMode.enuZoomInMode, enuPCDGraphMode.enuPCDModeDaily
+                Return False
+            Case Else
+                Return True
+        End Select
     End Function
 
     ''' <summary>A double click edits the drawing or plot under the mouse.</summary>

@@ -193,7 +193,10 @@ Module modMain
         If oGraph IsNot Nothing AndAlso oGraph.GetType() Is GetType(OTGraphs2008.CDrawTrendline) Then oGraph.SetProperties(AlbeTix.enuGraphProp.enuGraphType, nType)
         OTUtility2008.modMain.goGlobals.GraphMode = nMode
         DirectCast(oChart, AlbeTix.IOTGraphManager).GraphMode = nMode
-        If oGraph IsNot Nothing Then oChart.AddNewGraph(oGraph)
+        If oGraph Is Nothing Then Exit Sub
+        ' A drawing carries no alert (tag -1) until one is set on it; the alert tool's drawing makes its alert when drawn.
+        If nCommand <> AlbeTix.enuDrawCommand.enuDrawAlert Then oGraph.SetTag(-1)
+        oChart.AddNewGraph(oGraph)
     End Sub
 
     ''' <summary>
