@@ -72,6 +72,7 @@ Partial Friend Class CToolbarExecute
         goOTProcessCallback.ChartDays = nPeriods
         For Each fChart As frmChart In VisibleCharts()
             fChart.ChartDays = nPeriods
+            Call Redraw(fChart, "ChartPeriods")
         Next fChart
         OTToolbars2008.modMain.goToolBars.TB.ChartPeriodsSetPeriod(nPeriods)
     End Sub
@@ -104,6 +105,9 @@ Partial Friend Class CToolbarExecute
         Dim oTP As INSTradePeriodPC = ChartTP()
         goOTProcessCallback.ChartDate = dDate
         goOTProcessCallback.UpdateChartDate()
+        For Each fChart As frmChart In VisibleCharts()
+            Call Redraw(fChart, "ChartDate")
+        Next fChart
         If oTP IsNot Nothing Then OTToolbars2008.modMain.goToolBars.TB.ChartDateSetTBO(oTP.ConvertDateToTBO(dDate), Format(dDate, "d"))
     End Sub
 
@@ -112,6 +116,12 @@ Partial Friend Class CToolbarExecute
         If gfrmActiveChart IsNot Nothing AndAlso gfrmActiveChart.TP IsNot Nothing Then Return gfrmActiveChart.TP
         Return goTradePeriodMgr.DefaultTP(goGlobals.MainPeriodicity, goGlobals.MainCompression)
     End Function
+
+    ''' <summary>The chart is drawn anew (its bars shown or its date changed).</summary>
+    Private Sub Redraw(ByVal fChart As frmChart, ByVal sReason As String)
+        fChart.Chart.SetDirty(sReason)
+        fChart.ctlChart.Refresh()
+    End Sub
 
     Private Function VisibleCharts() As List(Of frmChart)
         Dim colCharts As New List(Of frmChart)
