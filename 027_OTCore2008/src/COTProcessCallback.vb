@@ -139,22 +139,14 @@ Partial Public Class COTProcessCallback
         End If
     End Sub
 
-    ''' <summary>A data item (CmdRequestAddDataItem): the data server's job.</summary>
-    Private Sub ExecuteDataItem(ByVal oItem As TypeSymbolItem)
-        Throw New NotImplementedException()
-    End Sub
-
-    ''' <summary>A symbol to analyze or chart (CmdRequestAddSymbolToAnalyze(Ex)): the analyze server's job.</summary>
-    Private Sub AnalyzeSymbolItem(ByVal oItem As TypeSymbolItem)
-        Throw New NotImplementedException()
-    End Sub
-
     Private Sub ExecuteOtherCommand(ByVal nCmd As enuCommandId, ByVal vtData As Object)
         Select Case nCmd
             Case enuCommandId.enuUpdatePortfolio
                 Call goBrokerManager.UpdatePortfolio()
             Case enuCommandId.enuReloadAllData
                 Call ChartBookReload(True, "")
+            Case enuCommandId.enuCloseProfile
+                Call CloseProfile()
             Case enuCommandId.enuFL_SetQuickChart
                 Call OpenChart(CStr(vtData))
             Case enuCommandId.enuSymbolReloadData
@@ -162,22 +154,6 @@ Partial Public Class COTProcessCallback
             Case Else
                 Throw New NotImplementedException()
         End Select
-    End Sub
-
-    Private Sub ChangeMode(ByVal nMode As enuMode)
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub EditStrategy(ByVal bStrategy As Boolean)
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub EditDataSettings()
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub EditBrokerageSettings()
-        Throw New NotImplementedException()
     End Sub
 
     Private Sub PrintReports()
@@ -198,7 +174,10 @@ Partial Public Class COTProcessCallback
 
     ''' <summary>Creates a new profile (its database, strategy and settings) and opens it.</summary>
     Private Sub NewProfile()
-        Dim sProfile As String = Trim(InputBox(TL("Name of the new profile:"), TL("New Profile")))
+        Dim sProfile As String = "", sType As String = "", sMode As String = ""
+        Using oDialog As New frmProfileNew
+            If Not oDialog.DisplayForm(sProfile, sType, sMode) Then Exit Sub
+        End Using
         If Len(sProfile) = 0 Then Exit Sub
         If Len(sProfile) > MAX_PROFILE_LEN OrElse sProfile.IndexOfAny(System.IO.Path.GetInvalidFileNameChars()) >= 0 Then
             MsgBox(TL("The name %1 is not a valid profile name.", sProfile), MsgBoxStyle.Exclamation)
@@ -208,18 +187,23 @@ Partial Public Class COTProcessCallback
             MsgBox(TL("The profile %1 already exists.", sProfile), MsgBoxStyle.Exclamation)
             Exit Sub
         End If
-        If CreateProfile(sProfile) Then Call SelectProfile(sProfile)
+        ' The licence decides which types and modes a profile may have.
+        If Not goSecurity.AuthorizedProfile(CType(Array.IndexOf(frmProfileNew.PROFILE_TYPES, sType), enuProfileType), CType(Array.IndexOf(frmProfileNew.PROFILE_MODES, sMode), enuProfileMode)) Then
+            MsgBox(TL("This copy is not licensed for %1 %2 profiles.", sMode, sType), MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
+        If CreateProfile(sProfile, sType, sMode) Then Call SelectProfile(sProfile)
     End Sub
 
-    ''' <summary>Makes the profile's database (.otp) with the settings CProfile reads: a stock, end-of-day profile.</summary>
-    Public Function CreateProfile(ByVal sProfile As String) As Boolean
+    ''' <summary>Makes the profile's database (.otp) with the settings CProfile reads: its type (Stocks, Futures, Funds) and mode (EOD, RT, TEST).</summary>
+    Public Function CreateProfile(ByVal sProfile As String, Optional ByVal sType As String = "Stocks", Optional ByVal sMode As String = "EOD") As Boolean
         Dim sStack As String = String.Empty
         Try
             System.IO.Directory.CreateDirectory(ProfileFolder())
             ' CIni creates the database and its Ini table when the file is missing.
             Dim oIni As New CIni(ProfilePath(sProfile), "Ini")
-            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_TYPE, "Stocks")
-            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_MODE, "EOD")
+            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_TYPE, sType)
+            oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_MODE, sMode)
             oIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_DESC, sProfile)
             oIni.Dispose()
             Return True
@@ -240,18 +224,21 @@ Partial Public Class COTProcessCallback
         goProfile.SetProfileIni(goProfileIni)
         goGlobals.gcolProfiles.Item(sProfile) = goProfile
         goGlobals.gdbProfile = goDBEngine.OpenDatabase(ProfilePath(sProfile))
-        ' The symbol lists keep the profile's lists in its database (logged and skipped on failure). The strategy
-        ' manager (goVote) is not loaded here yet: nothing makes it, and its LoadStrategies fails on a new profile.
+        Call OpenProfileData(sProfile)
+        ' The symbol lists keep the profile's lists in its database (logged and skipped on failure).
+        Call LoadStrategyManager(sProfile)
         Try
             If Not DordaZa.modMain.goSymbolListManager Is Nothing Then DordaZa.modMain.goSymbolListManager.InitializeProfile(ProfilePath(sProfile))
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
         If Not gmdiMain Is Nothing AndAlso Not gmdiMain.IsDisposed Then gmdiMain.Text = PRODUCT_NAME & " - " & sProfile
+        Call FLRefresh()
     End Sub
 
     ''' <summary>Closes the open profile's database and settings.</summary>
     Private Sub CloseProfile()
+        Call CloseProfileData()
         If Not DordaZa.modMain.goSymbolListManager Is Nothing Then DordaZa.modMain.goSymbolListManager.TerminateProfile()
         If Not goGlobals.gdbProfile Is Nothing Then goGlobals.gdbProfile.Close()
         goGlobals.gdbProfile = Nothing
@@ -366,18 +353,6 @@ Partial Public Class COTProcessCallback
 
 #Region "IOTProcessCallback"
 
-    Public Sub CalculateGroupStatisticsPC(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nSymbolClass As enuSymbolClass, ByVal sCorrSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sStrategy As String, ByVal bUpdateFL As Boolean, ByRef tSettings As TypeGroupTraderSettings, ByRef stats As TSTATS) Implements IOTProcessCallback.CalculateGroupStatisticsPC
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Function IsGroupSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef nSymbolClass As enuSymbolClass, ByRef sCorrSymbol As String) As Boolean Implements IOTProcessCallback.IsGroupSymbol
-        Throw New NotImplementedException()
-    End Function
-
-    Public Function ResolveSymbolEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tDPSymbol As tSymbol, ByRef tSymbol As tSymbol) As Boolean Implements IOTProcessCallback.ResolveSymbolEx
-        Throw New NotImplementedException()
-    End Function
-
     Public Sub ProcessCommands(ByVal bProcessCommands As Boolean, ByVal bProcessSymbols As Boolean) Implements IOTProcessCallback.ProcessCommands
         Dim oCmd As TypeCommand
         Dim oItem As TypeSymbolItem
@@ -472,56 +447,8 @@ Partial Public Class COTProcessCallback
         Call AddSymbolItem(oItem)
     End Sub
 
-    Public Function LoadOTData(ByVal oSymbol As INSSymbol, ByVal dMarketDate As Date, ByVal nDataType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer Implements IOTProcessCallback.LoadOTData
-        Throw New NotImplementedException()
-    End Function
-
-    Public Sub frmFocusListDataChanged() Implements IOTProcessCallback.frmFocusListDataChanged
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub frmFocusListDateOfSignals(ByVal dDate As Date) Implements IOTProcessCallback.frmFocusListDateOfSignals
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub frmFocusListFreeObjectReference(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchangeName As String, ByVal nSymbolType As enuSymbolType) Implements IOTProcessCallback.frmFocusListFreeObjectReference
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub frmFocusListRefreshRow(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType) Implements IOTProcessCallback.frmFocusListRefreshRow
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub frmFocusListApplyChartOptions() Implements IOTProcessCallback.frmFocusListApplyChartOptions
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Function frmFocusListSymbolExists(ByVal sSymbol As String, ByVal bAdd As Boolean, ByVal sListID As String) As Boolean Implements IOTProcessCallback.frmFocusListSymbolExists
-        Throw New NotImplementedException()
-    End Function
-
-    Public Sub frmFocusListUpdateSymbolFilter(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType) Implements IOTProcessCallback.frmFocusListUpdateSymbolFilter
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub frmFocusListCheckKeyDown(ByVal nKeyCode As Integer, ByVal nShift As Integer) Implements IOTProcessCallback.frmFocusListCheckKeyDown
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub StartupRealtime(ByVal nStartupType As enuRTStartup) Implements IOTProcessCallback.StartupRealtime
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub ManageTemplates() Implements IOTProcessCallback.ManageTemplates
         goChartTemplateMgr.EditTemplate(goChartTemplateMgr.DefaultTemplateObj, AppPath() & OTMDB, CChartTemplateMgr.enuTemplateCategory.enuDefault, goGlobals.Mode)
-    End Sub
-
-    Public Sub ViewDataPeriod() Implements IOTProcessCallback.ViewDataPeriod
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub EditTradeplans() Implements IOTProcessCallback.EditTradeplans
-        Throw New NotImplementedException()
     End Sub
 
     Public Sub ImportPriorSettings(ByVal bOnStartup As Boolean) Implements IOTProcessCallback.ImportPriorSettings
@@ -603,23 +530,6 @@ Partial Public Class COTProcessCallback
         Call RemoveRecentProfile(sProfile)
     End Sub
 
-    Public Property FLVisible() As Boolean Implements IOTProcessCallback.FLVisible
-        Get
-            Return mbFLVisible
-        End Get
-        Set(ByVal Value As Boolean)
-            mbFLVisible = Value
-        End Set
-    End Property
-
-    Public Sub FLRefresh() Implements IOTProcessCallback.FLRefresh
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub FLSetFocus() Implements IOTProcessCallback.FLSetFocus
-        Throw New NotImplementedException()
-    End Sub
-
     Public Function ValidProfileToImport(ByVal sPath As String, ByVal bAlertUI As Boolean) As Boolean Implements IOTProcessCallback.ValidProfileToImport
         Dim sReason As String = ""
         If Len(sPath) = 0 OrElse Not System.IO.File.Exists(sPath) Then
@@ -633,14 +543,6 @@ Partial Public Class COTProcessCallback
         Return (Len(sReason) = 0)
     End Function
 
-    Public Function ImportSymbols(ByVal sPath As String, ByVal nImportList As enuScanList, ByVal sListID As String) As Boolean Implements IOTProcessCallback.ImportSymbols
-        Throw New NotImplementedException()
-    End Function
-
-    Public Sub ImportSymbolListByPath(ByVal sPath As String, ByVal bOT As Boolean) Implements IOTProcessCallback.ImportSymbolListByPath
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub ChartBookReload(ByVal bAllCharts As Boolean, ByVal sSpecificSymbol As String) Implements IOTProcessCallback.ChartBookReload
         If gmdiMain Is Nothing Then Exit Sub
         For Each oChild As System.Windows.Forms.Form In gmdiMain.MdiChildren
@@ -650,10 +552,6 @@ Partial Public Class COTProcessCallback
         Next oChild
     End Sub
 
-    Public Function AddNewSymbol(ByVal nSymbolType As enuSymbolType, ByRef sSymbol As String, ByRef sCountry As String, ByRef sExchange As String) As Boolean Implements IOTProcessCallback.AddNewSymbol
-        Throw New NotImplementedException()
-    End Function
-
     Public Sub EditPatterns() Implements IOTProcessCallback.EditPatterns
         Throw New NotImplementedException()
     End Sub
@@ -662,21 +560,6 @@ Partial Public Class COTProcessCallback
         Return mcolSymbols.Count
     End Function
 
-    Public Function DetermineAnalysisPriority(ByVal oAnalyze As IAnalyze) As enuSymbolTestPriority Implements IOTProcessCallback.DetermineAnalysisPriority
-        Throw New NotImplementedException()
-    End Function
-
-    Public Sub RunTestsAndSignals(ByVal bDoTests As Boolean, ByVal bDoSignals As Boolean, ByVal dDateMarket As Date, ByVal dDateSignals As Date, ByVal nSubSet As Short, ByVal bLabMode As Boolean, ByVal nTrainingPass As enuNeuralNetworkPass, ByVal bGroupComponents As Boolean, ByVal bRunPortfolioSimulation As Boolean, ByVal bCacheData As Boolean) Implements IOTProcessCallback.RunTestsAndSignals
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub UpdateAllStrategyTables() Implements IOTProcessCallback.UpdateAllStrategyTables
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Function GetLoadSave(ByVal sDataSource As String, ByVal sDataPath As String) As INSLoadSave Implements IOTProcessCallback.GetLoadSave
-        Throw New NotImplementedException()
-    End Function
 
     Public Sub GetLoginInfo(ByRef sService As String, ByRef sUserName As String, ByRef sPassword As String, ByRef sProgID As String, ByRef sDatafeedName As String, ByRef sHostName As String, ByRef nTimeout As Short) Implements IOTProcessCallback.GetLoginInfo
         ' The last login is kept in the application INI (section Login); the password is not kept.
@@ -692,13 +575,6 @@ Partial Public Class COTProcessCallback
         mcolSymbols.RemoveAll(Function(oItem As TypeSymbolItem) oItem.nDataCommand <> enuCommandId.enuNone)
     End Sub
 
-    Public Sub UpdateProfile(ByVal sProfilePath As String) Implements IOTProcessCallback.UpdateProfile
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Function GetLoadSaveDataSources() As String() Implements IOTProcessCallback.GetLoadSaveDataSources
-        Throw New NotImplementedException()
-    End Function
 
     Public Sub SetActiveChart(ByVal oChart As INSChart) Implements IOTProcessCallback.SetActiveChart
         moActiveChart = oChart
@@ -736,10 +612,6 @@ Partial Public Class COTProcessCallback
     Public Sub ChartControlClose(ByVal oChart As INSChart) Implements IOTProcessCallback.ChartControlClose
         Dim oForm As frmChart = ChartForm(oChart)
         If Not oForm Is Nothing Then oForm.Close()
-    End Sub
-
-    Public Sub ToggleGroup(ByVal oChart As INSChart) Implements IOTProcessCallback.ToggleGroup
-        Throw New NotImplementedException()
     End Sub
 
 #End Region

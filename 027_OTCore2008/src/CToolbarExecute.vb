@@ -13,30 +13,6 @@ Imports OTToolbars2008
 Partial Friend Class CToolbarExecute
     Implements INSToolbarExecute
 
-    Public Sub BrokerageEnterLong() Implements INSToolbarExecute.BrokerageEnterLong
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub BrokerageEnterShort() Implements INSToolbarExecute.BrokerageEnterShort
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub BrokerageClosePosition() Implements INSToolbarExecute.BrokerageClosePosition
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub BrokerageViewNotifications() Implements INSToolbarExecute.BrokerageViewNotifications
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub BrokerageViewPortfolio() Implements INSToolbarExecute.BrokerageViewPortfolio
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub BrokerageViewAlerts() Implements INSToolbarExecute.BrokerageViewAlerts
-        Throw New NotImplementedException()
-    End Sub
-
     ''' <summary>The broker chosen on the brokerage toolbar becomes the default broker; the toolbar's own refresh while it switches is no new choice.</summary>
     Public Sub BrokerageSelectBroker(ByVal sBroker As String) Implements INSToolbarExecute.BrokerageSelectBroker
         Dim sError As String = ""
@@ -51,10 +27,6 @@ Partial Friend Class CToolbarExecute
     End Sub
 
     Private mbSelectingBroker As Boolean
-
-    Public Sub FOLIOfnDisplay() Implements INSToolbarExecute.FOLIOfnDisplay
-        Throw New NotImplementedException()
-    End Sub
 
     Public Sub PatternsEdit() Implements INSToolbarExecute.PatternsEdit
         Throw New NotImplementedException()
@@ -80,14 +52,6 @@ Partial Friend Class CToolbarExecute
         goOTProcessCallback.CmdRequest(enuCommandId.enuModeChange, nMode, enuProcessRequire.AllowOnlyOnce)
     End Sub
 
-    Public Sub StrategiesEditStrategy(ByVal sStrategy As String) Implements INSToolbarExecute.StrategiesEditStrategy
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub StrategiesSwitchStrategy(ByVal sStrategy As String) Implements INSToolbarExecute.StrategiesSwitchStrategy
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub SwitchMode(ByVal nMode As enuMode) Implements INSToolbarExecute.SwitchMode
         goOTProcessCallback.CmdRequest(enuCommandId.enuModeChange, nMode, enuProcessRequire.AllowOnlyOnce)
     End Sub
@@ -110,10 +74,6 @@ Partial Friend Class CToolbarExecute
         goOTProcessCallback.CmdRequest(enuCommandId.enuViewTODOList, False, enuProcessRequire.AllowOnlyOnce)
     End Sub
 
-    Public Sub ViewFulcrumList() Implements INSToolbarExecute.ViewFulcrumList
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub WindowsTile(ByVal nTile As Integer) Implements INSToolbarExecute.WindowsTile
         If Not gmdiMain Is Nothing Then gmdiMain.Tile(CType(nTile, System.Windows.Forms.MdiLayout), True, False)
     End Sub
@@ -134,7 +94,7 @@ Friend Class CToolbarsInfo
     Implements INSToolbarsInfo
 
     Public Sub FLMove(ByVal fLeft As Single, ByVal fTop As Single) Implements INSToolbarsInfo.FLMove
-        Throw New NotImplementedException()
+        DirectCast(goOTProcessCallback, COTProcessCallback).FLMove(fLeft, fTop)
     End Sub
 
     Public Property FLVisible() As Boolean Implements INSToolbarsInfo.FLVisible

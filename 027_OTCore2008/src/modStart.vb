@@ -16,7 +16,7 @@ Imports OTUtility2008.modAppUtils
 Module modStart
 
     ''' <summary>Folders under the program's folder that the program reads and writes (made on first start).</summary>
-    Private ReadOnly masFOLDERS() As String = {PROFILE_DIR, STRATEGY_DIR, "\Database", CHARTTEMPLATE_DIR, TRADEPLANS_DIR, VBA_DIR, RESULTS_DIR, "\Lists\US", "\Logs"}
+    Private ReadOnly masFOLDERS() As String = {PROFILE_DIR, STRATEGY_DIR, "\Database", CHARTTEMPLATE_DIR, TRADEPLANS_DIR, VBA_DIR, VBA_DIR & "\Indicators", VBA_DIR & "\Systems", VBA_DIR & "\Stops", RESULTS_DIR, "\Lists\US", "\Logs"}
 
     Public Sub Main()
         Dim sStack As String = String.Empty
@@ -84,7 +84,10 @@ Module modStart
             goSecurity.Initialize()
             Dim oProcessLib As New OTProcess2008.CProcessLib
             oProcessLib.Init()
-            goTradePeriodMgr = New OTExchangeMgr2008.CTradePeriodMgr
+            Dim oTradePeriodMgr As New OTExchangeMgr2008.CTradePeriodMgr
+            ' The exchanges, holidays and defaults kept by Edit > Exchange Info and Holiday Info.
+            oTradePeriodMgr.LoadSettings(goGlobals.goIni)
+            goTradePeriodMgr = oTradePeriodMgr
             OTProcess2008.modMain.goDataServer = New OTProcess2008.CDataServer
             OTProcess2008.modMain.goAnalyzeServer = New OTProcess2008.CAnalyzeServer
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
@@ -104,6 +107,8 @@ Module modStart
         Try
             OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
             OTUtility2008.modMain.goIDE = OTVBA2008.modGlobals.goIDE
+            ' The scripts' global project and user projects are built at start (the IDE recompiles only what changed).
+            OTVBA2008.modGlobals.goIDE.InitCompileGlobals()
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
@@ -114,10 +119,18 @@ Module modStart
             ' The brokerage engine reports its alerts, fulcrums, orders, positions and broker events to the signal-watch control's subscribers.
             Dim oSignalWatch As New PelriTia.CCTRLSignalWatch
             goBrokerManager.Initialize(oSignalWatch, New OTProcess2008.CDPMgr, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, goSecurity.CustomerNumber)
+            OTUtility2008.modMain.goAlertManager = goBrokerManager.AlertManager
             goChartTemplateMgr = New CChartTemplateMgr
             OTUtility2008.modMain.goChartTemplateMgr = goChartTemplateMgr
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
+        End Try
+
+        Try
+            ' The data library and the OmniScan symbol lists that the focus list shows.
+            Call StartSymbolLists()
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
+            Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
         End Try
     End Sub
 

@@ -1671,6 +1671,12 @@ Public Class CIDE
                     Return VBA_COLORCHARTS & CStr(IIf(sProject = "", "", "\" & sProject))
                 Case enumVBAScriptType.enuTradePlan
                     Return VBA_TRADEPLANS & CStr(IIf(sProject = "", "", "\" & sProject))
+                Case enumVBAScriptType.Formula
+                    Return "\Formulas"
+                Case enumVBAScriptType.Condition
+                    Return "\Conditions"
+                Case enumVBAScriptType.Command
+                    Return "\Commands"
                 Case Else
                     Return "\"
             End Select
@@ -1935,7 +1941,7 @@ Public Class CIDE
             asDirs = Directory.GetDirectories(AppPath & VBA_DIRECTORY)
             For nIndex = 0 To asDirs.Length - 1
                 ' Temp holds parsed copies and is skipped.
-                If StrComp(asDirs(nIndex), AppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then
+                If StrComp(asDirs(nIndex).Replace("/", "\"), (AppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY).Replace("/", "\"), CompareMethod.Text) = 0 Then
                     Continue For
                 End If
                 ' Only files directly in each VBA subfolder are read here. List and strategy
@@ -2185,13 +2191,13 @@ Public Class CIDE
             End If
         Next nScriptType
 
-        If StrComp(sDirectory, AppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then
+        If StrComp(sDirectory.Replace("/", "\"), (AppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY).Replace("/", "\"), CompareMethod.Text) = 0 Then
             Return True
         End If
-        If StrComp(sDirectory, sRoot & VBA_STRATEGIES, CompareMethod.Text) = 0 Then
+        If StrComp(sDirectory.Replace("/", "\"), (sRoot & VBA_STRATEGIES).Replace("/", "\"), CompareMethod.Text) = 0 Then
             Return True
         End If
-        If StrComp(sDirectory, sRoot & VBA_LISTS, CompareMethod.Text) = 0 Then
+        If StrComp(sDirectory.Replace("/", "\"), (sRoot & VBA_LISTS).Replace("/", "\"), CompareMethod.Text) = 0 Then
             Return True
         End If
 
