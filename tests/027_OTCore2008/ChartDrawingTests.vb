@@ -8,7 +8,7 @@ Imports modMain = OTUtility2008.modMain
 Public Class ChartDrawingTests
 
     ''' <summary>Twenty weekdays from Monday 6/1/2026: bar i opens 10 + i, high 12 + i, low 9 + i, closes 11 + i, volume 1000 (i + 1).</summary>
-    Private Shared Function RisingBars() As OTVotingEngine2008.CDP
+    Friend Shared Function RisingBars() As OTVotingEngine2008.CDP
         Dim oMgr As New OTExchangeMgr2008.CTradePeriodMgr
         modMain.goTradePeriodMgr = oMgr
         Dim oTP As INSTradePeriodPC = oMgr.GetReference("TST", "US", "NYSE", enuPeriodicity.enuPeriodDaily, 1, CType(0, enuNSTimeZone), Nothing)
@@ -22,7 +22,7 @@ Public Class ChartDrawingTests
     End Function
 
     ''' <summary>The chart as its control joins it: the renderer on a picture box, the chart its graph, over the bars.</summary>
-    Private Shared Function DrawChart(ByVal oBox As Windows.Forms.PictureBox, ByVal oDP As OTVotingEngine2008.CDP, ByRef oChart As CChart) As CGDIPlus
+    Friend Shared Function DrawChart(ByVal oBox As Windows.Forms.PictureBox, ByVal oDP As OTVotingEngine2008.CDP, ByRef oChart As CChart, Optional ByVal oData As OTProcess2008.CRTData = Nothing) As CGDIPlus
         AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "ChartDrawingTests.log")
         ' The program's start makes the pattern manager (027's own module field, Friend) and the broker manager.
         OTProcess2008.modMain.goPatternMgr = New OTPatternEngine2008.CPatternManager
@@ -35,7 +35,7 @@ Public Class ChartDrawingTests
         Dim tSymbol As tSymbol
         tSymbol.sSymbol = "TST" : tSymbol.sCountry = "US" : tSymbol.sExchange = "NYSE" : tSymbol.nSymbolType = enuSymbolType.enuSymbolTypeStock
         oChart.Template = New CChartTemplate
-        oChart.Initialize(Nothing, oDP, Nothing, tSymbol, tSymbol, enuPeriodicity.enuPeriodDaily, 1)
+        oChart.Initialize(oData, oDP, Nothing, tSymbol, tSymbol, enuPeriodicity.enuPeriodDaily, 1)
         oChart.RightDate = oDP.Date(19)
         oChart.NumRec = 20
         CType(oGDI, IOTGraphManager).AddGraph(oChart, enuPCDChartZone.enuChartZone_Unknown)

@@ -1,0 +1,59 @@
+Imports Xunit
+Imports AlbeTix
+Imports OTCore2008
+Imports OTUtility2008
+Imports modMain = OTUtility2008.modMain
+
+''' <summary>The chart window's mouse and keys: a trend line drawn with the drawing tool and deleted, as the chart's renderer hands them on.</summary>
+Public Class ChartWindowTests
+
+    <Fact>
+    Public Sub TrendLineIsDrawnWithTheMouseAndDeletedWithTheDeleteKey()
+        Dim sDb As String = IO.Path.Combine(IO.Path.GetTempPath(), "chartwindow" & Guid.NewGuid().ToString("N") & ".otp")
+        Dim oSavedDb As dao.Database = modMain.goGlobals.gdbProfile
+        Call New CIni(sDb, "Ini").Dispose()
+        modUtility.VerifyDBEngine()
+        modMain.goGlobals.gdbProfile = OTUtility2008.modGlobals.goDBEngine.OpenDatabase(sDb)
+        OTProcess2008.modMain.goGraphicalObjects = New OTProcess2008.CGraphicalObjects
+        ' The chart's drawing tools (the drawing toolbar's and the chart menu's DrawCommand, the program's own module).
+        Dim oDrawCommand As Reflection.MethodInfo = GetType(CChart).Assembly.GetType("OTCore2008.modMain").GetMethod("DrawCommand")
+        Try
+            Using oForm As New Windows.Forms.Form, oBox As New Windows.Forms.PictureBox
+                oBox.Size = New Drawing.Size(600, 400)
+                oForm.Controls.Add(oBox)
+                Dim oDP As OTVotingEngine2008.CDP = ChartDrawingTests.RisingBars()
+                Dim oChart As CChart = Nothing
+                ' The chart of a symbol the data server holds (its drawings are kept with the symbol).
+                Dim oData As New OTProcess2008.CRTData
+                oData.Symbol = "TST" : oData.Country = "US" : oData.Exchange = "NYSE" : oData.SymbolType = enuSymbolType.enuSymbolTypeStock
+                Dim oGDI As CGDIPlus = ChartDrawingTests.DrawChart(oBox, oDP, oChart, oData)
+                Dim oManager As IOTGraphManager = oGDI
+                Dim fX1, fY1, fX2, fY2 As Single
+                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(4), 15, fX1, fY1)
+                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(14), 25, fX2, fY2)
+
+                ' The trend line tool, then a press, a drag and a release on the prices draw the line, which the chart keeps.
+                oDrawCommand.Invoke(Nothing, New Object() {Nothing, oChart, enuDrawCommand.enuDrawSegment})
+                oManager.MouseDown(enuMouseButtons.enuLeftButton, 0, fX1, fY1)
+                oManager.MouseMove(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
+                oManager.MouseUp(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
+                Dim oLines As List(Of IOTGraph) = oChart.Graphs.FindAll(Function(oGraph As IOTGraph) oGraph.Type = enuGraphType.enuTrendline)
+                Assert.Equal(1, oLines.Count)
+                Assert.False(oLines(0).IsEmpty)
+
+                ' The pointer picks the line at its end; Delete deletes it.
+                oDrawCommand.Invoke(Nothing, New Object() {Nothing, oChart, enuDrawCommand.enuDrawPointer})
+                oManager.MouseDown(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
+                oManager.MouseUp(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
+                Assert.Same(oLines(0), DirectCast(oChart, IOTGraphManager).SelectedGraph)
+                Assert.True(oManager.KeyDown(CShort(Windows.Forms.Keys.Delete), 0))
+                Assert.DoesNotContain(oLines(0), oChart.Graphs)
+            End Using
+        Finally
+            modMain.goGlobals.gdbProfile.Close()
+            modMain.goGlobals.gdbProfile = oSavedDb
+            IO.File.Delete(sDb)
+        End Try
+    End Sub
+
+End Class
