@@ -38,7 +38,7 @@ Partial Public Class CAnalyze
     Private mdDateBTEnd As DateTime
     Private mbFullRun As Boolean
 
-    Private moSymbol As INSSymbol
+    Private moSymbol As INSSymbol = New CSymbol
     Private moData As IOTRTData
     ''' <summary>
     ''' Only the first mnPCCount entries are valid. The array can hold a spare slot.

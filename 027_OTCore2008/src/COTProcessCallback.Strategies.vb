@@ -20,11 +20,7 @@ Partial Public Class COTProcessCallback
             If Not goVote Is Nothing Then goVote.Reset()
             oVote.ProfilePath = ProfilePath(sProfile)
             goVote = oVote
-            ' The data periods live in the profile's PeriodSettings table; LoadPeriods seeds an empty one.
-            If Not goProfileIni.TableExists(PERIODSETTINGS_TABLE) Then
-                goGlobals.gdbProfile.Execute("CREATE TABLE " & PERIODSETTINGS_TABLE & " (Periodicity INTEGER, Compression SMALLINT, AdvisorThresholdPct SINGLE, votingTolerance INTEGER, " &
-                                             "enableGoodSys INTEGER, maxGoodSys INTEGER, MinSigForGoodSys INTEGER, [Use] INTEGER, Bars INTEGER, LastBars INTEGER, Description TEXT(50))")
-            End If
+            ' The data periods of the profile's PeriodSettings table (LoadPeriods seeds an empty one with daily and weekly).
             goProfile.LoadPeriods()
             oVote.LoadStrategies(ProfilePath(sProfile), goProfile.ProfileMode, Nothing, False)
             Call UpdateAllStrategyTables()
@@ -41,7 +37,18 @@ Partial Public Class COTProcessCallback
         Dim oVote As OTVotingEngine2008.CStrategyManager = TryCast(goVote, OTVotingEngine2008.CStrategyManager)
         If oVote Is Nothing OrElse goProfile Is Nothing Then Exit Sub
         If oVote.EditSettings(goProfile.Name, "") Then Call StrategiesChanged()
-        If bStrategy Then Call EditStrategyFlowchart(goVote.BestStrategy)
+        If bStrategy Then
+            Call EditStrategyFlowchart(goVote.BestStrategy)
+        ElseIf MsgBox(TL("Analyze the symbols of the focus list now?"), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, TL("To Do List")) = MsgBoxResult.Yes Then
+            Call QueueFocusListAnalysis()
+        End If
+    End Sub
+
+    ''' <summary>Every symbol of the focus list goes into the analysis queue.</summary>
+    Private Sub QueueFocusListAnalysis()
+        For Each tSym As tSymbol In FocusListSymbols()
+            CmdRequestAddSymbolToAnalyze("", "", tSym.sSymbol, tSym.sCountry, tSym.sExchange, tSym.nSymbolType, enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolRunStrategies, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.None, enuNeuralNetworkPass._None)
+        Next tSym
     End Sub
 
     ''' <summary>
@@ -100,6 +107,7 @@ Partial Public Class COTProcessCallback
         If (nCommand And enuSymbolCommand.enuSymbolOnlyProcessIfExistingAsChart) <> 0 AndAlso Not IsCharted(sSymbol) Then Exit Sub
         oAnalysis = goAnalyzeServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
         If oAnalysis Is Nothing Then Exit Sub
+        Call AddFocusListRow(oAnalysis.Symbol, oAnalysis.Country, oAnalysis.Exchange, oAnalysis.SymbolType)
         Try
             If Not oAnalysis.DataObjectExists() Then oAnalysis.GetDataObject()
             If (nCommand And ANALYZE_COMMANDS) <> 0 Then
@@ -120,24 +128,62 @@ Partial Public Class COTProcessCallback
         Return False
     End Function
 
-    ''' <summary>The focus list's symbols (Symbol, Country, ExchangeName, Type), in its order.</summary>
+    ''' <summary>The symbols of the list the focus list shows (else My Symbols), in its order.</summary>
     Private Function FocusListSymbols() As List(Of tSymbol)
-        Dim atSymbols As New List(Of tSymbol)
-        Dim tSym As tSymbol
-        Dim rs As dao.Recordset
-        If goGlobals.gdbProfile Is Nothing OrElse Not DAOTableExists(goGlobals.gdbProfile, "FocusList") Then Return atSymbols
-        rs = goGlobals.gdbProfile.OpenRecordset("SELECT Symbol, Country, ExchangeName, Type FROM FocusList", dao.RecordsetTypeEnum.dbOpenSnapshot)
-        Do While Not rs.EOF
-            tSym.sSymbol = CStr(rs.Fields("Symbol").Value)
-            tSym.sCountry = CStr(ScreenForNull(rs.Fields("Country").Value, ""))
-            tSym.sExchange = CStr(ScreenForNull(rs.Fields("ExchangeName").Value, ""))
-            tSym.nSymbolType = CInt(ScreenForNull(rs.Fields("Type").Value, 0))
-            atSymbols.Add(tSym)
-            rs.MoveNext()
-        Loop
-        rs.Close()
-        Return atSymbols
+        Dim oList As DordaZa.CSymbolList = If(FocusListMade() AndAlso Not mfrmFocusList.SelectedList Is Nothing, mfrmFocusList.SelectedList, StaticList(""))
+        Dim atSymbols() As tSymbol = Nothing
+        Dim nNumSymbols As Integer
+        If oList Is Nothing OrElse Not oList.GetSymbolsUsedInVb60(atSymbols, nNumSymbols) Then Return New List(Of tSymbol)
+        Return atSymbols.Take(nNumSymbols).ToList()
     End Function
+
+    ''' <summary>The signal fields the analysis writes for each analyzed timeframe (the field name is the period's prefix and these).</summary>
+    Private Shared ReadOnly masSignalFields() As String = {"SIG INTEGER", "ADV INTEGER", "BARS INTEGER", "SIGTYPE INTEGER", "STRATEGY TEXT(50)"}
+
+    ''' <summary>
+    ''' The profile's FocusList table, where the analysis keeps each symbol's signals: the symbol's key, its static lists,
+    ''' the date of its signals and the signal fields of every timeframe (added when a timeframe is new).
+    ''' </summary>
+    Private Sub EnsureFocusListTable()
+        Dim oDB As dao.Database = goGlobals.gdbProfile
+        Dim sField As String
+        If oDB Is Nothing OrElse goVote Is Nothing Then Exit Sub
+        If Not DAOTableExists(oDB, "FocusList") Then
+            oDB.Execute("CREATE TABLE [FocusList] ([Symbol] TEXT(20), [Country] TEXT(10), [ExchangeName] TEXT(50), [Type] INTEGER, [StaticLists] MEMO, [Tag] INTEGER, [SigRunDate] DATETIME)")
+            oDB.TableDefs.Refresh()
+        End If
+        For nPeriod As Integer = 0 To goVote.NumPeriods - 1
+            For Each sSignalField As String In masSignalFields
+                sField = goVote.Period(nPeriod).FieldPrefix() & sSignalField
+                If Not DAOFieldExists(oDB.TableDefs("FocusList"), sField.Substring(0, sField.IndexOf(" "c))) Then
+                    oDB.Execute("ALTER TABLE [FocusList] ADD COLUMN [" & sField.Replace(" ", "] ") & "")
+                    oDB.TableDefs.Refresh()
+                End If
+            Next sSignalField
+        Next nPeriod
+    End Sub
+
+    ''' <summary>The symbol's row of the FocusList table, added when it has none.</summary>
+    Private Sub AddFocusListRow(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
+        Dim oQuery As dao.QueryDef
+        Dim oRS As dao.Recordset
+        Dim bExists As Boolean
+        Call EnsureFocusListTable()
+        If goGlobals.gdbProfile Is Nothing Then Exit Sub
+        oQuery = goGlobals.gdbProfile.CreateQueryDef("", "PARAMETERS [parSymbol] Text; SELECT [Symbol] FROM [FocusList] WHERE [Symbol] = [parSymbol]")
+        oQuery.Parameters("parSymbol").Value = sSymbol
+        oRS = oQuery.OpenRecordset(dao.RecordsetTypeEnum.dbOpenSnapshot)
+        bExists = Not oRS.EOF
+        oRS.Close()
+        If bExists Then Exit Sub
+        oQuery = goGlobals.gdbProfile.CreateQueryDef("", "PARAMETERS [parSymbol] Text, [parCountry] Text, [parExchange] Text, [parType] Long; " &
+                                                     "INSERT INTO [FocusList] ([Symbol], [Country], [ExchangeName], [Type], [StaticLists], [Tag]) VALUES ([parSymbol], [parCountry], [parExchange], [parType], '', 0)")
+        oQuery.Parameters("parSymbol").Value = sSymbol
+        oQuery.Parameters("parCountry").Value = sCountry
+        oQuery.Parameters("parExchange").Value = sExchange
+        oQuery.Parameters("parType").Value = CInt(nSymbolType)
+        oQuery.Execute()
+    End Sub
 
     ''' <summary>Where a symbol's analysis stands in the queue: charted symbols and new signals first, open trades next.</summary>
     Public Function DetermineAnalysisPriority(ByVal oAnalyze As IAnalyze) As enuSymbolTestPriority Implements IOTProcessCallback.DetermineAnalysisPriority
@@ -170,8 +216,8 @@ Partial Public Class COTProcessCallback
     End Sub
 
     ''' <summary>
-    ''' Each loaded strategy keeps its signals in the profile's table FocusList_(strategy), made from the focus list; the
-    ''' tables of strategies no longer loaded go. The strategy toolbar lists the strategies.
+    ''' Each loaded strategy (and all of them together) keeps its signals in the profile's table FocusList_(strategy), made
+    ''' from the FocusList table; the tables of strategies no longer loaded go. The strategy toolbar lists the strategies.
     ''' </summary>
     Public Sub UpdateAllStrategyTables() Implements IOTProcessCallback.UpdateAllStrategyTables
         Dim asStrategies() As String = Nothing
@@ -180,17 +226,18 @@ Partial Public Class COTProcessCallback
         Dim oDB As dao.Database = goGlobals.gdbProfile
         If goVote Is Nothing OrElse oDB Is Nothing Then Exit Sub
         nStrategies = goVote.GetStrategyNames(asStrategies)
+        Call EnsureFocusListTable()
         If DAOTableExists(oDB, "FocusList") Then
             oDB.TableDefs.Refresh()
             For nIndex As Integer = 0 To oDB.TableDefs.Count - 1
                 If oDB.TableDefs(nIndex).Name.StartsWith("FocusList_", StringComparison.OrdinalIgnoreCase) Then asTables.Add(oDB.TableDefs(nIndex).Name)
             Next nIndex
             For Each sTable As String In asTables
-                If Not goVote.StrategyLoaded(sTable.Substring(Len("FocusList_"))) Then oDB.Execute("DROP TABLE [" & sTable & "]")
+                If Not goVote.StrategyLoaded(sTable.Substring(Len("FocusList_"))) AndAlso StrComp(sTable, "FocusList_" & ALLSTRATEGIES, CompareMethod.Text) <> 0 Then oDB.Execute("DROP TABLE [" & sTable & "]")
             Next sTable
-            For nIndex As Integer = 0 To nStrategies - 1
-                If Not DAOTableExists(oDB, "FocusList_" & asStrategies(nIndex)) Then oDB.Execute("SELECT * INTO [FocusList_" & asStrategies(nIndex) & "] FROM [FocusList]")
-            Next nIndex
+            For Each sStrategy As String In asStrategies.Take(nStrategies).Concat({ALLSTRATEGIES})
+                If Not DAOTableExists(oDB, "FocusList_" & sStrategy) Then oDB.Execute("SELECT * INTO [FocusList_" & sStrategy & "] FROM [FocusList]")
+            Next sStrategy
         End If
         If Not OTToolbars2008.modMain.goToolBars Is Nothing Then OTToolbars2008.modMain.goToolBars.StrategiesInitialize(asStrategies, goVote.BestStrategy, True)
     End Sub

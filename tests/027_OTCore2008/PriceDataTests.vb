@@ -22,6 +22,7 @@ Public Class PriceDataTests
         moSavedServer = OTProcess2008.modMain.goDataServer
         modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), msProfile & ".otd"), "INI")
         AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "PriceDataTests.log")
+        StrategyTests.StartObjects()
         OTProcess2008.modMain.goDataServer = New OTProcess2008.CDataServer
         moCallback = New COTProcessCallback
         Assert.True(moCallback.CreateProfile(msProfile, "Stocks", sMode))
@@ -29,8 +30,13 @@ Public Class PriceDataTests
     End Sub
 
     Private Sub RunCommand(ByVal nCmd As enuCommandId, ByVal vtData As Object)
+        ' Opening a profile of test data tells, in a message box, that its bars were fitted to its test period
+        ' (CProfile.ValidateNumberOfBarsLoaded); the box is closed.
+        Dim oTimer As Timer = AnswerDialogs(New Dictionary(Of Type, Action(Of Form)) From {
+            {GetType(MessageBox).GetNestedType("MessageBoxForm", Reflection.BindingFlags.NonPublic), Sub(f) f.Close()}})
         moCallback.CmdRequest(nCmd, vtData, enuProcessRequire.None)
         moCallback.ProcessCommands(True, False)
+        oTimer.Stop()
     End Sub
 
     Private Sub CloseProfile()
@@ -113,7 +119,12 @@ Public Class PriceDataTests
                                              DirectCast(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
                                          End Sub},
             {GetType(frmDataPeriods), Sub(f)
-                                          If f.Controls.OfType(Of ListBox)().First().Items.Count = 0 Then
+                                          ' The periods a new profile starts with (daily, weekly) are removed, then a weekly one of 50 bars is added.
+                                          Dim oList As ListBox = f.Controls.OfType(Of ListBox)().First()
+                                          If oList.Items.Count > 0 AndAlso Not CStr(oList.Items(0)).Contains(" 50 ") Then
+                                              oList.SelectedIndex = 0
+                                              f.Controls.OfType(Of Button)().ElementAt(1).PerformClick()
+                                          ElseIf oList.Items.Count = 0 Then
                                               f.Controls.OfType(Of Button)().First().PerformClick()
                                           Else
                                               DirectCast(f.AcceptButton, Button).PerformClick()

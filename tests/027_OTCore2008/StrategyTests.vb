@@ -93,4 +93,40 @@ Public Class StrategyTests
                         IO.File.Delete(IO.Path.Combine(modAppUtils.AppPath(), "Strategies", sProfile & ".ots"))
                     End Sub)
     End Sub
+
+    <Fact>
+    Public Sub QueuedSymbolsAreAnalyzedIntoTheFocusListTable()
+        Dim oSavedServer As OTProcess2008.CAnalyzeServer = OTProcess2008.modMain.goAnalyzeServer
+        Dim oSavedData As OTProcess2008.CDataServer = OTProcess2008.modMain.goDataServer
+        Dim oSavedCallback As IOTProcessCallback = modMain.goOTProcessCallback
+        OTProcess2008.modMain.goAnalyzeServer = New OTProcess2008.CAnalyzeServer
+        OTProcess2008.modMain.goDataServer = New OTProcess2008.CDataServer
+        Try
+            WithProfile(Sub(oCallback, sProfile)
+                            modMain.goOTProcessCallback = oCallback
+                            For Each sSymbol As String In {"AAA", "BBB"}
+                                oCallback.CmdRequestAddSymbolToAnalyze("", "", sSymbol, "US", "", enuSymbolType.Stock, enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolRunStrategies, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.None, enuNeuralNetworkPass._None)
+                            Next
+                            ' One symbol of the queue at a time.
+                            oCallback.ProcessCommands(False, True)
+                            Assert.Equal(1, oCallback.ProcessSymbolCmdCount())
+                            oCallback.ProcessCommands(False, True)
+                            Assert.Equal(0, oCallback.ProcessSymbolCmdCount())
+                            ' Each analyzed symbol has its row in the FocusList table, with the signal fields of the profile's timeframes.
+                            Dim rs As dao.Recordset = modMain.goGlobals.gdbProfile.OpenRecordset("SELECT * FROM FocusList ORDER BY Symbol", dao.RecordsetTypeEnum.dbOpenSnapshot)
+                            Dim asRows As New List(Of String)
+                            Do While Not rs.EOF
+                                asRows.Add(CStr(rs.Fields("Symbol").Value) & "|" & CStr(rs.Fields("Country").Value))
+                                rs.MoveNext()
+                            Loop
+                            Assert.Equal({"AAA|US", "BBB|US"}, asRows.ToArray())
+                            Assert.True(DAOFieldExists(modMain.goGlobals.gdbProfile.TableDefs("FocusList"), CPeriod.FieldPrefix(enuPeriodicity.Dailys, 1) & "SIG"))
+                            rs.Close()
+                        End Sub)
+        Finally
+            OTProcess2008.modMain.goAnalyzeServer = oSavedServer
+            OTProcess2008.modMain.goDataServer = oSavedData
+            modMain.goOTProcessCallback = oSavedCallback
+        End Try
+    End Sub
 End Class
