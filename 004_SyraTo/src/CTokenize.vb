@@ -1017,12 +1017,16 @@ Friend Class CTokenize
             End If
 
             ' Exactly one name before "As". An initializer "= expr" may follow, running to the
-            ' next ',' or to the end of the line. For "c As Int32 = 5", i points at As, the
-            ' expression starts at i + 3 and has j - i - 3 words.
+            ' next ',' outside its brackets (a call's arguments stay in it) or to the end of the
+            ' line. For "c As Int32 = 5", i points at As, the expression starts at i + 3 and has
+            ' j - i - 3 words.
             If i - nStartIndex = 1 Then
                 If i + 3 < asWords.Length AndAlso asWords(i + 2) = "=" Then
+                    Dim nDepth As Integer = If(asWords(i + 3) = "(", 1, 0)
                     For j = i + 4 To asWords.Length - 1
-                        If asWords(j) = "," Then
+                        If asWords(j) = "(" Then nDepth += 1
+                        If asWords(j) = ")" Then nDepth -= 1
+                        If asWords(j) = "," AndAlso nDepth = 0 Then
                             Exit For
                         End If
                     Next

@@ -51,7 +51,7 @@ Public Class IDETests
         Assert.False(OTVBA2008.modGlobals.goIDE.Compile(enuVBACompileProject.enuGlobal, "", False, False, False, True, Nothing, sErrors))
         Assert.Contains("FileName: " & sName & ".txt; Line: 4; 'Undeclared' is not declared", sErrors)
 
-        OTVBA2008.CIDE.SaveScript(enumVBAScriptType.Indicator, "", sName, "#Indicator" & vbCrLf & vbCrLf & "Return Close - 1", True)
+        OTVBA2008.CIDE.SaveScript(enumVBAScriptType.Indicator, "", sName, "#Indicator" & vbCrLf & "Dim fLevel As Single = Math.Max(1, 2)" & vbCrLf & "Return SMA(C, 3) - fLevel", True)
         Assert.True(OTVBA2008.modGlobals.goIDE.Compile(enuVBACompileProject.enuGlobal, "", False, False, False, True, Nothing, sErrors), sErrors)
         Assert.Contains(sName & ".txt", Array.ConvertAll(OTVBA2008.CIDE.GetScriptFiles(enumVBAScriptType.enuIndicator), AddressOf IO.Path.GetFileName))
 
