@@ -21,6 +21,10 @@ Partial Public Class COTProcessCallback
             oVote.ProfilePath = ProfilePath(sProfile)
             goVote = oVote
             ' The data periods of the profile's PeriodSettings table (LoadPeriods seeds an empty one with daily and weekly).
+            If Not goProfileIni.TableExists(PERIODSETTINGS_TABLE) Then
+                goGlobals.gdbProfile.Execute("CREATE TABLE " & PERIODSETTINGS_TABLE & " (Periodicity INTEGER, Compression SMALLINT, AdvisorThresholdPct SINGLE, votingTolerance INTEGER, " &
+                                             "enableGoodSys INTEGER, maxGoodSys INTEGER, MinSigForGoodSys INTEGER, [Use] INTEGER, Bars INTEGER, LastBars INTEGER, Description TEXT(50))")
+            End If
             goProfile.LoadPeriods()
             oVote.LoadStrategies(ProfilePath(sProfile), goProfile.ProfileMode, Nothing, False)
             Call UpdateAllStrategyTables()
