@@ -87,9 +87,9 @@ Public Class CGDIPlus
         If bRefresh Then Call Invalidate()
     End Sub
 
-    ''' <summary>Asks the control for a new paint (which renders).</summary>
+    ''' <summary>Asks the control for a new paint (which renders); asked while a render runs, that render serves.</summary>
     Private Sub Invalidate()
-        If Not moControl Is Nothing Then moControl.Invalidate()
+        If Not moControl Is Nothing AndAlso mcolShown Is Nothing Then moControl.Invalidate()
     End Sub
 
 #Region "IOTGraphManager"
@@ -813,8 +813,9 @@ Public Class CGDIPlus
 
 #Region "Graphs, zones and the surface"
 
+    ''' <summary>Draws the picture again now (onto GraphicsObject during a paint); asked while a render runs, that render serves.</summary>
     Public Sub Refresh() Implements IOTPicture.Refresh
-        Invalidate()
+        If mcolShown Is Nothing Then Render()
     End Sub
 
     Public Sub GraphChange(ByRef oGraph As IOTGraph) Implements IOTPicture.GraphChange
