@@ -97,10 +97,14 @@ Partial Public Class ctlChart
     End Sub
 
     ''' <summary>
-    ''' Prints the chart as it shows, one landscape page: through the print preview when bDisplayUI, else to the printer
-    ''' (to the preview's pages when no printer is installed).
+    ''' Prints the chart as it shows, one landscape page: through the print preview when bDisplayUI, else to the printer.
+    ''' Without an installed printer the page goes to a file (Prints\<symbol>.png beside the program).
     ''' </summary>
     Private Sub PrintChartPage(ByVal bDisplayUI As Boolean)
+        If System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count = 0 Then
+            Call PrintChartToFile()
+            Exit Sub
+        End If
         Using oDocument As New System.Drawing.Printing.PrintDocument
             oDocument.DocumentName = Title()
             oDocument.DefaultPageSettings.Landscape = True
@@ -111,22 +115,38 @@ Partial Public Class ctlChart
                     oPreview.ShowDialog(Me)
                 End Using
             Else
-                If System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count = 0 Then oDocument.PrintController = New System.Drawing.Printing.PreviewPrintController
                 oDocument.Print()
             End If
         End Using
     End Sub
 
-    ''' <summary>The chart's picture and signal rows, scaled into the page's margins.</summary>
     Private Sub PrintPageHandler(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs)
-        Dim oBitmap As New System.Drawing.Bitmap(System.Math.Max(Me.Width, 1), System.Math.Max(Me.Height, 1))
-        Dim fScale As Single
-        Me.DrawToBitmap(oBitmap, New System.Drawing.Rectangle(0, 0, oBitmap.Width, oBitmap.Height))
-        fScale = System.Math.Min(CSng(e.MarginBounds.Width / oBitmap.Width), CSng(e.MarginBounds.Height / oBitmap.Height))
-        e.Graphics.DrawString(Title(), Me.Font, System.Drawing.Brushes.Black, e.MarginBounds.Left, e.MarginBounds.Top - Me.Font.Height - 2)
-        e.Graphics.DrawImage(oBitmap, e.MarginBounds.Left, e.MarginBounds.Top, oBitmap.Width * fScale, oBitmap.Height * fScale)
-        oBitmap.Dispose()
+        Call DrawPage(e.Graphics, e.MarginBounds)
         e.HasMorePages = False
+    End Sub
+
+    ''' <summary>A landscape letter page at 100 dots an inch, with half-inch margins, saved as a picture.</summary>
+    Private Sub PrintChartToFile()
+        Dim sFolder As String = System.IO.Path.Combine(AppPath(), "Prints")
+        Using oPage As New System.Drawing.Bitmap(1100, 850), oGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(oPage)
+            oGraphics.Clear(System.Drawing.Color.White)
+            Call DrawPage(oGraphics, New System.Drawing.Rectangle(50, 50, 1000, 750))
+            System.IO.Directory.CreateDirectory(sFolder)
+            oPage.Save(System.IO.Path.Combine(sFolder, msSymbol & ".png"), System.Drawing.Imaging.ImageFormat.Png)
+        End Using
+        modOTError.Log(TL("Chart %1 printed to %2", msSymbol, System.IO.Path.Combine(sFolder, msSymbol & ".png")))
+    End Sub
+
+    ''' <summary>The chart's title and picture (as its renderer draws it), scaled into the page's margins.</summary>
+    Private Sub DrawPage(ByVal oGraphics As System.Drawing.Graphics, ByVal oMargins As System.Drawing.Rectangle)
+        Dim oFrame As System.Drawing.Bitmap
+        Dim fScale As Single
+        moGDI.Render()
+        oFrame = moGDI.Frame
+        oGraphics.DrawString(Title(), Me.Font, System.Drawing.Brushes.Black, oMargins.Left, oMargins.Top - Me.Font.Height - 2)
+        If oFrame Is Nothing Then Exit Sub
+        fScale = System.Math.Min(CSng(oMargins.Width / oFrame.Width), CSng(oMargins.Height / oFrame.Height))
+        oGraphics.DrawImage(oFrame, oMargins.Left, oMargins.Top, oFrame.Width * fScale, oFrame.Height * fScale)
     End Sub
 
 End Class

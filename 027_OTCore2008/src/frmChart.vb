@@ -99,6 +99,12 @@ Public Class frmChart
 
         Try
 
+            ' A deactivation that leaves this chart the main window's active child (Mono deactivates it while
+            ' a menu of the main window is open) keeps it the active chart; one that comes after another chart
+            ' took the activation (Mono's order) leaves that one active.
+            If Not gmdiMain Is Nothing AndAlso gmdiMain.ActiveMdiChild Is Me Then Exit Sub
+            If Not gfrmActiveChart Is Nothing AndAlso Not gfrmActiveChart Is Me Then Exit Sub
+
             ' This is cleared regardless of mode or RaiseActivateEvent, so it undoes Form_Load's
             ' claim even in modes where Form_Activate never sets it.
             gfrmActiveChart = Nothing

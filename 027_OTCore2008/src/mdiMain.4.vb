@@ -198,6 +198,8 @@ Partial Public Class mdiMain
 			mnuWindowTileHorizontal.Enabled = True
 			mnuWindowTileVertical.Enabled = True
 			mnuWindowArrangeAutomatically.Enabled = True
+			' Close All follows the windows open now (charts opened since the menus were last set).
+			mnuWindowCloseAll.Enabled = (Me.MdiChildren.Length > 0)
 
 		Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 
