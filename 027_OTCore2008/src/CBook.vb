@@ -70,7 +70,7 @@ Public Class CBook
     ''' <summary>Shows tab nTab: the current tab's charts are hidden, nTab's shown.</summary>
     Public Sub SelectTab(ByVal nTab As Integer)
         If nTab < 0 OrElse nTab >= NumTabs OrElse nTab = mnCurrentTab Then Exit Sub
-        mcolPages(mnCurrentTab).Hide()
+        Call HideCurrentPage()
         mnCurrentTab = nTab
         mcolPages(nTab).Show()
         Call UpdateToolbar()
@@ -106,14 +106,20 @@ Public Class CBook
 
     Private Sub AddTab(ByVal nTab As Integer, ByVal sCaption As String)
         Dim oPage As New CPage
-        Call EnsurePage()
-        mcolPages(mnCurrentTab).Hide()
+        Call HideCurrentPage()
         If Len(sCaption) = 0 Then sCaption = TL("Page %1", CStr(mcolPages.Count + 1))
         oPage.TabCaption = sCaption
         mcolPages.Insert(nTab, oPage)
         mnCurrentTab = nTab
         oPage.Show()
         Call UpdateToolbar()
+    End Sub
+
+    ''' <summary>The page on view (shown, so that it holds the charts open on it) is hidden with its charts.</summary>
+    Private Sub HideCurrentPage()
+        Call EnsurePage()
+        mcolPages(mnCurrentTab).Show()
+        mcolPages(mnCurrentTab).Hide()
     End Sub
 
     Private Sub EnsurePage()

@@ -38,6 +38,9 @@ Partial Public Class COTProcessCallback
         fChart.MdiParent = gmdiMain
         fChart.Show()
         goChartBook.SetChartSymbol(fChart, sSymbol)
+        ' Drawn again now that its bars and date are set.
+        fChart.Chart.SetDirty("OpenChart")
+        fChart.ctlChart.Refresh()
         gmdiMain.Retile(False, False)
         Call SetupChartControls()
     End Sub
