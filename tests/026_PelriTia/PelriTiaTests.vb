@@ -47,7 +47,7 @@ Public Class PelriTiaTests
         AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "PelriTiaTests.log")
         Dim oCallback As New OTCore2008.COTProcessCallback
         OTUtility2008.modMain.goOTProcessCallback = oCallback
-        OTUtility2008.modMain.goTradePeriodMgr = New OTExchangeMgr2008.CTradePeriodMgr
+        StrategyTests.StartObjects()
         Dim oSignalWatch As IOTSignalWatch = New PelriTia.CCTRLSignalWatch
         Try
             Assert.True(oCallback.CreateProfile(sProfile))
