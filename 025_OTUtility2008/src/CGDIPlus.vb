@@ -14,7 +14,7 @@ Imports System.Drawing.Drawing2D
 ''' buffers; the buffers a graph asks to be shown (DrawBuffer) are painted once all graphs have
 ''' drawn, back to front by the z-order each buffer was created with.
 ''' </remarks>
-Public Class CGDIPlus
+Partial Public Class CGDIPlus
     Implements IOTGraphManager
 
     Public Event RenderComplete()
@@ -343,6 +343,8 @@ Public Class CGDIPlus
             End If
             If Not moFrameGraphics Is Nothing Then moFrameGraphics.Dispose()
             moFrameGraphics = Nothing
+            ' Between renders (the crosshairs) drawing goes straight to the surface, not into the last buffer enabled.
+            moCurrent = Nothing
         End Sub
 
         Private Sub Paint(ByVal oGraphics As Graphics, ByVal oBuffer As CBuffer)

@@ -26,20 +26,22 @@ Partial Public Class COTProcessCallback
     ''' </summary>
     Private Sub OpenProfileData(ByVal sProfile As String)
         goWorld = goProfile
-        Dim bPeriods As Boolean
-        For Each td As dao.TableDef In goGlobals.gdbProfile.TableDefs
-            If StrComp(td.Name, PERIODSETTINGS_TABLE, CompareMethod.Text) = 0 Then bPeriods = True : Exit For
-        Next
-        If Not bPeriods Then goGlobals.gdbProfile.Execute("CREATE TABLE " & PERIODSETTINGS_TABLE & " (Periodicity LONG, Compression SHORT, AdvisorThresholdPct SINGLE, votingTolerance SINGLE, enableGoodSys LONG, maxGoodSys LONG, MinSigForGoodSys LONG, [Use] LONG, Bars LONG, LastBars LONG, Description TEXT(50))")
         moProfileData = New DordaZa.CFileDatabase
         moProfileData.Initialize(ProfileDataFolder(sProfile), False, True, False)
         If goDataServer Is Nothing Then Exit Sub
         goDataServer.LoadSettings(goProfileIni)
         If goProfile.IsUsingRTLoadSave Then goDataServer.goRTLoadSave = moProfileData
+        Call SetSymbolsDataSource()
+    End Sub
+
+    ''' <summary>The data layer that symbols look themselves up in (CSymbol.InDatabase): the profile's data source.</summary>
+    Private Sub SetSymbolsDataSource()
+        goGlobals.goLSNSData = GetLoadSave(goDataServer.DataSource, goDataServer.DataPath)
     End Sub
 
     Private Sub CloseProfileData()
         If Not goDataServer Is Nothing Then goDataServer.goRTLoadSave = Nothing
+        goGlobals.goLSNSData = Nothing
         If Not moProfileData Is Nothing Then moProfileData.Terminate()
         moProfileData = Nothing
         goWorld = Nothing
@@ -106,7 +108,7 @@ Partial Public Class COTProcessCallback
     Private Sub EditDataSettings()
         If goProfile Is Nothing OrElse goDataServer Is Nothing Then Exit Sub
         Using oDialog As New frmDataSettings
-            oDialog.DisplayForm(GetLoadSaveDataSources(), goProfileIni)
+            If oDialog.DisplayForm(GetLoadSaveDataSources(), goProfileIni) Then Call SetSymbolsDataSource()
         End Using
     End Sub
 

@@ -20,7 +20,11 @@ Partial Public Class COTProcessCallback
             If Not goVote Is Nothing Then goVote.Reset()
             oVote.ProfilePath = ProfilePath(sProfile)
             goVote = oVote
-            ' The data periods of the profile's PeriodSettings table (LoadPeriods seeds an empty one with daily and weekly).
+            ' The data periods live in the profile's PeriodSettings table; LoadPeriods seeds an empty one (daily and weekly).
+            If Not goProfileIni.TableExists(PERIODSETTINGS_TABLE) Then
+                goGlobals.gdbProfile.Execute("CREATE TABLE " & PERIODSETTINGS_TABLE & " (Periodicity LONG, Compression SHORT, AdvisorThresholdPct SINGLE, votingTolerance SINGLE, " &
+                                             "enableGoodSys LONG, maxGoodSys LONG, MinSigForGoodSys LONG, [Use] LONG, Bars LONG, LastBars LONG, Description TEXT(50))")
+            End If
             goProfile.LoadPeriods()
             oVote.LoadStrategies(ProfilePath(sProfile), goProfile.ProfileMode, Nothing, False)
             Call UpdateAllStrategyTables()
