@@ -65,4 +65,24 @@ Public Class StrategyBlockTests
             IO.File.Delete(sPath)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub FilterTakesOutTheSignalsItsFiltersDoNotAllow()
+        Dim oDP As CDP = MakeDP({10, 10, 10, 10, 10, 10, 10, 10, 10, 10})
+        Dim oNode As New CVotingSignals("Filter", True, False, True, 0)
+        ' The vote line: long on 3, short on 7; the filter allows no long on 3.
+        oNode.SetVoteLine(P, 1, 2, {SIG_LONG, SIG_SHORT}, {3, 7}, Nothing, Nothing)
+        Dim abLong(9) As Boolean, abShort(9) As Boolean
+        For i As Integer = 0 To 9
+            abLong(i) = (i <> 3)
+            abShort(i) = True
+        Next
+        oNode.AddFilter(P, 1, "Trend", "T", 10, abLong, abShort)
+        Dim oFilter As New CBlockFilter With {.UniqueID = "Filter"}
+        oFilter.Analyze(oDP, P, 1, 0, oDP.NumRec, False, Nothing, Nothing, Nothing, oNode)
+        Dim anSig() As Integer = Nothing, anRec() As Integer = Nothing
+        Dim nNum As Integer = oNode.VotedSignals(P, 1, anSig, anRec, Nothing, Nothing)
+        Assert.Equal({7}, anRec.Take(nNum).ToArray())
+        Assert.Equal(SIG_SHORT, anSig(0))
+    End Sub
 End Class
