@@ -133,7 +133,8 @@ namespace PelriTia {
         void global::AlbeTix.IOTSignalWatch.RefreshCharts() { CCTRLWalkForward.RequireCallback().ChartBookReload(true, ""); }
         global::System.String global::AlbeTix.IOTSignalWatch.Symbol() { throw new NotImplementedException(); }
         global::System.String global::AlbeTix.IOTSignalWatch.SymbolName() { throw new NotImplementedException(); }
-        global::AlbeTix.INSSymbol global::AlbeTix.IOTSignalWatch.GetSymbol(global::System.String @sSymbol, global::System.String @sCountry) { throw new NotImplementedException(); }
+        /// <summary>The symbol from the open profile's symbols (the program's OTProcess2008.CSymbol, found by its full name as CreateObject finds a class).</summary>
+        global::AlbeTix.INSSymbol global::AlbeTix.IOTSignalWatch.GetSymbol(global::System.String @sSymbol, global::System.String @sCountry) { var oSymbol = (global::AlbeTix.INSSymbol)global::System.Activator.CreateInstance(global::System.Type.GetType("OTProcess2008.CSymbol, OTProcess2008", true)); oSymbol.Initialize(@sSymbol, @sCountry, "", default(global::AlbeTix.enuSymbolType)); return oSymbol; }
         /// <summary>The program's market date (lab, game, fixed profile date or now), as a trade date of oTP when one is given.</summary>
         global::System.DateTime global::AlbeTix.IOTSignalWatch.GetMarketDate(global::AlbeTix.INSTradePeriodPC @oTP) { var dNow = global::OTUtility2008.modMain.goGlobals.OT_Now(); return @oTP == null ? dNow : @oTP.MakeTradeDate(dNow); }
         void global::AlbeTix.IOTSignalWatch.EnableTrendlineAlert(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lAlertID, global::System.Boolean @bEnable, global::System.Int16 @nAlertLine) { throw new NotImplementedException(); }

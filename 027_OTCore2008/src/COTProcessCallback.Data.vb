@@ -33,6 +33,7 @@ Partial Public Class COTProcessCallback
         If Not bPeriods Then goGlobals.gdbProfile.Execute("CREATE TABLE " & PERIODSETTINGS_TABLE & " (Periodicity LONG, Compression SHORT, AdvisorThresholdPct SINGLE, votingTolerance SINGLE, enableGoodSys LONG, maxGoodSys LONG, MinSigForGoodSys LONG, [Use] LONG, Bars LONG, LastBars LONG, Description TEXT(50))")
         moProfileData = New DordaZa.CFileDatabase
         moProfileData.Initialize(ProfileDataFolder(sProfile), False, True, False)
+        goGlobals.goLSNSData = moProfileData
         If goDataServer Is Nothing Then Exit Sub
         goDataServer.LoadSettings(goProfileIni)
         If goProfile.IsUsingRTLoadSave Then goDataServer.goRTLoadSave = moProfileData
@@ -40,6 +41,7 @@ Partial Public Class COTProcessCallback
 
     Private Sub CloseProfileData()
         If Not goDataServer Is Nothing Then goDataServer.goRTLoadSave = Nothing
+        goGlobals.goLSNSData = Nothing
         If Not moProfileData Is Nothing Then moProfileData.Terminate()
         moProfileData = Nothing
         goWorld = Nothing

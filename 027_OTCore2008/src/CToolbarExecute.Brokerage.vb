@@ -7,7 +7,7 @@ Imports OTUtility2008.modMain
 
 ''' <summary>
 ''' The brokerage toolbar and View menu: orders entered long or short on the active chart's symbol through a trade plan
-''' of the default template in the default broker's default account, its position closed, and the broker's portfolio,
+''' of the open profile's template (else the default one) in the default broker's default account, its position closed, and the broker's portfolio,
 ''' notifications, alerts and fulcrums shown; the FOLIOfn manager behind its licence.
 ''' </summary>
 Partial Friend Class CToolbarExecute
@@ -16,11 +16,11 @@ Partial Friend Class CToolbarExecute
     Private moFolioLib As OTFOLIOfn2008.CFOLIOfnLib
 
     Public Sub BrokerageEnterLong() Implements OTToolbars2008.INSToolbarExecute.BrokerageEnterLong
-        Call EnterPosition(IOrder.enuOrderAction.enuBuy)
+        Call EnterPosition(IOrder.enuOrderAction.enuOAAutoBuy)
     End Sub
 
     Public Sub BrokerageEnterShort() Implements OTToolbars2008.INSToolbarExecute.BrokerageEnterShort
-        Call EnterPosition(IOrder.enuOrderAction.enuSellShort)
+        Call EnterPosition(IOrder.enuOrderAction.enuOAAutoSell)
     End Sub
 
     ''' <summary>The active chart's symbol (False, with a message, when no chart or no connected broker is there).</summary>
@@ -47,7 +47,7 @@ Partial Friend Class CToolbarExecute
         If Not ActiveSymbol(oClient, sSymbol, sCountry, sExchange, nSymbolType) Then Exit Sub
         If oClient.DefaultAccount Is Nothing Then
             MsgBox(TL("The broker %1 has no account.", oClient.Name), MsgBoxStyle.Exclamation)
-        ElseIf Not oClient.TradePlanManager.CreateTradePlanAutoEx("", "", sSymbol, sCountry, oClient.DefaultAccount.AccountName, nAction, 0, sError) Then
+        ElseIf Not oClient.TradePlanManager.CreateTradePlanAutoEx(If(goProfile Is Nothing, "", goProfile.Name), "", sSymbol, sCountry, oClient.DefaultAccount.AccountName, nAction, 0, sError) Then
             MsgBox(sError, MsgBoxStyle.Exclamation)
         End If
     End Sub

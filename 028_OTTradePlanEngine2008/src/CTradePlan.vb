@@ -36,15 +36,15 @@ Public Class CTradePlan
 	Private mcolTradeSteps As New ArrayList
 
 	' General Info
-	Private msAccountName As String
-	Private msSymbol As String
-	Private msCountry As String
-	Private msExchange As String
+	Private msAccountName As String = ""
+	Private msSymbol As String = ""
+	Private msCountry As String = ""
+	Private msExchange As String = ""
 	Private mnSymbolType As enuSymbolType
 	Private mnPeriodicity As enuPeriodicity
 	Private mnCompression As Int16
 
-	Private msTradePlanBase As String
+	Private msTradePlanBase As String = ""
 	''' <summary>
 	''' Index of the pending step. Several members index mcolTradeSteps with it directly, so it
 	''' must stay in range while steps exist.
