@@ -28,6 +28,7 @@ Partial Public Class COTProcessCallback
         goWorld = goProfile
         moProfileData = New DordaZa.CFileDatabase
         moProfileData.Initialize(ProfileDataFolder(sProfile), False, True, False)
+        goGlobals.goLSNSData = moProfileData
         If goDataServer Is Nothing Then Exit Sub
         goDataServer.LoadSettings(goProfileIni)
         If goProfile.IsUsingRTLoadSave Then goDataServer.goRTLoadSave = moProfileData
