@@ -577,8 +577,9 @@ Partial Public Class CChartTemplate
         mbShowExitDelays = False
         mbShowExitCodes = False
         mfOpaqueness = 1.0F
-        moFont = Nothing
-        moChevronFont = Nothing
+        ' A template starts with the standard fonts, which Load takes as the defaults of a template that saved none.
+        moFont = New stdole.StdFont
+        moChevronFont = New stdole.StdFont
         Call SetColorScheme(AlbeTix.enuChartColorScheme.enuChartColorSchemeNormal)
         mbDirty = False
     End Sub

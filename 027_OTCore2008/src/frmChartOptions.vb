@@ -476,9 +476,9 @@ Partial Friend Class frmChartOptions
             Case CChartTemplateMgr.enuTemplateCategory.enuChart, CChartTemplateMgr.enuTemplateCategory.enuDefault
                 Return "tabChart"
             Case Else
-                ' Chart and Default both open the chart tab; any other category raises here and
+                ' Chart and Default both open the chart tab; a value outside the enumeration raises here and
                 ' the exception leaves Init.
-                Throw New NotImplementedException("Invalid/not implemented category: " & nCategory)
+                Throw New ArgumentOutOfRangeException("nCategory", "Invalid category: " & nCategory)
         End Select
     End Function
 
