@@ -36,26 +36,50 @@ Partial Public Class CChartTemplate
         End Get
     End Property
 
+    ''' <summary>Set when a script of one of the template's plots changed, so the final call redraws the charts once.</summary>
+    Private mbScriptChanged As Boolean
+
     Private ReadOnly Property IOTVBAScriptNotify_VBAScriptNotifyPriority() As AlbeTix.enumNotifyPriority Implements AlbeTix.IOTVBAScriptNotify.VBAScriptNotifyPriority
         Get
-            Throw New NotImplementedException()
+            Return AlbeTix.enumNotifyPriority.enuMedium
         End Get
     End Property
 
+    ''' <summary>The colour chart's rule functions were compiled again: the charts of the template redraw with them.</summary>
     Private Sub IOTVBAScriptNotify_DelegatesUpdated(ByVal nType As AlbeTix.enuVBACompileProject) Implements AlbeTix.IOTVBAScriptNotify.DelegatesUpdated
-        Throw New NotImplementedException()
+        If nType = AlbeTix.enuVBACompileProject.enuVBACompileProject_ColorChart OrElse nType = AlbeTix.enuVBACompileProject.enuCompileAll Then Call Refresh(True)
     End Sub
 
+    ''' <summary>Plots of a changed script take a new object of the recompiled class, with their settings.</summary>
     Private Sub IOTVBAScriptNotify_VBAScriptChanged(ByRef anType() As AlbeTix.enumVBAScriptType, ByRef asProgID() As String) Implements AlbeTix.IOTVBAScriptNotify.VBAScriptChanged
-        Throw New NotImplementedException()
+        If asProgID Is Nothing Then Exit Sub
+        For Each sProgID As String In asProgID
+            For nPlot As Integer = 0 To mcolPlots.Count - 1
+                If StrComp(mcolPlots.Item(nPlot).ProgID, sProgID, CompareMethod.Text) = 0 AndAlso TypeOf mcolPlots.Item(nPlot).Plottable Is AlbeTix.CPlottableBase Then
+                    mcolPlots.Item(nPlot).Plottable = ClonePlottable(CType(mcolPlots.Item(nPlot).Plottable, AlbeTix.CPlottableBase), sProgID)
+                    mbScriptChanged = True
+                End If
+            Next nPlot
+        Next sProgID
     End Sub
 
     Private Sub IOTVBAScriptNotify_VBAScriptChangedFinalCall() Implements AlbeTix.IOTVBAScriptNotify.VBAScriptChangedFinalCall
-        Throw New NotImplementedException()
+        If Not mbScriptChanged Then Exit Sub
+        mbScriptChanged = False
+        mbDirty = True
+        Call Refresh(True)
     End Sub
 
+    ''' <summary>The plots of a deleted script leave the template.</summary>
     Private Sub IOTVBAScriptNotify_VBAScriptDeleted(ByVal nType As AlbeTix.enumVBAScriptType, ByVal sProgID As String) Implements AlbeTix.IOTVBAScriptNotify.VBAScriptDeleted
-        Throw New NotImplementedException()
+        Dim bRemoved As Boolean = False
+        For nPlot As Integer = mcolPlots.Count - 1 To 0 Step -1
+            If StrComp(mcolPlots.Item(nPlot).ProgID, sProgID, CompareMethod.Text) = 0 Then
+                Call RemovePlot(nPlot)
+                bRemoved = True
+            End If
+        Next nPlot
+        If bRemoved Then Call Refresh(True)
     End Sub
 
 End Class

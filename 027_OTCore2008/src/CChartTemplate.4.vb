@@ -782,7 +782,24 @@ Partial Public Class CChartTemplate
 
     ''' <summary>Creates the template's plottables from their ProgIDs and reads their settings.</summary>
     Private Sub LoadPlots(ByVal oIni As OTUtility2008.CIni)
-        Throw New NotImplementedException()
+        Dim sSection As String
+        Dim sProgID As String
+        Dim nType As AlbeTix.enuPlotType
+        Dim oPlottable As AlbeTix.CPlottableBase
+        For nPlot As Integer = 0 To oIni.LoadData(INI_SECT_PLOTS, "NumPlots", 0) - 1
+            sSection = INI_SECT_PLOTS & "_" & nPlot
+            sProgID = oIni.LoadData(sSection, "ProgID", "")
+            nType = CType(oIni.LoadData(sSection, "Type", CInt(AlbeTix.enuPlotType.enuPlotType_Invalid)), AlbeTix.enuPlotType)
+            ' A plot whose ProgID no library makes any more stays in the template as an invalid plot.
+            Try
+                oPlottable = OTVotingEngine2008.CVotingEngineLib.CreatePlottableObject(sProgID)
+                CPlottableUtil.LoadPlottable(oPlottable, True, True, oIni, sSection)
+            Catch ex As Exception
+                oPlottable = Nothing
+                nType = AlbeTix.enuPlotType.enuPlotType_Invalid
+            End Try
+            mcolPlots.Add(CType(oIni.LoadData(sSection, "PlotArea", 0), AlbeTix.enuPCDChartZone), nType, oPlottable, sProgID, oIni.LoadData(sSection, "SubProgID", 0))
+        Next nPlot
     End Sub
 
     ''' <summary>The template's plots become a copy of colPlots.</summary>
@@ -833,7 +850,13 @@ Partial Public Class CChartTemplate
 
     ''' <summary>A copy of a plottable with its parameters and line styles (a new object of its ProgID).</summary>
     Public Shared Function ClonePlottable(ByVal oPlottable As AlbeTix.CPlottableBase, ByVal sProgID As String) As AlbeTix.CPlottableBase
-        Throw New NotImplementedException()
+        If oPlottable Is Nothing Then Return Nothing
+        Dim oClone As AlbeTix.CPlottableBase = OTVotingEngine2008.CVotingEngineLib.CreatePlottableObject(sProgID)
+        Dim oIni As New OTUtility2008.CIni
+        CPlottableUtil.SavePlottable(oPlottable, True, True, oIni, sProgID)
+        CPlottableUtil.LoadPlottable(oClone, True, True, oIni, sProgID)
+        oClone.Enabled = oPlottable.Enabled
+        Return oClone
     End Function
 
     ''' <summary>The colours the colour chart's rules give the bars lStartRec..lEndRec of an area; False when no rule applies.</summary>
@@ -916,11 +939,46 @@ End Class
 Friend NotInheritable Class CPlottableUtil
 
     Public Shared Sub LoadPlottable(ByVal oPlottable As AlbeTix.CPlottableBase, ByVal bLoadParameters As Boolean, ByVal bLoadLineStyles As Boolean, ByVal oIni As OTUtility2008.CIni, ByVal sSection As String)
-        Throw New NotImplementedException()
+        If bLoadParameters Then
+            Dim nNumParameters As Integer = oIni.LoadData(sSection, "NumParameters", oPlottable.NumParameters)
+            If nNumParameters <> oPlottable.NumParameters Then oPlottable.NumParameters = nNumParameters
+            For nParam As Integer = 0 To oPlottable.NumParameters - 1
+                If oPlottable.ParameterType(nParam) = AlbeTix.enuParamType.enuParamTypeString Then
+                    oPlottable.ParameterValueString(nParam) = oIni.LoadData(sSection, "Parameter" & nParam, oPlottable.ParameterValueString(nParam))
+                Else
+                    oPlottable.ParameterValue(nParam) = oIni.LoadData(sSection, "Parameter" & nParam, oPlottable.ParameterValue(nParam))
+                End If
+            Next nParam
+        End If
+        If bLoadLineStyles Then
+            ' Only the lines the plottable still has take the saved styles.
+            For nLine As Integer = 0 To Math.Min(oPlottable.NumLines, oIni.LoadData(sSection, "NumLines", oPlottable.NumLines)) - 1
+                oPlottable.LineColor(nLine) = oIni.LoadData(sSection, "LineColor" & nLine, oPlottable.LineColor(nLine))
+                oPlottable.LineStyle(nLine) = CType(oIni.LoadData(sSection, "LineStyle" & nLine, CInt(oPlottable.LineStyle(nLine))), AlbeTix.enuLineStyle)
+                oPlottable.LineWidth(nLine) = oIni.LoadData(sSection, "LineWidth" & nLine, oPlottable.LineWidth(nLine))
+            Next nLine
+        End If
     End Sub
 
     Public Shared Sub SavePlottable(ByVal oPlottable As AlbeTix.CPlottableBase, ByVal bSaveParameters As Boolean, ByVal bSaveLineStyles As Boolean, ByVal oIni As OTUtility2008.CIni, ByVal sSection As String)
-        Throw New NotImplementedException()
+        If bSaveParameters Then
+            oIni.SaveData(sSection, "NumParameters", oPlottable.NumParameters)
+            For nParam As Integer = 0 To oPlottable.NumParameters - 1
+                If oPlottable.ParameterType(nParam) = AlbeTix.enuParamType.enuParamTypeString Then
+                    oIni.SaveData(sSection, "Parameter" & nParam, oPlottable.ParameterValueString(nParam))
+                Else
+                    oIni.SaveData(sSection, "Parameter" & nParam, oPlottable.ParameterValue(nParam))
+                End If
+            Next nParam
+        End If
+        If bSaveLineStyles Then
+            oIni.SaveData(sSection, "NumLines", oPlottable.NumLines)
+            For nLine As Integer = 0 To oPlottable.NumLines - 1
+                oIni.SaveData(sSection, "LineColor" & nLine, oPlottable.LineColor(nLine))
+                oIni.SaveData(sSection, "LineStyle" & nLine, CInt(oPlottable.LineStyle(nLine)))
+                oIni.SaveData(sSection, "LineWidth" & nLine, CInt(oPlottable.LineWidth(nLine)))
+            Next nLine
+        End If
     End Sub
 
 End Class

@@ -1,0 +1,52 @@
+Imports Xunit
+Imports AlbeTix
+Imports OTCore2008
+
+''' <summary>Chart templates: plottables saved with a template and loaded back, colour-chart rules.</summary>
+Public Class ChartTemplateTests
+
+    ''' <summary>A template with a 5-bar Chande momentum oscillator (red first line) in the first indicator pane.</summary>
+    Private Shared Function TemplateWithIndicator() As CChartTemplate
+        Dim oIndicator As New OTIndi2008.CChandeMomentum
+        oIndicator.ParameterValue(0) = 5
+        oIndicator.LineColor(0) = &HFF
+        Dim colPlots As New CPlotTemplateCollectionCore
+        colPlots.Add(enuPCDChartZone.enuChartZonePlot1, enuPlotType.Indicator, oIndicator, "OTIndi2008.CChandeMomentum", 1)
+        Dim oTemplate As New CChartTemplate
+        oTemplate.SetPlots(colPlots)
+        Return oTemplate
+    End Function
+
+    <Fact>
+    Public Sub IndicatorIsSavedWithTheTemplateAndLoadedBack()
+        Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "ChartTemplateTests" & Guid.NewGuid().ToString("N") & ".otd")
+        TemplateWithIndicator().SaveAs(sPath, "INI")
+
+        ' The template is read from its store as the template manager reads a named one.
+        Dim oLoaded As New CChartTemplate(New OTUtility2008.CIni(sPath, "INI"))
+        GetType(CChartTemplate).GetMethod("Load", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oLoaded, New Object() {New OTUtility2008.CIni(sPath, "INI")})
+        Dim colPlots As New CPlotTemplateCollectionCore
+        oLoaded.GetPlots(colPlots)
+
+        Assert.Equal(1, colPlots.Count)
+        Assert.Equal(enuPCDChartZone.enuChartZonePlot1, colPlots.Item(0).PlotArea)
+        Assert.Equal(enuPlotType.Indicator, colPlots.Item(0).Type)
+        Assert.IsType(Of OTIndi2008.CChandeMomentum)(colPlots.Item(0).Plottable)
+        Assert.Equal(5.0F, colPlots.Item(0).Plottable.ParameterValue(0))
+        Assert.Equal(&HFF, colPlots.Item(0).Plottable.LineColor(0))
+    End Sub
+
+    <Fact>
+    Public Sub ClonedTemplateHasItsOwnCopyOfThePlottable()
+        Dim oTemplate As CChartTemplate = TemplateWithIndicator()
+        Dim colOriginal As New CPlotTemplateCollectionCore, colClone As New CPlotTemplateCollectionCore
+        oTemplate.GetPlots(colOriginal)
+        oTemplate.Clone().GetPlots(colClone)
+
+        Assert.NotSame(colOriginal.Item(0).Plottable, colClone.Item(0).Plottable)
+        Assert.Equal(5.0F, colClone.Item(0).Plottable.ParameterValue(0))
+        colClone.Item(0).Plottable.ParameterValue(0) = 9
+        Assert.Equal(5.0F, colOriginal.Item(0).Plottable.ParameterValue(0))
+    End Sub
+
+End Class
