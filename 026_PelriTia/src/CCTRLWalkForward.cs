@@ -6,7 +6,8 @@ namespace PelriTia {
     /// The main program's walk-forward control (AlbeTix.IOTWalkForward), created by ProgID (027 Debug >
     /// Pattern Manager Tool, 011 Strategy Finder, the pilot language). It acts through the main
     /// program's process callback (OTUtility2008.modMain.goOTProcessCallback); members that are
-    /// large jobs of the main program throw NotImplementedException.
+    /// served by the open profile (goProfile), the data server (003 CDPMgr), the strategy
+    /// manager's results (014 COrders) and the brokerage's lab control.
     /// </summary>
     [ComVisible(true)]
     [Guid(modGUIDs.CCTRLWalkForwardClassID)]
@@ -41,37 +42,112 @@ namespace PelriTia {
 
         global::System.String global::AlbeTix.IOTWalkForward.ProfileName { get { return CurrentProfileName(); } }
         global::System.String global::AlbeTix.IOTWalkForward.ProfileDBPath { get { return global::OTUtility2008.modMain.goProfile == null ? "" : global::OTUtility2008.modMain.goProfile.ProfileDatabase; } }
-        global::System.Boolean global::AlbeTix.IOTWalkForward.FloatingBackTestPeriod { get { throw new NotImplementedException(); } }
-        global::System.Boolean global::AlbeTix.IOTWalkForward.LimitDataToFTBTPeriod { get { throw new NotImplementedException(); } }
+        global::System.Boolean global::AlbeTix.IOTWalkForward.FloatingBackTestPeriod { get { return global::OTUtility2008.modMain.goProfile != null && global::OTUtility2008.modMain.goProfile.FloatingBTPeriod; } }
+        global::System.Boolean global::AlbeTix.IOTWalkForward.LimitDataToFTBTPeriod { get { return global::OTUtility2008.modMain.goProfileIni != null && Convert.ToBoolean(global::OTUtility2008.modMain.goProfileIni.LoadData("Time Periods", "LimitDataToFTBTPeriod", false)); } }
         void global::AlbeTix.IOTWalkForward.OTStatus(ref global::System.Boolean @bInitialized, ref global::System.Boolean @bExisting) { @bInitialized = Callback != null && global::OTUtility2008.modMain.goGlobals.Mode != global::AlbeTix.enuMode.STARTUP_MODE; @bExisting = @bInitialized; }
         void global::AlbeTix.IOTWalkForward.CloseOT(global::AlbeTix.enumShutdownMethod @nMethod) { RequestShutdown(@nMethod); }
         global::System.String global::AlbeTix.IOTWalkForward.OTPath() { return global::OTUtility2008.modAppUtils.AppPath(); }
         void global::AlbeTix.IOTWalkForward.ProcessCommands() { RequireCallback().ProcessCommands(true, true); }
         void global::AlbeTix.IOTWalkForward.ChangeMode(global::AlbeTix.enuMode @nMode) { RequireCallback().CmdRequest(global::AlbeTix.enuCommandId.enuModeChangeProgramatically, @nMode, global::AlbeTix.enuProcessRequire.PROCESS_APPMESSAGE); }
-        void global::AlbeTix.IOTWalkForward.CloseProfile() { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTWalkForward.CloseProfile() {
+            var oCallback = RequireCallback();
+            oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuCloseProfile, null, global::AlbeTix.enuProcessRequire.PROCESS_APPMESSAGE);
+            oCallback.ProcessCommands(true, false);
+        }
         global::System.Boolean global::AlbeTix.IOTWalkForward.OpenProfile(global::System.String @sProfileName) { return OpenProfileByName(@sProfileName, true); }
-        void global::AlbeTix.IOTWalkForward.CloseOpenProfileWindow() { throw new NotImplementedException(); }
-        global::AlbeTix.IOTDP global::AlbeTix.IOTWalkForward.GetDP(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { throw new NotImplementedException(); }
-        global::AlbeTix.IOTDP global::AlbeTix.IOTWalkForward.GetDPEx(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTWalkForward.CloseOpenProfileWindow() {
+            // The main program's File > Open Profile window, when it is showing
+            string sTitle = global::AlbeTix.modLocalize.TL("Open Profile");
+            var aoForms = new System.Collections.Generic.List<System.Windows.Forms.Form>();
+            foreach (System.Windows.Forms.Form oForm in System.Windows.Forms.Application.OpenForms) if (oForm.Text == sTitle) aoForms.Add(oForm);
+            foreach (var oForm in aoForms) oForm.Close();
+        }
+        global::AlbeTix.IOTDP global::AlbeTix.IOTWalkForward.GetDP(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) {
+            var oGlobals = global::OTUtility2008.modMain.goGlobals;
+            return ((global::AlbeTix.IOTWalkForward)this).GetDPEx(@sSymbol, @sCountry, @sExchange, @nSymbolType, oGlobals.MainPeriodicity, oGlobals.MainCompression);
+        }
+        /// <summary>The bars of a symbol from the data server; the reference is held until FreeDataReference.</summary>
+        global::AlbeTix.IOTDP global::AlbeTix.IOTWalkForward.GetDPEx(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) {
+            var tDPSymbol = new global::AlbeTix.tSymbol();
+            global::AlbeTix.IOTRTData oRTData = null;
+            RequireCallback();
+            var oDP = DPMgr().GetDataReference(@sSymbol, @sCountry, @sExchange, @nSymbolType, ref tDPSymbol, @nPeriodicity, @nCompression, false, ref oRTData);
+            if (oRTData != null) mcolDataReferences.Add(oRTData);
+            return oDP;
+        }
         void global::AlbeTix.IOTWalkForward.CloseAllCharts() { RequireCallback().CloseAllCharts(); }
         void global::AlbeTix.IOTWalkForward.RunToDo(global::System.Boolean @bUpdateCOT, global::System.Boolean @bUpdatePortfolio, global::System.Boolean @bConfirmOrders, global::System.Boolean @bDownloadData, global::System.Boolean @bRunLists, global::System.Boolean @bRecalcAllOmniScanLists, global::System.Boolean @bAnalyze, global::System.Boolean @bForceALL, global::System.Boolean @bAnalyzeCurrentListOnly, global::System.Boolean @bTrain, global::System.Boolean @bIncludeGroupComponents, global::System.Boolean @bRunPortfolioSimulation, global::System.Boolean @bWaitForCompletion) {
-            // The chosen steps are queued as the main program's commands; the steps it has no command for are not served.
-            if (@bUpdateCOT || @bConfirmOrders || @bDownloadData || @bRunLists || @bRecalcAllOmniScanLists || @bAnalyze || @bIncludeGroupComponents) throw new NotImplementedException();
+            // The data and the portfolio first (queued commands of the main program), then the analysis, then the simulation over its results.
             var oCallback = RequireCallback();
-            if (@bUpdatePortfolio) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuUpdatePortfolio, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
+            // COT reports, symbol lists and OmniScan lists have no source in the main program here (no download server for them).
+            if (@bUpdateCOT || @bRunLists || @bRecalcAllOmniScanLists) global::AlbeTix.modOTError.Log("To Do: COT, list and OmniScan updates are not available.");
+            if (@bDownloadData) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuReloadAllData, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
+            if (@bUpdatePortfolio || @bConfirmOrders) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuUpdatePortfolio, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
             if (@bTrain) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuTrainNeuralNetwork, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
+            if (@bWaitForCompletion) oCallback.ProcessCommands(true, true);
+            // The analysis: the strategies over the focus list (bForceALL: the back tests again), at once
+            if (@bAnalyze) {
+                var dMarket = global::OTUtility2008.modMain.goGlobals.LabModeBegin ? global::OTUtility2008.modMain.goGlobals.LabMarketDate : DateTime.Today;
+                oCallback.RunTestsAndSignals(@bForceALL, true, dMarket, dMarket, 0, global::OTUtility2008.modMain.goGlobals.LabModeBegin, global::AlbeTix.enuNeuralNetworkPass._None, @bIncludeGroupComponents, false, false);
+            }
             if (@bRunPortfolioSimulation) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuRunPortfolioSimulation, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
             if (@bWaitForCompletion) oCallback.ProcessCommands(true, true);
         }
-        void global::AlbeTix.IOTWalkForward.RunToDoDefault(global::System.Boolean @bWaitForCompletion) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTWalkForward.FreeDataReference() { /* this control holds no data references of its own (GetDP is not served) */ }
+        /// <summary>The To Do list as the program runs it by default: the portfolio, then the analysis of the focus list.</summary>
+        void global::AlbeTix.IOTWalkForward.RunToDoDefault(global::System.Boolean @bWaitForCompletion) {
+            ((global::AlbeTix.IOTWalkForward)this).RunToDo(false, true, false, false, false, false, true, false, false, false, false, false, @bWaitForCompletion);
+        }
+        private readonly System.Collections.Generic.List<global::AlbeTix.IOTRTData> mcolDataReferences = new System.Collections.Generic.List<global::AlbeTix.IOTRTData>();
+        private global::AlbeTix.IOTDPMgr moDPMgr;
+        private global::AlbeTix.IOTDPMgr DPMgr() { return moDPMgr ?? (moDPMgr = new global::OTProcess2008.CDPMgr()); }
+        void global::AlbeTix.IOTWalkForward.FreeDataReference() {
+            foreach (var oRTData in mcolDataReferences) DPMgr().FreeDataReference(oRTData);
+            mcolDataReferences.Clear();
+        }
         void global::AlbeTix.IOTWalkForward.ReOpenProfile() { OpenProfileByName(CurrentProfileName(), false); }
-        global::AlbeTix.IOTDPMgr global::AlbeTix.IOTWalkForward.GetDPMgr() { throw new NotImplementedException(); }
-        global::System.Object global::AlbeTix.IOTWalkForward.GetFLField(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.String @sStrategy, global::System.String @sField, global::System.Boolean @bSymbols32) { throw new NotImplementedException(); }
+        global::AlbeTix.IOTDPMgr global::AlbeTix.IOTWalkForward.GetDPMgr() { return DPMgr(); }
+        /// <summary>A field of the symbol's row in the profile's focus list of sStrategy (FocusList_strategy; the FocusList table without a strategy); Nothing without one.</summary>
+        global::System.Object global::AlbeTix.IOTWalkForward.GetFLField(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.String @sStrategy, global::System.String @sField, global::System.Boolean @bSymbols32) {
+            var oDB = global::OTUtility2008.modMain.goGlobals.gdbProfile;
+            string sTable = string.IsNullOrEmpty(@sStrategy) ? "FocusList" : "FocusList_" + @sStrategy;
+            if (oDB == null || !global::OTUtility2008.modDBUtils.DAOTableExists(oDB, sTable)) return null;
+            var oQuery = oDB.CreateQueryDef("", "PARAMETERS [parSymbol] Text, [parType] Long; SELECT [" + @sField + "] FROM [" + sTable + "] WHERE [Symbol] = [parSymbol] AND [Type] = [parType]");
+            oQuery.Parameters["parSymbol"].Value = @sSymbol;
+            oQuery.Parameters["parType"].Value = (int)@nSymbolType;
+            var oRS = oQuery.OpenRecordset();
+            try { return oRS.EOF ? null : oRS.Fields[@sField].Value; } finally { oRS.Close(); }
+        }
         void global::AlbeTix.IOTWalkForward.ReloadAllData() { RequireCallback().CmdRequest(global::AlbeTix.enuCommandId.enuReloadAllData, null, global::AlbeTix.enuProcessRequire.PROCESS_APPMESSAGE); }
-        void global::AlbeTix.IOTWalkForward.SetModeReal() { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTWalkForward.SetModeLab(global::System.DateTime @dMarketdate, global::System.Double @dStartBal) { throw new NotImplementedException(); }
-        global::System.DateTime global::AlbeTix.IOTWalkForward.AdvanceBar() { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTWalkForward.DumpTrades(global::System.String @sStrategy, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.DateTime @dStartDate, global::System.DateTime @dEndDate, global::System.String @sFile) { throw new NotImplementedException(); }
+        void global::AlbeTix.IOTWalkForward.SetModeReal() {
+            var oGlobals = global::OTUtility2008.modMain.goGlobals;
+            if (oGlobals.LabModeBegin && global::OTUtility2008.modMain.goBrokerManager != null) global::OTUtility2008.modMain.goBrokerManager.LabControl.EndLabSession();
+            oGlobals.LabModeBegin = false;
+            SwitchMode(global::AlbeTix.enuMode.REAL_MODE);
+        }
+        /// <summary>Lab mode from dMarketdate: a new lab account holding dStartBal, the market date the lab's.</summary>
+        void global::AlbeTix.IOTWalkForward.SetModeLab(global::System.DateTime @dMarketdate, global::System.Double @dStartBal) {
+            var oGlobals = global::OTUtility2008.modMain.goGlobals;
+            if (global::OTUtility2008.modMain.goBrokerManager != null) global::OTUtility2008.modMain.goBrokerManager.LabControl.StartLabSession(@dMarketdate, @dStartBal);
+            oGlobals.LabMarketDate = @dMarketdate;
+            oGlobals.LabModeBegin = true;
+            SwitchMode(global::AlbeTix.enuMode.LAB_MODE);
+        }
+        /// <summary>The lab's next bar: the brokerage fills its orders on it and the market date moves to it.</summary>
+        global::System.DateTime global::AlbeTix.IOTWalkForward.AdvanceBar() {
+            var oGlobals = global::OTUtility2008.modMain.goGlobals;
+            var oTP = global::OTUtility2008.modMain.goTradePeriodMgr.DefaultTP(oGlobals.MainPeriodicity, oGlobals.MainCompression);
+            oGlobals.LabMarketDate = oTP.NextTradeDate(oGlobals.LabMarketDate);
+            if (global::OTUtility2008.modMain.goBrokerManager != null) global::OTUtility2008.modMain.goBrokerManager.LabControl.AdvanceBar(oGlobals.MainPeriodicity, oGlobals.MainCompression);
+            return oGlobals.LabMarketDate;
+        }
+        /// <summary>The strategy's back-test trades between the dates, as CSV lines to sFile (014 COrders).</summary>
+        void global::AlbeTix.IOTWalkForward.DumpTrades(global::System.String @sStrategy, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.DateTime @dStartDate, global::System.DateTime @dEndDate, global::System.String @sFile) {
+            new global::OTReportingEngine2008.COrders().DumpTrades(@sStrategy, @nPeriodicity, @nCompression, @dStartDate, @dEndDate, @sFile);
+        }
+        private static void SwitchMode(global::AlbeTix.enuMode nMode) {
+            var oCallback = RequireCallback();
+            oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuModeChangeProgramatically, nMode, global::AlbeTix.enuProcessRequire.PROCESS_APPMESSAGE);
+            oCallback.ProcessCommands(true, false);
+        }
     }
 }
