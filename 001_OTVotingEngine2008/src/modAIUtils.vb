@@ -131,36 +131,143 @@ Public Module modAIUtils
         Throw New NotImplementedException()
     End Function
 
+    ' The measurements of a trade's bars, the targets the NN Score block trains on (CBlockScoring.CalculateTargetPerRecord).
+    ' A trade enters at the close of bar nRec and lasts nExitRec bars (GetTargetOrders gives the bars in the trade, which
+    ' FormatData adds to nRec); bars past the data's end are left out.
+
+    ''' <summary>The last bar of the window that starts at nRec and lasts nBars bars.</summary>
+    Private Function LastRec(ByVal nRec As Integer, ByVal nBars As Integer, ByVal oDP As COTDPBase) As Integer
+        Return Math.Min(nRec + Math.Max(nBars, 0), oDP.NumRec - 1)
+    End Function
+
+    ''' <summary>The bars of the window: fParameter bars when it is at least 1, else the trade's.</summary>
+    Private Function WindowBars(ByVal nExitRec As Integer, ByVal fParameter As Single) As Integer
+        Return If(fParameter >= 1, CInt(fParameter), nExitRec)
+    End Function
+
+    ''' <summary>The close's move from nRec to nLast, in the trade's direction.</summary>
+    Private Function NetMove(ByVal bLong As Boolean, ByVal nRec As Integer, ByVal nLast As Integer, ByVal oDP As COTDPBase) As Single
+        Return (oDP.Close(nLast) - oDP.Close(nRec)) * If(bLong, 1, -1)
+    End Function
+
+    ''' <summary>The net move in the trade's direction over the path the closes took (the sum of the bar-to-bar moves): 1 is a straight gain, -1 a straight loss.</summary>
     Public Function SignalToNoiseRatio(ByVal bLong As Boolean, ByVal nRec As Integer, ByVal nExitRec As Integer, ByVal oDP As COTDPBase) As Single
-        Throw New NotImplementedException()
+        Dim nLast As Integer = LastRec(nRec, nExitRec, oDP)
+        Dim fNoise As Single
+        For i As Integer = nRec + 1 To nLast
+            fNoise += Math.Abs(oDP.Close(i) - oDP.Close(i - 1))
+        Next
+        If fNoise = 0 Then Return 0
+        Return NetMove(bLong, nRec, nLast, oDP) / fNoise
     End Function
 
+    ''' <summary>The trade's profit (a fraction) less its largest adverse excursion below (long) or above (short) the entry close, as a fraction of that close.</summary>
     Public Function Excursion(ByVal bLong As Boolean, ByVal nRec As Integer, ByVal nExitRec As Integer, ByVal fProfitPct As Single, ByVal oDP As COTDPBase) As Single
-        Throw New NotImplementedException()
+        Dim nLast As Integer = LastRec(nRec, nExitRec, oDP)
+        Dim fEntry As Single = oDP.Close(nRec)
+        Dim fAdverse As Single
+        If fEntry = 0 Then Return fProfitPct
+        For i As Integer = nRec + 1 To nLast
+            fAdverse = Math.Max(fAdverse, If(bLong, fEntry - oDP.Low(i), oDP.High(i) - fEntry))
+        Next
+        Return fProfitPct - fAdverse / fEntry
     End Function
 
+    ''' <summary>The net move in the trade's direction in units of the average true range (Wilder's) over the trade's bars, a bar's risk.</summary>
     Public Function WildersRisk(ByVal bLong As Boolean, ByVal nRec As Integer, ByVal nExitRec As Integer, ByVal oDP As COTDPBase) As Single
-        Throw New NotImplementedException()
+        Dim nLast As Integer = LastRec(nRec, nExitRec, oDP)
+        Dim fATR As Single
+        Dim nBars As Integer
+        For i As Integer = nRec + 1 To nLast
+            nBars += 1
+            ' the running mean of Wilder's true range (the bar's range, reaching back to the previous close)
+            fATR += (Math.Max(oDP.High(i), oDP.Close(i - 1)) - Math.Min(oDP.Low(i), oDP.Close(i - 1)) - fATR) / nBars
+        Next
+        If fATR = 0 Then Return 0
+        Return NetMove(bLong, nRec, nLast, oDP) / fATR
     End Function
 
+    ''' <summary>The highest high less the lowest low of the window's bars after nRec, as a fraction of the close of nRec.</summary>
     Public Function Range(ByVal nRec As Integer, ByVal nExitRec As Integer, ByVal oDP As COTDPBase, ByVal fParameter As Single) As Single
-        Throw New NotImplementedException()
+        Dim fHigh As Single, fLow As Single
+        If Not HighLow(nRec, LastRec(nRec, WindowBars(nExitRec, fParameter), oDP), oDP, fHigh, fLow) OrElse oDP.Close(nRec) = 0 Then Return 0
+        Return (fHigh - fLow) / oDP.Close(nRec)
     End Function
 
+    ''' <summary>The close's net move over the window (signed) as a fraction of the window's range.</summary>
     Public Function NetRange(ByVal nRec As Integer, ByVal nExitRec As Integer, ByVal oDP As COTDPBase, ByVal fParameter As Single) As Single
-        Throw New NotImplementedException()
+        Dim fHigh As Single, fLow As Single
+        Dim nLast As Integer = LastRec(nRec, WindowBars(nExitRec, fParameter), oDP)
+        If Not HighLow(nRec, nLast, oDP, fHigh, fLow) OrElse fHigh = fLow Then Return 0
+        Return (oDP.Close(nLast) - oDP.Close(nRec)) / (fHigh - fLow)
     End Function
 
+    Private Function HighLow(ByVal nRec As Integer, ByVal nLast As Integer, ByVal oDP As COTDPBase, ByRef fHigh As Single, ByRef fLow As Single) As Boolean
+        If nLast <= nRec Then Return False
+        fHigh = Single.MinValue
+        fLow = Single.MaxValue
+        For i As Integer = nRec + 1 To nLast
+            fHigh = Math.Max(fHigh, oDP.High(i))
+            fLow = Math.Min(fLow, oDP.Low(i))
+        Next
+        Return True
+    End Function
+
+    ''' <summary>How often the close crosses the middle of the trade's range (from one side to the other), per bar.</summary>
     Public Function RangeSignChanges(ByVal nRec As Integer, ByVal nExitRec As Integer, ByVal oDP As COTDPBase) As Single
-        Throw New NotImplementedException()
+        Dim fHigh As Single, fLow As Single, fMid As Single
+        Dim nLast As Integer = LastRec(nRec, nExitRec, oDP)
+        Dim nSide As Integer, nPrevSide As Integer, nChanges As Integer
+        If Not HighLow(nRec, nLast, oDP, fHigh, fLow) Then Return 0
+        fMid = (fHigh + fLow) / 2
+        For i As Integer = nRec + 1 To nLast
+            nSide = Math.Sign(oDP.Close(i) - fMid)
+            If nSide <> 0 Then
+                If nPrevSide <> 0 AndAlso nSide <> nPrevSide Then nChanges += 1
+                nPrevSide = nSide
+            End If
+        Next
+        Return CSng(nChanges / (nLast - nRec))
     End Function
 
+    ''' <summary>How often the close turns (an up move after a down move or the reverse), per bar of the trade.</summary>
     Public Function DirectionChanges(ByVal nRec As Integer, ByVal nExitRec As Integer, ByVal oDP As COTDPBase) As Single
-        Throw New NotImplementedException()
+        Dim nLast As Integer = LastRec(nRec, nExitRec, oDP)
+        Dim nDir As Integer, nPrevDir As Integer, nChanges As Integer
+        If nLast <= nRec Then Return 0
+        For i As Integer = nRec + 1 To nLast
+            nDir = Math.Sign(oDP.Close(i) - oDP.Close(i - 1))
+            If nDir <> 0 Then
+                If nPrevDir <> 0 AndAlso nDir <> nPrevDir Then nChanges += 1
+                nPrevDir = nDir
+            End If
+        Next
+        Return CSng(nChanges / (nLast - nRec))
     End Function
 
+    ''' <summary>
+    ''' The Hurst exponent of the window's closes by rescaled range: log(R/S) / log(n) over the n log returns, R the range
+    ''' of their cumulative deviation from the mean, S their standard deviation (0.5 a random walk, above it a trend, below
+    ''' it a reverting market). 0.5 where the window has fewer than three returns or no movement.
+    ''' </summary>
     Public Function HurstExponent(ByVal nRec As Integer, ByVal nExitRec As Integer, ByVal oDP As COTDPBase, ByVal fParameter As Single) As Single
-        Throw New NotImplementedException()
+        Dim nLast As Integer = LastRec(nRec, WindowBars(nExitRec, fParameter), oDP)
+        Dim nNum As Integer = nLast - nRec
+        Dim dReturn As Double, dMean As Double, dSum As Double, dMax As Double, dMin As Double, dVar As Double
+        If nNum < 3 Then Return 0.5
+        For i As Integer = nRec + 1 To nLast
+            If oDP.Close(i - 1) <= 0 OrElse oDP.Close(i) <= 0 Then Return 0.5
+            dMean += Math.Log(oDP.Close(i) / oDP.Close(i - 1)) / nNum
+        Next
+        For i As Integer = nRec + 1 To nLast
+            dReturn = Math.Log(oDP.Close(i) / oDP.Close(i - 1)) - dMean
+            dSum += dReturn
+            dMax = Math.Max(dMax, dSum)
+            dMin = Math.Min(dMin, dSum)
+            dVar += dReturn * dReturn / nNum
+        Next
+        If dVar = 0 OrElse dMax = dMin Then Return 0.5
+        Return CSng(Math.Log((dMax - dMin) / Math.Sqrt(dVar)) / Math.Log(nNum))
     End Function
 
     Public Function VBATarget(ByVal bLong As Boolean, ByVal nRec As Integer, ByVal nExitRec As Integer, ByVal oDP As COTDPBase, ByVal sVBARootName As String) As Single
