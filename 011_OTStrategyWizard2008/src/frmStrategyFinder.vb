@@ -315,6 +315,17 @@ Partial Class frmStrategyFinder
         End Try
     End Sub
 
+    ''' <summary>Escape stops a running search, else closes the window.</summary>
+    Private Sub frmStrategyFinder_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
+        If e.KeyCode <> Keys.Escape Then Exit Sub
+        e.Handled = True
+        If mbRunning Then
+            cmdStop_Click(cmdStop, EventArgs.Empty)
+        Else
+            Close()
+        End If
+    End Sub
+
     Private Sub frmStrategyFinder_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         Dim sStack As String = String.Empty
         Try

@@ -151,6 +151,8 @@ Partial Public Class COTProcessCallback
                 Call OpenChart(CStr(vtData))
             Case enuCommandId.enuSymbolReloadData
                 Call ChartBookReload(False, CStr(vtData))
+            Case enuCommandId.enuRunPortfolioSimulation
+                Call RunPortfolioSimulation()
             Case Else
                 Throw New NotImplementedException()
         End Select
