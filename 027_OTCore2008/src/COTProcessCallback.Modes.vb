@@ -54,6 +54,7 @@ Partial Public Class COTProcessCallback
             Case enuMode.LAB_MODE : Return TL("Lab")
             Case enuMode.AUTO_MODE : Return TL("Auto")
             Case enuMode.SIMULATION_MODE : Return TL("Simulation")
+            Case enuMode.HOT_STRATEGY_FINDER_MODE : Return TL("Hot Strategy Finder")
         End Select
         Return CStr(nMode)
     End Function
@@ -72,6 +73,8 @@ Partial Public Class COTProcessCallback
                 goBrokerManager.LabControl.StartLabSession(goGlobals.OT_Now(), MODE_STARTING_CAPITAL)
             Case enuMode.SIMULATION_MODE
                 Call OpenPortfolioSimulation()
+            Case enuMode.HOT_STRATEGY_FINDER_MODE
+                Call OpenHotStrategyFinder()
         End Select
     End Sub
 
@@ -83,6 +86,8 @@ Partial Public Class COTProcessCallback
                 goBrokerManager.LabControl.EndLabSession()
             Case enuMode.SIMULATION_MODE
                 Call ClosePortfolioSimulation()
+            Case enuMode.HOT_STRATEGY_FINDER_MODE
+                Call CloseHotStrategyFinder()
         End Select
     End Sub
 

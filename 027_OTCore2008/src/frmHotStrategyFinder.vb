@@ -18,6 +18,7 @@ Public Class frmHotStrategyFinder
     Private WithEvents cmdSettings As System.Windows.Forms.Button
     Private WithEvents cmdRun As System.Windows.Forms.Button
     Private WithEvents picChart As System.Windows.Forms.PictureBox
+    Private lvwResults As System.Windows.Forms.ListView
 
     Private mtSettings As TypeHotStrategyFinderSettings
     Private mtRunResults As TypeHotStrategyFinderRunResults
@@ -35,7 +36,14 @@ Public Class frmHotStrategyFinder
         cmdSettings.SetBounds(8, 8, 90, 24)
         cmdRun.Text = "&Run"
         cmdRun.SetBounds(106, 8, 90, 24)
-        picChart.SetBounds(8, 40, 400, 300)
+        lvwResults = New System.Windows.Forms.ListView With {.View = System.Windows.Forms.View.Details, .FullRowSelect = True}
+        lvwResults.SetBounds(8, 40, 400, 150)
+        lvwResults.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right
+        For Each sColumn As String In {"Rank", "Strategy", "NT", "HR", "PPT", "P%", "APR", "PPT*NT"}
+            lvwResults.Columns.Add(sColumn, If(sColumn = "Strategy", 120, 50))
+        Next
+        Me.Controls.Add(lvwResults)
+        picChart.SetBounds(8, 196, 400, 144)
         picChart.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right Or System.Windows.Forms.AnchorStyles.Bottom
         Me.Controls.Add(cmdSettings)
         Me.Controls.Add(cmdRun)
@@ -72,7 +80,17 @@ Public Class frmHotStrategyFinder
 
     ''' <summary>Shows a run's results (the ranked strategies and their statistics) and charts the best one.</summary>
     Public Sub DisplayResults(ByRef tRunResults As TypeHotStrategyFinderRunResults, ByVal oExtra As Object)
-        Throw New NotImplementedException()
+        mtRunResults = tRunResults
+        lvwResults.Items.Clear()
+        If tRunResults.atResults IsNot Nothing Then
+            For Each tResult As TypeHotStrategyFinderResults In tRunResults.atResults.OrderBy(Function(t) t.nRank)
+                With tResult.tCumulativeStats
+                    lvwResults.Items.Add(New System.Windows.Forms.ListViewItem({CStr(tResult.nRank), tResult.sStrategy, CStr(.nNT), CStr(.fHR), CStr(.fPPT), CStr(.fPPercent), CStr(.fAPR), CStr(.fPPTNT)}))
+                End With
+            Next
+        End If
+        ' The chart of the best strategies is drawn anew.
+        picChart.Invalidate()
     End Sub
 
     Public Sub InvalidatePicBox()
