@@ -117,6 +117,9 @@ Public Class CEquity
             .nLeverage = oIni.LoadData(sSection, "Leverage", 1)
             .nTestPeriod = oIni.LoadData(sSection, "TestPeriod", CInt(enuSimulationPeriod.enuBackTest))
             .nTradeSource = oIni.LoadData(sSection, "TradeSource", 0)
+            .sAccount = oIni.LoadData(sSection, "Account", String.Empty)
+            .sList = oIni.LoadData(sSection, "List", String.Empty)
+            .sSymbol = oIni.LoadData(sSection, "Symbol", String.Empty)
             .sProfile = oIni.LoadData(sSection, "Profile", String.Empty)
             .sStrategy = oIni.LoadData(sSection, "Strategy", String.Empty)
             .nPeriodicity = CType(oIni.LoadData(sSection, "Periodicity", CInt(enuPeriodicity.ePeriodDaily)), enuPeriodicity)
@@ -195,6 +198,9 @@ Public Class CEquity
             oIni.SaveData(sSection, "Leverage", .nLeverage)
             oIni.SaveData(sSection, "TestPeriod", .nTestPeriod)
             oIni.SaveData(sSection, "TradeSource", .nTradeSource)
+            oIni.SaveData(sSection, "Account", .sAccount)
+            oIni.SaveData(sSection, "List", .sList)
+            oIni.SaveData(sSection, "Symbol", .sSymbol)
             oIni.SaveData(sSection, "Profile", .sProfile & "")
             oIni.SaveData(sSection, "Strategy", .sStrategy & "")
             oIni.SaveData(sSection, "Periodicity", CInt(.nPeriodicity))
@@ -241,7 +247,7 @@ Public Class CEquity
     End Function
 
     ''' <summary>
-    ''' Runs every enabled method over the strategy's orders of the test period (or over aoOrders
+    ''' Runs every enabled method over the orders of the trade source (or over aoOrders
     ''' when given, pairs of entry and exit orders), fills each method's calculation (dates in array
     ''' 0, equity in array 1, amount invested in array 2; BooleanValue(1) = the run met the
     ''' parameters' limits) and statistics, keeps the trade lists for the reports and stores the
@@ -251,7 +257,7 @@ Public Class CEquity
         Dim nMethod As Integer
 
         moParameters = oParams
-        If aoOrders Is Nothing Then aoOrders = GetStrategyOrders(oParams)
+        If aoOrders Is Nothing Then aoOrders = GetTradeSourceOrders(oParams, oSignalWatch)
 
         ReDim aoStats(moSimulationMethods.Count - 1)
         ReDim maoRunDetails(moSimulationMethods.Count - 1)
@@ -456,6 +462,23 @@ Public Class CEquity
         oTable.Columns.Add("Long", GetType(Boolean))
         oTable.Columns.Add("Profit", GetType(Double))
         Return oTable
+    End Function
+
+    ''' <summary>
+    ''' The orders of the run's trade source: a portfolio account's positions and cash (through the signal watch), or the
+    ''' strategy's orders, of one symbol or of all.
+    ''' </summary>
+    Private Function GetTradeSourceOrders(ByVal oParams As CEquityParameters, ByVal oSignalWatch As IOTSignalWatch) As CEquityOrder()
+        Dim aoOrders() As CEquityOrder = Nothing
+        Select Case oParams.nTradeSource
+            Case enuSymbolSource.eAccount
+                If oSignalWatch Is Nothing OrElse Len(oParams.sAccount) = 0 OrElse oSignalWatch.GetSimulationOrdersFromPortfolio(oParams.sAccount, aoOrders) = 0 Then Return New CEquityOrder() {}
+                Return aoOrders
+            Case enuSymbolSource.eSingleStock
+                Return Array.FindAll(GetStrategyOrders(oParams), Function(oOrder As CEquityOrder) StrComp(oOrder.sSymbol, oParams.sSymbol, CompareMethod.Text) = 0)
+            Case Else
+                Return GetStrategyOrders(oParams)
+        End Select
     End Function
 
     ''' <summary>

@@ -51,12 +51,30 @@ Public Class IDETests
         Assert.False(OTVBA2008.modGlobals.goIDE.Compile(enuVBACompileProject.enuGlobal, "", False, False, False, True, Nothing, sErrors))
         Assert.Contains("FileName: " & sName & ".txt; Line: 4; 'Undeclared' is not declared", sErrors)
 
-        OTVBA2008.CIDE.SaveScript(enumVBAScriptType.Indicator, "", sName, "#Indicator" & vbCrLf & vbCrLf & "Return Close - 1", True)
+        OTVBA2008.CIDE.SaveScript(enumVBAScriptType.Indicator, "", sName, "#Indicator" & vbCrLf & "Dim fLevel As Single = Math.Max(1, 2)" & vbCrLf & "Return SMA(C, 3) - fLevel", True)
         Assert.True(OTVBA2008.modGlobals.goIDE.Compile(enuVBACompileProject.enuGlobal, "", False, False, False, True, Nothing, sErrors), sErrors)
         Assert.Contains(sName & ".txt", Array.ConvertAll(OTVBA2008.CIDE.GetScriptFiles(enumVBAScriptType.enuIndicator), AddressOf IO.Path.GetFileName))
 
         Assert.True(OTVBA2008.CIDE.DeleteScriptWithFullPath(sPath))
         Assert.DoesNotContain(sName & ".txt", Array.ConvertAll(OTVBA2008.CIDE.GetScriptFiles(enumVBAScriptType.enuIndicator), AddressOf IO.Path.GetFileName))
+    End Sub
+
+    <Fact>
+    Public Sub FormulaBuilderInsertsTheChosenBlock()
+        Dim frmBuilder As New OTVBA2008.frmFormulaBuilder
+        frmBuilder.Initialize("Edit", "Return ", False)
+        Dim sFormula As String = Nothing
+        AddHandler frmBuilder.OKButtonClick, Sub(sender As Object, e As OTVBA2008.FormulaBuilderEventArgs) sFormula = e.FormulaText
+        frmBuilder.Show()
+        Dim lstBlocks As Windows.Forms.ListBox = DirectCast(GetType(OTVBA2008.ctlFormulaBuildingBlocks).GetField("_mlstBlocks", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frmBuilder.ctlBuildingBlocks), Windows.Forms.ListBox)
+        For nIndex As Integer = 0 To lstBlocks.Items.Count - 1
+            If CType(lstBlocks.Items(nIndex), KeyValuePair(Of String, OTVBA2008.ctlFormulaBuildingBlocks.CBuildingBlock)).Key = "SMA" Then lstBlocks.SelectedIndex = nIndex
+        Next
+        frmBuilder.cmdInsertBlock.PerformClick()
+        frmBuilder.cmdOK.PerformClick()
+        frmBuilder.Close()
+        Assert.Contains("Return", sFormula)
+        Assert.Contains("SMA", sFormula)
     End Sub
 
     <Fact>
