@@ -31,7 +31,7 @@ Partial Public Class COTProcessCallback
                     Exit Sub
                 End If
             Case enuMode.SIMULATION_MODE
-                ' The simulation runs over the open profile's strategy orders.
+                ' The simulation runs over the open profile: its settings, strategies and time frames.
                 If goProfile Is Nothing Then
                     MsgBox(TL("Open a profile to run the portfolio simulation."), MsgBoxStyle.Information, TL("Mode"))
                     Call ShowMode()
