@@ -778,6 +778,7 @@ Partial Public Class CChartTemplate
                 Next k
             Next j
         Next i
+        moColorChart.AddDefaultPanes()
     End Sub
 
     ''' <summary>Creates the template's plottables from their ProgIDs and reads their settings.</summary>
@@ -869,7 +870,27 @@ Partial Public Class CChartTemplate
         If nPane < 0 Then Return False
         Dim nArea As Integer = moColorChart.Item(nPane).GetAreaIndex(sArea)
         If nArea < 0 OrElse moColorChart.Item(nPane).Item(nArea).NumCriteriaRules = 0 Then Return False
-        Throw New NotImplementedException()
+        Dim oArea As CColorPaneArea = moColorChart.Item(nPane).Item(nArea)
+        Dim abValues() As Boolean
+        Dim nColor As Integer
+        Dim bColor As Boolean = False
+        ReDim alColor(Math.Max(lEndRec, 0))
+        For nRec As Integer = 0 To alColor.Length - 1
+            alColor(nRec) = -1
+        Next nRec
+        ' The lowest priority first, so that a rule of higher priority colours over it.
+        For nRule As Integer = oArea.NumCriteriaRules - 1 To 0 Step -1
+            abValues = New OTVBA2008.CVBAFuncBool(frmColorChartRule.ScriptFolder(msName) & "\" & oArea.Function(nRule)).Calculate(CType(oDP, AlbeTix.CNSDPBase), New OTIndi2008.CIndicatorLib)
+            If abValues Is Nothing Then Continue For
+            nColor = System.Drawing.ColorTranslator.ToOle(oArea.Color(nRule))
+            For nRec As Integer = Math.Max(lStartRec, 0) To Math.Min(lEndRec, abValues.Length - 1)
+                If abValues(nRec) Then
+                    alColor(nRec) = nColor
+                    bColor = True
+                End If
+            Next nRec
+        Next nRule
+        Return bColor
     End Function
 
     Public Sub GetPaneHeights(ByRef fPricePercHeight As Single, ByRef fVolumePercHeight As Single, ByRef nNumPanes As Integer, ByRef afHeightPerc() As Single)

@@ -21,6 +21,20 @@ Public Class CColorChart
     Private ReadOnly mcolPanes As New List(Of CColorPane)
     Private mnUpdateDepth As Integer
 
+    ''' <summary>A colour chart always has the top (price bars) and the bottom (volume) pane, which the options form always lists.</summary>
+    Public Sub New()
+        Call AddDefaultPanes()
+    End Sub
+
+    ''' <summary>The top pane with the areas of the price bars, the bottom one with the volume's (the areas the chart colours).</summary>
+    Public Sub AddDefaultPanes()
+        Call AddPane(enuPCDChartZone.ePCDChartTop)
+        Call AddPane(enuPCDChartZone.ePCDChartBottom)
+        mcolPanes(GetPaneIndex(enuPCDChartZone.ePCDChartTop)).GetAreaIndex("Bar")
+        mcolPanes(GetPaneIndex(enuPCDChartZone.ePCDChartTop)).GetAreaIndex("Bar Edge")
+        mcolPanes(GetPaneIndex(enuPCDChartZone.ePCDChartBottom)).GetAreaIndex("Volume")
+    End Sub
+
     Public ReadOnly Property NumColorPanes() As Integer
         Get
             Return mcolPanes.Count
@@ -41,6 +55,9 @@ Public Class CColorChart
 
     ''' <summary>Index of the pane of the chart zone, or -1.</summary>
     Public Function GetPaneIndex(ByVal nChartZone As enuPCDChartZone) As Integer
+        ' The chart asks for its price and volume zones, which the rules keep as the top and the bottom pane.
+        If nChartZone = enuPCDChartZone.enuChartPrice Then nChartZone = enuPCDChartZone.ePCDChartTop
+        If nChartZone = enuPCDChartZone.enuChartVolume Then nChartZone = enuPCDChartZone.ePCDChartBottom
         Return mcolPanes.FindIndex(Function(oPane As CColorPane) oPane.ChartZone = nChartZone)
     End Function
 
@@ -69,6 +86,36 @@ Public Class CColorChart
         nOldColor = System.Drawing.ColorTranslator.ToOle(oArea.Color(nPriority - 1))
         oArea.DeleteRule(nPriority - 1)
         RaiseEvent RuleDeleted(nPane, nArea, nPriority - 1, nPriority, sOldRule, nOldColor)
+    End Sub
+
+    ''' <summary>Adds a rule at the lowest priority of area sArea of the pane of nChartZone (the pane and area made when missing); RuleAdded.</summary>
+    Public Function AddColorChartRule(ByVal nChartZone As enuPCDChartZone, ByVal sArea As String, ByVal sRule As String, ByVal sSymbol As String, ByVal oColor As System.Drawing.Color, ByVal sFunction As String) As Integer
+        Call AddPane(nChartZone)
+        Dim nPane As Integer = GetPaneIndex(nChartZone)
+        Dim nArea As Integer = mcolPanes(nPane).GetAreaIndex(sArea)
+        Dim nRule As Integer = mcolPanes(nPane).Item(nArea).AddRule(sRule, sSymbol, oColor, sFunction)
+        RaiseEvent RuleAdded(nPane, nArea, nRule)
+        Return nRule
+    End Function
+
+    ''' <summary>Gives rule nRule of an area a new script, symbol and colour, each change reported (RuleChanged, SymbolChanged, ColorChanged).</summary>
+    Public Sub ChangeColorChartRule(ByVal nPane As Integer, ByVal nArea As Integer, ByVal nRule As Integer, ByVal sRule As String, ByVal sSymbol As String, ByVal oColor As System.Drawing.Color)
+        Dim oArea As CColorPaneArea = mcolPanes(nPane).Item(nArea)
+        Dim sOld As String = oArea.Rule(nRule)
+        Dim nOldColor As Integer = System.Drawing.ColorTranslator.ToOle(oArea.Color(nRule))
+        If sOld <> sRule Then
+            oArea.Rule(nRule) = sRule
+            RaiseEvent RuleChanged(nPane, nArea, nRule, sOld)
+        End If
+        sOld = oArea.Symbol(nRule)
+        If sOld <> sSymbol Then
+            oArea.Symbol(nRule) = sSymbol
+            RaiseEvent SymbolChanged(nPane, nArea, nRule, sOld)
+        End If
+        If nOldColor <> System.Drawing.ColorTranslator.ToOle(oColor) Then
+            oArea.Color(nRule) = oColor
+            RaiseEvent ColorChanged(nPane, nArea, nRule, nOldColor)
+        End If
     End Sub
 
     ''' <summary>Several changes in a row (the options form's edits); nested calls count.</summary>

@@ -257,6 +257,10 @@ Partial Friend Class frmChartOptions
 
         OTUtility2008.CGrid.InitGrid(tdbPanes)
         tdbPanes.SetDataBinding(mdtPanes, "", True)
+        ' The grid shows priority, rule, symbol and colour (tdbPanes_OwnerDrawCell draws those); the other columns only key the rows.
+        For Each sColumn As String In New String() {"Row Type", "Pane", "Chart Zone", "Area"}
+            tdbPanes.Splits(0).DisplayColumns(sColumn).Visible = False
+        Next sColumn
 
         moGridPanes.SelectRow(0)
 
