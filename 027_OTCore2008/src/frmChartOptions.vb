@@ -66,6 +66,8 @@ Partial Friend Class frmChartOptions
         moTemplateMgr = oTemplateMgr
         msSettingsPath = sSettingsPath
         mnCategory = nCategory
+        ' Opened to manage the templates (Edit > Templates), the form saves the template under a new name.
+        cmdSaveAs.Visible = (nCategory = CChartTemplateMgr.enuTemplateCategory.enuDefault)
 
         moGridStops = New OTUtility2008.CGrid(tdbStops, OTUtility2008.CGrid.enuMultiSelect.flexMultiSelectRows, False)
         moGridIndicators = New OTUtility2008.CGrid(tdbIndicators, OTUtility2008.CGrid.enuMultiSelect.flexMultiSelectRows, False)
@@ -252,6 +254,10 @@ Partial Friend Class frmChartOptions
             ElseIf moTemplateMgr.GetTemplate(sNewName, False) Is Nothing Then
                 'Call the template manager to duplicate the template
                 moTemplateMgr.Duplicate(moTemplate, sNewName)
+                ' The list of templates shows the new one, selected, so the form's settings are the new template's.
+                Dim oNode As TreeNode = Nothing
+                InitializeTemplatesTreeView(cmbTemplates.TreeView, moTemplateMgr.TemplateTree, sNewName, oNode)
+                cmbTemplates.SelectedNode = oNode
                 Call LoadFormDataChartOptions(moTemplateMgr.GetTemplate(sNewName, False), oIni)
             Else
                 MessageBox.Show(Me, TL("The template '%1' already exists!", sNewName), "Can't duplicate", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
