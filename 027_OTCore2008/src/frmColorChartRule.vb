@@ -151,7 +151,7 @@ Public Class frmColorChartRule
     End Sub
 
     ''' <summary>The folder of a template's colour-chart scripts (AppPath\VBA\ColorCharts\template).</summary>
-    Friend Shared Function ScriptFolder(ByVal sTemplate As String) As String
+    Public Shared Function ScriptFolder(ByVal sTemplate As String) As String
         Return OTUtility2008.modAppUtils.AppPath() & OTVBA2008.CIDE.VBA_DIRECTORY & OTVBA2008.CIDE.GetScriptDirectory(enumVBAScriptType.enuColorChartFunc, sTemplate)
     End Function
 

@@ -49,4 +49,32 @@ Public Class ChartTemplateTests
         Assert.Equal(5.0F, colOriginal.Item(0).Plottable.ParameterValue(0))
     End Sub
 
+    <Fact>
+    Public Sub ColorChartRuleIsReportedSavedWithTheTemplateAndGivenAsAScript()
+        Dim oTemplate As New CChartTemplate
+        Dim nAdded As Integer = -1
+        AddHandler oTemplate.ColorChartRuleAdded, Sub(oT As CChartTemplate, nPane As Integer, nArea As Integer, nRule As Integer) nAdded = nRule
+        ' The chart's price zone is the colour chart's top pane, which every template has.
+        oTemplate.ColorChart.AddColorChartRule(enuPCDChartZone.enuChartPrice, "Bar", "Close > Open", "", Drawing.Color.Blue, "CCTest")
+        Assert.Equal(0, nAdded)
+        Assert.True(oTemplate.Dirty)
+
+        Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "ChartTemplateTests" & Guid.NewGuid().ToString("N") & ".otd")
+        oTemplate.SaveAs(sPath, "INI")
+        Dim oLoaded As New CChartTemplate(New OTUtility2008.CIni(sPath, "INI"))
+        GetType(CChartTemplate).GetMethod("Load", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oLoaded, New Object() {New OTUtility2008.CIni(sPath, "INI")})
+        Dim oPane As CColorPane = oLoaded.ColorChart.Item(oLoaded.ColorChart.GetPaneIndex(enuPCDChartZone.ePCDChartTop))
+        Dim oArea As CColorPaneArea = oPane.Item(oPane.GetAreaIndex("Bar"))
+        Assert.Equal(1, oArea.NumCriteriaRules)
+        Assert.Equal("Close > Open", oArea.Rule(0))
+        Assert.Equal(Drawing.Color.Blue.ToArgb(), oArea.Color(0).ToArgb())
+
+        ' The rule goes to the script compiler as a Boolean function of the template's colour-chart project, and is taken back.
+        Dim sScript As String = frmColorChartRule.ScriptFolder(oTemplate.Name) & "\CCTest.txt"
+        frmColorChartRule.SaveScripts(oLoaded.ColorChart, oTemplate.Name)
+        Assert.Equal("Return Close > Open", IO.File.ReadAllText(sScript).Trim())
+        frmColorChartRule.DeleteScripts(oLoaded.ColorChart, oTemplate.Name)
+        Assert.False(IO.File.Exists(sScript))
+    End Sub
+
 End Class
