@@ -89,24 +89,46 @@ Partial Public Class CProfile
 
 #Region "IWorld: symbols, groups and updates"
 
+    ''' <summary>The data object of the group symbol sGroup that the program's data manager holds; Nothing when none is held.</summary>
     Public Function GetRTDataGroup(ByVal sGroup As String) As IOTRTData Implements IWorld.GetRTDataGroup
-        Throw New NotImplementedException()
+        If goBrokerManager Is Nothing OrElse goBrokerManager.DataManager Is Nothing Then Return Nothing
+        Return goBrokerManager.DataManager.GetDataObject(sGroup, "", "", enuSymbolType.onctGroup)
     End Function
 
+    ''' <summary>True when sGroup is a group symbol (asked of the main program, goOTProcessCallback.IsGroupSymbol).</summary>
     Public Function GroupExists(ByVal sGroup As String) As Boolean Implements IWorld.GroupExists
-        Throw New NotImplementedException()
+        Dim nSymbolClass As enuSymbolClass
+        Dim sCorrSymbol As String = ""
+        If goOTProcessCallback Is Nothing OrElse Len(Trim(sGroup)) = 0 Then Return False
+        Return goOTProcessCallback.IsGroupSymbol(sGroup, "", "", SymbolTypeEnum, nSymbolClass, sCorrSymbol)
     End Function
 
     Public Sub Transform() Implements IWorld.Transform
         Throw New NotImplementedException()
     End Sub
 
+    ''' <summary>
+    ''' Brings the profile's signals up to its market date: the analysis of the focus list (the main program's
+    ''' RunTestsAndSignals) with the profile's group-component and portfolio-simulation settings; bForced runs the back tests again.
+    ''' </summary>
     Public Sub UpdateWorld(ByVal bForced As Boolean) Implements IWorld.UpdateWorld
-        Throw New NotImplementedException()
+        If goOTProcessCallback Is Nothing Then Exit Sub
+        goOTProcessCallback.RunTestsAndSignals(bForced, True, MarketDate, MarketDate, 0, goGlobals.LabModeBegin, enuNeuralNetworkPass._None, AnalyzeGroupComponents, RunPortfolioSimulation, False)
     End Sub
 
+    ''' <summary>The symbol as the main program resolves it (goOTProcessCallback.ResolveSymbolEx) in the profile's symbol type; False when it does not resolve.</summary>
     Public Function FindSymbolEx(ByVal sSymbol As String, ByRef sBaseSymbol As String, ByRef sName As String, ByRef sCountry As String, ByRef sExchange As String, ByRef sGroup As String, ByRef nSymbolType As enuSymbolType) As Boolean Implements IWorld.FindSymbolEx
-        Throw New NotImplementedException()
+        Dim tDPSymbol As tSymbol
+        Dim tFound As tSymbol
+        If goOTProcessCallback Is Nothing Then Return False
+        If Not goOTProcessCallback.ResolveSymbolEx(sSymbol, "", "", SymbolTypeEnum, tDPSymbol, tFound) Then Return False
+        sBaseSymbol = tFound.sSymbol
+        sName = tFound.sName
+        sCountry = tFound.sCountry
+        sExchange = tFound.sExchange
+        sGroup = tFound.sGroup
+        nSymbolType = tFound.nSymbolType
+        Return True
     End Function
 
     ''' <summary>
@@ -123,8 +145,10 @@ Partial Public Class CProfile
                              goVote.BestStrategy, "", CType(oDP, INSDP), oSignals, oDP.GetSymbolObject(), nPeriodicity, nCompression, nRec, "")
     End Sub
 
+    ''' <summary>Sets the settings store's load and save counts (CIni.mnLoadCount, CIni.mnSaveCount) back to zero.</summary>
     Public Sub ResetDataLoadStatistics() Implements IWorld.ResetDataLoadStatistics
-        Throw New NotImplementedException()
+        CIni.mnLoadCount = 0
+        CIni.mnSaveCount = 0
     End Sub
 
 #End Region

@@ -230,4 +230,30 @@ Public Class PriceDataTests
             modMain.goOTProcessCallback = oSavedCallback
         End Try
     End Sub
+
+    <Fact>
+    Public Sub TheOpenProfileAsTheWorldFindsSymbolsAndGroupsThroughTheProgram()
+        Dim sBase As String = Nothing, sName As String = Nothing, sCountry As String = Nothing, sExchange As String = Nothing, sGroup As String = Nothing
+        Dim nType As enuSymbolType
+        Dim oSavedCallback As IOTProcessCallback = modMain.goOTProcessCallback
+        OpenNewProfile("TEST")
+        Try
+            modMain.goOTProcessCallback = moCallback
+            Dim oWorld As IWorld = modMain.goWorld
+            Assert.True(oWorld.FindSymbolEx(" IBM ", sBase, sName, sCountry, sExchange, sGroup, nType))
+            Assert.Equal("IBM", sBase)
+            Assert.Equal(modMain.goProfile.SymbolTypeEnum, nType)
+            Assert.False(oWorld.FindSymbolEx("  ", sBase, sName, sCountry, sExchange, sGroup, nType))
+            Assert.False(oWorld.GroupExists("IBM"))
+            modMain.goProfileIni.LoadData("Analysis", "AnalyzeFormingBars", False)
+            Assert.NotEqual(0L, CIni.mnLoadCount)
+            oWorld.ResetDataLoadStatistics()
+            Assert.Equal(0L, CIni.mnLoadCount)
+            Assert.Equal(0L, CIni.mnSaveCount)
+        Finally
+            modMain.goOTProcessCallback = oSavedCallback
+            CloseProfile()
+        End Try
+    End Sub
+
 End Class
