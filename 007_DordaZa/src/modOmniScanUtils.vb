@@ -147,4 +147,24 @@ Public Module modEntitlementsUtils
         Return False
     End Function
 
+    ''' <summary>
+    ''' Logs in to the end-of-day download server (CGatewayConn, the symbol servers of Database\OTWeb.INI) as sUser and
+    ''' tells whether the login grants end-of-day data of sCountry's nSymbolType. A login that fails grants nothing.
+    ''' </summary>
+    Public Function IsEntitledToDownload(ByVal sUser As String, ByVal sPassword As String, ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As Boolean
+        Dim oGateway As New CGatewayConn
+        Dim oResult As CGatewayConn.CLoginResult = Nothing
+        Dim bEntitled As Boolean
+
+        Try
+            oGateway.Connect(modCommDataFeed.enuEODDataMode.enuSymbol, sUser, sPassword, TimeSpan.FromSeconds(30), oResult)
+            bEntitled = oResult.IsEntitledForSymbolType(sCountry, nSymbolType, False)
+            If Not bEntitled Then modOTError.Log("The download server grants no end-of-day data of {0} {1}.", sCountry, nSymbolType)
+            oGateway.Disconnect()
+        Catch ex As Exception
+            modOTError.Log("Download server login failed: {0}", ex.Message)
+        End Try
+        Return bEntitled
+    End Function
+
 End Module

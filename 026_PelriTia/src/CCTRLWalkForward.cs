@@ -81,7 +81,7 @@ namespace PelriTia {
             var oCallback = RequireCallback();
             // COT reports, symbol lists and OmniScan lists have no source in the main program here (no download server for them).
             if (@bUpdateCOT || @bRunLists || @bRecalcAllOmniScanLists) global::AlbeTix.modOTError.Log("To Do: COT, list and OmniScan updates are not available.");
-            if (@bDownloadData) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuReloadAllData, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
+            if (@bDownloadData) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuReloadAllData, true, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
             if (@bUpdatePortfolio || @bConfirmOrders) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuUpdatePortfolio, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
             if (@bTrain) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuTrainNeuralNetwork, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
             if (@bWaitForCompletion) oCallback.ProcessCommands(true, true);

@@ -142,4 +142,19 @@ Partial Public Class COTProcessCallback
         If goDataServer.RTInitialized Then goDataServer.StartRTProcessing(True)
     End Sub
 
+    ''' <summary>
+    ''' The To Do list's download step: once the end-of-day download server's login (the last login's user) grants the open
+    ''' profile's data, every data object of the data server loads again and asks its provider for the missing bars. True
+    ''' when the download was asked for.
+    ''' </summary>
+    Public Function DownloadAllData() As Boolean
+        Dim sService As String = "", sUserName As String = "", sPassword As String = "", sProgID As String = ""
+        Dim sDatafeedName As String = "", sHostName As String = "", nTimeout As Short = 30
+
+        If goProfile Is Nothing OrElse goDataServer Is Nothing Then Return False
+        Call GetLoginInfo(sService, sUserName, sPassword, sProgID, sDatafeedName, sHostName, nTimeout)
+        If Not DordaZa.modEntitlementsUtils.IsEntitledToDownload(sUserName, sPassword, DordaZa.modDataGlobal.gsCountry, goProfile.SymbolTypeEnum) Then Return False
+        Return goDataServer.ReloadAllData(False, True)
+    End Function
+
 End Class

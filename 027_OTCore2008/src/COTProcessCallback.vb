@@ -144,6 +144,7 @@ Partial Public Class COTProcessCallback
             Case enuCommandId.enuUpdatePortfolio
                 Call goBrokerManager.UpdatePortfolio()
             Case enuCommandId.enuReloadAllData
+                If TypeOf vtData Is Boolean AndAlso CBool(vtData) Then Call DownloadAllData()
                 Call ChartBookReload(True, "")
             Case enuCommandId.enuCloseProfile
                 Call CloseProfile()

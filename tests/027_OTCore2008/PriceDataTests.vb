@@ -256,4 +256,15 @@ Public Class PriceDataTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheToDoListsDownloadStaysBehindTheDownloadServersLogin()
+        OpenNewProfile("TEST")
+        Try
+            ' The download server's login is refused here (no credentials, no entitlement granted), so nothing is downloaded.
+            Assert.False(moCallback.DownloadAllData())
+        Finally
+            CloseProfile()
+        End Try
+    End Sub
+
 End Class
