@@ -154,6 +154,8 @@ Partial Public Class COTProcessCallback
         If oDB Is Nothing OrElse goVote Is Nothing Then Exit Sub
         If Not DAOTableExists(oDB, "FocusList") Then
             oDB.Execute("CREATE TABLE [FocusList] ([Symbol] TEXT(20), [Country] TEXT(10), [ExchangeName] TEXT(50), [Type] INTEGER, [StaticLists] MEMO, [Tag] INTEGER, [SigRunDate] DATETIME)")
+            ' The chart book's pages find a chart's symbol by this index (CPage.Show).
+            oDB.Execute("CREATE INDEX [SymbolKey] ON [FocusList] ([Symbol])")
             oDB.TableDefs.Refresh()
         End If
         For nPeriod As Integer = 0 To goVote.NumPeriods - 1
