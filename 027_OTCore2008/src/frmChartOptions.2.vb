@@ -505,23 +505,24 @@ Partial Friend Class frmChartOptions
 		lblColorTPMarkersBrokerage.Text = ""
 
 		'Set label background colors
-		lblColorBackground.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorBackground)
-		lblColorBackgroundStatistics.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorRTStatsBackground)
-		lblColorDataValuesBackground.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorDataValuesBackground)
-		lblColorText.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorText)
-		lblColorRTStatsText.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorRTStatsText)
-		lblColorDataValuesText.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorDataValuesText)
-		lblColorPriceUpBar.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorPriceUpBar)
-		lblColorPriceDownBar.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorPriceDownBar)
-		lblColorBarEdgeUp.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorPriceBarEdgeUp)
-		lblColorBarEdgeDown.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorPriceBarEdgeDown)
-		lblColorVolumeUp.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorVolumeUp)
-		lblColorVolumeDown.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorVolumeDown)
-		lblColorGrid.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorGrid)
-		lblColorDivider.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorDivider)
-		lblColorBTMarks.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorBTMarks)
-		lblColorTPMarkersBrokerage.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorTPMarkersBrokerage)
-		lblColorTPMarkersStrategies.BackColor = System.Drawing.Color.FromArgb(moTemplate.ColorTPMarkersStrategies)
+		' The template keeps OLE colours (red in the low byte), as the chart draws them.
+		lblColorBackground.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorBackground)
+		lblColorBackgroundStatistics.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorRTStatsBackground)
+		lblColorDataValuesBackground.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorDataValuesBackground)
+		lblColorText.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorText)
+		lblColorRTStatsText.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorRTStatsText)
+		lblColorDataValuesText.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorDataValuesText)
+		lblColorPriceUpBar.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorPriceUpBar)
+		lblColorPriceDownBar.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorPriceDownBar)
+		lblColorBarEdgeUp.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorPriceBarEdgeUp)
+		lblColorBarEdgeDown.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorPriceBarEdgeDown)
+		lblColorVolumeUp.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorVolumeUp)
+		lblColorVolumeDown.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorVolumeDown)
+		lblColorGrid.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorGrid)
+		lblColorDivider.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorDivider)
+		lblColorBTMarks.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorBTMarks)
+		lblColorTPMarkersBrokerage.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorTPMarkersBrokerage)
+		lblColorTPMarkersStrategies.BackColor = System.Drawing.ColorTranslator.FromOle(moTemplate.ColorTPMarkersStrategies)
 
 		'Enable or disable color options
 		Dim bEnable As Boolean = moTemplate.ChartColorScheme = enuChartColorScheme.Custom
@@ -575,23 +576,23 @@ Partial Friend Class frmChartOptions
 		Else
 			If moTemplate.ChartColorScheme = enuChartColorScheme.Custom Then
 				'User has selected custom color option
-				moTemplate.ColorBackground = lblColorBackground.BackColor.ToArgb
-				moTemplate.ColorRTStatsBackground = lblColorBackgroundStatistics.BackColor.ToArgb
-				moTemplate.ColorDataValuesBackground = lblColorDataValuesBackground.BackColor.ToArgb
-				moTemplate.ColorText = lblColorText.BackColor.ToArgb
-				moTemplate.ColorRTStatsText = lblColorRTStatsText.BackColor.ToArgb
-				moTemplate.ColorDataValuesText = lblColorDataValuesText.BackColor.ToArgb
-				moTemplate.ColorPriceUpBar = lblColorPriceUpBar.BackColor.ToArgb
-				moTemplate.ColorPriceDownBar = lblColorPriceDownBar.BackColor.ToArgb
-				moTemplate.ColorPriceBarEdgeUp = lblColorBarEdgeUp.BackColor.ToArgb
-				moTemplate.ColorPriceBarEdgeDown = lblColorBarEdgeDown.BackColor.ToArgb
-				moTemplate.ColorVolumeUp = lblColorVolumeUp.BackColor.ToArgb
-				moTemplate.ColorVolumeDown = lblColorVolumeDown.BackColor.ToArgb
-				moTemplate.ColorGrid = lblColorGrid.BackColor.ToArgb
-				moTemplate.ColorDivider = lblColorDivider.BackColor.ToArgb
-				moTemplate.ColorBTMarks = lblColorBTMarks.BackColor.ToArgb
-				moTemplate.ColorTPMarkersBrokerage = lblColorTPMarkersBrokerage.BackColor.ToArgb
-				moTemplate.ColorTPMarkersStrategies = lblColorTPMarkersStrategies.BackColor.ToArgb
+				moTemplate.ColorBackground = System.Drawing.ColorTranslator.ToOle(lblColorBackground.BackColor)
+				moTemplate.ColorRTStatsBackground = System.Drawing.ColorTranslator.ToOle(lblColorBackgroundStatistics.BackColor)
+				moTemplate.ColorDataValuesBackground = System.Drawing.ColorTranslator.ToOle(lblColorDataValuesBackground.BackColor)
+				moTemplate.ColorText = System.Drawing.ColorTranslator.ToOle(lblColorText.BackColor)
+				moTemplate.ColorRTStatsText = System.Drawing.ColorTranslator.ToOle(lblColorRTStatsText.BackColor)
+				moTemplate.ColorDataValuesText = System.Drawing.ColorTranslator.ToOle(lblColorDataValuesText.BackColor)
+				moTemplate.ColorPriceUpBar = System.Drawing.ColorTranslator.ToOle(lblColorPriceUpBar.BackColor)
+				moTemplate.ColorPriceDownBar = System.Drawing.ColorTranslator.ToOle(lblColorPriceDownBar.BackColor)
+				moTemplate.ColorPriceBarEdgeUp = System.Drawing.ColorTranslator.ToOle(lblColorBarEdgeUp.BackColor)
+				moTemplate.ColorPriceBarEdgeDown = System.Drawing.ColorTranslator.ToOle(lblColorBarEdgeDown.BackColor)
+				moTemplate.ColorVolumeUp = System.Drawing.ColorTranslator.ToOle(lblColorVolumeUp.BackColor)
+				moTemplate.ColorVolumeDown = System.Drawing.ColorTranslator.ToOle(lblColorVolumeDown.BackColor)
+				moTemplate.ColorGrid = System.Drawing.ColorTranslator.ToOle(lblColorGrid.BackColor)
+				moTemplate.ColorDivider = System.Drawing.ColorTranslator.ToOle(lblColorDivider.BackColor)
+				moTemplate.ColorBTMarks = System.Drawing.ColorTranslator.ToOle(lblColorBTMarks.BackColor)
+				moTemplate.ColorTPMarkersBrokerage = System.Drawing.ColorTranslator.ToOle(lblColorTPMarkersBrokerage.BackColor)
+				moTemplate.ColorTPMarkersStrategies = System.Drawing.ColorTranslator.ToOle(lblColorTPMarkersStrategies.BackColor)
 			End If
 		End If
 
