@@ -24,6 +24,7 @@ Partial Public Class CChartTemplate
         Dim sNativeInfo As String = String.Empty
         Try
             moIni = Nothing
+            If mnVBAScriptNotifyUniqueID <> 0 Then OTVBA2008.modGlobals.goIDE.RemoveVBAScriptNotification(Me)
 
             If Not (mcolPlots Is Nothing) Then
                 Dim i As Integer
@@ -102,6 +103,9 @@ Partial Public Class CChartTemplate
         Load(moIni)
 
         moIni.SwitchToMemory()
+
+        ' The template hears of recompiled and changed scripts (IOTVBAScriptNotify), so its charts redraw with them.
+        If mnVBAScriptNotifyUniqueID = 0 Then OTVBA2008.modGlobals.goIDE.AddVBAScriptNotification(Me)
 
         'Primes the main colorchart instance with OTVBA scripts
         'for each scripted colorchart rule, and then compiles all
