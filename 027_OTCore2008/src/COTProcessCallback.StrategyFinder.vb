@@ -51,7 +51,7 @@ Partial Public Class COTProcessCallback
         Call New CPortfolioSimulation().RunAnalysis(goGlobals.gdbProfile.Name, goProfile.Name, oDPMgr, New PelriTia.CCTRLSignalWatch, aoChart, Nothing)
     End Sub
 
-    ''' <summary>A chart over an empty data object of the profile's first timeframe, which a simulation fills with equity.</summary>
+    ''' <summary>A chart (with the template a new chart takes) over an empty data object of the profile's first timeframe, which a simulation fills with equity.</summary>
     Private Function NewEquityChart(ByVal oDPMgr As IOTDPMgr) As IOTGraph
         Dim oPeriod As CPeriod = If(goVote Is Nothing OrElse goVote.NumPeriods = 0, New CPeriod(enuPeriodicity.enuPeriodDaily, 1), goVote.Period(0))
         Dim oChart As New CChart
@@ -59,6 +59,7 @@ Partial Public Class COTProcessCallback
         Dim tSymbol As New tSymbol
         tSymbol.sSymbol = SIMULATION_SYMBOL
         oDP.Initialize(SIMULATION_SYMBOL, "", "", enuSymbolType.Stock, 0.01, oPeriod.Periodicity, oPeriod.Compression, goTradePeriodMgr(oPeriod.Periodicity, oPeriod.Compression), oDPMgr, Nothing, Nothing)
+        oChart.Template = CChartTemplateMgr.GetChartTemplate()
         oChart.Initialize(Nothing, oDP, Nothing, tSymbol, tSymbol, oPeriod.Periodicity, oPeriod.Compression)
         Return oChart
     End Function
