@@ -1074,11 +1074,17 @@ Public Class CHotStrategyFinder
     ''' The table holds a single row, edited if present and added otherwise, with all results in one
     ''' binary field.
     ''' </summary>
+    ''' <summary>The results database keeps the finder's results in a table of its own (made when it is missing: the results database is made empty).</summary>
+    Private Sub EnsureResultsTable()
+        If Not DAOTableExists(goDBResults(), STRATEGY_FINDER_RESULTS_TABLE) Then goDBResults().Execute("CREATE TABLE [" & STRATEGY_FINDER_RESULTS_TABLE & "] ([ResultsData] LONGBINARY)")
+    End Sub
+
     Private Sub SaveResults(ByVal tRunResults As TypeHotStrategyFinderRunResults)
 
         Dim oRec As Recordset
         Dim sSQL As String
 
+        EnsureResultsTable()
         sSQL = "Select * From [" & SQLFixup(STRATEGY_FINDER_RESULTS_TABLE) & "]"
         oRec = goDBResults.OpenRecordset(sSQL, RecordsetTypeEnum.dbOpenDynaset)
 
@@ -1133,6 +1139,7 @@ Public Class CHotStrategyFinder
         ' Don't bother clearing if db is unattached.
         If goDBResults() Is Nothing Then Exit Sub
 
+        EnsureResultsTable()
         sSQL = "Delete From [" & SQLFixup(STRATEGY_FINDER_RESULTS_TABLE) & "]"
         goDBResults.Execute(sSQL)
 
@@ -1145,6 +1152,7 @@ Public Class CHotStrategyFinder
         ' Don't bother loading if db is unattached.
         If goDBResults() Is Nothing Then Exit Sub
 
+        EnsureResultsTable()
         sSQL = "Select * From [" & SQLFixup(STRATEGY_FINDER_RESULTS_TABLE) & "]"
         oRec = goDBResults().OpenRecordset(sSQL, RecordsetTypeEnum.dbOpenDynaset)
 

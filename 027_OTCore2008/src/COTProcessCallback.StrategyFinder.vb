@@ -22,12 +22,20 @@ Partial Public Class COTProcessCallback
         Dim oChart As IOTGraph = NewEquityChart(New OTProcess2008.CDPMgr)
         Dim anSettings() As Byte = Nothing
         Dim hWnd As IntPtr
+        Dim bProcessing As Boolean = mbProcessing
         Call CloseHotStrategyFinder()
         moHotStrategyFinder = New CHotStrategyFinder
-        If goProfile Is Nothing OrElse Not moHotStrategyFinder.Initialize(ProfileFolder(), goProfile.Name, New PelriTia.CCTRLSignalWatch, New CUtility, oChart, anSettings, gmdiMain, If(gmdiMain Is Nothing, IntPtr.Zero, gmdiMain.Handle), 0, 0, 640, 480, hWnd) Then
-            moHotStrategyFinder = Nothing
-            goGlobals.Mode = enuMode.REAL_MODE
-        End If
+        ' The finder opens its copy of the profile bypassing the queue (IOTSignalWatch.OpenProfile): the commands run
+        ' while this one does.
+        mbProcessing = False
+        Try
+            If goProfile Is Nothing OrElse Not moHotStrategyFinder.Initialize(ProfileFolder(), goProfile.Name, New PelriTia.CCTRLSignalWatch, New CUtility, oChart, anSettings, gmdiMain, If(gmdiMain Is Nothing, IntPtr.Zero, gmdiMain.Handle), 0, 0, 640, 480, hWnd) Then
+                moHotStrategyFinder = Nothing
+                goGlobals.Mode = enuMode.REAL_MODE
+            End If
+        Finally
+            mbProcessing = bProcessing
+        End Try
     End Sub
 
     Private Sub CloseHotStrategyFinder()
