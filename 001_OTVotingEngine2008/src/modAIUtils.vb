@@ -95,20 +95,58 @@ Public Module modAIUtils
         Throw New NotImplementedException()
     End Sub
 
+    ''' <summary>The block's inputs from its inputs table (Number, Signal, Type), in their order.</summary>
     Public Sub InitInputs(ByVal dtInputs As DataTable, ByVal dtSystemParams As DataTable, ByVal bShowLong As Boolean, ByRef colInputs As Collection)
-        Throw New NotImplementedException()
+        colInputs = New Collection
+        If dtInputs Is Nothing Then Exit Sub
+        For Each oRow As DataRow In dtInputs.Select("", "Number ASC")
+            colInputs.Add(New TypeInput With {.nNumber = CInt(oRow("Number")), .nSignal = CType(CInt(oRow("Signal")), enuSignalType), .nType = CType(CInt(oRow("Type")), enuInputType)})
+        Next
     End Sub
 
+    ''' <summary>The inputs table after an edit: inputs no longer in colInputs go (with their system parameters), the others take their signal and type, new ones are added.</summary>
     Public Sub UpdateAIDataTables(ByVal colInputs As Collection, ByVal bShowLong As Boolean, ByRef dtInputs As DataTable, ByRef dtSystemParams As DataTable)
-        Throw New NotImplementedException()
+        Dim colNumbers As New Dictionary(Of Integer, TypeInput)
+        Dim aoRows() As DataRow
+        For Each tInput As TypeInput In colInputs
+            colNumbers(tInput.nNumber) = tInput
+        Next
+        For Each oRow As DataRow In dtInputs.Select()
+            If Not colNumbers.ContainsKey(CInt(oRow("Number"))) Then
+                If dtSystemParams IsNot Nothing Then
+                    For Each oParam As DataRow In dtSystemParams.Select("Number = " & CInt(oRow("Number")))
+                        oParam.Delete()
+                    Next
+                End If
+                oRow.Delete()
+            End If
+        Next
+        For Each tInput As TypeInput In colNumbers.Values
+            aoRows = dtInputs.Select("Number = " & tInput.nNumber)
+            If aoRows.Length = 0 Then
+                aoRows = {dtInputs.NewRow()}
+                aoRows(0)("Number") = tInput.nNumber
+                If dtInputs.Columns.Contains("Measurement") Then aoRows(0)("Measurement") = ""
+                If dtInputs.Columns.Contains("Symbol") Then aoRows(0)("Symbol") = ""
+                If dtInputs.Columns.Contains("Tolerance") Then aoRows(0)("Tolerance") = 0
+                dtInputs.Rows.Add(aoRows(0))
+            End If
+            aoRows(0)("Signal") = CInt(tInput.nSignal)
+            aoRows(0)("Type") = CInt(tInput.nType)
+        Next
     End Sub
 
     Public Sub SaveInputScripts(ByVal dtInputs As DataTable, ByVal sVBATargetLong As String, ByVal sVBATargetShort As String, ByVal sVBARootName As String, ByVal sInputBlock As String, ByVal sLibrary As String)
         Throw New NotImplementedException()
     End Sub
 
+    ''' <summary>A stop of the block under its own section ("Stop " and its name): whether it is active and its parameter values.</summary>
     Public Sub SaveStop(ByVal oIni As CIni, ByVal oStop As CStopBase)
-        Throw New NotImplementedException()
+        If oStop Is Nothing Then Exit Sub
+        oIni.SaveData("Stop " & oStop.Name, "Active", oStop.Active)
+        For i As Integer = 0 To oStop.NumParameters - 1
+            oIni.SaveData("Stop " & oStop.Name, "Param_" & i, oStop.ParameterValue(i))
+        Next
     End Sub
 
     Public Sub UpdateMeasurements(ByVal oConn As CADOConnection, ByVal sUniqueID As String, ByVal bForce As Boolean)
@@ -123,8 +161,18 @@ Public Module modAIUtils
         Throw New NotImplementedException()
     End Sub
 
+    ''' <summary>
+    ''' The records the networks train on: those of lStartRec..lStartRec+lNumRec-1 within the symbol's back-test period
+    ''' (tSettings' symbol back-test dates, where set); with bForce the whole range.
+    ''' </summary>
     Public Sub GetTrainingPeriod(ByVal bForce As Boolean, ByVal oNetwork As Object, ByVal oNN As OTNeuralNetworkSolver2008.CNeuralNetwork, ByVal oDP As CNSDPBase, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal tSettings As TypeAnalyzeSettings, ByRef nStartRec As Integer, ByRef nNumRec As Integer)
-        Throw New NotImplementedException()
+        Dim nLastRec As Integer = lStartRec + lNumRec - 1
+        nStartRec = lStartRec
+        If Not bForce AndAlso tSettings.dSymBTEndDate > tSettings.dSymBTStartDate Then
+            nStartRec = Math.Max(lStartRec, oDP.FindRecordByDate(tSettings.dSymBTStartDate.AddSeconds(-1)) + 1)
+            nLastRec = Math.Min(nLastRec, oDP.FindRecordByDate(tSettings.dSymBTEndDate))
+        End If
+        nNumRec = Math.Max(nLastRec - nStartRec + 1, 0)
     End Sub
 
     Public Function GetTargetOrders(ByVal bLong As Boolean, ByVal nRec As Integer, ByVal oDP As COTDPBase, ByVal oSymbol As INSSymbol, ByVal bTradePlan As Boolean, ByVal oTradePlans As CBlockTradePlans, ByVal oStops As CBlockStops, ByVal tSettings As TypeAnalyzeSettings, ByVal oResult As CVotingResultBase, ByVal anLongScore() As Short, ByVal anShortScore() As Short, ByRef nExitRec As Integer, ByRef oOrder As COrderStrategy) As Boolean
