@@ -22,12 +22,20 @@ Partial Public Class COTProcessCallback
         Dim oChart As IOTGraph = NewEquityChart(New OTProcess2008.CDPMgr)
         Dim anSettings() As Byte = Nothing
         Dim hWnd As IntPtr
+        Dim bProcessing As Boolean = mbProcessing
         Call CloseHotStrategyFinder()
         moHotStrategyFinder = New CHotStrategyFinder
-        If goProfile Is Nothing OrElse Not moHotStrategyFinder.Initialize(ProfileFolder(), goProfile.Name, New PelriTia.CCTRLSignalWatch, New CUtility, oChart, anSettings, gmdiMain, If(gmdiMain Is Nothing, IntPtr.Zero, gmdiMain.Handle), 0, 0, 640, 480, hWnd) Then
-            moHotStrategyFinder = Nothing
-            goGlobals.Mode = enuMode.REAL_MODE
-        End If
+        ' The finder opens its copy of the profile bypassing the queue (IOTSignalWatch.OpenProfile): the commands run
+        ' while this one does.
+        mbProcessing = False
+        Try
+            If goProfile Is Nothing OrElse Not moHotStrategyFinder.Initialize(ProfileFolder(), goProfile.Name, New PelriTia.CCTRLSignalWatch, New CUtility, oChart, anSettings, gmdiMain, If(gmdiMain Is Nothing, IntPtr.Zero, gmdiMain.Handle), 0, 0, 640, 480, hWnd) Then
+                moHotStrategyFinder = Nothing
+                goGlobals.Mode = enuMode.REAL_MODE
+            End If
+        Finally
+            mbProcessing = bProcessing
+        End Try
     End Sub
 
     Private Sub CloseHotStrategyFinder()
@@ -51,7 +59,7 @@ Partial Public Class COTProcessCallback
         Call New CPortfolioSimulation().RunAnalysis(goGlobals.gdbProfile.Name, goProfile.Name, oDPMgr, New PelriTia.CCTRLSignalWatch, aoChart, Nothing)
     End Sub
 
-    ''' <summary>A chart over an empty data object of the profile's first timeframe, which a simulation fills with equity.</summary>
+    ''' <summary>A chart (with the template a new chart takes) over an empty data object of the profile's first timeframe, which a simulation fills with equity.</summary>
     Private Function NewEquityChart(ByVal oDPMgr As IOTDPMgr) As IOTGraph
         Dim oPeriod As CPeriod = If(goVote Is Nothing OrElse goVote.NumPeriods = 0, New CPeriod(enuPeriodicity.enuPeriodDaily, 1), goVote.Period(0))
         Dim oChart As New CChart
@@ -59,6 +67,7 @@ Partial Public Class COTProcessCallback
         Dim tSymbol As New tSymbol
         tSymbol.sSymbol = SIMULATION_SYMBOL
         oDP.Initialize(SIMULATION_SYMBOL, "", "", enuSymbolType.Stock, 0.01, oPeriod.Periodicity, oPeriod.Compression, goTradePeriodMgr(oPeriod.Periodicity, oPeriod.Compression), oDPMgr, Nothing, Nothing)
+        oChart.Template = CChartTemplateMgr.GetChartTemplate()
         oChart.Initialize(Nothing, oDP, Nothing, tSymbol, tSymbol, oPeriod.Periodicity, oPeriod.Compression)
         Return oChart
     End Function
