@@ -32,9 +32,11 @@ Public Class FocusListTests
         WriteList(IO.Path.Combine(sRoot, "Other", "Profiles", "Energy.otp"), New String() {"XOM"})
         modMain.goGlobals.goIni = New CIni(IO.Path.Combine(sRoot, "OT.otd"), "INI")
         AlbeTix.modOTError.InitError(sRoot, "FocusListTests.log")
+        StrategyTests.StartObjects()
         ' The OmniScan lists as the program's start opens them (StartSymbolLists), over this test's OmniData folder.
         CSymbolListManager.CreateSystemListsDatabase(CFileDatabase.GetSymbolsDatabaseName(sRoot, "US", enuSymbolType.enuStock, False))
         DordaZa.modMain.gsRootPath = sRoot
+        gsPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
         modDataGlobal.gsCountry = "US"
         modDataGlobal.InitializeDataGlobals(False)
         Assert.True(modDataGlobal.InitializeOmniScans(enuSymbolType.enuStock, True, True, False))
