@@ -69,5 +69,6 @@ Public Enum enuPlotType
     ptPattern = enuPlotTypePatterns
     ptTradePlan = enuPlotTypeTradePlans
     ptMeasurement = enuPlotTypeMeasurement
-    ptArea = 57
+    ' The indicator plots drawn in a chart area (the options form adds them as ptIndicator).
+    ptArea = enuPlotTypeIndicator
 End Enum
