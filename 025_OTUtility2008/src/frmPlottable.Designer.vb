@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmPlottable
     Inherits AlbeTix.frmBase
 
@@ -13,7 +14,7 @@ Partial Class frmPlottable
     Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
     Friend WithEvents cmdClose As System.Windows.Forms.Button
     Friend WithEvents lblctlPlottableSettings1 As System.Windows.Forms.Label
-    Private WithEvents ctlPlottableSettings1 As ctlPlottableSettings
+    Private WithEvents ctlPlottableSettings1 As ctlPlottableSettings = New ctlPlottableSettings()
 
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
