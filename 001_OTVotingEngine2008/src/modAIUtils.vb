@@ -175,8 +175,22 @@ Public Module modAIUtils
         nNumRec = Math.Max(nLastRec - nStartRec + 1, 0)
     End Sub
 
+    ''' <summary>
+    ''' The trade a long (bLong) or short signal on nRec would make with the strategy's exits (the stops block's stops,
+    ''' one order only); nExitRec is the number of bars it lasts (FormatData adds it to nRec). False without an exit
+    ''' before the last bar, or without a stops block.
+    ''' </summary>
     Public Function GetTargetOrders(ByVal bLong As Boolean, ByVal nRec As Integer, ByVal oDP As COTDPBase, ByVal oSymbol As INSSymbol, ByVal bTradePlan As Boolean, ByVal oTradePlans As CBlockTradePlans, ByVal oStops As CBlockStops, ByVal tSettings As TypeAnalyzeSettings, ByVal oResult As CVotingResultBase, ByVal anLongScore() As Short, ByVal anShortScore() As Short, ByRef nExitRec As Integer, ByRef oOrder As COrderStrategy) As Boolean
-        Throw New NotImplementedException()
+        Dim anSig(oDP.NumRec - 1) As Integer
+        Dim aoOrders() As COrderStrategy = Nothing
+        If oStops Is Nothing OrElse nRec < 0 OrElse nRec >= oDP.NumRec - 1 Then Return False
+        anSig(nRec) = If(bLong, SIG_LONG, SIG_SHORT)
+        If oStops.ApplyStops(oDP, oDP.ArrTBO, oDP.ArrClose, oDP.TradePeriodPC.NumBarsPerYear, tSettings.tCommissions, anLongScore, anShortScore, anSig, Nothing, anSig.Length, aoOrders, nRec, oDP.NumRec - 1, False, False, True, True) = 0 Then Return False
+        oOrder = aoOrders(0)
+        ' An order still open on the last bar has no target yet.
+        If oOrder.nExitRec <= nRec OrElse oOrder.nExitRec >= oDP.NumRec - 1 Then Return False
+        nExitRec = oOrder.nExitRec - nRec
+        Return True
     End Function
 
     ' The measurements of a trade's bars, the targets the NN Score block trains on (CBlockScoring.CalculateTargetPerRecord).

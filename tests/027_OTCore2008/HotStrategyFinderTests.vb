@@ -19,12 +19,16 @@ Public Class HotStrategyFinderTests
         modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), sProfile & ".otd"), "INI")
         AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "HotStrategyFinderTests.log")
         Dim frmMain As New mdiMain
+        Dim oSavedProcess As IOTProcessStatus = AlbeTix.modMain.goProcess
         AlbeTix.modMain.goProcess = frmMain
         ' What the program's start makes (CreateLibraries): the chart templates and the voting engine's library (without its check of the plug-in folder, which has none here)
         Dim oSavedBroker As IBrokerManager = modMain.goBrokerManager
         If oSavedBroker Is Nothing Then modMain.goBrokerManager = CFake.Make(Of IBrokerManager)(Function(s, a) Nothing)
-        If OTVBA2008.modGlobals.goIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
-        IO.Directory.CreateDirectory(IO.Path.Combine(modAppUtils.AppPath(), "VBA"))
+        Dim oSavedIDE As OTVBA2008.CIDE = OTVBA2008.modGlobals.goIDE
+        If oSavedIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
+        Dim sScripts As String = IO.Path.Combine(modAppUtils.AppPath(), "VBA")
+        Dim bScripts As Boolean = IO.Directory.Exists(sScripts)
+        IO.Directory.CreateDirectory(sScripts)
         Dim oStart As Type = GetType(COTProcessCallback).Assembly.GetType("OTCore2008.modMain")
         Dim oMainWindow As Reflection.FieldInfo = GetType(COTProcessCallback).Assembly.GetType("OTCore2008.modGlobals").GetField("gmdiMain", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
         oMainWindow.SetValue(Nothing, frmMain)
@@ -70,6 +74,9 @@ Public Class HotStrategyFinderTests
             oTimer.Stop()
             oMainWindow.SetValue(Nothing, Nothing)
             frmMain.Dispose()
+            AlbeTix.modMain.goProcess = oSavedProcess
+            OTVBA2008.modGlobals.goIDE = oSavedIDE
+            If Not bScripts Then IO.Directory.Delete(sScripts, True)
             modMain.goBrokerManager = oSavedBroker
             Call New CUtility().SetDBResults(Nothing)
             If modMain.goGlobals.gdbProfile IsNot Nothing Then modMain.goGlobals.gdbProfile.Close()
