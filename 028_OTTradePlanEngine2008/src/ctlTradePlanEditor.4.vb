@@ -183,7 +183,7 @@ Partial Public Class ctlTradePlanEditor
 	'''	tdbTPView row change event handler
 	''' </summary>
 	''' <remarks>This populates the Virtual tab. Other tabs are populated from this tab's DataCombo</remarks>
-	Private Sub moGridTradePlan_SelectionChanged()
+	Private Sub moGridTradePlan_SelectionChanged() Handles moGridTradePlan.SelectionChanged
 		Dim sNatStack As String = String.Empty
 
 		Try
@@ -455,7 +455,7 @@ Partial Public Class ctlTradePlanEditor
 	'''	tdbVirtuals row change event handler
 	''' </summary>
 	''' <remarks>Populates the selected row</remarks>
-	Private Sub moGridVirtuals_SelectionChanged()
+	Private Sub moGridVirtuals_SelectionChanged() Handles moGridVirtuals.SelectionChanged
 		Dim sNatStack As String = String.Empty
 
 		Try
@@ -568,7 +568,7 @@ Partial Public Class ctlTradePlanEditor
 	'''	tdbVirtuals BeforeColUpdate event handler - used to enable/disable virtual conditions
 	''' </summary>
 	''' <remarks>The virtual condition that's checked is the one that populates the grids. Updates are not allowed while an add parameter dialog is active.</remarks>
-	Private Sub tdbVirtuals_BeforeColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.BeforeColUpdateEventArgs)
+	Private Sub tdbVirtuals_BeforeColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.BeforeColUpdateEventArgs) Handles tdbVirtuals.BeforeColUpdate
 		Dim sNatStack As String = String.Empty
 
 		Try

@@ -16,7 +16,7 @@ Partial Public Class ctlTradePlanEditor
     Inherits ctlBase
 
 #Region "VIRTUALS"
-    Private Sub tdbVirtuals_AfterColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs)
+    Private Sub tdbVirtuals_AfterColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs) Handles tdbVirtuals.AfterColUpdate
         Dim sNativeInfo As String = String.Empty
         Try
             If (StrComp("ENABLED", e.Column.DataColumn.DataField, CompareMethod.Text) = 0) _
@@ -34,7 +34,7 @@ Partial Public Class ctlTradePlanEditor
 
     End Sub
 
-    Private Sub tdbVirtuals_AfterUpdate(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub tdbVirtuals_AfterUpdate(ByVal sender As Object, ByVal e As System.EventArgs) Handles tdbVirtuals.AfterUpdate
 
         Dim sNativeInfo As String = String.Empty
         Try
@@ -296,7 +296,7 @@ Partial Public Class ctlTradePlanEditor
 
 #Region "TDBGrid Orders"
 
-    Private Sub moGridOrders_SelectionChanged()
+    Private Sub moGridOrders_SelectionChanged() Handles moGridOrders.SelectionChanged
         Dim sNativeInfo As String = String.Empty
 
         Dim lenabled As Boolean
@@ -405,7 +405,7 @@ Partial Public Class ctlTradePlanEditor
 
     End Sub
 
-    Private Sub tdbOrders_BeforeColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.BeforeColUpdateEventArgs)
+    Private Sub tdbOrders_BeforeColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.BeforeColUpdateEventArgs) Handles tdbOrders.BeforeColUpdate
 
         Dim sNativeInfo As String = String.Empty
 
@@ -441,7 +441,7 @@ Partial Public Class ctlTradePlanEditor
 
     End Sub
 
-    Private Sub tdbOrders_AfterColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs)
+    Private Sub tdbOrders_AfterColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs) Handles tdbOrders.AfterColUpdate
         Dim sNativeInfo As String = String.Empty
         Try
             If (StrComp("ENABLED", e.Column.DataColumn.DataField, CompareMethod.Text) = 0) _
@@ -456,7 +456,7 @@ Partial Public Class ctlTradePlanEditor
 
     End Sub
 
-    Private Sub tdbOrders_AfterUpdate(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub tdbOrders_AfterUpdate(ByVal sender As Object, ByVal e As System.EventArgs) Handles tdbOrders.AfterUpdate
 
 
         Dim sNativeInfo As String = String.Empty
