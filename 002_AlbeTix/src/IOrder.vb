@@ -314,7 +314,7 @@ Public Interface IOrder
     ' Further names that callers use (added for the callers; see albetix notes).
     Down = 12
     DownPercent = 13
-    Up = 14
+    Up = enuAboveClose
     ctAboveClose = enuAboveClose
     ctAboveEntry = enuAboveEntry
     ctAboveHigh = enuAboveHigh
