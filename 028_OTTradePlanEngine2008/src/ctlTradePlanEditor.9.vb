@@ -169,6 +169,9 @@ Partial Public Class ctlTradePlanEditor
             oCondition.TimeLimit = CInt(mdvOrderParams.Item(0)("PeriodsInForce"))
             oCondition.OrderRoute = CStr(mdvOrderParams.Item(0)("OrderRoute"))
             oCondition.UseOutOfSession = CBool(mdvOrderParams.Item(0)("UseOutOfSession"))
+            oCondition.AllorNone = CBool(mdvOrderParams.Item(0)("AllorNone"))
+            oCondition.TriggerAtTime = CBool(mdvOrderParams.Item(0)("UseTimeTrigger"))
+            oCondition.TriggerTime = CDate(mdvOrderParams.Item(0)("TriggerTime"))
         End If
 
     End Sub
