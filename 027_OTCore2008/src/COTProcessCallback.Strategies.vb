@@ -25,6 +25,13 @@ Partial Public Class COTProcessCallback
                 goGlobals.gdbProfile.Execute("CREATE TABLE " & PERIODSETTINGS_TABLE & " (Periodicity INTEGER, Compression SMALLINT, AdvisorThresholdPct SINGLE, votingTolerance INTEGER, " &
                                              "enableGoodSys INTEGER, maxGoodSys INTEGER, MinSigForGoodSys INTEGER, [Use] INTEGER, Bars INTEGER, LastBars INTEGER, Description TEXT(50))")
             End If
+            ' The profile's focus-list columns (CProfile.GetIndicatorColumns, which the analysis reads): one visibility and
+            ' position column per profile type.
+            If Not goProfileIni.TableExists("Columns") Then
+                goGlobals.gdbProfile.Execute("CREATE TABLE [Columns] ([Class] TEXT(1), [ProfileMode] TEXT(1), [Period] TEXT(1), [Field] TEXT(50), [Description] TEXT(255), [Column] TEXT(50), " &
+                                             "[Memo] MEMO, [Width] INTEGER, [DataType] INTEGER, [DataWidth] INTEGER, [Stocks] INTEGER, [StocksFL] INTEGER, [Futures] INTEGER, " &
+                                             "[FuturesFL] INTEGER, [Funds] INTEGER, [FundsFL] INTEGER, [RequiredFL] INTEGER, [FenveLio] INTEGER)")
+            End If
             goProfile.LoadPeriods()
             oVote.LoadStrategies(ProfilePath(sProfile), goProfile.ProfileMode, Nothing, False)
             Call UpdateAllStrategyTables()

@@ -61,6 +61,8 @@ Public Class StrategyTests
                         Assert.NotNull(oVote.Period(enuPeriodicity.weeklys, 1))
                         Dim asNames() As String = Nothing
                         Assert.Equal(0, oVote.GetStrategyNames(asNames))
+                        ' The focus-list columns the analysis reads: none configured in a new profile.
+                        Assert.Equal(0, modMain.goProfile.GetIndicatorColumns(asNames, Nothing))
                         ' What Debug > Strategy Modified reads.
                         Assert.True(oVote.SettingsDate <= Now)
                     End Sub)
