@@ -871,7 +871,7 @@ Partial Public Class ctlChart
         End Try
     End Sub
 
-    Private Sub picSID_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles picSID.Resize
+    Private Sub picSID_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles picSID.Resize, picSID.Move
         Dim sNativeInfo As String = String.Empty
         Try
             If (moChart Is Nothing = False) And (moSymbol Is Nothing = False) Then
@@ -1184,6 +1184,7 @@ Partial Public Class ctlChart
 
             nLabel = 5
             Call InitChart()
+            Call picSID_Resize(picSID, EventArgs.Empty)
             moGDI.Render()
             SID.RefreshSID()
 
@@ -1723,6 +1724,7 @@ Partial Public Class ctlChart
         SID.TreeIndentation = 2
 
         picSID.Visible = (goGlobals.ChartSpeed <> enuChartSpeed.enuFullChartCreation)
+        SID.Visible = picSID.Visible
 
     End Sub
 
