@@ -12,6 +12,8 @@ Public Class TradePlanEditorTests
         AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "TradePlanEditorTests.log")
         AlbeTix.modOTError.SilentReport = True
         OTUtility2008.modUtility.VerifyDBEngine()
+        ' The brokerage folder beside the program, as the program's start makes it (the editor keeps its settings there).
+        IO.Directory.CreateDirectory(IO.Path.Combine(OTUtility2008.modAppUtils.AppPath(), "Brokerage"))
         Dim oPlan As ITradePlan = New CTradePlan
         Dim oFirst As ITradeStep = New CTradeStep
         Dim oCondition As ITradeCondition = New CTradeCondition
