@@ -11,6 +11,7 @@ Public Class ChartBookTests
     Public Sub TabIsAddedLabelledChosenAndRemovedFromTheToolbar()
         Dim sDb As String = IO.Path.Combine(IO.Path.GetTempPath(), "chartbook" & Guid.NewGuid().ToString("N") & ".otp")
         Dim oSavedDb As dao.Database = modMain.goGlobals.gdbProfile
+        Dim oSavedProcess As IOTProcessStatus = AlbeTix.modMain.goProcess
         Dim oCore As Reflection.Assembly = GetType(CBook).Assembly
         Call New CIni(sDb, "Ini").Dispose()
         modUtility.VerifyDBEngine()
@@ -43,6 +44,9 @@ Public Class ChartBookTests
                 oExecute.ChartBookReset()
             End Using
         Finally
+            ' No closed main window stays behind as the status of the tests after this one.
+            oCore.GetType("OTCore2008.modGlobals").GetField("gmdiMain", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+            AlbeTix.modMain.goProcess = oSavedProcess
             modMain.goGlobals.gdbProfile.Close()
             modMain.goGlobals.gdbProfile = oSavedDb
             IO.File.Delete(sDb)
