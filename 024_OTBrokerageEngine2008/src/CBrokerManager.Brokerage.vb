@@ -240,36 +240,22 @@ Partial Public Class CBrokerManager
 
     ''' <summary>Closes the trade plan of the symbol in the current trade plan manager (the default broker's).</summary>
     Private Function INSBrokerage_CloseTradePlan(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef sError As String) As Boolean Implements INSBrokerage.CloseTradePlan
-        Dim sNativeFilter As String = String.Empty
-        Try
-            Dim oPlanMgr As ITradePlanManager = CurrentTradePlanManager(True)
-            If oPlanMgr Is Nothing Then
-                sError = TL("No broker is connected.")
-                Return False
-            End If
-            Return oPlanMgr.CloseTradePlan(sSymbol, sCountry, sExchange, nSymbolType, sError)
-        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeFilter)
-            LogBrokerageError(ex, sNativeFilter)
-            sError = ex.Message
-        End Try
+        Return WithCurrentTradePlanManager(Function(oPlanMgr As ITradePlanManager, ByRef sCallError As String) oPlanMgr.CloseTradePlan(sSymbol, sCountry, sExchange, nSymbolType, sCallError), sError)
     End Function
 
     Private Function INSBrokerage_CloseAllTradePlansInAccount(ByVal sAccountName As String, ByRef sError As String) As Boolean Implements INSBrokerage.CloseAllTradePlansInAccount
-        Dim sNativeFilter As String = String.Empty
-        Try
-            Dim oPlanMgr As ITradePlanManager = CurrentTradePlanManager(True)
-            If oPlanMgr Is Nothing Then
-                sError = TL("No broker is connected.")
-                Return False
-            End If
-            Return oPlanMgr.CloseAllTradePlansInAccount(sAccountName, sError)
-        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeFilter)
-            LogBrokerageError(ex, sNativeFilter)
-            sError = ex.Message
-        End Try
+        Return WithCurrentTradePlanManager(Function(oPlanMgr As ITradePlanManager, ByRef sCallError As String) oPlanMgr.CloseAllTradePlansInAccount(sAccountName, sCallError), sError)
     End Function
 
     Private Function INSBrokerage_CloseAllTradePlans(ByRef sError As String) As Boolean Implements INSBrokerage.CloseAllTradePlans
+        Return WithCurrentTradePlanManager(Function(oPlanMgr As ITradePlanManager, ByRef sCallError As String) oPlanMgr.CloseAllTradePlans(sCallError), sError)
+    End Function
+
+    ''' <summary>A call on the current trade plan manager (the default broker's) that reports its error in sError.</summary>
+    Private Delegate Function TradePlanManagerCall(ByVal oPlanMgr As ITradePlanManager, ByRef sError As String) As Boolean
+
+    ''' <summary>Runs oCall on the current trade plan manager; False with sError when no broker is connected or the call fails.</summary>
+    Private Function WithCurrentTradePlanManager(ByVal oCall As TradePlanManagerCall, ByRef sError As String) As Boolean
         Dim sNativeFilter As String = String.Empty
         Try
             Dim oPlanMgr As ITradePlanManager = CurrentTradePlanManager(True)
@@ -277,7 +263,7 @@ Partial Public Class CBrokerManager
                 sError = TL("No broker is connected.")
                 Return False
             End If
-            Return oPlanMgr.CloseAllTradePlans(sError)
+            Return oCall(oPlanMgr, sError)
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeFilter)
             LogBrokerageError(ex, sNativeFilter)
             sError = ex.Message
