@@ -263,20 +263,23 @@ namespace PelriTia {
         /// <summary>A chart of sSymbol on page sPageName, of the size and bars given (0: the program's); False when there is no such page or the symbol cannot be charted.</summary>
         global::System.Boolean global::AlbeTix.IOTSignalWatch.AddChart(global::System.String @sPageName, global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.Int16 @nChartWidth, global::System.Int16 @nChartHeight, global::System.Int32 @nNumBars) {
             if (!SelectPage(@sPageName)) return false;
+            // A new chart shows the bars the program's charts show (its chart periods), an open one is set to them.
+            if (@nNumBars > 0) CCTRLWalkForward.RequireCallback().ChartDays = @nNumBars;
             Form oForm = OpenChart(@sSymbol, @nPeriodicity, @nCompression);
             if (oForm == null) return false;
+            if (@nNumBars > 0 && Convert.ToInt32(LateGet(oForm, "ChartDays")) != @nNumBars) Interaction.CallByName(oForm, "ChartDays", CallType.Let, @nNumBars);
             if (@nChartWidth > 0) oForm.Width = @nChartWidth;
             if (@nChartHeight > 0) oForm.Height = @nChartHeight;
-            if (@nNumBars > 0) Interaction.CallByName(oForm, "ChartDays", CallType.Let, @nNumBars);
             Redraw(oForm, "AddChart");
             return true;
         }
-        /// <summary>The picture of the symbol's chart on page sPageName, saved to sPath (PNG, or BMP/JPEG/GIF by its extension).</summary>
+        /// <summary>The picture of the symbol's chart on page sPageName as the chart's renderer draws it, saved to sPath (PNG, or BMP/JPEG/GIF by its extension).</summary>
         void global::AlbeTix.IOTSignalWatch.SaveChart(global::System.String @sPageName, global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.String @sPath) {
             if (!SelectPage(@sPageName)) return;
             var colWindows = ChartWindows(@sSymbol, @nPeriodicity, @nCompression, false);
-            if (colWindows.Count == 0) return;
-            var oControl = (Control)LateGet(colWindows[0], "ctlChart");
+            var oRenderer = colWindows.Count == 0 ? null : ((global::AlbeTix.IOTGraph)ChartOf(colWindows[0])).PictureObject as global::OTUtility2008.CGDIPlus;
+            if (oRenderer == null) return;
+            oRenderer.Render();
             System.Drawing.Imaging.ImageFormat oFormat;
             switch (System.IO.Path.GetExtension(@sPath).ToLowerInvariant()) {
                 case ".bmp": oFormat = System.Drawing.Imaging.ImageFormat.Bmp; break;
@@ -284,10 +287,7 @@ namespace PelriTia {
                 case ".gif": oFormat = System.Drawing.Imaging.ImageFormat.Gif; break;
                 default: oFormat = System.Drawing.Imaging.ImageFormat.Png; break;
             }
-            using (var oPicture = new System.Drawing.Bitmap(Math.Max(oControl.Width, 1), Math.Max(oControl.Height, 1))) {
-                oControl.DrawToBitmap(oPicture, new System.Drawing.Rectangle(0, 0, oPicture.Width, oPicture.Height));
-                oPicture.Save(@sPath, oFormat);
-            }
+            oRenderer.Frame.Save(@sPath, oFormat);
         }
         global::System.Int32 global::AlbeTix.IOTSignalWatch.MainHandle() { var oMain = global::OTUtility2008.modMain.goMainWindow; return oMain == null ? 0 : oMain.Handle; }
         /// <summary>Every focus-list symbol's position (its field Pos) is flat again, before the brokerage sets the open ones.</summary>
