@@ -63,6 +63,11 @@ namespace PelriTia {
             return ChartWindows().Find(oForm => GraphsOf(oForm).Contains(oGraph));
         }
 
+        /// <summary>oGraph goes on the chart's price plot.</summary>
+        private static void PlaceGraph(Form oForm, global::AlbeTix.IOTGraph oGraph) {
+            ((global::AlbeTix.IOTGraphManager)ChartOf(oForm)).AddGraph(oGraph, global::AlbeTix.enuPCDChartZone.enuChartZonePricePlot);
+        }
+
         /// <summary>The graphs' store keeps the chart's graphs (GraphicalObjects of the open profile).</summary>
         private static void StoreGraphs(Form oForm, global::AlbeTix.IOTGraph oAdded, global::AlbeTix.IOTGraph oChanged) {
             if (global::OTUtility2008.modMain.goGlobals.gdbProfile == null) return;
@@ -155,7 +160,7 @@ namespace PelriTia {
             oSignal.MouseDown(global::AlbeTix.enuMouseButtons.enuLeftButton, 0, fX, fY, 0, 0, 0, 0);
             oSignal.MouseUp(global::AlbeTix.enuMouseButtons.enuLeftButton, 0, fX, fY, 0, 0, 0, 0);
             oSignal.SetTag(-1);
-            ((global::AlbeTix.IOTGraphManager)ChartOf(oForm)).AddGraph(oSignal, global::AlbeTix.enuPCDChartZone.enuChartZonePricePlot);
+            PlaceGraph(oForm, oSignal);
             Redraw(oForm, "AddSignalToChart");
         }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.IsCharted(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { return ChartWindows(@sSymbol, @nPeriodicity, @nCompression, false).Count > 0; }
@@ -223,7 +228,7 @@ namespace PelriTia {
         global::System.Boolean global::AlbeTix.IOTSignalWatch.AddGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.IOTGraph @oGraph) {
             var colWindows = ChartWindows(@sSymbol, @nPeriodicity, @nCompression, false);
             if (colWindows.Count == 0 || @oGraph == null) return false;
-            ((global::AlbeTix.IOTGraphManager)ChartOf(colWindows[0])).AddGraph(@oGraph, global::AlbeTix.enuPCDChartZone.enuChartZonePricePlot);
+            PlaceGraph(colWindows[0], @oGraph);
             StoreGraphs(colWindows[0], @oGraph, null);
             Redraw(colWindows[0], "AddGraph");
             return true;
