@@ -79,8 +79,14 @@ namespace PelriTia {
         void global::AlbeTix.IOTWalkForward.RunToDo(global::System.Boolean @bUpdateCOT, global::System.Boolean @bUpdatePortfolio, global::System.Boolean @bConfirmOrders, global::System.Boolean @bDownloadData, global::System.Boolean @bRunLists, global::System.Boolean @bRecalcAllOmniScanLists, global::System.Boolean @bAnalyze, global::System.Boolean @bForceALL, global::System.Boolean @bAnalyzeCurrentListOnly, global::System.Boolean @bTrain, global::System.Boolean @bIncludeGroupComponents, global::System.Boolean @bRunPortfolioSimulation, global::System.Boolean @bWaitForCompletion) {
             // The data and the portfolio first (queued commands of the main program), then the analysis, then the simulation over its results.
             var oCallback = RequireCallback();
-            // COT reports, symbol lists and OmniScan lists have no source in the main program here (no download server for them).
-            if (@bUpdateCOT || @bRunLists || @bRecalcAllOmniScanLists) global::AlbeTix.modOTError.Log("To Do: COT, list and OmniScan updates are not available.");
+            // COT reports have no source in the main program here (no COT download server).
+            if (@bUpdateCOT) global::AlbeTix.modOTError.Log("To Do: COT updates are not available.");
+            // The lists: the data layer's OmniScan update, of the selected lists or (bRecalcAllOmniScanLists) all; its entitlement decides.
+            if (@bRunLists || @bRecalcAllOmniScanLists) {
+                var oScans = global::OTProcess2008.modMain.goOmniScans ?? new global::DordaZa.COmniScans();
+                var oProfile = global::OTUtility2008.modMain.goProfile;
+                if (!oScans.UpdateLists(oProfile == null ? global::AlbeTix.enuSymbolType.enuStock : oProfile.SymbolTypeEnum, true, true, !@bRecalcAllOmniScanLists)) global::AlbeTix.modOTError.Log("To Do: the OmniScan lists were not updated.");
+            }
             if (@bDownloadData) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuReloadAllData, true, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
             if (@bUpdatePortfolio || @bConfirmOrders) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuUpdatePortfolio, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
             if (@bTrain) oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuTrainNeuralNetwork, null, global::AlbeTix.enuProcessRequire.AllowOnlyOnce);
