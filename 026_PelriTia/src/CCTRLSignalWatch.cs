@@ -47,42 +47,21 @@ namespace PelriTia {
         global::AlbeTix.enuPeriodicity global::AlbeTix.IOTSignalWatch.Periodicity { get { return global::OTUtility2008.modMain.goGlobals.MainPeriodicity; } }
         global::System.Int16 global::AlbeTix.IOTSignalWatch.Compression { get { return global::OTUtility2008.modMain.goGlobals.MainCompression; } }
         global::AlbeTix.enuMode global::AlbeTix.IOTSignalWatch.Mode { get { return global::OTUtility2008.modMain.goGlobals.Mode; } set { CCTRLWalkForward.RequireCallback().CmdRequest(global::AlbeTix.enuCommandId.enuModeChangeProgramatically, value, global::AlbeTix.enuProcessRequire.PROCESS_APPMESSAGE); } }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.FLVisible { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
         global::System.DateTime global::AlbeTix.IOTSignalWatch.ChartDate { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
         global::System.Int16 global::AlbeTix.IOTSignalWatch.ChartBars { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
         global::System.Single global::AlbeTix.IOTSignalWatch.SIDHeight { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
-        global::System.Object global::AlbeTix.IOTSignalWatch.this[global::System.String @sSymbol, global::System.String @sField] { get { throw new NotImplementedException(); } }
         global::System.String global::AlbeTix.IOTSignalWatch.ProfileName { get { return CCTRLWalkForward.CurrentProfileName(); } }
-        global::System.String global::AlbeTix.IOTSignalWatch.GameProfileName { get { throw new NotImplementedException(); } }
-        global::System.String global::AlbeTix.IOTSignalWatch.NewLabProfileName { get { throw new NotImplementedException(); } }
-        global::System.DateTime global::AlbeTix.IOTSignalWatch.ProfileDate { get { throw new NotImplementedException(); } }
         global::System.String global::AlbeTix.IOTSignalWatch.AppPath { get { return global::OTUtility2008.modAppUtils.AppPath(); } }
-        global::System.Int16 global::AlbeTix.IOTSignalWatch.Version { get { throw new NotImplementedException(); } }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.Initialized { get { return Callback != null; } }
         global::System.Int32 global::AlbeTix.IOTSignalWatch.CommandCount { get { return Callback == null ? 0 : Callback.ProcessSymbolCmdCount(); } }
-        global::System.String global::AlbeTix.IOTSignalWatch.Strategy { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
-        global::System.String global::AlbeTix.IOTSignalWatch.FLSort { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
-        global::System.String global::AlbeTix.IOTSignalWatch.FLList { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
-        void global::AlbeTix.IOTSignalWatch.PeriodicityCompression(global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.OpenProfile(global::System.String @sProfileName, global::System.Boolean @bBypassQueue) { return CCTRLWalkForward.OpenProfileByName(@sProfileName, @bBypassQueue); }
         void global::AlbeTix.IOTSignalWatch.CloseProfile() { var oCallback = CCTRLWalkForward.RequireCallback(); oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuCloseProfile, null, global::AlbeTix.enuProcessRequire.PROCESS_APPMESSAGE); oCallback.ProcessCommands(true, false); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.SymbolExists(global::System.String @sSymbol) { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.AddSymbol(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { throw new NotImplementedException(); }
-        global::System.DateTime global::AlbeTix.IOTSignalWatch.MakeTradeDate(global::System.DateTime @dDate) { throw new NotImplementedException(); }
-        global::System.DateTime global::AlbeTix.IOTSignalWatch.PrevTradeDate(global::System.DateTime @dDate) { throw new NotImplementedException(); }
-        global::System.DateTime global::AlbeTix.IOTSignalWatch.NextTradeDate(global::System.DateTime @dDate) { throw new NotImplementedException(); }
-        global::System.String global::AlbeTix.IOTSignalWatch.GetRTField(global::System.String @sSymbol, global::AlbeTix.enuField @nFieldID) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.SetupChart(global::System.String @sFont, global::System.Single @fFontSize, global::AlbeTix.enuChartType @nChartType, global::AlbeTix.enuChartColorScheme @nColorScheme, global::System.Int32 @lWidth, global::System.Int32 @lHeight) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.AddSignalToChart(global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.DateTime @dSigDate, global::AlbeTix.enuSignals @nSignal) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.IsCharted(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.ReplaceChart(global::System.String @Symbol) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.CurrentOrderDetails(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, ref global::System.DateTime @dSignalDate, ref global::System.DateTime @dEntryDate, ref global::System.Int32 @nAdvisor, ref global::System.String @sClosestStop, ref global::System.Single @fClosestStopLevel) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.CloseCharts() { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.EnableFLFilter(global::System.Int32 @nNumProfiles, ref global::System.String[] @asProfiles) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.DisableFLFilter(global::System.Int32 @nNumProfiles, ref global::System.String[] @asProfiles) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.SetDataService(global::System.String @sServiceID, global::System.String @sUserName, global::System.String @sPassword, global::System.Boolean @bEndOfDay, global::System.Boolean @bIntraday, global::System.Boolean @bRealtime, global::System.Int16 @nTab) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.SetDataSettings(global::AlbeTix.IOTSignalWatch.enuCheckState @nOnDemand, global::AlbeTix.IOTSignalWatch.enuCheckState @nAllowIntraday) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.RunAutoMode(global::System.Int32 @nNumProfiles, ref global::System.String[] @asProfiles, global::AlbeTix.IOTSignalWatch.enuCheckState @nCollectData, global::AlbeTix.IOTSignalWatch.enuCheckState @nUpdatePortfolio, global::AlbeTix.IOTSignalWatch.enuCheckState @nAnalyze, global::AlbeTix.IOTSignalWatch.enuCheckState @nOptionAsNeeded) { throw new NotImplementedException(); }
         private static global::OTToolbars2008.CToolBars ToolBars { get { return global::OTToolbars2008.modMain.goToolBars; } }
 
         /// <summary>The brokerage toolbar lists the brokers with sBroker (null: the default broker) selected, and the default broker's connection.</summary>
@@ -105,9 +84,6 @@ namespace PelriTia {
         void global::AlbeTix.IOTSignalWatch.MainWindowDetails(ref global::AlbeTix.IWindowInfo @oWindow) { @oWindow = global::OTUtility2008.modMain.goMainWindow; }
         void global::AlbeTix.IOTSignalWatch.MainChartDetails(ref global::AlbeTix.IWindowInfo @oWindow) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.CloseOT() { CCTRLWalkForward.RequestShutdown(global::AlbeTix.enumShutdownMethod.enuExitOT); }
-        global::System.DateTime global::AlbeTix.IOTSignalWatch.get_LastDPDate(global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
-        global::System.String global::AlbeTix.IOTSignalWatch.get_IniFile(global::System.String @sFile, global::System.String @sSection, global::System.String @sItem) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.set_IniFile(global::System.String @sFile, global::System.String @sSection, global::System.String @sItem, global::System.String @Value) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.SubscribeAnalyzeNotification(global::AlbeTix.INSAnalyzeNotify @oNotifee, ref global::System.String @sHandle) { @sHandle = Subscribe(@oNotifee, @sHandle); }
         void global::AlbeTix.IOTSignalWatch.UnSubscribeAnalyzeNotification(global::System.String @sHandle) { Unsubscribe(@sHandle); }
         void global::AlbeTix.IOTSignalWatch.SubscribeOrderNotification(global::AlbeTix.IOrderEventsNotify @oNotifee, ref global::System.String @sHandle) { @sHandle = Subscribe(@oNotifee, @sHandle); }
@@ -120,19 +96,12 @@ namespace PelriTia {
         void global::AlbeTix.IOTSignalWatch.UnSubscribePositionNotification(global::System.String @sHandle) { Unsubscribe(@sHandle); }
         void global::AlbeTix.IOTSignalWatch.SubscribeBrokerNotification(global::AlbeTix.IBrokerEventsNotify @oNotifee, ref global::System.String @sHandle) { @sHandle = Subscribe(@oNotifee, @sHandle); }
         void global::AlbeTix.IOTSignalWatch.UnSubscribeBrokerNotification(global::System.String @sHandle) { Unsubscribe(@sHandle); }
-        global::AlbeTix.IOTRTData global::AlbeTix.IOTSignalWatch.GetDataReference(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.IOTDataNotify @oNotify) { throw new NotImplementedException(); }
-        global::AlbeTix.IOTRTData global::AlbeTix.IOTSignalWatch.GetDataReferenceEx(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.IOTDataNotify @oNotify, global::AlbeTix.IOTDataNotifyTicks @oNotifyTicks) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.FreeDataReference(global::AlbeTix.IOTRTData @oData, global::AlbeTix.IOTDataNotify @oNotify) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.FreeDataReferenceEx(global::AlbeTix.IOTRTData @oData, global::AlbeTix.IOTDataNotify @oNotify, global::AlbeTix.IOTDataNotifyTicks @oNotifyTicks) { throw new NotImplementedException(); }
         global::AlbeTix.INSPlottable global::AlbeTix.IOTSignalWatch.CreatePlottable(global::System.String @sProgID) { throw new NotImplementedException(); }
         global::AlbeTix.INSIndicatorLib global::AlbeTix.IOTSignalWatch.IndicatorLib() { throw new NotImplementedException(); }
-        global::System.Int32 global::AlbeTix.IOTSignalWatch.GetAllStops(ref global::System.String[] @SasNames, ref global::System.String[] @asProgIDs) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.CancelProcess() { if (global::AlbeTix.modMain.goProcess != null) global::AlbeTix.modMain.goProcess.CancelProcess(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.ProcessIsCancellable() { return global::AlbeTix.modMain.goProcess != null && global::AlbeTix.modMain.goProcess.ProcessIsCancelable; }
         void global::AlbeTix.IOTSignalWatch.RefreshChart(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { CCTRLWalkForward.RequireCallback().ChartBookReload(false, @sSymbol); }
         void global::AlbeTix.IOTSignalWatch.RefreshCharts() { CCTRLWalkForward.RequireCallback().ChartBookReload(true, ""); }
-        global::System.String global::AlbeTix.IOTSignalWatch.Symbol() { throw new NotImplementedException(); }
-        global::System.String global::AlbeTix.IOTSignalWatch.SymbolName() { throw new NotImplementedException(); }
         /// <summary>The symbol from the open profile's symbols (the program's OTProcess2008.CSymbol, found by its full name as CreateObject finds a class).</summary>
         global::AlbeTix.INSSymbol global::AlbeTix.IOTSignalWatch.GetSymbol(global::System.String @sSymbol, global::System.String @sCountry) { var oSymbol = (global::AlbeTix.INSSymbol)global::System.Activator.CreateInstance(global::System.Type.GetType("OTProcess2008.CSymbol, OTProcess2008", true)); oSymbol.Initialize(@sSymbol, @sCountry, "", default(global::AlbeTix.enuSymbolType)); return oSymbol; }
         /// <summary>The program's market date (lab, game, fixed profile date or now), as a trade date of oTP when one is given.</summary>
@@ -142,50 +111,23 @@ namespace PelriTia {
         void global::AlbeTix.IOTSignalWatch.RemoveFulcrum(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lFulcrumID) { throw new NotImplementedException(); }
         global::System.Int32 global::AlbeTix.IOTSignalWatch.LoadedPCs(ref global::AlbeTix.enuPeriodicity[] @anPeriodicities, ref global::System.Int16[] @anCompressions) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.SetBroker(global::System.String @sBroker) { ShowBrokers(@sBroker); }
-        void global::AlbeTix.IOTSignalWatch.RefreshRowFL(global::System.String @sSymbol) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.NotificationsAlert(global::System.Boolean @bEnable) { if (ToolBars != null) ToolBars.BrokerNotificationsAlert(@bEnable); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.FLListExists(global::System.String @sList, global::System.Boolean @bEnabledOnly) { throw new NotImplementedException(); }
-        global::System.String global::AlbeTix.IOTSignalWatch.GetFLQuery(global::System.String @sList) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.GetFLLists(global::System.Boolean @bEnabledOnly, ref global::System.Int32 @lNumLists, ref global::System.String[] @asLists) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.GetListSymbols(global::System.String @sList, ref global::AlbeTix.tSymbol[] @atSymbols, ref global::System.Int32 @nNumSymbols) { throw new NotImplementedException(); }
-        global::System.Int32 global::AlbeTix.IOTSignalWatch.GetProfileTimeframes(global::System.String @sProfile, ref global::AlbeTix.enuPeriodicity[] @anPeriodicity, ref global::System.Int32[] @anCompression, ref global::System.Boolean[] @abAnalysis) { throw new NotImplementedException(); }
-        global::System.String[] global::AlbeTix.IOTSignalWatch.GetProfileEnabledStrategies(global::System.String @sProfile) { throw new NotImplementedException(); }
-        global::System.String[] global::AlbeTix.IOTSignalWatch.GetProfileLists(global::System.String @sProfile) { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.InList(global::System.String @sListName, global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.GetSymbolInfo(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, ref global::AlbeTix.TypeSymbolInfo @tSymbolInfo) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.AddGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.IOTGraph @oGraph) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.ChangeGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.IOTGraph @oGraph) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.DeleteGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.IOTGraph @oGraph) { throw new NotImplementedException(); }
         global::AlbeTix.IOTGraph global::AlbeTix.IOTSignalWatch.GetGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.enuGraphType @nGraphType, global::System.Int32 @nTag) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.RemoveAllSymbols() { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.ImportMySymbols(global::System.String @sProfile) { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.ImportList(global::System.String @sProfile, global::System.String @sListName) { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.SendEmail(global::System.Int32 @nCustNum, global::System.String @sFrom, global::System.String @sFromName, global::System.String @sTo, global::System.String @sToName, global::System.String @sSubject, global::System.String @sBody, global::System.Boolean @bHighPriority) { throw new NotImplementedException(); }
-        global::AlbeTix.CSFData global::AlbeTix.IOTSignalWatch.GetParameterList() { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.SetParameters(global::AlbeTix.CSFData @oData) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.SaveStrategy(global::System.String @sStrategy) { throw new NotImplementedException(); }
-        global::AlbeTix.CSFData global::AlbeTix.IOTSignalWatch.GetPerformanceDetailReport(global::System.String @sStrategy) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.PerformNirvanaSubCheck() { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.RefreshBrokerList() { ShowBrokers(null); }
-        void global::AlbeTix.IOTSignalWatch.CreateListSymbolsTable(global::System.String @sTableName, global::System.String @sListName, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.CreatePage(global::System.String @sPageName) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.DeletePage(global::System.String @sPageName) { throw new NotImplementedException(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.AddChart(global::System.String @sPageName, global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.Int16 @nChartWidth, global::System.Int16 @nChartHeight, global::System.Int32 @nNumBars) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.SaveChart(global::System.String @sPageName, global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.String @sPath) { throw new NotImplementedException(); }
         global::System.Int32 global::AlbeTix.IOTSignalWatch.MainHandle() { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.DeleteListSymbolsTable(global::System.String @sTableName) { throw new NotImplementedException(); }
         /// <summary>A portfolio account's positions and cash as the portfolio simulation's orders (the brokerage's paper accounts).</summary>
         global::System.Int32 global::AlbeTix.IOTSignalWatch.GetSimulationOrdersFromPortfolio(global::System.String @sAccountName, ref global::AlbeTix.CEquityOrder[] @aoOrders) { return global::OTUtility2008.modMain.goBrokerManager.GetSimulationOrdersFromPortfolio(@sAccountName, ref @aoOrders); }
         /// <summary>The open profile's analysis settings (test periods) for the time frame; False without a profile.</summary>
         global::System.Boolean global::AlbeTix.IOTSignalWatch.GetAnalyzeSettings(global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, ref global::AlbeTix.TypeAnalyzeSettings @tSettings) { var oProfile = global::OTUtility2008.modMain.goProfile; return oProfile != null && oProfile.GetAnalyzeSettings(@nPeriodicity, @nCompression, ref @tSettings); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.ResetOpenPositions() { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.RefreshList(global::System.String @sListID) { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.SetFieldLong(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sField, global::System.Int32 @nValue) { throw new NotImplementedException(); }
-        global::AlbeTix.INSTimeZoneMgr global::AlbeTix.IOTSignalWatch.TimeZoneMgr() { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.BrokerDisconnected() { ShowConnection(false); }
         void global::AlbeTix.IOTSignalWatch.BrokerReconnected() { ShowConnection(true); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.DoBrokerageAgreementCheck() { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.SetMarketDateMode(global::System.Boolean @bFixed) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.SetMarketDate(global::System.DateTime @dMarketDate) { throw new NotImplementedException(); }
     }
 }
