@@ -82,6 +82,7 @@ Public Class PilotToDoTests
             "    Next" & vbCrLf &
             "    ToDoList.Analyze()" & vbCrLf &
             "    _LogActionOP(""Analyzed "" & goWalkForward.GetFLField(""AAA"", ""US"", """", enuSymbolType.Stock, """", ""Symbol"", False) & "" "" & goWalkForward.GetFLField(""BBB"", ""US"", """", enuSymbolType.Stock, """", ""Symbol"", False), _CMisc.enuLogImportance.enuInformation)" & vbCrLf &
+            "    _LogActionOP(""Tag "" & goSignalWatch.SetFieldLong(""AAA"", ""US"", ""Tag"", 7) & "" "" & goSignalWatch(""AAA"", ""Tag"") & "" "" & goSignalWatch.SetFieldLong(""ZZZ"", ""US"", ""Tag"", 7), _CMisc.enuLogImportance.enuInformation)" & vbCrLf &
             "End Sub" & vbCrLf)
         Dim frmIDE As New OmniPilot2008.frmMain
         Try
@@ -98,6 +99,8 @@ Public Class PilotToDoTests
             Assert.Contains("Read BBB My Symbols 20 50 69 2026-12-11", sPrinted)
             Assert.Equal(New String() {"AAA", "BBB"}, goSymbolListManager.FindListByID(CSymbolListManager.MYSYMBOLS_LIST_ID).StaticSymbols.Cast(Of String)().ToArray())
             Assert.Contains("Analyzed AAA BBB", sPrinted)
+            ' A column of a symbol's focus-list row is set and read back; a symbol without a row is refused.
+            Assert.Contains("Tag True 7 False", sPrinted)
         Finally
             oTimer.Stop()
             frmIDE.Close()
