@@ -36,6 +36,12 @@ Public Class PelriTiaTests
         Assert.Contains(oNotifee, PelriTia.CCTRLSignalWatch.Subscribers(Of INSAnalyzeNotify)())
         oSignalWatch.UnSubscribeAnalyzeNotification(sHandle)
         Assert.DoesNotContain(oNotifee, PelriTia.CCTRLSignalWatch.Subscribers(Of INSAnalyzeNotify)())
+        ' A subscriber of the analysis that is also an order listener (the trade plans) is not told of orders: it passes them on to the control.
+        Dim oBoth As INSAnalyzeNotify = CFake.Make(Of INSAnalyzeNotify)(Function(s, a) Nothing)
+        sHandle = ""
+        oSignalWatch.SubscribeAnalyzeNotification(oBoth, sHandle)
+        Assert.DoesNotContain(DirectCast(oBoth, IOrderEventsNotify), PelriTia.CCTRLSignalWatch.Subscribers(Of IOrderEventsNotify)())
+        oSignalWatch.UnSubscribeAnalyzeNotification(sHandle)
     End Sub
 
     <Fact>
