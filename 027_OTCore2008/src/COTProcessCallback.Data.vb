@@ -87,8 +87,8 @@ Partial Public Class COTProcessCallback
     Public Function ResolveSymbolEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tDPSymbol As tSymbol, ByRef tSymbol As tSymbol) As Boolean Implements IOTProcessCallback.ResolveSymbolEx
         If Len(Trim(sSymbol)) = 0 Then Return False
         tSymbol.sSymbol = Trim(sSymbol)
-        tSymbol.sCountry = If(Len(sCountry) > 0, sCountry, tDPSymbol.sCountry)
-        tSymbol.sExchange = If(Len(sExchange) > 0, sExchange, tDPSymbol.sExchange)
+        tSymbol.sCountry = If(Len(sCountry) > 0, sCountry, If(tDPSymbol.sCountry, ""))
+        tSymbol.sExchange = If(Len(sExchange) > 0, sExchange, If(tDPSymbol.sExchange, ""))
         tSymbol.nSymbolType = If(nSymbolType > 0, nSymbolType, tDPSymbol.nSymbolType)
         Return True
     End Function
