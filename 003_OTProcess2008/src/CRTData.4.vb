@@ -228,6 +228,8 @@ Partial Public Class CRTData
         mbCallLoadOTData = True
         
         .DP = lNewDataDP
+        Dim oNewDP As IOTDP = Nothing
+        If lNewDataDP <> 0 Then CreateDPWithProfitData(lNewDataDP, True, oNewDP, msCountry, msExchange, mnSymbolType, 0, New CDPMgr, Nothing, Nothing)
         nNumRec = GetNumRec(lNewDataDP)
         If nNumRec > 0 Then
           GetDPData(lNewDataDP, nNumRec - 1, lDate, fOpen, fHigh, fLow, fClose, fVolume, fOpenInt)

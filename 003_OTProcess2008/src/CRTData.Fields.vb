@@ -281,6 +281,7 @@ Partial Public Class CRTData
             If .DP = 0 Then
                 .DP = modDLLs.AllocDP(msSymbol, msCountry, msExchange, mnSymbolType, .oTradePeriodPC, .Periodicity, .Compression, 0)
                 mlDP = modDLLs.AddDPToChain(.DP, mlDP)
+                CreateDPWithProfitData(.DP, True, oDP, msCountry, msExchange, mnSymbolType, 0, New CDPMgr, Nothing, Nothing)
             End If
             oDP = modDLLs.GetDPObject(.DP)
         End With

@@ -134,6 +134,8 @@ Public Module modDLLs
         If goTradePeriodMgr IsNot Nothing Then oTP = goTradePeriodMgr.GetReference(oSource.Symbol, oSource.Country, oSource.Exchange, nPeriodicity, nCompression, enuNSTimeZone.None, Nothing)
         lDP = AllocDP(oSource.Symbol, oSource.Country, oSource.Exchange, oSource.SymbolType, oTP, nPeriodicity, nCompression, 0)
         CompressBars(oSource, Entry(lDP).oDP, oTP)
+        ' The same symbol's profit data (price factor, currency, margin).
+        Entry(lDP).oDP.ProfitData = oSource.ProfitData
         AddDPToChain(lDP, lChain)
         Return lDP
     End Function

@@ -33,7 +33,13 @@ Partial Public Class COTProcessCallback
                                              "[FuturesFL] INTEGER, [Funds] INTEGER, [FundsFL] INTEGER, [RequiredFL] INTEGER, [FenveLio] INTEGER)")
             End If
             goProfile.LoadPeriods()
+            ' The profile's results database (RESULTS\<profile>.otr): the strategies' back-test orders and the simulation's results.
+            Call New CUtility().InitializeResults(sProfile)
             oVote.LoadStrategies(ProfilePath(sProfile), goProfile.ProfileMode, Nothing, False)
+            ' The data server loads the analyzed data periods for every symbol it serves.
+            For nPeriod As Integer = 0 To oVote.NumPeriods - 1
+                If oVote.Period(nPeriod).Analyze AndAlso Not goDataServer Is Nothing Then goDataServer.AddPCToLoad(oVote.Period(nPeriod).Periodicity, oVote.Period(nPeriod).Compression, oVote.Period(nPeriod).MinRecs, False)
+            Next nPeriod
             Call UpdateAllStrategyTables()
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
@@ -121,6 +127,16 @@ Partial Public Class COTProcessCallback
         Call AddFocusListRow(oAnalysis.Symbol, oAnalysis.Country, oAnalysis.Exchange, oAnalysis.SymbolType)
         Try
             If Not oAnalysis.DataObjectExists() Then oAnalysis.GetDataObject()
+            ' Its bars of the analyzed periods, as a chart of the symbol loads them.
+            Dim oData As OTProcess2008.CRTData = goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
+            If goProfile.ProfileMode = enuProfileMode.enuEOD Then
+                Dim oSymbol As New OTProcess2008.CSymbol
+                oSymbol.Initialize(sSymbol, sCountry, sExchange, nSymbolType)
+                oData.LoadData(oSymbol.PathName, oSymbol.PathIndex)
+            Else
+                oData.LoadData("", 0)
+            End If
+            goDataServer.FreeReference(oData, Nothing)
             If (nCommand And ANALYZE_COMMANDS) <> 0 Then
                 oAnalysis.RunAnalysis((nCommand And enuSymbolCommand.enuSymbolAnalyzeAsNeeded) = 0, (nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, nTrainingPass, goGlobals.GroupTrader)
                 oAnalysis.NotifyClients()

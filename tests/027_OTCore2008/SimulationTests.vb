@@ -1,0 +1,325 @@
+Imports System.Windows.Forms
+Imports Xunit
+Imports AlbeTix
+Imports OTCore2008
+Imports OTUtility2008
+Imports modMain = OTUtility2008.modMain
+
+''' <summary>
+''' Mode > Simulation over a profile's strategy: the analysis of two symbols' bars stores the strategy's back-test
+''' orders, and the portfolio simulation's run replays them into each method's statistics and equity curve.
+''' </summary>
+Public Class SimulationTests
+
+    ''' <summary>
+    ''' A plug-in system as a user's Plugins\*.nsl holds one (no library: LibraryID 0): long on a bar that closes
+    ''' higher than the bar before, short on one that closes lower.
+    ''' </summary>
+    Public Class RisingCloseSystem
+        Inherits CSystemBase
+        Public Overrides ReadOnly Property [Class] As enuSystemClass = enuSystemClass.enuSystemClassTrend
+        Public Overrides ReadOnly Property AdvisorText As String = ""
+        Public Overrides ReadOnly Property NumMeasurements As Integer = 0
+        Public Overrides Sub CreateSignals(lStartRec As Integer, lEndRec As Integer, oDP As INSDP, oSignals As IOTSignals, oIndicators As INSIndicatorLib)
+            For nRec As Integer = Math.Max(lStartRec, 1) To lEndRec
+                Dim nSignal As enuSignals = If(oDP.Close(nRec) > oDP.Close(nRec - 1), enuSignals.enuSignalsLong, If(oDP.Close(nRec) < oDP.Close(nRec - 1), enuSignals.enuSignalsShort, enuSignals.enuSignalsNone))
+                If nSignal <> enuSignals.enuSignalsNone AndAlso nSignal <> oSignals.LastSignal Then oSignals.AddSignal(nSignal, nRec)
+            Next
+        End Sub
+        Public Overrides Sub CreatePlot(oDP As INSDP, osignals As IOTSignals, oIndicators As INSIndicatorLib, oPlot As IOTSystemPlot)
+        End Sub
+        Public Overrides Sub CalculateSystemMeasurements(lStartRec As Integer, lEndRec As Integer, oDP As INSDP, oSignals As IOTSignals, oIndicators As INSIndicatorLib, nIndex As Integer, ByRef afMeasurement() As Single)
+        End Sub
+        Public Overrides ReadOnly Property MenuCategory As String = "Test"
+        Public Overrides ReadOnly Property LibraryID As Integer = 0
+        Public Overrides ReadOnly Property Name As String = "Rising Close"
+        Public Overrides ReadOnly Property ParameterName(nIndex As Integer) As String
+            Get
+                Return ""
+            End Get
+        End Property
+        Public Overrides Property LineColor(nIndex As Integer) As Integer
+            Get
+                Return Nothing
+            End Get
+            Set(value As Integer)
+            End Set
+        End Property
+        Public Overrides ReadOnly Property LineColorDefault(nIndex As Integer) As Integer
+            Get
+                Return 0
+            End Get
+        End Property
+        Public Overrides ReadOnly Property Proprietary As Boolean = False
+        Public Overrides Property Enabled As Boolean = True
+        Public Overrides ReadOnly Property ShortName As String = "RisingClose"
+        Public Overrides ReadOnly Property Abbreviation As String = "RC"
+        Public Overrides ReadOnly Property Description As String = ""
+        Public Overrides ReadOnly Property Summary As String = ""
+        Public Overrides ReadOnly Property SignalsBased As Boolean = True
+        Public Overrides Property NumParameters As Integer = 0
+        Public Overrides ReadOnly Property ParameterType(nIndex As Integer) As enuParamType
+            Get
+                Return enuParamType.enuParamTypeFloat
+            End Get
+        End Property
+        Public Overrides Property ParameterValue(nIndex As Integer) As Single
+            Get
+                Return Nothing
+            End Get
+            Set(value As Single)
+            End Set
+        End Property
+        Public Overrides Property ParameterValueString(nIndex As Integer) As String
+            Get
+                Return Nothing
+            End Get
+            Set(value As String)
+            End Set
+        End Property
+        Public Overrides ReadOnly Property ParameterFixedValueString(nIndex As Integer) As String
+            Get
+                Return ""
+            End Get
+        End Property
+        Public Overrides ReadOnly Property ParameterOptimized(nIndex As Integer) As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+        Public Overrides ReadOnly Property ParameterMinValue(nIndex As Integer) As Single
+            Get
+                Return 0
+            End Get
+        End Property
+        Public Overrides ReadOnly Property ParameterMaxValue(nIndex As Integer) As Single
+            Get
+                Return 0
+            End Get
+        End Property
+        Public Overrides ReadOnly Property ParameterIncrementValue(nIndex As Integer) As Single
+            Get
+                Return 0
+            End Get
+        End Property
+        Public Overrides ReadOnly Property ParameterFixedValue(nIndex As Integer) As Single
+            Get
+                Return 0
+            End Get
+        End Property
+        Public Overrides ReadOnly Property ParameterDisplayMin(nIndex As Integer) As Single
+            Get
+                Return 0
+            End Get
+        End Property
+        Public Overrides ReadOnly Property ParameterDisplayMax(nIndex As Integer) As Single
+            Get
+                Return 0
+            End Get
+        End Property
+        Public Overrides Function ParameterDisplayEnum(nIndex As Integer, ByRef anValues() As Integer, ByRef asNames() As String) As Integer
+            Return 0
+        End Function
+        Public Overrides ReadOnly Property ParameterUsesUnit(nIndex As Integer) As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+        Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
+            Return 1
+        End Function
+        Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
+            Return True
+        End Function
+        Public Overrides ReadOnly Property NumLines As Integer = 0
+        Public Overrides ReadOnly Property LineName(nIndex As Integer) As String
+            Get
+                Return ""
+            End Get
+        End Property
+        Public Overrides ReadOnly Property LineStyleDefault(nIndex As Integer) As enuLineStyle
+            Get
+                Return Nothing
+            End Get
+        End Property
+        Public Overrides ReadOnly Property LineWidthDefault(nIndex As Integer) As Short
+            Get
+                Return 1
+            End Get
+        End Property
+        Public Overrides Property LineStyle(nIndex As Integer) As enuLineStyle
+            Get
+                Return Nothing
+            End Get
+            Set(value As enuLineStyle)
+            End Set
+        End Property
+        Public Overrides Property LineWidth(nIndex As Integer) As Short
+            Get
+                Return Nothing
+            End Get
+            Set(value As Short)
+            End Set
+        End Property
+        Public Overrides ReadOnly Property PlotType As enuPlotType = enuPlotType.enuPlotTypeSystem
+        Public Overrides Sub SetSymbol(sSymbol As String, sCountry As String, sExchange As String, nSymbolType As enuSymbolType)
+        End Sub
+        Public Overrides ReadOnly Property Symbol As String = ""
+        Public Overrides ReadOnly Property Country As String = ""
+        Public Overrides ReadOnly Property Exchange As String = ""
+        Public Overrides ReadOnly Property SymbolType As enuSymbolType
+        Public Overrides Function CompareTo(oPlottable As INSPlottable) As Integer
+            Return 0
+        End Function
+        Public Overrides ReadOnly Property ShortNameParam As String = "RisingClose"
+        Public Overrides Sub Dispose()
+        End Sub
+    End Class
+
+    ''' <summary>A strategy file: Orders, fed by a Voting block over a Systems block running the plug-in system.</summary>
+    Private Shared Sub WriteStrategy(ByVal sPath As String)
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sPath))
+        goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+        Dim oIni As New CIni(sPath, "Ini")
+        oIni.SaveData("Start", "Section", "Orders1")
+        For Each asBlock As String() In {New String() {"Orders1", "CBlockStops", "Voting1"}, New String() {"Voting1", "CBlockVoting", "Systems1"}, New String() {"Systems1", "CBlockSystemTesting", ""}}
+            oIni.SaveData(asBlock(0), "ProgID", "OTVotingEngine2008." & asBlock(1))
+            oIni.SaveData(asBlock(0), "NumConnections", If(asBlock(2) = "", 0, 1))
+            If asBlock(2) <> "" Then oIni.SaveData(asBlock(0), "Link_0", asBlock(2))
+        Next
+        oIni.Dispose()
+        oIni = New CIni(sPath, "Systems1")
+        oIni.SaveData("Systems", "Count", 1)
+        oIni.SaveData("Systems", "ProgID_0", GetType(RisingCloseSystem).FullName)
+        oIni.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub SimulationReplaysTheStrategyOrdersOfTwoSymbolsAnalyzedFromTheirBars()
+        Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim sStrategy As String = IO.Path.Combine(modAppUtils.AppPath(), "Strategies", sProfile & ".ots")
+        Dim oSavedIni As CIni = modMain.goGlobals.goIni
+        Dim oSavedServer As OTProcess2008.CDataServer = OTProcess2008.modMain.goDataServer
+        Dim oSavedAnalyze As OTProcess2008.CAnalyzeServer = OTProcess2008.modMain.goAnalyzeServer
+        Dim oSavedProcess As IOTProcessStatus = AlbeTix.modMain.goProcess
+        Dim oSavedBroker As IBrokerManager = modMain.goBrokerManager
+        Dim oCallback As New COTProcessCallback
+        Dim asShown As New List(Of String)
+        Dim sRoot As String = IO.Path.Combine(IO.Path.GetTempPath(), "sim" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(sRoot)
+        StrategyTests.StartObjects()
+        modMain.goGlobals.goIni = New CIni(IO.Path.Combine(sRoot, "OT.otd"), "INI")
+        AlbeTix.modOTError.InitError(sRoot, "SimulationTests.log")
+        ' The focus list's symbol lists as the program's start opens them, over this test's OmniData folder.
+        DordaZa.CSymbolListManager.CreateSystemListsDatabase(DordaZa.CFileDatabase.GetSymbolsDatabaseName(sRoot, "US", enuSymbolType.enuStock, False))
+        DordaZa.modMain.gsRootPath = sRoot
+        DordaZa.modMain.gsPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
+        DordaZa.modDataGlobal.gsCountry = "US"
+        DordaZa.modDataGlobal.InitializeDataGlobals(False)
+        Assert.True(DordaZa.modDataGlobal.InitializeOmniScans(enuSymbolType.enuStock, True, True, False))
+        ' The indicator library and pattern manager the analysis asks, as the program's start makes them.
+        Dim oSavedIndicators As CIndicatorLibBase = DordaZa.modMain.goIndiLib
+        If oSavedIndicators Is Nothing Then DordaZa.modMain.goIndiLib = New OTIndi2008.CIndicatorLib
+        Dim oSavedPatterns As OTPatternEngine2008.CPatternManager = OTProcess2008.modMain.goPatternMgr
+        ' (with patterns off: their statistics are the patterns job's)
+        OTProcess2008.modMain.goPatternMgr = New OTPatternEngine2008.CPatternManager With {.PatternsEnabled = False}
+        modMain.goPatternTool = OTProcess2008.modMain.goPatternMgr
+        Dim oSavedToolBars As OTToolbars2008.CToolBars = OTToolbars2008.modMain.goToolBars
+        If oSavedToolBars Is Nothing Then OTToolbars2008.modMain.goToolBars = New OTToolbars2008.CToolBars
+        Dim oSavedIDE As OTVBA2008.CIDE = OTVBA2008.modGlobals.goIDE
+        If oSavedIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
+        OTProcess2008.modMain.goDataServer = New OTProcess2008.CDataServer
+        OTProcess2008.modMain.goAnalyzeServer = New OTProcess2008.CAnalyzeServer
+        Dim frmMain As New mdiMain
+        AlbeTix.modMain.goProcess = frmMain
+        If oSavedBroker Is Nothing Then modMain.goBrokerManager = CFake.Make(Of IBrokerManager)(Function(s, a) Nothing)
+        Dim oStart As Type = GetType(COTProcessCallback).Assembly.GetType("OTCore2008.modMain")
+        Dim oMainWindow As Reflection.FieldInfo = GetType(COTProcessCallback).Assembly.GetType("OTCore2008.modGlobals").GetField("gmdiMain", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        oMainWindow.SetValue(Nothing, frmMain)
+        oStart.GetField("goChartTemplateMgr").SetValue(Nothing, New CChartTemplateMgr)
+        Dim oTimer As New Timer With {.Interval = 200}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each oForm As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                        If oForm.GetType().Name = "MessageBoxForm" OrElse oForm.Modal Then asShown.Add(oForm.Text) : oForm.Close()
+                                    Next
+                                End Sub
+        oTimer.Start()
+        modMain.goOTProcessCallback = oCallback
+        Try
+            Assert.True(oCallback.CreateProfile(sProfile, "Stocks", "TEST"), String.Join(" | ", asShown))
+            oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
+            oCallback.ProcessCommands(True, False)
+            ' Daily bars of two symbols up to the last market day: AAA zigzags upwards, BBB downwards.
+            Dim dDay As Date = Today.AddDays(-1)
+            For Each sSymbol As String In {"AAA", "BBB"}
+                Dim nBars As Integer = 120
+                Dim adDate(nBars - 1) As Date, afO(nBars - 1) As Single, afH(nBars - 1) As Single, afL(nBars - 1) As Single, afC(nBars - 1) As Single, afV(nBars - 1) As Single, afOI(nBars - 1) As Single
+                Dim d As Date = dDay
+                For i As Integer = nBars - 1 To 0 Step -1
+                    While d.DayOfWeek = DayOfWeek.Saturday OrElse d.DayOfWeek = DayOfWeek.Sunday
+                        d = d.AddDays(-1)
+                    End While
+                    adDate(i) = d
+                    d = d.AddDays(-1)
+                Next
+                For i As Integer = 0 To nBars - 1
+                    afC(i) = CSng(If(sSymbol = "AAA", 20 + i * 0.1, 40 - i * 0.1) + If((i \ 3) Mod 2 = 0, 1, -1))
+                    afO(i) = afC(i) : afH(i) = afC(i) + 0.5F : afL(i) = afC(i) - 0.5F : afV(i) = 1000
+                Next
+                OTProcess2008.modMain.goDataServer.goRTLoadSave.SaveData(sSymbol, sSymbol, sSymbol, enuSymbolType.Stock, sSymbol, "", modMain.goProfile.ProfileMode, enuPeriodicity.Dailys, 1, True, nBars, adDate, afO, afH, afL, afC, afV, afOI, nBars)
+            Next
+            WriteStrategy(sStrategy)
+            modMain.goVote.EnableStrategy(sProfile)
+            DirectCast(modMain.goVote, OTVotingEngine2008.CStrategyManager).AddStrategy(sStrategy)
+            oCallback.UpdateAllStrategyTables()
+
+            For Each sSymbol As String In {"AAA", "BBB"}
+                Assert.True(oCallback.frmFocusListSymbolExists(sSymbol, True, ""))
+                oCallback.CmdRequestAddSymbolToAnalyze("", "", sSymbol, "US", "", enuSymbolType.Stock, enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolRunStrategies, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.None, enuNeuralNetworkPass._None)
+            Next
+            oCallback.ProcessCommands(False, True)
+            oCallback.ProcessCommands(False, True)
+
+            oCallback.CmdRequest(enuCommandId.enuModeChange, enuMode.SIMULATION_MODE, enuProcessRequire.None)
+            oCallback.ProcessCommands(True, False)
+            Assert.True(modMain.goGlobals.Mode = enuMode.SIMULATION_MODE, "mode " & String.Join(" | ", asShown))
+            Dim oOrders As New OTReportingEngine2008.COrders
+            oOrders.Initialize(sProfile, Nothing)
+            oOrders.LoadOrders(enuPeriodicity.Dailys, 1)
+            Assert.Equal({"AAA", "BBB"}, oOrders.GetSymbols(enuPeriodicity.Dailys, 1))
+        Finally
+            oTimer.Stop()
+            DordaZa.modDataGlobal.TerminateOmniScans()
+            DordaZa.modDataGlobal.TerminateDataGlobals()
+            DordaZa.modMain.goSymbolListManager = Nothing
+            OTVBA2008.modGlobals.goIDE = oSavedIDE
+            OTProcess2008.modMain.goPatternMgr = oSavedPatterns
+            DordaZa.modMain.goIndiLib = oSavedIndicators
+            OTToolbars2008.modMain.goToolBars = oSavedToolBars
+            modMain.goPatternTool = oSavedPatterns
+            oCallback.CmdRequest(enuCommandId.enuModeChange, enuMode.REAL_MODE, enuProcessRequire.None)
+            oCallback.ProcessCommands(True, False)
+            oMainWindow.SetValue(Nothing, Nothing)
+            frmMain.Dispose()
+            AlbeTix.modMain.goProcess = oSavedProcess
+            modMain.goBrokerManager = oSavedBroker
+            OTProcess2008.modMain.goDataServer = oSavedServer
+            OTProcess2008.modMain.goAnalyzeServer = oSavedAnalyze
+            Call New CUtility().SetDBResults(Nothing)
+            If modMain.goGlobals.gdbProfile IsNot Nothing Then modMain.goGlobals.gdbProfile.Close()
+            modMain.goGlobals.gdbProfile = Nothing
+            If modMain.goProfile IsNot Nothing Then modMain.goProfile.Dispose()
+            If modMain.goVote IsNot Nothing Then modMain.goVote.Reset()
+            modMain.goVote = Nothing
+            modMain.goProfile = Nothing
+            modMain.goProfileIni = Nothing
+            modMain.goGlobals.goIni = oSavedIni
+            modMain.goGlobals.Mode = enuMode.STARTUP_MODE
+            modMain.goOTProcessCallback = Nothing
+            For Each sFile As String In {IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"), sStrategy}
+                If IO.File.Exists(sFile) Then IO.File.Delete(sFile)
+            Next
+        End Try
+    End Sub
+
+End Class
