@@ -194,6 +194,10 @@ Public Class SimulationTests
         oIni.Dispose()
     End Sub
 
+    Private Shared Function AllControls(ByVal oParent As Control) As IEnumerable(Of Control)
+        Return oParent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(AllControls(c)))
+    End Function
+
     <Fact>
     Public Sub SimulationReplaysTheStrategyOrdersOfTwoSymbolsAnalyzedFromTheirBars()
         Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -228,6 +232,9 @@ Public Class SimulationTests
         If oSavedToolBars Is Nothing Then OTToolbars2008.modMain.goToolBars = New OTToolbars2008.CToolBars
         Dim oSavedIDE As OTVBA2008.CIDE = OTVBA2008.modGlobals.goIDE
         If oSavedIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
+        Dim sScripts As String = IO.Path.Combine(modAppUtils.AppPath(), "VBA")
+        Dim bScripts As Boolean = IO.Directory.Exists(sScripts)
+        IO.Directory.CreateDirectory(sScripts)
         OTProcess2008.modMain.goDataServer = New OTProcess2008.CDataServer
         OTProcess2008.modMain.goAnalyzeServer = New OTProcess2008.CAnalyzeServer
         Dim frmMain As New mdiMain
@@ -237,10 +244,24 @@ Public Class SimulationTests
         Dim oMainWindow As Reflection.FieldInfo = GetType(COTProcessCallback).Assembly.GetType("OTCore2008.modGlobals").GetField("gmdiMain", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
         oMainWindow.SetValue(Nothing, frmMain)
         oStart.GetField("goChartTemplateMgr").SetValue(Nothing, New CChartTemplateMgr)
+        ' The program's licence flags (all off), as its start makes them.
+        Dim oSecurity As Reflection.FieldInfo = oStart.GetField("goSecurity", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim oSavedSecurity As Object = oSecurity.GetValue(Nothing)
+        If oSavedSecurity Is Nothing Then
+            oSecurity.SetValue(Nothing, Activator.CreateInstance(oSecurity.FieldType, True))
+            oSecurity.FieldType.GetMethod("Initialize", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Invoke(oSecurity.GetValue(Nothing), Nothing)
+        End If
         Dim oTimer As New Timer With {.Interval = 200}
         AddHandler oTimer.Tick, Sub()
                                     For Each oForm As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                        If oForm.GetType().Name = "MessageBoxForm" OrElse oForm.Modal Then asShown.Add(oForm.Text) : oForm.Close()
+                                        If oForm.GetType().Name = "frmPortfolioSimulationSettings" Then
+                                            ' The settings: the strategy's orders over the focus list.
+                                            DirectCast(oForm.Controls.Find("optFocusList", True)(0), RadioButton).Checked = True
+                                            oForm.Controls.Find("cmbStrategy", True)(0).Text = sProfile
+                                            DirectCast(oForm.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                                        ElseIf oForm.GetType().Name = "MessageBoxForm" OrElse oForm.Modal Then
+                                            asShown.Add(oForm.Text & ":" & String.Join("/", AllControls(oForm).Select(Function(c) c.Text))) : oForm.Close()
+                                        End If
                                     Next
                                 End Sub
         oTimer.Start()
@@ -283,16 +304,39 @@ Public Class SimulationTests
             oCallback.CmdRequest(enuCommandId.enuModeChange, enuMode.SIMULATION_MODE, enuProcessRequire.None)
             oCallback.ProcessCommands(True, False)
             Assert.True(modMain.goGlobals.Mode = enuMode.SIMULATION_MODE, "mode " & String.Join(" | ", asShown))
-            Dim oOrders As New OTReportingEngine2008.COrders
-            oOrders.Initialize(sProfile, Nothing)
-            oOrders.LoadOrders(enuPeriodicity.Dailys, 1)
-            Assert.Equal({"AAA", "BBB"}, oOrders.GetSymbols(enuPeriodicity.Dailys, 1))
+            Dim oSimulation As Form = frmMain.MdiChildren.Single(Function(f) f.GetType().Name = "frmPortfolioSimulation")
+            Dim oClick As Reflection.MethodInfo = GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            oClick.Invoke(oSimulation.Controls.Find("cmdEditSettings", True)(0), {EventArgs.Empty})
+            oClick.Invoke(oSimulation.Controls.Find("cmdRunAnalysis", True)(0), {EventArgs.Empty})
+            Application.DoEvents()
+            Assert.DoesNotContain(asShown, Function(sShown) sShown.StartsWith("No Orders!"))
+            ' Each method's statistics and trades: "Fixed Trade Size" (100 shares a trade) traded both symbols' orders.
+            Dim oField As Func(Of String, Object) = Function(sName) oSimulation.GetType().GetField(sName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oSimulation)
+            Dim oEquity As OTReportingEngine2008.CEquity = DirectCast(oField("moEquity"), OTReportingEngine2008.CEquity)
+            Dim nMethod As Integer = oEquity.SimulationMethods.FindIndex(Function(m) m.Name = "Fixed Trade Size")
+            Dim oStats As CEquityStatistics = DirectCast(oField("maoStats"), CEquityStatistics())(nMethod)
+            Dim oTrades As DataSet = Nothing
+            oEquity.ViewTradeReport(nMethod, oEquity.EquityParameters, True, oTrades)
+            Dim colSymbols As New SortedSet(Of String)(oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Symbol"))))
+            Assert.Equal({"AAA", "BBB"}, colSymbols.ToArray())
+            Assert.Equal(oTrades.Tables("Fixed Trade Size").Rows.Count, oStats.nNumberOfTrades)
+            Dim dProfit As Double = oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)().Sum(Function(r) CDbl(r("Profit")))
+            Assert.Equal(100000 + dProfit, oStats.dblEndingEquity, 3)
+            ' The statistics box shows the method's statistics.
+            oSimulation.GetType().GetMethod("DisplayStatistics", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oSimulation, {nMethod})
+            Assert.Contains(vbTab & oStats.nNumberOfTrades & vbCrLf, oField("_ctlStatistics").ToString())
+            ' Its equity curve, on the dates of the orders: the last point is the ending equity on the last exit's date.
+            Dim oChart As INSChart = DirectCast(DirectCast(oField("maoChart"), IOTGraph())(oEquity.SimulationMethods.Count), INSChart)
+            Dim oCurve As CCalculationsBase = DirectCast(oChart.DPEx(enuPeriodicity.Dailys, 1), OTVotingEngine2008.CDP).GetDPCalculation(enuDPCalculationType.eCalcEquityVS, -1, New Single() {nMethod})
+            Assert.Equal(CSng(oStats.dblEndingEquity), oCurve.ArraySingleData(1).Last())
+            Assert.Equal(oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)().Max(Function(r) CDate(r("ExitDate"))), oCurve.ArrayDateData(0).Last())
         Finally
             oTimer.Stop()
             DordaZa.modDataGlobal.TerminateOmniScans()
             DordaZa.modDataGlobal.TerminateDataGlobals()
             DordaZa.modMain.goSymbolListManager = Nothing
             OTVBA2008.modGlobals.goIDE = oSavedIDE
+            If Not bScripts Then IO.Directory.Delete(sScripts, True)
             OTProcess2008.modMain.goPatternMgr = oSavedPatterns
             DordaZa.modMain.goIndiLib = oSavedIndicators
             OTToolbars2008.modMain.goToolBars = oSavedToolBars
@@ -300,6 +344,7 @@ Public Class SimulationTests
             oCallback.CmdRequest(enuCommandId.enuModeChange, enuMode.REAL_MODE, enuProcessRequire.None)
             oCallback.ProcessCommands(True, False)
             oMainWindow.SetValue(Nothing, Nothing)
+            oSecurity.SetValue(Nothing, oSavedSecurity)
             frmMain.Dispose()
             AlbeTix.modMain.goProcess = oSavedProcess
             modMain.goBrokerManager = oSavedBroker
@@ -316,9 +361,11 @@ Public Class SimulationTests
             modMain.goGlobals.goIni = oSavedIni
             modMain.goGlobals.Mode = enuMode.STARTUP_MODE
             modMain.goOTProcessCallback = Nothing
-            For Each sFile As String In {IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"), sStrategy}
+            For Each sFile As String In {IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"), IO.Path.Combine(modAppUtils.AppPath(), "RESULTS", sProfile & RESULTS_EXT), sStrategy}
                 If IO.File.Exists(sFile) Then IO.File.Delete(sFile)
             Next
+            If IO.Directory.Exists(oCallback.ProfileDataFolder(sProfile)) Then IO.Directory.Delete(oCallback.ProfileDataFolder(sProfile), True)
+            IO.Directory.Delete(sRoot, True)
         End Try
     End Sub
 
