@@ -310,6 +310,8 @@ Public Class CEquity
         oRun.bConstraintsMet = True
         dRealized = oParams.dblStartingBalance
         dPeak = dRealized
+        ' Until the method has closed trades of its own, optimal f is that of the orders' trades of one unit each.
+        oRun.dOptimalF = OptimalF(UnitProfits(aoOrders))
 
         For Each oOrder As CEquityOrder In SortOrders(aoOrders)
             If oMethod.Enabled Then
@@ -355,7 +357,7 @@ Public Class CEquity
                         If dProfit < oRun.dMaximumLoss Then oRun.dMaximumLoss = dProfit
                     End If
                     oProfits.Add(dProfit)
-                    oRun.dOptimalF = OptimalF(oProfits)
+                    If OptimalF(oProfits) > 0 Then oRun.dOptimalF = OptimalF(oProfits)
                     oClosed.Add(oTrade)
                     oTrades.Rows.Add(oOrder.sSymbol, oTrade.oEntry.dDate, oOrder.dDate, oTrade.oEntry.fCurrentPrice, oOrder.fCurrentPrice, oTrade.dQuantity, oTrade.oEntry.bLong, dProfit)
                     If oParams.bWorstTrade AndAlso oTrade.dInvested > 0 AndAlso (dProfit / oTrade.dInvested * 100) < -Math.Abs(oParams.fWorstTrade) Then oRun.bConstraintsMet = False
@@ -433,6 +435,21 @@ Public Class CEquity
             If dTWR > dBestTWR Then dBestTWR = dTWR : dBestF = dF
         Next
         Return dBestF
+    End Function
+
+    ''' <summary>The profit of each entry and its symbol's next exit, one unit traded.</summary>
+    Private Shared Function UnitProfits(ByVal aoOrders() As CEquityOrder) As List(Of Double)
+        Dim oOpen As New Dictionary(Of String, CEquityOrder)(StringComparer.OrdinalIgnoreCase)
+        Dim oProfits As New List(Of Double)
+        For Each oOrder As CEquityOrder In SortOrders(aoOrders)
+            If oOrder.bNewPosition AndAlso Not oOpen.ContainsKey(oOrder.sSymbol) Then
+                oOpen(oOrder.sSymbol) = oOrder
+            ElseIf oOrder.bExit AndAlso oOpen.ContainsKey(oOrder.sSymbol) Then
+                oProfits.Add((oOrder.fCurrentPrice - oOpen(oOrder.sSymbol).fCurrentPrice) * If(oOpen(oOrder.sSymbol).bLong, 1, -1))
+                oOpen.Remove(oOrder.sSymbol)
+            End If
+        Next
+        Return oProfits
     End Function
 
     ''' <summary>Orders by date; on one date exits come before entries.</summary>

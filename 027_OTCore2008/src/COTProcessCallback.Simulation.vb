@@ -15,9 +15,9 @@ Partial Public Class COTProcessCallback
 
     ''' <summary>
     ''' Opens the portfolio simulation on the open profile: the profile's time frames (the strategy manager's data
-    ''' periods), its strategies and the simulation accounts of the brokerage, and one equity chart per method and one
-    ''' for the summary, each with the template a new chart takes and over a data object of its own that the run fills with
-    ''' the method's equity.
+    ''' periods), its strategies, the focus list's lists and symbols and the simulation accounts of the brokerage, and one
+    ''' equity chart per method and one for the summary, each with the template a new chart takes and over a data object
+    ''' of its own that the run fills with the method's equity.
     ''' </summary>
     Private Sub OpenPortfolioSimulation()
         Dim asAccounts() As String = Nothing
@@ -38,6 +38,9 @@ Partial Public Class COTProcessCallback
         If asAccounts Is Nothing Then asAccounts = New String() {}
         asStrategies = goProfile.GetEnabledStrategies()
         If asStrategies Is Nothing Then asStrategies = New String() {}
+        ' The focus list's lists and symbols, for the trade sources List and Single.
+        Dim asLists() As String = New String() {}
+        If Not DordaZa.modMain.goSymbolListManager Is Nothing AndAlso DordaZa.modMain.goSymbolListManager.IsInitialized Then asLists = DordaZa.modMain.goSymbolListManager.GetLists(False, "").Cast(Of DordaZa.CSymbolList)().Select(Function(oList) oList.ListName).ToArray()
 
         goSimulation = New CPortfolioSimulation
         tSymbol.sSymbol = SIMULATION_SYMBOL
@@ -50,7 +53,7 @@ Partial Public Class COTProcessCallback
             oChart.Initialize(Nothing, oDP, Nothing, tSymbol, tSymbol, colPeriods(0).Periodicity, colPeriods(0).Compression)
             aoChart(nChart) = oChart
         Next nChart
-        goSimulation.Initialize(goGlobals.gdbProfile.Name, goProfile.Name, asAccounts, asStrategies, New String() {}, New tSymbol() {}, colPeriods.ToArray(), oDPMgr, New PelriTia.CCTRLSignalWatch, aoChart, Nothing, gmdiMain, If(gmdiMain Is Nothing, IntPtr.Zero, gmdiMain.Handle), 0, 0, 640, 480, False)
+        goSimulation.Initialize(goGlobals.gdbProfile.Name, goProfile.Name, asAccounts, asStrategies, asLists, FocusListSymbols().ToArray(), colPeriods.ToArray(), oDPMgr, New PelriTia.CCTRLSignalWatch, aoChart, Nothing, gmdiMain, If(gmdiMain Is Nothing, IntPtr.Zero, gmdiMain.Handle), 0, 0, 640, 480, False)
     End Sub
 
     Private Sub ClosePortfolioSimulation()

@@ -78,6 +78,8 @@ Public Class ReportingEngineTests
             Assert.Equal(50.0, .dblHR, 3)
             Assert.Equal(CSng(300 / 100200 * 100), .fMaxDrawDownPercent, 3)
         End With
+        ' Optimal F sizes its first trade by the optimal f of the orders' own trades (one unit each).
+        Assert.Equal(2, aoStats(oEquity.SimulationMethods.FindIndex(Function(m) m.Name = "Optimal F")).nNumberOfTrades)
         ' The statistics as the simulation window lists them (the method's statistics box).
         Dim colLines As New List(Of String)
         Dim oBox As IOTListBoxOwnerDrawn = CFake.Make(Of IOTListBoxOwnerDrawn)(Function(sName, aoArgs)
