@@ -696,7 +696,13 @@ Public Class CEquity
         maoStats = aoStats
         If Not vCalcs Is Nothing Then
             For i As Integer = 0 To Math.Min(vCalcs.Length, aoRun.Length) - 1
-                If Not vCalcs(i) Is Nothing Then vCalcs(i).BooleanValue(1) = aoRun(i).bConstraintsMet
+                If Not vCalcs(i) Is Nothing Then
+                    vCalcs(i).BooleanValue(1) = aoRun(i).bConstraintsMet
+                    ' No curve: its dates, equity and amount invested are empty.
+                    vCalcs(i).SetArrayDateData(0, New Date() {})
+                    vCalcs(i).SetArraySingleData(1, New Single() {})
+                    vCalcs(i).SetArraySingleData(2, New Single() {})
+                End If
             Next
         End If
         Return True
