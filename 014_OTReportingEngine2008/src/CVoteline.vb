@@ -30,15 +30,52 @@ Public Class CVoteline
         msDBPath = OTUtility2008.modAppUtils.AppPath & "\" & REPORT_SYMBOL_VOTELINE_DB
         If Not OTUtility2008.modAppUtils.FileExists(msDBPath) Then
             Dim oDB As dao.Database = goDBEngine.CreateDatabase(msDBPath, ";LANGID=0x0409;CP=1252;COUNTRY=0")
-            oDB.Execute("CREATE TABLE [" & VOTELINE_TABLE & "] ([Symbol] TEXT(50), [Strategy] TEXT(50), [Date] DATETIME, [VoteLine] DOUBLE, [Signal] TEXT(20))")
+            oDB.Execute("CREATE TABLE [" & VOTELINE_TABLE & "] ([Symbol] TEXT(20), [TimeFrame] TEXT(30), [Strategy] TEXT(50), [Date] DATETIME, [VoteLine] LONG, [Advisor] LONG, [Bars] LONG)")
             oDB.Close()
         End If
     End Sub
 
-    ''' <summary>The vote lines stored in the report database, as the report's data.</summary>
+    ''' <summary>
+    ''' The report database's Voteline table made again from the votes the analysis keeps in the open profile's
+    ''' FocusList table: for each symbol and analyzed timeframe, the voted signal, the advisor, the bars in the signal
+    ''' and the strategy that gave it, with the date of the run.
+    ''' </summary>
+    Private Sub CopyProfileVotes(ByVal oDB As dao.Database)
+        Dim oProfileDB As dao.Database = goGlobals.gdbProfile
+        Dim oInsert As dao.QueryDef
+        Dim oRS As dao.Recordset
+        Dim oPeriod As CPeriod
+        Dim sPrefix As String
+
+        oDB.Execute("DELETE FROM [" & VOTELINE_TABLE & "]")
+        If oProfileDB Is Nothing OrElse goVote Is Nothing OrElse Not DAOTableExists(oProfileDB, "FocusList") Then Exit Sub
+        oInsert = oDB.CreateQueryDef("", "PARAMETERS [parSymbol] Text, [parTimeFrame] Text, [parStrategy] Text, [parDate] DateTime, [parVoteLine] Long, [parAdvisor] Long, [parBars] Long; " &
+                                     "INSERT INTO [" & VOTELINE_TABLE & "] ([Symbol], [TimeFrame], [Strategy], [Date], [VoteLine], [Advisor], [Bars]) VALUES ([parSymbol], [parTimeFrame], [parStrategy], [parDate], [parVoteLine], [parAdvisor], [parBars])")
+        For nPeriod As Integer = 0 To goVote.NumPeriods - 1
+            oPeriod = goVote.Period(nPeriod)
+            sPrefix = oPeriod.FieldPrefix()
+            If Not DAOFieldExists(oProfileDB.TableDefs("FocusList"), sPrefix & "SIG") Then Continue For
+            oRS = oProfileDB.OpenRecordset("SELECT * FROM [FocusList] WHERE [" & sPrefix & "SIG] IS NOT NULL ORDER BY [Symbol]", dao.RecordsetTypeEnum.dbOpenSnapshot)
+            While Not oRS.EOF
+                oInsert.Parameters("parSymbol").Value = oRS.Fields("Symbol").Value
+                oInsert.Parameters("parTimeFrame").Value = oPeriod.ToString()
+                oInsert.Parameters("parStrategy").Value = ScreenForNull(oRS.Fields(sPrefix & "STRATEGY").Value, "")
+                oInsert.Parameters("parDate").Value = oRS.Fields("SigRunDate").Value
+                oInsert.Parameters("parVoteLine").Value = oRS.Fields(sPrefix & "SIG").Value
+                oInsert.Parameters("parAdvisor").Value = oRS.Fields(sPrefix & "ADV").Value
+                oInsert.Parameters("parBars").Value = oRS.Fields(sPrefix & "BARS").Value
+                oInsert.Execute()
+                oRS.MoveNext()
+            End While
+            oRS.Close()
+        Next nPeriod
+    End Sub
+
+    ''' <summary>The open profile's votes, through the report database, as the report's data.</summary>
     Private Function LoadVotelineData() As DataTable
         Dim oTable As New DataTable(VOTELINE_TABLE)
         Dim oDB As dao.Database = goDBEngine.OpenDatabase(msDBPath)
+        CopyProfileVotes(oDB)
         Dim oRS As dao.Recordset = oDB.OpenRecordset(VOTELINE_TABLE, dao.RecordsetTypeEnum.dbOpenSnapshot)
         For Each oField As dao.Field In oRS.Fields
             oTable.Columns.Add(oField.Name)
@@ -58,8 +95,8 @@ Public Class CVoteline
 
 
     ''' <summary>
-    ''' Returns False for any report type other than the two voteline types. If the filter passes an
-    ''' exception, it is logged here.
+    ''' Returns False for any report type other than the two voteline types, and when the open profile
+    ''' has no votes. If the filter passes an exception, it is logged here.
     ''' </summary>
     Public Function GenerateReport(ByVal nReportType As enuReportTypes, ByVal bPrint As Boolean) As Boolean
         Dim strNativeInfo As String = String.Empty
@@ -90,13 +127,16 @@ Public Class CVoteline
         ' Both reports build the same CReportVoteline object. Only the report type and title
         ' passed to ShowReport tell them apart, and bPrint chooses printing over display.
         Dim oCrpt As CReportVoteline
+        Dim oData As DataTable
 
         '-- Report  (remove the .rpt)
         oCrpt = New CReportVoteline
 
         '-- Connection info
         CCrystalUtils.ApplyConnectionInfo(oCrpt, "Admin", "", msDBPath)
-        oCrpt.SetDataSource(LoadVotelineData())
+        oData = LoadVotelineData()
+        If oData.Rows.Count = 0 Then Return False
+        oCrpt.SetDataSource(oData)
 
         '-- Show report
         CCrystalUtils.ShowReport(oCrpt, enuReportTypes.REPORT_VOTELINE_REPORT, TITLE_VOTELINE_REPORT, Nothing, bPrint, True)
@@ -106,13 +146,16 @@ Public Class CVoteline
 
     Private Function GenerateVotelineSummary(ByVal bPrint As Boolean) As Boolean
         Dim oCrpt As CReportVoteline
+        Dim oData As DataTable
 
         '-- Report  (remove the .rpt)
         oCrpt = New CReportVoteline
 
         '-- Connection info
         CCrystalUtils.ApplyConnectionInfo(oCrpt, "Admin", "", msDBPath)
-        oCrpt.SetDataSource(LoadVotelineData())
+        oData = LoadVotelineData()
+        If oData.Rows.Count = 0 Then Return False
+        oCrpt.SetDataSource(oData)
 
         '-- Show report
         CCrystalUtils.ShowReport(oCrpt, enuReportTypes.REPORT_VOTELINE_SUMMARY, TITLE_VOTELINE_SUMMARY, Nothing, bPrint, True)

@@ -159,10 +159,6 @@ Partial Public Class COTProcessCallback
         End Select
     End Sub
 
-    Private Sub PrintReports()
-        Throw New NotImplementedException()
-    End Sub
-
 #End Region
 
 #Region "Profiles"
