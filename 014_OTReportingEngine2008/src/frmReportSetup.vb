@@ -4,9 +4,9 @@ Option Explicit On
 ''' <summary>
 ''' Picks a report and what it shows: the back-test performance of a strategy (all its symbols) or of each symbol
 ''' (frmSymbolReport) over the strategy's stored orders (COrders), for a timeframe, the trades (long, short or both)
-''' and summary or detail; opened by File > Print Reports also the vote-line reports (CVoteline) and the default
-''' broker's portfolio reports (IBrokerManager.GenerateReport) of an account and dates. View shows the report,
-''' Print prints it. 001 frmStrategyMain's Reports button opens it for the performance reports.
+''' and summary or detail; the vote-line reports of the open profile (CVoteline); the default broker's portfolio
+''' reports (IBrokerManager.GenerateReport) of an account and dates. View shows the report, Print prints it.
+''' File > Print Reports and 001 frmStrategyMain's Reports button open it.
 ''' </summary>
 Public Class frmReportSetup
     Inherits frmBase
@@ -50,7 +50,7 @@ Public Class frmReportSetup
     Public Sub New()
         MyBase.New()
         Dim nTop As Integer = 12
-        Text = TL("Performance Reports")
+        Text = TL("Reports")
         FormBorderStyle = Windows.Forms.FormBorderStyle.FixedDialog
         MaximizeBox = False : MinimizeBox = False
         StartPosition = FormStartPosition.CenterParent
@@ -62,7 +62,16 @@ Public Class frmReportSetup
             cmb.DropDownStyle = ComboBoxStyle.DropDownList
         Next
         cmbReport.Items.AddRange(New Object() {New ReportItem("Strategy Performance", enuReportTypes.enuStrategyPerformanceSummary),
-                                               New ReportItem("Symbol Performance", enuReportTypes.enuSymbolPerformanceSummary)})
+                                               New ReportItem("Symbol Performance", enuReportTypes.enuSymbolPerformanceSummary),
+                                               New ReportItem("Voteline Report", enuReportTypes.REPORT_VOTELINE_REPORT),
+                                               New ReportItem("Voteline Summary Report", enuReportTypes.REPORT_VOTELINE_SUMMARY),
+                                               New ReportItem("Account Summary", enuReportTypes.AccountReport),
+                                               New ReportItem("Open Orders Summary", enuReportTypes.OpenOrdersReport),
+                                               New ReportItem("Open Position Summary", enuReportTypes.OpenPositionsReport),
+                                               New ReportItem("Closed Position Summary", enuReportTypes.ClosedPositionsReport),
+                                               New ReportItem("Transaction Summary", enuReportTypes.TransactionReport),
+                                               New ReportItem("Schedule D (Short Term Positions)", enuReportTypes.ClosedPositionsReportScheduleD, True),
+                                               New ReportItem("Schedule D (Long Term Positions)", enuReportTypes.ClosedPositionsReportScheduleD, False)})
         cmbReport.SelectedIndex = 0
         cmbTrades.Items.AddRange(New Object() {TL("Long and Short"), TL("Long"), TL("Short")})
         cmbTrades.SelectedIndex = 0
@@ -73,8 +82,8 @@ Public Class frmReportSetup
         AddRow(TL("Account:"), cmbAccount, nTop)
         AddRow(TL("From:"), dtpFrom, nTop)
         AddRow(TL("To:"), dtpTo, nTop)
-        dtpFrom.Value = Today.AddYears(-1)
-        dtpTo.Value = Today
+        dtpFrom.Format = DateTimePickerFormat.Short : dtpFrom.Value = Today.AddYears(-1)
+        dtpTo.Format = DateTimePickerFormat.Short : dtpTo.Value = Today
         cmdView.Text = TL("View") : cmdView.SetBounds(62, nTop + 10, 80, 26)
         cmdPrint.Text = TL("Print") : cmdPrint.SetBounds(150, nTop + 10, 80, 26)
         cmdClose.Text = TL("Close") : cmdClose.SetBounds(238, nTop + 10, 80, 26)
@@ -92,9 +101,9 @@ Public Class frmReportSetup
         nTop += 30
     End Sub
 
-    ''' <summary>The strategies and the timeframes (periodicity and compression by index) to offer; with
-    ''' bAllReports (File > Print Reports) also the vote-line reports and the default broker's reports of its accounts.</summary>
-    Public Sub Initialize(ByVal sProfilePath As String, ByVal sProfileName As String, ByVal asStrategies() As String, ByVal anPeriodicity() As enuPeriodicity, ByVal anCompression() As Short, ByVal tSettings As TypeAnalyzeSettings, Optional ByVal bAllReports As Boolean = False)
+    ''' <summary>The strategies and the timeframes (periodicity and compression by index) to offer, and the accounts
+    ''' of the default broker.</summary>
+    Public Sub Initialize(ByVal sProfilePath As String, ByVal sProfileName As String, ByVal asStrategies() As String, ByVal anPeriodicity() As enuPeriodicity, ByVal anCompression() As Short, ByVal tSettings As TypeAnalyzeSettings)
         msProfilePath = sProfilePath
         msProfileName = sProfileName
         manPeriodicity = anPeriodicity
@@ -106,21 +115,10 @@ Public Class frmReportSetup
         cmbTimeFrame.Items.Clear()
         If Not anPeriodicity Is Nothing Then
             For i As Integer = 0 To anPeriodicity.Length - 1
-                cmbTimeFrame.Items.Add(anCompression(i) & " " & anPeriodicity(i).ToString)
+                cmbTimeFrame.Items.Add(New CPeriod(anPeriodicity(i), anCompression(i)).ToString)
             Next
         End If
         If cmbTimeFrame.Items.Count > 0 Then cmbTimeFrame.SelectedIndex = 0
-        If Not bAllReports Then Exit Sub
-        Text = TL("Print Reports")
-        cmbReport.Items.AddRange(New Object() {New ReportItem("Voteline Report", enuReportTypes.REPORT_VOTELINE_REPORT),
-                                               New ReportItem("Voteline Summary Report", enuReportTypes.REPORT_VOTELINE_SUMMARY),
-                                               New ReportItem("Account Summary", enuReportTypes.AccountReport),
-                                               New ReportItem("Open Orders Summary", enuReportTypes.OpenOrdersReport),
-                                               New ReportItem("Open Position Summary", enuReportTypes.OpenPositionsReport),
-                                               New ReportItem("Closed Position Summary", enuReportTypes.ClosedPositionsReport),
-                                               New ReportItem("Transaction Summary", enuReportTypes.TransactionReport),
-                                               New ReportItem("Schedule D (Short Term Positions)", enuReportTypes.ClosedPositionsReportScheduleD, True),
-                                               New ReportItem("Schedule D (Long Term Positions)", enuReportTypes.ClosedPositionsReportScheduleD, False)})
         Dim asAccounts() As String = Nothing
         If Not goBrokerManager Is Nothing AndAlso Not goBrokerManager.DefaultBroker Is Nothing AndAlso
             goBrokerManager.DefaultBroker.AccountCollection.GetAccountNames(asAccounts) > 0 Then cmbAccount.Items.AddRange(asAccounts)

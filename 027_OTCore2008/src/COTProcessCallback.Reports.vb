@@ -30,7 +30,7 @@ Partial Public Class COTProcessCallback
         Next nPeriod
         If anPeriodicity.Length > 0 Then goProfile.GetAnalyzeSettings(anPeriodicity(0), anCompression(0), tSettings)
         Using frmReports As New OTReportingEngine2008.frmReportSetup
-            frmReports.Initialize(ProfilePath(goProfile.Name), goProfile.Name, asStrategies, anPeriodicity, anCompression, tSettings, True)
+            frmReports.Initialize(ProfilePath(goProfile.Name), goProfile.Name, asStrategies, anPeriodicity, anCompression, tSettings)
             frmReports.ShowDialog(gmdiMain)
         End Using
     End Sub
