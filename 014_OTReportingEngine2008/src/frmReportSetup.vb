@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 ''' <summary>
-''' Picks a report and what it shows: the back-test performance of a strategy (all its symbols) or of each symbol
+''' Picks a report and what it shows: the back-test performance of a strategy or of all strategies (all its symbols) or of each symbol
 ''' (frmSymbolReport) over the strategy's stored orders (COrders), for a timeframe, the trades (long, short or both)
 ''' and summary or detail; the vote-line reports of the open profile (CVoteline); the default broker's portfolio
 ''' reports (IBrokerManager.GenerateReport) of an account and dates. View shows the report, Print prints it.
@@ -111,6 +111,8 @@ Public Class frmReportSetup
         mtSettings = tSettings
         cmbStrategy.Items.Clear()
         If Not asStrategies Is Nothing Then cmbStrategy.Items.AddRange(asStrategies)
+        ' The voted orders of all the strategies are stored under this name (COrders).
+        cmbStrategy.Items.Add(ALLSTRATEGIES)
         If cmbStrategy.Items.Count > 0 Then cmbStrategy.SelectedIndex = 0
         cmbTimeFrame.Items.Clear()
         If Not anPeriodicity Is Nothing Then
@@ -135,23 +137,29 @@ Public Class frmReportSetup
 
     ''' <summary>Shows (or with bPrint prints) the chosen report; with nothing to report it says so.</summary>
     Private Sub RunReport(ByVal bPrint As Boolean)
+        Dim sHiddenError As String = String.Empty
         Dim oItem As ReportItem = TryCast(cmbReport.SelectedItem, ReportItem)
         Dim sNone As String
 
         If oItem Is Nothing Then Exit Sub
-        Select Case oItem.nType
-            Case enuReportTypes.enuStrategyPerformanceSummary, enuReportTypes.enuSymbolPerformanceSummary
-                If PerformanceReport(oItem.nType = enuReportTypes.enuSymbolPerformanceSummary, bPrint) Then Exit Sub
-                sNone = TL("There are no stored trades of this strategy and time frame. Run the analysis first.")
-            Case enuReportTypes.REPORT_VOTELINE_REPORT, enuReportTypes.REPORT_VOTELINE_SUMMARY
-                If New CVoteline().GenerateReport(oItem.nType, bPrint) Then Exit Sub
-                sNone = TL("There are no votes in this profile. Run the analysis first.")
-            Case Else
-                If Not goBrokerManager Is Nothing AndAlso Not goBrokerManager.DefaultBroker Is Nothing AndAlso
-                    goBrokerManager.GenerateReport(Nothing, oItem.nType, CStr(cmbAccount.SelectedItem), dtpFrom.Value.Date, dtpTo.Value.Date, oItem.bShortTerm, bPrint) Then Exit Sub
-                sNone = TL("The broker has nothing to report for this account and these dates.")
-        End Select
-        MsgBox(sNone, MsgBoxStyle.Information, Text)
+        Try
+            Select Case oItem.nType
+                Case enuReportTypes.enuStrategyPerformanceSummary, enuReportTypes.enuSymbolPerformanceSummary
+                    If PerformanceReport(oItem.nType = enuReportTypes.enuSymbolPerformanceSummary, bPrint) Then Exit Sub
+                    sNone = TL("There are no stored trades of this strategy and time frame. Run the analysis first.")
+                Case enuReportTypes.REPORT_VOTELINE_REPORT, enuReportTypes.REPORT_VOTELINE_SUMMARY
+                    If New CVoteline().GenerateReport(oItem.nType, bPrint) Then Exit Sub
+                    sNone = TL("There are no votes in this profile. Run the analysis first.")
+                Case Else
+                    If Not goBrokerManager Is Nothing AndAlso Not goBrokerManager.DefaultBroker Is Nothing AndAlso
+                        goBrokerManager.GenerateReport(Nothing, oItem.nType, CStr(cmbAccount.SelectedItem), dtpFrom.Value.Date, dtpTo.Value.Date, oItem.bShortTerm, bPrint) Then Exit Sub
+                    sNone = TL("The broker has nothing to report for this account and these dates.")
+            End Select
+            MsgBox(sNone, MsgBoxStyle.Information, Text)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHiddenError) = True
+            goMouse.Done()
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sHiddenError, True)
+        End Try
     End Sub
 
     ''' <summary>The back-test performance report of the strategy's stored orders: of all its symbols as one report,

@@ -94,7 +94,7 @@ Public Class PriceDataTests
     ''' Answers the dialogs that a command opens: each tick acts, outside the tick, on the newest open form of a type
     ''' it knows that is not still being answered (an answer may open a dialog of its own).
     ''' </summary>
-    Private Shared Function AnswerDialogs(ByVal colAnswers As Dictionary(Of Type, Action(Of Form))) As Timer
+    Friend Shared Function AnswerDialogs(ByVal colAnswers As Dictionary(Of Type, Action(Of Form))) As Timer
         Dim oTimer As New Timer With {.Interval = 100}
         Dim colBusy As New HashSet(Of Form)
         AddHandler oTimer.Tick, Sub()
