@@ -151,8 +151,9 @@ Public Class frmReportSetup
                     If New CVoteline().GenerateReport(oItem.nType, bPrint) Then Exit Sub
                     sNone = TL("There are no votes in this profile. Run the analysis first.")
                 Case Else
+                    ' The dates are whole days: the To day up to its last moment.
                     If Not goBrokerManager Is Nothing AndAlso Not goBrokerManager.DefaultBroker Is Nothing AndAlso
-                        goBrokerManager.GenerateReport(Nothing, oItem.nType, CStr(cmbAccount.SelectedItem), dtpFrom.Value.Date, dtpTo.Value.Date, oItem.bShortTerm, bPrint) Then Exit Sub
+                        goBrokerManager.GenerateReport(Nothing, oItem.nType, CStr(cmbAccount.SelectedItem), dtpFrom.Value.Date, dtpTo.Value.Date.AddDays(1).AddTicks(-1), oItem.bShortTerm, bPrint) Then Exit Sub
                     sNone = TL("The broker has nothing to report for this account and these dates.")
             End Select
             MsgBox(sNone, MsgBoxStyle.Information, Text)

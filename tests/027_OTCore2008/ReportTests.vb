@@ -26,7 +26,7 @@ Public Class ReportTests
         Dim oSavedData As OTProcess2008.CDataServer = OTProcess2008.modMain.goDataServer
         Dim oSavedCallback As IOTProcessCallback = modMain.goOTProcessCallback
         ' The reports to view in turn (Nothing: the votes are cleared first); what each showed (Nothing: a message).
-        Dim colReports As New Queue(Of String)({"Strategy Performance", "Voteline Report", Nothing, "Voteline Report"})
+        Dim colReports As New Queue(Of String)({"Strategy Performance", "Symbol Performance", "Voteline Report", Nothing, "Voteline Report"})
         Dim colShown As New List(Of DataTable)
         Dim colAnswers As New Dictionary(Of Type, Action(Of Form))
         colAnswers.Add(GetType(OTReportingEngine2008.frmReportSetup),
@@ -46,11 +46,13 @@ Public Class ReportTests
                            cmbStrategy.SelectedItem = "All Strategies"
                            DirectCast(f.AcceptButton, Button).PerformClick()
                        End Sub)
-        ' A report window (or a message box) is read and closed.
-        colAnswers.Add(GetType(Form), Sub(f)
-                                          colShown.Add(ShownTable(f))
-                                          f.Close()
-                                      End Sub)
+        ' A report window, the symbol report viewer or a message box is read and closed.
+        For Each oType As Type In {GetType(Form), GetType(OTReportingEngine2008.frmReportSetup).Assembly.GetType("OTReportingEngine2008.frmSymbolReport")}
+            colAnswers.Add(oType, Sub(f)
+                                      colShown.Add(ShownTable(f))
+                                      f.Close()
+                                  End Sub)
+        Next
         Dim oTimer As Timer = PriceDataTests.AnswerDialogs(colAnswers)
         StrategyTests.StartObjects()
         modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), sProfile & ".otd"), "INI")
@@ -90,17 +92,20 @@ Public Class ReportTests
             oCallback.CmdRequest(enuCommandId.cmdReportPrint, Nothing, enuProcessRequire.None)
             oCallback.ProcessCommands(True, False)
 
-            Assert.Equal(3, colShown.Count)
+            Assert.Equal(4, colShown.Count)
             ' The back test of all strategies: two trades, the long won (10 to 12), the short lost (12 to 13).
             Dim oSummary As DataRow = colShown(0).Rows(0)
             Assert.Equal({2, 1}, {CInt(oSummary("Trades")), CInt(oSummary("ProfitableTrades"))})
             Assert.Equal(50.0!, CSng(oSummary("HitRate")), 2)
             Assert.Equal(2.0!, CSng(oSummary("HighestProfit")), 2)
+            ' The symbol report of AAA (the first symbol) in the viewer.
+            Assert.Equal("AAA", CStr(colShown(1).Rows(0)("Symbol")))
+            Assert.Equal(2, CInt(colShown(1).Rows(0)("Trades")))
             ' The vote of AAA on the daily bars.
-            Dim oVote As DataRow = colShown(1).Rows.Cast(Of DataRow)().Single()
+            Dim oVote As DataRow = colShown(2).Rows.Cast(Of DataRow)().Single()
             Assert.Equal({"AAA", "S1", "1", "75", "4"}, {CStr(oVote("Symbol")), CStr(oVote("Strategy")), CStr(oVote("VoteLine")), CStr(oVote("Advisor")), CStr(oVote("Bars"))})
             ' Without votes the report is not shown: the message says so.
-            Assert.Null(colShown(2))
+            Assert.Null(colShown(3))
         Finally
             oTimer.Stop()
             If modUtility.goDBResults() IsNot Nothing Then modUtility.goDBResults().Close()
