@@ -36,6 +36,7 @@ Partial Public Class ctlChart
             Case "mnuPaneInsert" : moChart.PaneInsert(moChart.ChartZoneFromPoint(mfMouseX, mfMouseY))
             Case "mnuPaneRemove" : moChart.PaneRemove(moChart.ChartZoneFromPoint(mfMouseX, mfMouseY))
             Case "mnuPaneSizeEqual" : moChart.PaneSizeEqual()
+            Case "mnuTemplateSaveAs" : Call SaveMenuTemplateAs()
             Case "mnuTemplateManage" : modMain.goChartTemplateMgr.EditTemplate(moChart.Template, AppPath() & OTMDB, CChartTemplateMgr.enuTemplateCategory.enuChart, goGlobals.Mode)
             Case "mnuAlert" : modMain.DrawCommand(Me, moChart, enuDrawCommand.enuDrawAlert)
             Case "mnuSupport" : modMain.DrawCommand(Me, moChart, enuDrawCommand.enuDrawSupport)
@@ -85,8 +86,29 @@ Partial Public Class ctlChart
                     nZone = DirectCast(moChart, IOTPicture).GetPlotArea(oPlottable.ShortNameParam, oPlottable.PlotType)
             End Select
         End If
-        moChart.AddPlottable(oPlottable, sProgID, True, nZone, True)
-        moChart.SetDirty("AddPlottable")
+        ' The plot goes into the chart's template (or the chart's own copy of it, as the options say), which then draws the chart.
+        moChart.SwitchToCustomIfApplicable()
+        Dim colPlots As New CPlotTemplateCollectionCore
+        moChart.Template.GetPlots(colPlots)
+        colPlots.Add(nZone, If(TypeOf oPlottable Is INSIndicator, enuPlotType.ptArea, enuPlotType.ptSystem), oPlottable, sProgID, moChart.Template.GetNextSubProgId(sProgID, colPlots))
+        moChart.Template.SetPlots(colPlots)
+        moChart.Template.Save()
+        moChart.ApplyTemplate(True, True, CChartTemplate.enuTemplateUpdate.enuAll)
+    End Sub
+
+    ''' <summary>The chart's template saved under a name asked for (a valid name of no template yet), then applied to the chart.</summary>
+    Private Sub SaveMenuTemplateAs()
+        Dim sMsg As String = ""
+        Dim sName As String = Trim(InputBox(TL("Enter the name for the template"), TL("Save Template As")))
+        If Len(sName) = 0 Then Exit Sub
+        If Not modMain.goChartTemplateMgr.ValidTemplateName(sName, sMsg) Then
+            MsgBox(sMsg, MsgBoxStyle.Exclamation)
+        ElseIf Not modMain.goChartTemplateMgr.GetTemplate(sName, False) Is Nothing Then
+            MsgBox(TL("The template '%1' already exists!", sName), MsgBoxStyle.Exclamation)
+        Else
+            modMain.goChartTemplateMgr.Duplicate(moChart.Template, sName)
+            Call ApplyMenuTemplate(sName)
+        End If
     End Sub
 
     Private Sub ApplyMenuTemplate(ByVal sTemplate As String)
