@@ -2,9 +2,9 @@ Option Strict Off
 Option Explicit On
 
 ''' <summary>
-''' Picks a report and what it shows: the back-test performance of a strategy or of all strategies (all its symbols) or of each symbol
-''' (frmSymbolReport) over the strategy's stored orders (COrders), for a timeframe, the trades (long, short or both)
-''' and summary or detail; the vote-line reports of the open profile (CVoteline); the default broker's portfolio
+''' Picks a report and what it shows: the back-test performance of a strategy or of all strategies (all their
+''' symbols) or of each symbol (frmSymbolReport) over the stored orders (COrders), for a timeframe, the trades (long,
+''' short or both) and summary or detail; the vote-line reports of the open profile (CVoteline); the default broker's portfolio
 ''' reports (IBrokerManager.GenerateReport) of an account and dates. View shows the report, Print prints it.
 ''' File > Print Reports and 001 frmStrategyMain's Reports button open it.
 ''' </summary>
