@@ -23,6 +23,6 @@ Public MustInherit Class CLibraryBase
     ''' Starts the error log of the library's assembly in sPath under sLogFileName.
     ''' </summary>
     Public Overridable Sub InitError(ByVal sPath As String, ByVal sLogFileName As String)
-        modOTError.InitError(sPath, sLogFileName)
+        modOTError.InitError(sPath, sLogFileName, Me.GetType().Assembly)
     End Sub
 End Class

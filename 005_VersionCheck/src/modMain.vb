@@ -277,8 +277,8 @@ Public Module modMain
             eLog(sResult & vbTab & sFileKey & sThisVer & sTestVer & sDac)
 
 
-            sDac = ""
             For lCntr = 0 To nCount - 1
+                sDac = ""
 
                 sFileKey = CStr(oKey(lCntr))
                 oForm.lblstatus1.Text = sFileKey

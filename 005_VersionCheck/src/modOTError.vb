@@ -35,6 +35,9 @@ Public Module modOTError
         Public ErrorsOccurred As Boolean
         Public ErrorCount As Long
         Public Standalone As Boolean
+        ' The log file that InitError named for this assembly (Nothing: the first one named).
+        Public LogPath As String
+        Public LogFileName As String
         Private Structure TypeFilterException
             Dim sExceptionTypeName As String
             Dim nErrorNr As Integer
@@ -79,11 +82,15 @@ Public Module modOTError
     ''  Inputs:
     ''      sPath           Path to place the log file
     ''      sLogFilename    Name of the log file
-    Public Sub InitError(ByVal sPath As String, ByVal sLogFileName As String)
+    ''      oAssembly       The assembly whose errors go there (by default the caller's)
+    Public Sub InitError(ByVal sPath As String, ByVal sLogFileName As String, Optional ByVal oAssembly As Assembly = Nothing)
         Try
-            msLogFileName = sLogFileName
-
-            msLogPath = sPath
+            With ErrorData(If(oAssembly, Assembly.GetCallingAssembly).FullName)
+                .LogPath = sPath
+                .LogFileName = sLogFileName
+            End With
+            ' The first log named (the program's) takes the entries of assemblies that name none.
+            If msLogPath Is Nothing Then msLogPath = sPath : msLogFileName = sLogFileName
 
             Dim sProductName As String = FileVersionInfo.GetVersionInfo(Reflection.Assembly.GetExecutingAssembly.Location).ProductName
             msProductName = sProductName
@@ -463,12 +470,15 @@ Public Module modOTError
 
     End Function
 
-    Private Sub InitLogWriter()
+    Private Sub InitLogWriter(Optional ByVal oErrorData As CErrorData = Nothing)
         Try
+            ' An assembly's errors go to the log InitError named for it.
+            Dim sLogFile As String = msLogPath & "\" & msLogFileName
+            If oErrorData IsNot Nothing AndAlso oErrorData.LogPath IsNot Nothing Then sLogFile = oErrorData.LogPath & "\" & oErrorData.LogFileName
             ' Each write opens the file in Append mode and closes it in the caller's Finally.
             ' FileShare.ReadWrite lets other processes read or write the file meanwhile, and
             ' AutoFlush pushes every WriteLine to disk. A failure here is traced, not thrown.
-            moLogFile = New StreamWriter(New FileStream(msLogPath & "\" & msLogFileName, FileMode.Append, FileAccess.Write, FileShare.ReadWrite))
+            moLogFile = New StreamWriter(New FileStream(sLogFile, FileMode.Append, FileAccess.Write, FileShare.ReadWrite))
             moLogFile.AutoFlush = True
         Catch oExcept As Exception
             If moLogLock.IsWriterLockHeld Then
@@ -479,14 +489,14 @@ Public Module modOTError
     End Sub
 
     ''' <summary>
-    ''' Every output stays "N/A" unless the first non-blank line starts with "   at ". The routine
+    ''' Every output stays "N/A" unless the first non-blank line starts with "at " after its indent. The routine
     ''' is taken from the first frame outside system, c1, microsoft and the LogError entry points of
     ''' this module.
     ''' </summary>
     Private Sub ParseStack(ByVal sFullStack As String, ByRef sAssembly As String, ByRef sModule As String, ByRef sRoutine As String, ByRef sCallStack As String)
         Dim nIdx As Integer
         Dim aCRLF() As Char = {ControlChars.Lf, ControlChars.Cr}
-        Dim aPeriodParen() As Char = {"."c, "("c}
+        Dim aPeriodParen() As Char = {"."c, "("c, " "c}
         Dim asStackLines() As String
         Dim asParts() As String
         Dim asStack() As String
@@ -513,7 +523,8 @@ Public Module modOTError
 
         For nIdx = 0 To asStackLines.Length - 1
             If asStackLines(nIdx).Trim.Length <> 0 Then
-                asStack(nInsertIdx) = asStackLines(nIdx)
+                ' Mono indents its frames by two spaces ("  at X (args)"), Windows by three.
+                asStack(nInsertIdx) = "   " & asStackLines(nIdx).TrimStart()
                 nInsertIdx += 1
             End If
         Next
@@ -549,7 +560,7 @@ Public Module modOTError
                 ' three dotted segments are used, so deeper namespaces shift what lands in
                 ' assembly, module and routine.
                 asParts = asStack(nIdx).Substring(6).Split(aPeriodParen)
-                If asParts.Length >= 3 AndAlso _
+                If asParts.Length >= 3 AndAlso asParts(0).Length > 0 AndAlso _
                         Not (asParts(0).ToLower() = "system" OrElse asParts(0).ToLower() = "c1" OrElse asParts(0).ToLower() = "microsoft") Then
                     If Not (asParts(1).ToLower() = "modoterror" AndAlso _
                             (asParts(2).ToLower() = "logerror" OrElse asParts(2).ToLower() = "logerrorinternal" OrElse _
@@ -650,7 +661,7 @@ Public Module modOTError
         End If
 
         Try
-            InitLogWriter()
+            InitLogWriter(oErrorData)
 
             ' The flag is sticky and only positive error numbers set it. Zero or negative numbers
             ' are logged without marking the session.

@@ -28,6 +28,7 @@ Public Class CToolBars
     Private msQuickChartActiveSymbol As String = ""
     Private mbDrawingPropertiesEnabled As Boolean
     Private mbDrawingPointer As Boolean = True
+    Private mbDrawingTBQuickClick As Boolean?
     Private mnChartDateTBOMin As Integer
     Private mnChartDateTBOMax As Integer
     Private mnChartDateTBO As Integer
@@ -117,13 +118,15 @@ Public Class CToolBars
     End Property
 
     ''' <summary>Drawing tools act on one click (True) or stay selected until switched back to the pointer.</summary>
+    ''' <remarks>Read from the settings once; Tools > Options saves the key, and the session takes its value here.</remarks>
     Public Property DrawingTBQuickClick() As Boolean
         Get
             If goIni Is Nothing Then Return False
-            Return goIni.LoadData(CPersistToolBar.INI_SECT_TOOLBARS, "DrawingTBQuickClick", False)
+            If mbDrawingTBQuickClick Is Nothing Then mbDrawingTBQuickClick = goIni.LoadData(CPersistToolBar.INI_SECT_TOOLBARS, "DrawingTBQuickClick", False)
+            Return mbDrawingTBQuickClick.Value
         End Get
         Set(ByVal bValue As Boolean)
-            If goIni IsNot Nothing Then goIni.SaveData(CPersistToolBar.INI_SECT_TOOLBARS, "DrawingTBQuickClick", bValue)
+            mbDrawingTBQuickClick = bValue
         End Set
     End Property
 

@@ -56,13 +56,13 @@ Partial Public Class CProfile
             End Try
         End Get
         Set(ByVal sProfileName As String)
-            ' The name is stored in lower case. The database path is derived from it under
-            ' AppPath()\PROFILES.
+            ' The name is stored in lower case. The database path is the file as named under
+            ' AppPath()\Profiles.
             msProfileName = LCase(sProfileName)
             ' The short name is computed from the name as given and must be unique among the
             ' loaded profiles.
             msProfileShortName = UniqueProfileShortName(sProfileName, "1")
-            msProfileDatabase = AppPath() & "\PROFILES\" & msProfileName & PROFILE_EXT
+            msProfileDatabase = AppPath() & "\Profiles\" & sProfileName & PROFILE_EXT
         End Set
     End Property
 
@@ -933,9 +933,9 @@ Partial Public Class CProfile
                 End If
             End If
 
-            If System.IO.File.Exists(AppPath() & "\PROFILES\" & sProfileName & PROFILE_EXT) Then
+            If System.IO.File.Exists(AppPath() & "\Profiles\" & sProfileName & PROFILE_EXT) Then
                 'Delete the file
-                System.IO.File.Delete(AppPath() & "\PROFILES\" & sProfileName & PROFILE_EXT)
+                System.IO.File.Delete(AppPath() & "\Profiles\" & sProfileName & PROFILE_EXT)
                 ' The profile is removed from the collection only when its file existed and
                 ' was deleted.
                 goGlobals.gcolProfiles.Remove(sProfileName)

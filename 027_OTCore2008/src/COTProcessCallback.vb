@@ -17,7 +17,6 @@ Imports OTProcess2008.modMain
 Partial Public Class COTProcessCallback
     Implements IOTProcessCallback
 
-    Private Const PRODUCT_NAME As String = "OmniTrader"
     Private Const INI_SECT_LOGIN As String = "Login"
 
     ''' <summary>A queued command (CmdRequest).</summary>
@@ -222,7 +221,7 @@ Partial Public Class COTProcessCallback
         Call CloseProfile()
         goProfile = New CProfile
         goProfile.Name = sProfile
-        ' The file as it stands in the Profiles folder (CProfile's path is the upper-cased folder and the lower-cased name).
+        ' The file as it stands in the Profiles folder.
         goProfileIni = New CIni(ProfilePath(sProfile), "Ini")
         goProfile.SetProfileIni(goProfileIni)
         goGlobals.gcolProfiles.Item(sProfile) = goProfile
@@ -235,7 +234,7 @@ Partial Public Class COTProcessCallback
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
-        If Not gmdiMain Is Nothing AndAlso Not gmdiMain.IsDisposed Then gmdiMain.Text = PRODUCT_NAME & " - " & sProfile
+        If Not gmdiMain Is Nothing AndAlso Not gmdiMain.IsDisposed Then gmdiMain.Text = PRODUCT & " - " & sProfile
         Call FLRefresh()
     End Sub
 
@@ -454,14 +453,6 @@ Partial Public Class COTProcessCallback
         goChartTemplateMgr.EditTemplate(goChartTemplateMgr.DefaultTemplateObj, AppPath() & OTMDB, CChartTemplateMgr.enuTemplateCategory.enuDefault, goGlobals.Mode)
     End Sub
 
-    Public Sub ImportPriorSettings(ByVal bOnStartup As Boolean) Implements IOTProcessCallback.ImportPriorSettings
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub ShowRepairForm() Implements IOTProcessCallback.ShowRepairForm
-        Throw New NotImplementedException()
-    End Sub
-
     Public Sub CloseAllCharts() Implements IOTProcessCallback.CloseAllCharts
         If gmdiMain Is Nothing Then Exit Sub
         For Each oChild As System.Windows.Forms.Form In gmdiMain.MdiChildren
@@ -477,8 +468,8 @@ Partial Public Class COTProcessCallback
     End Sub
 
     Public Function Edition(ByVal bMainProductOnly As Boolean) As String Implements IOTProcessCallback.Edition
-        If bMainProductOnly Then Return PRODUCT_NAME
-        Return PRODUCT_NAME & " " & goGlobals.DISPLAY_VER
+        If bMainProductOnly Then Return PRODUCT
+        Return PRODUCT & " " & goGlobals.DISPLAY_VER
     End Function
 
     Public Sub UpdateChartDate() Implements IOTProcessCallback.UpdateChartDate
@@ -505,14 +496,6 @@ Partial Public Class COTProcessCallback
             mdChartDate = Value
         End Set
     End Property
-
-    Public Function FormatSubscriptionsInfo() As String Implements IOTProcessCallback.FormatSubscriptionsInfo
-        Throw New NotImplementedException()
-    End Function
-
-    Public Sub SubmitLogs() Implements IOTProcessCallback.SubmitLogs
-        Throw New NotImplementedException()
-    End Sub
 
     Public Sub ShowDeleteProfile() Implements IOTProcessCallback.ShowDeleteProfile
         Dim sProfile As String

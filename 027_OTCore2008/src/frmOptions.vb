@@ -53,7 +53,7 @@ Public Class frmOptions
 
     ' Brokerage
     Private Const INI_SECT_BROKERAGE As String = "Brokerage Options"
-    Private msBrokerageDBPath As String
+    Private msBrokerageDBPath As String = OTBrokerageUtility2008.CDBUtils.BrokerageDBPath()
 
     ''' <summary>
     ''' Opened in Load and disposed in Closed. No call may use it outside that span.

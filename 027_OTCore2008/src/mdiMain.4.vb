@@ -383,10 +383,10 @@ Partial Public Class mdiMain
 	End Sub
 
 	''' <summary>
-	''' One handler serves five manual menu items. Each item's Tag must hold the path or document
+	''' One handler serves the seven manual menu items. Each item's Tag must hold the path or document
 	''' that ShellExecute should open.
 	''' </summary>
-	Private Sub mnuHelpManualGeneric(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuHelpManualTradeStation.Click, mnuHelpManualAmazonXML.Click, mnuHelpManualDLLKeyMap.Click, mnuHelpManualMetastockMVS.Click, mnuHelpManualAmibroker.Click
+	Private Sub mnuHelpManualGeneric(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuHelpManual.Click, mnuHelpManualsARM2.Click, mnuHelpManualTradeStation.Click, mnuHelpManualAmazonXML.Click, mnuHelpManualDLLKeyMap.Click, mnuHelpManualMetastockMVS.Click, mnuHelpManualAmibroker.Click
 
 		Const cstrFunction As String = "mnuHelpManualGeneric"
 

@@ -341,7 +341,7 @@ Partial Class mdiMain
         Me.mnuHelpManuals.Name = "mnuHelpManuals"
         Me.mnuHelpManuals.Text = "&Manuals"
         Me.mnuHelpManual.Name = "mnuHelpManual"
-        Me.mnuHelpManual.Text = "OmniTrader Manual"
+        Me.mnuHelpManual.Text = AlbeTix.modConstants.PRODUCT & " Manual"
         Me.mnuHelpManualsARM2.Name = "mnuHelpManualsARM2"
         Me.mnuHelpManualsARM2.Text = "ARM2 Manual"
         Me.mnuHelpManualTradeStation.Name = "mnuHelpManualTradeStation"
@@ -355,6 +355,10 @@ Partial Class mdiMain
         Me.mnuHelpManualAmibroker.Name = "mnuHelpManualAmibroker"
         Me.mnuHelpManualAmibroker.Text = "Amibroker"
         Me.mnuHelpManuals.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuHelpManual, Me.mnuHelpManualsARM2, Me.mnuHelpManualTradeStation, Me.mnuHelpManualAmazonXML, Me.mnuHelpManualDLLKeyMap, Me.mnuHelpManualMetastockMVS, Me.mnuHelpManualAmibroker})
+        ' Each manual is the PDF named as its item in the program's Manuals folder (mnuHelpManualGeneric opens the Tag).
+        For Each oManual As System.Windows.Forms.ToolStripItem In Me.mnuHelpManuals.DropDownItems
+            oManual.Tag = OTUtility2008.modAppUtils.AppPath() & "\Manuals\" & oManual.Text & ".pdf"
+        Next oManual
         Me.mnuHelpTutorials.Name = "mnuHelpTutorials"
         Me.mnuHelpTutorials.Text = "&Online"
         Me.mnuHelpOnlineNirvana.Name = "mnuHelpOnlineNirvana"
@@ -526,7 +530,7 @@ Partial Class mdiMain
         Me.IsMdiContainer = True
         Me.MainMenuStrip = Me.MenuStripMain
         Me.Name = "mdiMain"
-        Me.Text = "OmniTrader"
+        Me.Text = AlbeTix.modConstants.PRODUCT
         Me.MenuStripMain.ResumeLayout(False)
         Me.MenuStripMain.PerformLayout()
         Me.mnuStatusbar.ResumeLayout(False)
