@@ -123,12 +123,15 @@ Public Module modDBUtils
                 ' database where it was with at most a stale .cmp beside it, which the next call
                 ' deletes.
                 goDBEngine.CompactDatabase(sPath, sNewPath, ";LANGID=0x0409;CP=1252;COUNTRY=0", dao.DatabaseTypeEnum.dbVersion40)
+                ' Mono's FileInfo moves and deletes by the state it last read (missing, above): read it again.
+                fiNew.Refresh()
 
                 nStatus = 3
                 ' From here until the next move the database exists only as the .old and .cmp
                 ' files. nStatus records how far the swap got, so the handler can tell whether the
                 ' original has to be put back.
                 fiDB.MoveTo(sOldPath)
+                fiOld.Refresh()
 
                 nStatus = 4
                 ' FileInfo.MoveTo throws if the destination exists. Anything found at the original

@@ -55,12 +55,15 @@ Public Class CUtility
     ''' <summary>Opens the web page named by sItem in section sSection of sIniPath, for customer sCustomerNumber.</summary>
     ''' <remarks>
     ''' A "%1" in the address takes the customer number; sParameters is added as the query. The page opens
-    ''' with the desktop's opener (xdg-open on Unix, the shell elsewhere). No address, no page.
+    ''' with the desktop's opener (xdg-open on Unix, the shell elsewhere). With no address the user is told so.
     ''' </remarks>
     Public Shared Sub JumpToWeb(ByVal sCustomerNumber As String, ByVal sIniPath As String, ByVal sSection As String, ByVal sItem As String, ByVal sParameters As String)
         Dim sURL As String = CIni.LoadStringFromIni(sIniPath, sSection, sItem, "").Trim()
 
-        If sURL.Length = 0 Then Exit Sub
+        If sURL.Length = 0 Then
+            MsgBox(AlbeTix.TL("No web address is set for %1 ([%2] in %3).", sItem, sSection, sIniPath), MsgBoxStyle.Information)
+            Exit Sub
+        End If
         sURL = sURL.Replace("%1", If(sCustomerNumber, ""))
         If Len(sParameters) > 0 Then sURL &= If(sURL.Contains("?"), "&", "?") & sParameters.TrimStart("?"c, "&"c)
         If Environment.OSVersion.Platform = PlatformID.Unix Or Environment.OSVersion.Platform = PlatformID.MacOSX Then

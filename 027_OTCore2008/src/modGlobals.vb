@@ -49,6 +49,8 @@ Module modGlobals
 
     ''' <summary>Opens a help file (.chm) at its contents, index or search page.</summary>
     Friend Function HtmlHelp(ByVal hWnd As Integer, ByVal sHelpFile As String, ByVal nCommand As Short, ByVal nData As Integer) As Integer
+        ' Help.ShowHelp shows nothing under Mono: there the help file opens as a document (and a missing one says so).
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then Return ShellExecute(hWnd, "open", sHelpFile, vbNullString, vbNullString, conSwNormal)
         Dim oParent As System.Windows.Forms.Control = System.Windows.Forms.Control.FromHandle(New IntPtr(hWnd))
         Select Case nCommand
             Case HH_DISPLAY_INDEX
@@ -63,11 +65,12 @@ Module modGlobals
 
     ''' <summary>Opens a help file (.chm) at a topic page.</summary>
     Friend Function HtmlHelpTopic(ByVal hWnd As Integer, ByVal sHelpFile As String, ByVal nCommand As Short, ByVal sTopic As String) As Integer
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then Return HtmlHelp(hWnd, sHelpFile, nCommand, 0)
         System.Windows.Forms.Help.ShowHelp(System.Windows.Forms.Control.FromHandle(New IntPtr(hWnd)), sHelpFile, System.Windows.Forms.HelpNavigator.Topic, sTopic)
         Return 0
     End Function
 
-    ''' <summary>Opens a document or address with the program the system gives it; like the shell call, above 32 means done.</summary>
+    ''' <summary>Opens a document with the program the system gives it; like the shell call, above 32 means done, and the user is told why not.</summary>
     Friend Function ShellExecute(ByVal hWnd As Integer, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As Integer
         Dim oStart As New System.Diagnostics.ProcessStartInfo(lpFile)
         oStart.UseShellExecute = True
@@ -75,12 +78,15 @@ Module modGlobals
         If Len(lpParameters) > 0 Then oStart.Arguments = lpParameters
         If Len(lpDirectory) > 0 Then oStart.WorkingDirectory = lpDirectory
         Try
+            If Not System.IO.File.Exists(lpFile) Then Throw New System.IO.FileNotFoundException(AlbeTix.TL("The file %1 is not installed.", lpFile), lpFile)
             System.Diagnostics.Process.Start(oStart)
             Return 33
         Catch ex As System.ComponentModel.Win32Exception
-            Return 2 ' file not found
+            MsgBox(AlbeTix.TL("%1 cannot be opened: %2", lpFile, ex.Message), MsgBoxStyle.Exclamation)
+            Return 31 ' no program for it
         Catch ex As System.IO.FileNotFoundException
-            Return 2
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+            Return 2 ' file not found
         End Try
     End Function
 
