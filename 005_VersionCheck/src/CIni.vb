@@ -1436,6 +1436,8 @@ Partial Public Class CIni
 
     '----- Add a new record if the Item wasn't in memory, otherwise update
     If bAddNew Then
+      ' The row may have been added through another CIni of the same table since this recordset was read.
+      mrsData.Requery()
       '-> Faster search
       mrsData.FindFirst("Section='" & SQLFixup(sSection) & "' AND Item='" & SQLFixup(sItem) & "'")
       ' An item missing from memory can still have a row in the table, because BuildDataList skips

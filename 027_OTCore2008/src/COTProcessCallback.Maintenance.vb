@@ -49,7 +49,9 @@ Partial Public Class COTProcessCallback
             oPrior.GetItemListSectionStartWith("", colSections)
             oPrior.Dispose()
             For Each sSection As String In colSections.Keys
-                goGlobals.goIni.CopySection(sFolder & OTMDB, sSection, sSection)
+                For Each oItem As DictionaryEntry In DirectCast(colSections(sSection), SortedList)
+                    goGlobals.goIni.SaveData(sSection, CStr(oItem.Key), oItem.Value)
+                Next oItem
             Next sSection
         End If
         Return nProfiles
