@@ -2,6 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports AlbeTix
+Imports AlbeTix.modOTError
 Imports OTUtility2008
 Imports OTUtility2008.modMain
 Imports OTUtility2008.modAppUtils
@@ -75,19 +76,19 @@ Partial Public Class COTProcessCallback
     End Sub
 
     ''' <summary>
-    ''' Checks the database (it opens and lists its tables through DAO) and compacts it (modDBUtils.DBCompact, which
-    ''' logs why it failed); False when either fails, as for a database another part of the program holds open.
+    ''' Checks the database (it opens and lists its tables through DAO; a damaged one is an error) and compacts it
+    ''' (modDBUtils.DBCompact, which logs why it failed); False when the compaction fails, as for a database in use.
     ''' </summary>
     Friend Function RepairDatabase(ByVal sPath As String) As Boolean
+        Dim sStack As String = String.Empty
         Try
             Dim oDB As dao.Database = goDBEngine.OpenDatabase(sPath)
             Dim nTables As Integer = oDB.TableDefs.Count
             oDB.Close()
-        Catch ex As Exception
-            Log("RepairDatabase: " & sPath & " cannot be read: " & ex.Message)
-            Return False
+            Return modDBUtils.DBCompact(sPath)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
+            Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
-        Return modDBUtils.DBCompact(sPath)
     End Function
 
     ''' <summary>The customer's subscriptions, one a line: what the licence authorizes.</summary>

@@ -52,6 +52,24 @@ Public Class CIniTests
             IO.File.Delete(sPath)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ItemAddedThroughAnotherIniOfTheTableIsUpdatedNotAddedAgain()
+        Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".otd")
+        Try
+            Dim oProgram As New CIni(sPath, "INI")
+            Dim oDialog As New CIni(sPath, "INI")
+            oDialog.SaveData("Toolbars", "DrawingTBQuickClick", True)
+            oProgram.SaveData("Toolbars", "DrawingTBQuickClick", False)
+            oDialog.Dispose()
+            oProgram.Dispose()
+            Dim oRead As New CIni(sPath, "INI")
+            Assert.False(oRead.LoadData("Toolbars", "DrawingTBQuickClick", True))
+            oRead.Dispose()
+        Finally
+            IO.File.Delete(sPath)
+        End Try
+    End Sub
 End Class
 
 Public Class CPeriodTests
