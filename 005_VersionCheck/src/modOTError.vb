@@ -490,7 +490,7 @@ Public Module modOTError
 
     ''' <summary>
     ''' Every output stays "N/A" unless the first non-blank line starts with "at " after its indent. The routine
-    ''' is taken from the first frame outside system, c1, microsoft and the LogError entry points of
+    ''' is taken from the first frame outside system, c1, microsoft, mono and the LogError entry points of
     ''' this module.
     ''' </summary>
     Private Sub ParseStack(ByVal sFullStack As String, ByRef sAssembly As String, ByRef sModule As String, ByRef sRoutine As String, ByRef sCallStack As String)
@@ -561,7 +561,7 @@ Public Module modOTError
                 ' assembly, module and routine.
                 asParts = asStack(nIdx).Substring(6).Split(aPeriodParen)
                 If asParts.Length >= 3 AndAlso asParts(0).Length > 0 AndAlso _
-                        Not (asParts(0).ToLower() = "system" OrElse asParts(0).ToLower() = "c1" OrElse asParts(0).ToLower() = "microsoft") Then
+                        Not (asParts(0).ToLower() = "system" OrElse asParts(0).ToLower() = "c1" OrElse asParts(0).ToLower() = "microsoft" OrElse asParts(0).ToLower() = "mono") Then
                     If Not (asParts(1).ToLower() = "modoterror" AndAlso _
                             (asParts(2).ToLower() = "logerror" OrElse asParts(2).ToLower() = "logerrorinternal" OrElse _
                             asParts(2).ToLower() = "logcompleteerror") _

@@ -8,10 +8,11 @@ Public Class ErrorLogTests
     End Function
 
     <Fact>
-    Public Sub RoutineIsReadFromMonosStackLinesPastWrapperFrames()
+    Public Sub RoutineIsReadFromMonosStackLinesPastWrapperAndRuntimeFrames()
         Dim sFolder As String = NewLogFolder()
         AlbeTix.modOTError.InitError(sFolder, "ErrorLogTests.log")
         Dim sStack As String = "  at (wrapper managed-to-native) System.Object.__icall_wrapper_mono_delegate_invoke (object) [0x00000] in <abc>:0" & vbLf & _
+            "  at Mono.Data.Sqlite.SqliteCommand.ExecuteReader () [0x00010] in <abc>:0" & vbLf & _
             "  at OTCore2008.mdiMain.mnuToolsRepairDB_Click (System.Object sender, System.EventArgs e) [0x00008] in <def>:0"
         AlbeTix.modOTError.LogError(New Exception("forced"), 5, "forced", sStack, True, True)
         Assert.Contains("Occured in routine - mdiMain .mnuToolsRepairDB_Click", IO.File.ReadAllText(IO.Path.Combine(sFolder, "ErrorLogTests.log")))
