@@ -34,6 +34,47 @@ Public Class MaintenanceTests
     End Sub
 
     <Fact>
+    Public Sub OptionsSavedAreReadBackWhenTheDialogOpensAgain()
+        Dim oSavedToolBars As OTToolbars2008.CToolBars = OTToolbars2008.modMain.goToolBars
+        Dim oSavedTemplates As CChartTemplateMgr = OTCore2008.modMain.goChartTemplateMgr
+        Dim sTimeout As String = CStr(New Random().Next(10, 99))
+        IO.Directory.CreateDirectory(IO.Path.Combine(modAppUtils.AppPath(), "Brokerage"))
+        WithSettings({}, Sub(oCallback)
+                             OTCore2008.modMain.goChartTemplateMgr = New CChartTemplateMgr
+                             OTToolbars2008.modMain.goToolBars = New OTToolbars2008.CToolBars
+                             Try
+                                 ' Tools > Options: a new timeout and the drawing toolbar's quick click, then OK.
+                                 ShowOptions(Sub(f)
+                                                 f.txtConnectTime.Text = sTimeout
+                                                 f.chkDrawingTBQuickClick.Checked = Not f.chkDrawingTBQuickClick.Checked
+                                                 f.cmdOK.PerformClick()
+                                             End Sub)
+                                 Dim bQuickClick As Boolean = OTToolbars2008.modMain.goToolBars.DrawingTBQuickClick
+                                 ' Saved a second time: each key is updated where it stands.
+                                 ShowOptions(Sub(f) f.cmdOK.PerformClick())
+                                 Dim sRead As String = "", bRead As Boolean = Not bQuickClick
+                                 ShowOptions(Sub(f)
+                                                 sRead = f.txtConnectTime.Text
+                                                 bRead = f.chkDrawingTBQuickClick.Checked
+                                                 f.cmdCancel.PerformClick()
+                                             End Sub)
+                                 Assert.Equal(sTimeout, sRead)
+                                 Assert.Equal(bQuickClick, bRead)
+                             Finally
+                                 OTToolbars2008.modMain.goToolBars = oSavedToolBars
+                                 OTCore2008.modMain.goChartTemplateMgr = oSavedTemplates
+                             End Try
+                         End Sub)
+    End Sub
+
+    Private Shared Sub ShowOptions(ByVal oAnswer As Action(Of frmOptions))
+        Using oOptions As New frmOptions
+            AddHandler oOptions.Shown, Sub() oOptions.BeginInvoke(Sub() oAnswer(oOptions))
+            oOptions.ShowDialog()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CopiedProfileReadsAsItsSource()
         Dim sSource As String = NewName("Source"), sCopy As String = NewName("Copy")
         WithSettings({sSource, sCopy}, Sub(oCallback)
