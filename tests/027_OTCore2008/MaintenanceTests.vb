@@ -140,3 +140,25 @@ Public Class MaintenanceTests
     End Sub
 
 End Class
+
+''' <summary>The Help menu's files (modGlobals.HtmlHelp, ShellExecute): a file that is not installed is named to the user.</summary>
+Public Class HelpTests
+    <Fact>
+    Public Sub MissingHelpFileIsToldToTheUser()
+        Dim nBoxes As Integer
+        Dim oTimer As New Timer With {.Interval = 100}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each oBox As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+                                        nBoxes += 1
+                                        oBox.Close()
+                                    Next oBox
+                                End Sub
+        oTimer.Start()
+        Try
+            Assert.Equal(2, OTCore2008.modGlobals.HtmlHelp(0, IO.Path.Combine(modAppUtils.AppPath(), "NotInstalled_Help.chm"), 1, 0))
+        Finally
+            oTimer.Stop()
+        End Try
+        Assert.Equal(1, nBoxes)
+    End Sub
+End Class
