@@ -25,7 +25,6 @@ Public Class PilotToDoTests
         Dim sRoot As String = IO.Path.Combine(IO.Path.GetTempPath(), "pilot" & Guid.NewGuid().ToString("N"))
         Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim sScript As String = OTUtility2008.modAppUtils.AppPath() & "\VBA\OmniPilot\PilotToDo.txt"
-        Dim sLog As String = IO.Path.Combine(sRoot, "PilotToDoTests.log")
         Dim oSavedIni As OTUtility2008.CIni = modMain.goGlobals.goIni
         Dim oSavedServer As OTProcess2008.CDataServer = OTProcess2008.modMain.goDataServer
         IO.Directory.CreateDirectory(sRoot)
@@ -87,13 +86,9 @@ Public Class PilotToDoTests
         Dim frmIDE As New OmniPilot2008.frmMain
         Try
             frmIDE.Show()
-            Dim nLogStart As Long = If(IO.File.Exists(sLog), New IO.FileInfo(sLog).Length, 0)
             Assert.True(OmniPilot2008.modMain.goIDE.RunScript(sScript, "Main"))
-            Dim sPrinted As String
-            Using oReader As New IO.StreamReader(New IO.FileStream(sLog, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
-                oReader.BaseStream.Seek(nLogStart, IO.SeekOrigin.Begin)
-                sPrinted = oReader.ReadToEnd()
-            End Using
+            ' What the script printed, as the IDE's Runtime page shows it.
+            Dim sPrinted As String = frmIDE.Controls.OfType(Of System.Windows.Forms.TabControl)().First().TabPages(1).Controls(0).Text
             ' 20 daily bars from 16 Nov to 11 Dec 2026, closes rising by 1 from 10 (AAA) and 50 (BBB).
             Assert.Contains("Read AAA My Symbols 20 10 29 2026-12-11", sPrinted)
             Assert.Contains("Read BBB My Symbols 20 50 69 2026-12-11", sPrinted)
