@@ -13,6 +13,7 @@ Public Class CPatternManager
     Private Const DARKRED As Integer = &HFF
 
     Private mbPatternsEnabled As Boolean = True
+    Private mcolPatternsOff As New List(Of String)
     Private mabFibonacciEnabled(2) As Boolean
     Private moEngine As New CPatternEngineLib
     Private mcolResults As New Hashtable
@@ -38,6 +39,22 @@ Public Class CPatternManager
         End Set
     End Property
 
+    ''' <summary>Whether the rules look for the pattern sName (Edit > Patterns switches patterns off).</summary>
+    Public Property PatternEnabled(ByVal sName As String) As Boolean
+        Get
+            Return Not mcolPatternsOff.Contains(sName)
+        End Get
+        Set(ByVal bValue As Boolean)
+            mcolPatternsOff.Remove(sName)
+            If Not bValue Then mcolPatternsOff.Add(sName)
+        End Set
+    End Property
+
+    ''' <summary>The patterns of the engine's rules that are switched on, completed on the records 0 to nLastRec.</summary>
+    Public Function FindPatterns(ByVal oDP As INSDP, ByVal oIndiLib As INSIndicatorLib, ByVal nLastRec As Integer) As List(Of CActivePattern)
+        Return moEngine.FindPatterns(oDP, oIndiLib, nLastRec).FindAll(Function(oPattern As CActivePattern) PatternEnabled(oPattern.Name))
+    End Function
+
     Public ReadOnly Property Engine() As CPatternEngineLib
         Get
             Return moEngine
@@ -50,7 +67,7 @@ Public Class CPatternManager
     ''' </summary>
     Public Sub AnalyzePatterns(ByVal sProfileName As String, ByVal oDP As INSDP, ByVal oIndiLib As INSIndicatorLib, ByVal oPatternInfo As CPatternInfo)
         If oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
-        Dim colPatterns As List(Of CActivePattern) = moEngine.FindPatterns(oDP, oIndiLib, oDP.NumRec - 1)
+        Dim colPatterns As List(Of CActivePattern) = FindPatterns(oDP, oIndiLib, oDP.NumRec - 1)
         SetFinalPatterns(colPatterns, oPatternInfo, oDP.NumRec - 1)
 
         Dim atResults(colPatterns.Count - 1) As CPatternBase.TypePatternResult
@@ -73,7 +90,7 @@ Public Class CPatternManager
 
     ''' <summary>Fills oPatternInfo with the final pattern of each power completed up to record nRec.</summary>
     Public Sub GetFinalPatterns(ByVal oDP As INSDP, ByVal oPatternInfo As CPatternInfo, ByVal nRec As Integer)
-        SetFinalPatterns(moEngine.FindPatterns(oDP, New OTIndi2008.CIndicatorLib, nRec), oPatternInfo, nRec)
+        SetFinalPatterns(FindPatterns(oDP, New OTIndi2008.CIndicatorLib, nRec), oPatternInfo, nRec)
     End Sub
 
     ''' <summary>The results of the last analysis of a symbol in a profile, or Nothing.</summary>
@@ -91,7 +108,7 @@ Public Class CPatternManager
     Public Sub PlotPatterns(ByVal sProfileName As String, ByVal oDP As INSDP, ByVal oIndiLib As INSIndicatorLib, ByVal oSystemPlot As IOTSystemPlot, _
                             ByVal nPower As enuPatternPower, ByVal dStart As Date, ByVal dEnd As Date, ByVal sPatternName As String, ByVal sPatternKey As String)
         If Not mbPatternsEnabled OrElse oDP Is Nothing OrElse oDP.NumRec = 0 OrElse nPower = enuPatternPower.enuPatternPowerOff Then Exit Sub
-        For Each oPattern As CActivePattern In moEngine.FindPatterns(oDP, oIndiLib, oDP.NumRec - 1)
+        For Each oPattern As CActivePattern In FindPatterns(oDP, oIndiLib, oDP.NumRec - 1)
             If nPower <> enuPatternPower.enuPatternPowerToolbarDefined AndAlso oPattern.Power <> nPower Then Continue For
             If oPattern.BreakDate < dStart OrElse oPattern.BreakDate > dEnd Then Continue For
             If Not String.IsNullOrEmpty(sPatternName) AndAlso oPattern.Name <> sPatternName Then Continue For
@@ -124,7 +141,7 @@ Public Class CPatternManager
     ''' </summary>
     Public Sub AnalyzePatternForSymbol(ByVal oSymbol As Object, ByVal oDP As INSDP, ByVal oIndiLib As INSIndicatorLib, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
         If Not IsManagerLoaded OrElse oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
-        For Each oPattern As CActivePattern In moEngine.FindPatterns(oDP, oIndiLib, oDP.NumRec - 1)
+        For Each oPattern As CActivePattern In FindPatterns(oDP, oIndiLib, oDP.NumRec - 1)
             moSignalWatch.AddSignalToChart(oDP.Symbol, nPeriodicity, nCompression, oPattern.BreakDate, If(oPattern.IsLong, enuSignals.enuEntryUp, enuSignals.enuEntryDown))
         Next
     End Sub

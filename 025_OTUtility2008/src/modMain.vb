@@ -36,7 +36,7 @@ Public Module modMain
     Public Const INI_ITEM_DATE_TEST_PERIOD As String = "Test Period Date"
 
     Public Const LIMITBARSDAILYDEFAULT As Integer = 500
-    Public Const PAT_STATS_TABLE As String = "PatStats"
+    Public Const PAT_STATS_TABLE As String = "PatternStats"
     Public Const PERIODSETTINGS_TABLE As String = "PeriodSettings"
     Public Const GAME_PROFILE_NAME As String = "Game"
     Public Const LABPROFNAME As String = "Lab"

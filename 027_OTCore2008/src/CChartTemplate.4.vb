@@ -116,6 +116,8 @@ Partial Public Class CChartTemplate
         End Get
         Set(ByVal Value As AlbeTix.enuPatternPower)
             mnPatternPowerToolbar = Value
+            ' A power to draw gives the template its pattern plot (charts draw the patterns of this power).
+            If Value <> AlbeTix.enuPatternPower.enuPatternPowerOff Then DisplayPatterns()
             mbDirty = True
         End Set
     End Property

@@ -252,6 +252,7 @@ Partial Public Class COTProcessCallback
                 If Not DAOTableExists(oDB, "FocusList_" & sStrategy) Then oDB.Execute("SELECT * INTO [FocusList_" & sStrategy & "] FROM [FocusList]")
             Next sStrategy
         End If
+        Call EnsurePatternTables()
         If Not OTToolbars2008.modMain.goToolBars Is Nothing Then OTToolbars2008.modMain.goToolBars.StrategiesInitialize(asStrategies, goVote.BestStrategy, True)
     End Sub
 

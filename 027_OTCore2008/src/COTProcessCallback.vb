@@ -555,10 +555,6 @@ Partial Public Class COTProcessCallback
         Next oChild
     End Sub
 
-    Public Sub EditPatterns() Implements IOTProcessCallback.EditPatterns
-        Throw New NotImplementedException()
-    End Sub
-
     Public Function ProcessSymbolCmdCount() As Integer Implements IOTProcessCallback.ProcessSymbolCmdCount
         Return mcolSymbols.Count
     End Function

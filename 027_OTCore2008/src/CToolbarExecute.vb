@@ -28,14 +28,6 @@ Partial Friend Class CToolbarExecute
 
     Private mbSelectingBroker As Boolean
 
-    Public Sub PatternsEdit() Implements INSToolbarExecute.PatternsEdit
-        Throw New NotImplementedException()
-    End Sub
-
-    Public Sub PatternsSetPower(ByVal nPower As enuPatternPower) Implements INSToolbarExecute.PatternsSetPower
-        Throw New NotImplementedException()
-    End Sub
-
     ''' <summary>The charts' periodicity: the main one changes and the chart book is drawn again in it.</summary>
     Public Sub PeriodicitySetPeriodicityCompression(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements INSToolbarExecute.PeriodicitySetPeriodicityCompression
         goGlobals.MainPeriodicity = nPeriodicity
