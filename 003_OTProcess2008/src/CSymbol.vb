@@ -60,8 +60,9 @@ Public Class CSymbol
             mbInDatabase = goGlobals.goLSNSData.GetSymbolInfo(msCountry, msSymbol, tInfo)
         End If
         If mbInDatabase Then
-            If Len(msCountry) = 0 Then msCountry = tInfo.sCountry
-            If Len(msExchange) = 0 Then msExchange = tInfo.sExchange
+            ' A store without a country or exchange for the symbol leaves them empty, as the focus list's and pattern tables' rows keep them.
+            If Len(msCountry) = 0 Then msCountry = If(tInfo.sCountry, "")
+            If Len(msExchange) = 0 Then msExchange = If(tInfo.sExchange, "")
             If mnSymType = 0 Then mnSymType = tInfo.nSymbolType
         End If
 
