@@ -793,14 +793,18 @@ Partial Public Class CChartTemplate
             sSection = INI_SECT_PLOTS & "_" & nPlot
             sProgID = oIni.LoadData(sSection, "ProgID", "")
             nType = CType(oIni.LoadData(sSection, "Type", CInt(AlbeTix.enuPlotType.enuPlotType_Invalid)), AlbeTix.enuPlotType)
-            ' A plot whose ProgID no library makes any more stays in the template as an invalid plot.
-            Try
-                oPlottable = OTVotingEngine2008.CVotingEngineLib.CreatePlottableObject(sProgID)
-                CPlottableUtil.LoadPlottable(oPlottable, True, True, oIni, sSection)
-            Catch ex As Exception
-                oPlottable = Nothing
-                nType = AlbeTix.enuPlotType.enuPlotType_Invalid
-            End Try
+            ' A plot whose ProgID no library makes any more stays in the template as an invalid plot; the stop, pattern
+            ' and trade-plan plots (DisplayPatterns) have no ProgID and no plottable.
+            oPlottable = Nothing
+            If Len(sProgID) > 0 Then
+                Try
+                    oPlottable = OTVotingEngine2008.CVotingEngineLib.CreatePlottableObject(sProgID)
+                    CPlottableUtil.LoadPlottable(oPlottable, True, True, oIni, sSection)
+                Catch ex As Exception
+                    oPlottable = Nothing
+                    nType = AlbeTix.enuPlotType.enuPlotType_Invalid
+                End Try
+            End If
             mcolPlots.Add(CType(oIni.LoadData(sSection, "PlotArea", 0), AlbeTix.enuPCDChartZone), nType, oPlottable, sProgID, oIni.LoadData(sSection, "SubProgID", 0))
         Next nPlot
     End Sub
