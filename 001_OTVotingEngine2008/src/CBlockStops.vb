@@ -222,6 +222,65 @@ Imports OTUtility2008.modSignals
         End Get
     End Property
 
+    ''' <summary>Adds a stop (its type's ProgID, whether it is active, its parameter values) to the block's stops.</summary>
+    Friend Sub AddStop(ByVal oStop As CStopBase)
+        If mdtStops Is Nothing Then NewStopTables()
+        Dim nNumber As Integer = mdtStops.Rows.Count
+        mdtStops.Rows.Add(nNumber, oStop.GetType().FullName, oStop.Active)
+        For i As Integer = 0 To oStop.NumParameters - 1
+            mdtParameters.Rows.Add(nNumber, i, oStop.ParameterValue(i))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' What a search (the Strategy Finder) may vary: the exits ("Exits": ReversingSignals, ExitExecution) and each stop
+    ''' ("Stop 1", "Stop 2" ...: Active and the stop's own parameters by name).
+    ''' </summary>
+    Public Overrides Sub GetParameterList(ByVal colList As SortedList)
+        Dim colItem As New SortedList(New CaseInsensitiveComparer)
+        Dim oStop As CStopBase
+        colItem.Add("ReversingSignals", enuFieldType.otBoolean)
+        colItem.Add("ExitExecution", enuFieldType.Integer)
+        colList("Exits") = colItem
+        If mdtStops Is Nothing Then NewStopTables()
+        For i As Integer = 0 To mdtStops.Rows.Count - 1
+            oStop = CVotingEngineLib.CreateStopObject(CStr(mdtStops.Rows(i)("ProgID")))
+            colItem = New SortedList(New CaseInsensitiveComparer)
+            colItem.Add("Active", enuFieldType.otBoolean)
+            For j As Integer = 0 To oStop.NumParameters - 1
+                colItem(oStop.ParameterName(j)) = enuFieldType.NumericField
+            Next
+            colList("Stop " & (i + 1)) = colItem
+        Next
+    End Sub
+
+    ''' <summary>Takes the values of a list shaped as GetParameterList's; what it does not name stays.</summary>
+    Public Overrides Sub SetParameters(ByVal colList As SortedList)
+        Dim colItem As SortedList
+        Dim oStop As CStopBase
+        Dim aoRows() As DataRow
+        Dim nNumber As Integer
+        If colList.Contains("Exits") Then
+            colItem = CType(colList("Exits"), SortedList)
+            If colItem.Contains("ReversingSignals") Then mbReversingSignals = CBool(colItem("ReversingSignals"))
+            If colItem.Contains("ExitExecution") Then mnExitExecution = CType(CInt(colItem("ExitExecution")), enumExitExecution)
+        End If
+        If mdtStops Is Nothing Then NewStopTables()
+        For i As Integer = 0 To mdtStops.Rows.Count - 1
+            If Not colList.Contains("Stop " & (i + 1)) Then Continue For
+            colItem = CType(colList("Stop " & (i + 1)), SortedList)
+            nNumber = CInt(mdtStops.Rows(i)("Number"))
+            If colItem.Contains("Active") Then mdtStops.Rows(i)("Active") = CBool(colItem("Active"))
+            oStop = CVotingEngineLib.CreateStopObject(CStr(mdtStops.Rows(i)("ProgID")))
+            For j As Integer = 0 To oStop.NumParameters - 1
+                If Not colItem.Contains(oStop.ParameterName(j)) Then Continue For
+                aoRows = mdtParameters.Select("Number = " & nNumber & " AND Parameter = " & j)
+                If aoRows.Length = 0 Then mdtParameters.Rows.Add(nNumber, j, CSng(colItem(oStop.ParameterName(j)))) Else aoRows(0)("Value") = CSng(colItem(oStop.ParameterName(j)))
+            Next
+        Next
+        mbDirty = True
+    End Sub
+
     Protected Overrides Sub LoadIni(ByVal oIni As OTUtility2008.CIni)
         Dim i As Integer
         MyBase.LoadIni(oIni)

@@ -77,10 +77,36 @@ Imports OTUtility2008
         Return False
     End Function
 
+    ''' <summary>What a search (the Strategy Finder) may vary: each system's parameters by name ("System 1", "System 2" ...), and whether it is forced.</summary>
     Public Overrides Sub GetParameterList(ByVal colList As SortedList)
+        Dim colItem As SortedList
+        Dim oSystem As CSystemBase
+        For i As Integer = 0 To mcolSystems.Count - 1
+            oSystem = CVotingEngineLib.CreateSystemObject(mcolSystems(i).sProgID)
+            colItem = New SortedList(New CaseInsensitiveComparer)
+            colItem.Add("Forced", enuFieldType.otBoolean)
+            For j As Integer = 0 To oSystem.NumParameters - 1
+                colItem(oSystem.ParameterName(j)) = enuFieldType.NumericField
+            Next
+            colList("System " & (i + 1)) = colItem
+        Next
     End Sub
 
+    ''' <summary>Takes the values of a list shaped as GetParameterList's; what it does not name stays.</summary>
     Public Overrides Sub SetParameters(ByVal colList As SortedList)
+        Dim colItem As SortedList
+        Dim oSystem As CSystemBase
+        For i As Integer = 0 To mcolSystems.Count - 1
+            If Not colList.Contains("System " & (i + 1)) Then Continue For
+            colItem = CType(colList("System " & (i + 1)), SortedList)
+            If colItem.Contains("Forced") Then mcolSystems(i).bForced = CBool(colItem("Forced"))
+            oSystem = CVotingEngineLib.CreateSystemObject(mcolSystems(i).sProgID)
+            If mcolSystems(i).afParams.Length < oSystem.NumParameters Then ReDim Preserve mcolSystems(i).afParams(oSystem.NumParameters - 1)
+            For j As Integer = 0 To oSystem.NumParameters - 1
+                If colItem.Contains(oSystem.ParameterName(j)) Then mcolSystems(i).afParams(j) = CSng(colItem(oSystem.ParameterName(j)))
+            Next
+        Next
+        mbDirty = True
     End Sub
 
     Public Overrides Sub SetTimeFrames(ByVal nNumPCs As Short, ByRef anPeriodicity() As enuPeriodicity, ByRef anCompression() As Short)

@@ -228,15 +228,20 @@ Imports OTVBA2008
         Return True
     End Function
 
+    ''' <summary>Each block's parameters under its unique ID (the level the Strategy Finder's parameters name after the strategy); a block without any is left out.</summary>
     Public Overrides Sub GetParameterList(ByVal colList As SortedList)
+        Dim colItem As SortedList
         For Each oBlock As CStrategyBlockBase In Blocks()
-            oBlock.GetParameterList(colList)
+            colItem = New SortedList(New CaseInsensitiveComparer)
+            oBlock.GetParameterList(colItem)
+            If colItem.Count > 0 Then colList(oBlock.UniqueID) = colItem
         Next
     End Sub
 
+    ''' <summary>Hands each block the values under its unique ID.</summary>
     Public Overrides Sub SetParameters(ByVal colList As SortedList)
         For Each oBlock As CStrategyBlockBase In Blocks()
-            oBlock.SetParameters(colList)
+            If colList.Contains(oBlock.UniqueID) Then oBlock.SetParameters(CType(colList(oBlock.UniqueID), SortedList))
         Next
     End Sub
 

@@ -91,9 +91,44 @@ Public Module modAIUtils
         Next
     End Sub
 
+    ''' <summary>
+    ''' The block's target exits: its N-Bar and next-pivot-point stops from their sections (as SaveStop keeps them; the N-Bar
+    ''' stop is the one enabled by default), made anew with bInitStops or when missing. With bInitStops also the exits its
+    ''' targets are measured with (GetTargetOrders), in the order the block's description names them: an Orders block
+    ''' holding the enabled N-Bar or else next-pivot-point stop, else the strategy's own trade plans block (bTradePlan) and
+    ''' Orders block.
+    ''' </summary>
     Public Sub InitStops(ByVal oIni As CIni, ByVal sStrategyPath As String, ByRef oTradePlans As CBlockTradePlans, ByRef oStops As CBlockStops, ByRef oStopNBar As CStopBase, ByRef oStopNPP As CStopBase, ByRef bTradePlan As Boolean, ByVal bInitStops As Boolean)
-        Throw New NotImplementedException()
+        Dim oStrategy As CStrategyMain
+        If bInitStops OrElse oStopNBar Is Nothing Then oStopNBar = LoadStop(oIni, New OTStops2008.CStops_NBar, True)
+        If bInitStops OrElse oStopNPP Is Nothing Then oStopNPP = LoadStop(oIni, New OTStops2008.CStops_NextPivotPoint, False)
+        If Not bInitStops Then Exit Sub
+        oTradePlans = Nothing
+        oStops = Nothing
+        bTradePlan = False
+        If oStopNBar.Enabled OrElse oStopNPP.Enabled Then
+            oStops = New CBlockStops
+            oStops.AddStop(If(oStopNBar.Enabled, oStopNBar, oStopNPP))
+            Exit Sub
+        End If
+        If Not System.IO.File.Exists(sStrategyPath) Then Exit Sub
+        oStrategy = New CStrategyMain
+        oStrategy.LoadSettings(sStrategyPath, "", "", "")
+        oTradePlans = oStrategy.GetTradePlansBlock()
+        oStops = oStrategy.GetStopsBlock()
+        bTradePlan = oTradePlans IsNot Nothing
     End Sub
+
+    Private Function LoadStop(ByVal oIni As CIni, ByVal oStop As CStopBase, ByVal bEnabled As Boolean) As CStopBase
+        Dim sSection As String = "Stop " & oStop.Name
+        oStop.Enabled = oIni.LoadData(sSection, "Enabled", bEnabled)
+        oStop.Active = oIni.LoadData(sSection, "Active", oStop.Active)
+        oStop.Term = CType(oIni.LoadData(sSection, "Term", CInt(oStop.Term)), enuTerm)
+        For i As Integer = 0 To oStop.NumParameters - 1
+            oStop.ParameterValue(i) = oIni.LoadData(sSection, "Param_" & i, oStop.ParameterValue(i))
+        Next
+        Return oStop
+    End Function
 
     ''' <summary>The block's inputs from its inputs table (Number, Signal, Type), in their order.</summary>
     Public Sub InitInputs(ByVal dtInputs As DataTable, ByVal dtSystemParams As DataTable, ByVal bShowLong As Boolean, ByRef colInputs As Collection)
@@ -136,29 +171,127 @@ Public Module modAIUtils
         Next
     End Sub
 
+    ''' <summary>
+    ''' The block's formulas as Single functions (a value per bar) of the strategy's script project sLibrary, which the
+    ''' strategy compiles: each input's measurement as sInputBlock and its number (UploadData), the VBA targets as
+    ''' sVBARootName "TargetLong" and "TargetShort" (VBATarget). An empty formula saves no script.
+    ''' </summary>
     Public Sub SaveInputScripts(ByVal dtInputs As DataTable, ByVal sVBATargetLong As String, ByVal sVBATargetShort As String, ByVal sVBARootName As String, ByVal sInputBlock As String, ByVal sLibrary As String)
-        Throw New NotImplementedException()
+        If dtInputs IsNot Nothing Then
+            For Each oRow As DataRow In dtInputs.Select()
+                SaveFormula(sLibrary, sInputBlock & CInt(oRow("Number")), CStr(oRow("Measurement")))
+            Next
+        End If
+        SaveFormula(sLibrary, sVBARootName & "TargetLong", sVBATargetLong)
+        SaveFormula(sLibrary, sVBARootName & "TargetShort", sVBATargetShort)
+    End Sub
+
+    Private Sub SaveFormula(ByVal sLibrary As String, ByVal sName As String, ByVal sFormula As String)
+        If sFormula Is Nothing OrElse sFormula.Trim = "" Then Exit Sub
+        sFormula = sFormula.Replace(vbCrLf, " ").Trim
+        If InStr(sFormula, "Return", CompareMethod.Text) <> 1 Then sFormula = "Return " & sFormula
+        OTVBA2008.CIDE.SaveScript(enumVBAScriptType.enuFloatFunc, sLibrary, sName, sFormula, True)
     End Sub
 
     ''' <summary>A stop of the block under its own section ("Stop " and its name): whether it is active and its parameter values.</summary>
     Public Sub SaveStop(ByVal oIni As CIni, ByVal oStop As CStopBase)
         If oStop Is Nothing Then Exit Sub
+        oIni.SaveData("Stop " & oStop.Name, "Enabled", oStop.Enabled)
         oIni.SaveData("Stop " & oStop.Name, "Active", oStop.Active)
+        oIni.SaveData("Stop " & oStop.Name, "Term", CInt(oStop.Term))
         For i As Integer = 0 To oStop.NumParameters - 1
             oIni.SaveData("Stop " & oStop.Name, "Param_" & i, oStop.ParameterValue(i))
         Next
     End Sub
 
+    ''' <summary>
+    ''' Keeps each input's parameters (its rows of the _SystemParams table) in step with its measurement where that names an
+    ''' indicator of the library: parameters it lacks are added with the indicator's values, those it no longer has go; with
+    ''' bForce all go back to the indicator's values. A measurement that is a formula keeps its rows.
+    ''' </summary>
     Public Sub UpdateMeasurements(ByVal oConn As CADOConnection, ByVal sUniqueID As String, ByVal bForce As Boolean)
-        Throw New NotImplementedException()
+        Dim sSelect As String = "SELECT * FROM [" & sUniqueID & "_SystemParams]"
+        Dim dtInputs As DataTable
+        Dim dtParams As DataTable
+        Dim oIndicator As CPlottableBase
+        Dim nNumber As Integer
+        If Not oConn.TableExists(sUniqueID & "_NNInputs") OrElse Not oConn.TableExists(sUniqueID & "_SystemParams") Then Exit Sub
+        dtInputs = oConn.GetDataTable("SELECT * FROM [" & sUniqueID & "_NNInputs]", sUniqueID & "_NNInputs")
+        dtParams = oConn.GetDataTable(sSelect, sUniqueID & "_SystemParams")
+        For Each oInput As DataRow In dtInputs.Rows
+            oIndicator = MeasurementIndicator(CStr(oInput("Measurement")))
+            If oIndicator Is Nothing Then Continue For
+            nNumber = CInt(oInput("Number"))
+            For Each oRow As DataRow In dtParams.Select("Number = " & nNumber)
+                If bForce OrElse CInt(oRow("Parameter")) >= oIndicator.NumParameters Then oRow.Delete()
+            Next
+            For i As Integer = 0 To oIndicator.NumParameters - 1
+                If dtParams.Select("Number = " & nNumber & " AND Parameter = " & i).Length = 0 Then dtParams.Rows.Add(nNumber, i, oIndicator.ParameterName(i), oIndicator.ParameterValue(i))
+            Next
+        Next
+        oConn.Update(dtParams, sSelect)
     End Sub
 
+    ''' <summary>The indicator of the library that sName names (a new one, with its own values), or Nothing.</summary>
+    Private Function MeasurementIndicator(ByVal sName As String) As CPlottableBase
+        If modSDK.gcolAllIndicators Is Nothing OrElse Not modSDK.gcolAllIndicators.Contains(sName) Then Return Nothing
+        Try
+            Return CVotingEngineLib.CreatePlottableObject(CStr(modSDK.gcolAllIndicators(sName)))
+        Catch ex As TypeLoadException
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The older block kept one network for both sides: each of its tables (sUniqueID and the table's name) goes into the
+    ''' long and the short side's table of 009's network, which take the same values, and is dropped. A side that already
+    ''' holds a network keeps it unless bForce.
+    ''' </summary>
     Public Sub ConvertToOT2006(ByVal oConn As CADOConnection, ByVal sUniqueID As String, ByVal bForce As Boolean, ByVal sStrategyPath As String)
-        Throw New NotImplementedException()
+        Dim oNN As New OTNeuralNetworkSolver2008.CNeuralNetwork
+        Dim sNew As String
+        oNN.Path = sStrategyPath
+        For Each bLong As Boolean In New Boolean() {True, False}
+            oNN.CreateAllTables(oConn, bLong, sUniqueID)
+        Next
+        For Each sTable As String In New String() {"_Winputhidden", "_Whiddenhidden", "_Whiddenoutput", "_Certainty"}
+            If Not oConn.TableExists(sUniqueID & sTable) Then Continue For
+            For Each sSide As String In New String() {"-L", "-S"}
+                sNew = sUniqueID & sTable & sSide
+                If bForce Then oConn.ExecuteNonQuery("DELETE FROM [" & sNew & "]")
+                If CInt(oConn.ExecuteScalar("SELECT COUNT(*) FROM [" & sNew & "]")) = 0 Then oConn.ExecuteNonQuery("INSERT INTO [" & sNew & "] SELECT * FROM [" & sUniqueID & sTable & "]")
+            Next
+            oConn.ExecuteNonQuery("DROP TABLE [" & sUniqueID & sTable & "]")
+        Next
     End Sub
 
+    ''' <summary>
+    ''' The inputs' values on records nStartRec to nStartRec + nEndRec - 1 (the callers pass the number of records): row n of
+    ''' afData (n = 1 to the number of inputs, in colInputs' order; row 0 is left for the target) holds input n's value on
+    ''' each record, its formula sInputScript and its number (SaveInputScripts); a binary input is 1 where its value is not
+    ''' 0, else 0; an input without a value gives NaN, which leaves the record out. The probes get the probed record's inputs.
+    ''' </summary>
     Public Sub UploadData(ByVal colInputs As Collection, ByVal oDP As CNSDPBase, ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal sInputScript As String, ByRef afData(,) As Single, ByVal oProbeLong As CAIProbe, ByVal oProbeShort As CAIProbe)
-        Throw New NotImplementedException()
+        Dim afValues() As Single
+        Dim nInput As Integer
+        Dim nLast As Integer = Math.Min(nStartRec + nEndRec, oDP.NumRec) - 1
+        ReDim afData(colInputs.Count, Math.Max(oDP.NumRec - 1, 0))
+        For Each tInput As TypeInput In colInputs
+            nInput += 1
+            afValues = New OTVBA2008.CVBAFuncFloat(sInputScript & tInput.nNumber).Calculate(oDP)
+            For nRec As Integer = Math.Max(nStartRec, 0) To nLast
+                If afValues Is Nothing OrElse nRec >= afValues.Length Then
+                    afData(nInput, nRec) = Single.NaN
+                ElseIf tInput.nType = enuInputType.enuBinary Then
+                    afData(nInput, nRec) = If(afValues(nRec) <> 0, 1, 0)
+                Else
+                    afData(nInput, nRec) = afValues(nRec)
+                End If
+            Next
+            For Each oProbe As CAIProbe In New CAIProbe() {oProbeLong, oProbeShort}
+                If oProbe IsNot Nothing AndAlso oProbe.Rec >= 0 AndAlso oProbe.Rec <= nLast Then oProbe.GeneResults.Add(New CAIProbe.CGeneResult With {.Value = afData(nInput, oProbe.Rec)})
+            Next
+        Next
     End Sub
 
     ''' <summary>
@@ -332,8 +465,25 @@ Public Module modAIUtils
         Return CSng(Math.Log((dMax - dMin) / Math.Sqrt(dVar)) / Math.Log(nNum))
     End Function
 
+    ''' <summary>
+    ''' The user's target formula of the side (SaveInputScripts: sVBARootName "TargetLong" or "TargetShort") on the trade's
+    ''' last bar, nExitRec bars after nRec, where it has seen the trade's bars; NaN (no target) where it has no value.
+    ''' </summary>
     Public Function VBATarget(ByVal bLong As Boolean, ByVal nRec As Integer, ByVal nExitRec As Integer, ByVal oDP As COTDPBase, ByVal sVBARootName As String) As Single
-        Throw New NotImplementedException()
+        Dim sName As String = sVBARootName & If(bLong, "TargetLong", "TargetShort")
+        Dim nLast As Integer = LastRec(nRec, nExitRec, oDP)
+        If Not (oDP Is moTargetDP AndAlso sName = msTargetName) Then
+            mafTarget = New OTVBA2008.CVBAFuncFloat(sName).Calculate(oDP)
+            moTargetDP = oDP
+            msTargetName = sName
+        End If
+        If mafTarget Is Nothing OrElse nLast >= mafTarget.Length Then Return Single.NaN
+        Return mafTarget(nLast)
     End Function
+
+    ' The last target formula's values (VBATarget runs it once for all the records of a data object).
+    Private moTargetDP As COTDPBase
+    Private msTargetName As String
+    Private mafTarget() As Single
 
 End Module

@@ -28,12 +28,12 @@ Friend Module modVBAScriptProc
     End Function
 
     ''' <summary>
-    ''' Runs a compiled Boolean script on oDP as the runtime wrapper does: oDP becomes the scripts'
+    ''' Runs a compiled script (a value per bar) on oDP as the runtime wrapper does: oDP becomes the scripts'
     ''' SymbolData, the failure flag is cleared before and read after. A failure or a run-time
     ''' error (reported to the IDE, at the script's line) gives Nothing.
     ''' </summary>
-    Friend Function RunScript(ByVal sName As String, ByVal oDP As AlbeTix.CNSDPBase, ByVal delRun As Func(Of Boolean())) As Boolean()
-        Dim abResult() As Boolean
+    Friend Function RunScript(Of T)(ByVal sName As String, ByVal oDP As AlbeTix.CNSDPBase, ByVal delRun As Func(Of T())) As T()
+        Dim abResult() As T
         OTLanguage2008._modMain.SymbolData = CType(oDP, AlbeTix.IOTDP)
         OTLanguage2008._modMain._SetVBAFailure(False)
         Try
@@ -113,8 +113,27 @@ Public Class CVBAFuncBool
     End Sub
 End Class
 
-''' <summary>A Single function: a value per bar.</summary>
-Friend Class CVBAFuncFloat
+''' <summary>A Single function: a value per bar (the NN Score block's inputs and targets, 001 modAIUtils).</summary>
+Public Class CVBAFuncFloat
+
+    Friend Delegate Function DelegateFuncFloat(ByVal afParam() As Single, ByVal bPlotFlag As Boolean) As Single()
+
+    Private msName As String
+
+    ''' <summary>The compiled function saved as sFunctionName (a path or a name; its file name is the function's name).</summary>
+    Public Sub New(ByVal sFunctionName As String)
+        msName = ScriptFileName(sFunctionName)
+    End Sub
+
+    ''' <summary>The function's value on each bar of oDP, or Nothing when it is not compiled or failed.</summary>
+    Public Function Calculate(ByVal oDP As AlbeTix.CNSDPBase) As Single()
+        If goIDE Is Nothing Then Return Nothing
+        Dim delFunction As DelegateFuncFloat = CType(goIDE.GetDelegate(CIDE.MODULEPREFIX & msName, msName, GetType(DelegateFuncFloat), _
+            {GetType(Single()), GetType(Boolean)}, GetType(Single())), DelegateFuncFloat)
+        If delFunction Is Nothing Then Return Nothing
+        Return RunScript(msName, oDP, Function() delFunction(New Single() {}, False))
+    End Function
+
     Public Shared Sub GetProcInfo(ByVal sName As String, ByRef sProcDeclaration As String, ByRef sParamID As String, _
             ByRef oReturnType As Type, ByRef sPlotFlag As String)
         SetProcInfo(sName, True, GetType(Single()), sProcDeclaration, sParamID, oReturnType, sPlotFlag)

@@ -1,0 +1,452 @@
+Option Strict Off
+Option Explicit On
+
+''' <summary>
+''' The N-bar stop: exits a trade on the close of the bar that lies its one parameter, Bars, after the
+''' entry bar (the NN Score block's "N-Bar" target).
+''' </summary>
+<Serializable()> Public Class CStops_NBar
+    Inherits CStopBase
+
+    Private mnLineColor As Integer = &HFF
+    Private mnLineStyle As enuLineStyle
+    Private mnLineWidth As Short = 1
+    Private mbEnabled As Boolean = True
+    Private mbActive As Boolean = True
+    Private mbUseClosePrice As Boolean
+    Private mnUnit As enuPriceUnit
+    Private mnEntryCalcOption As INSStops.enuEntryCalcOptions
+    Private mnTerm As enuTerm = enuTerm.enuTermShort
+    Private mfBars As Single = 10
+    Private msSymbol As String = ""
+    Private msCountry As String = ""
+    Private msExchange As String = ""
+    Private mnSymbolType As enuSymbolType
+
+    Public Overrides ReadOnly Property LibraryID() As Integer
+        Get
+            Return 0
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Name() As String
+        Get
+            Return "NBar"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ShortName() As String
+        Get
+            Return "NBar"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ShortNameParam() As String
+        Get
+            Return "NBar(" & mfBars & ")"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Abbreviation() As String
+        Get
+            Return "NBar"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Description() As String
+        Get
+            Return "N-Bar"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Summary() As String
+        Get
+            Return "Exits a given number of bars after the entry."
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Proprietary() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides Property Enabled() As Boolean
+        Get
+            Return mbEnabled
+        End Get
+        Set(ByVal Value As Boolean)
+            mbEnabled = Value
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property SignalsBased() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property PlotType() As enuPlotType
+        Get
+            Return enuPlotType.enuPlotTypeStops
+        End Get
+    End Property
+
+#Region " Parameters "
+
+    Public Overrides Property NumParameters() As Integer
+        Get
+            Return 1
+        End Get
+        Set(ByVal Value As Integer)
+        End Set
+    End Property
+
+    Private Shared Sub CheckIndex(ByVal nIndex As Integer)
+        If nIndex <> 0 Then Throw New ArgumentOutOfRangeException("nIndex", nIndex, "NBar has one parameter.")
+    End Sub
+
+    Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+        Get
+            CheckIndex(nIndex)
+            Return "Bars"
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterType(ByVal nIndex As Integer) As enuParamType
+        Get
+            CheckIndex(nIndex)
+            Return enuParamType.eInteger
+        End Get
+    End Property
+
+    Public Overrides Property ParameterValue(ByVal nIndex As Integer) As Single
+        Get
+            CheckIndex(nIndex)
+            Return mfBars
+        End Get
+        Set(ByVal Value As Single)
+            CheckIndex(nIndex)
+            mfBars = Value
+        End Set
+    End Property
+
+    Public Overrides Property ParameterValueString(ByVal nIndex As Integer) As String
+        Get
+            Return CStr(ParameterValue(nIndex))
+        End Get
+        Set(ByVal Value As String)
+            ParameterValue(nIndex) = CSng(Value)
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property ParameterFixedValueString(ByVal nIndex As Integer) As String
+        Get
+            Return CStr(ParameterFixedValue(nIndex))
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterOptimized(ByVal nIndex As Integer) As Boolean
+        Get
+            CheckIndex(nIndex)
+            Return False
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterMinValue(ByVal nIndex As Integer) As Single
+        Get
+            CheckIndex(nIndex)
+            Return 1
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterMaxValue(ByVal nIndex As Integer) As Single
+        Get
+            CheckIndex(nIndex)
+            Return 1000
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterIncrementValue(ByVal nIndex As Integer) As Single
+        Get
+            CheckIndex(nIndex)
+            Return 1
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterFixedValue(ByVal nIndex As Integer) As Single
+        Get
+            CheckIndex(nIndex)
+            Return 10
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterDisplayMin(ByVal nIndex As Integer) As Single
+        Get
+            Return ParameterMinValue(nIndex)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParameterDisplayMax(ByVal nIndex As Integer) As Single
+        Get
+            Return ParameterMaxValue(nIndex)
+        End Get
+    End Property
+
+    Public Overrides Function ParameterDisplayEnum(ByVal nIndex As Integer, ByRef anValues() As Integer, ByRef asNames() As String) As Integer
+        CheckIndex(nIndex)
+        Return 0
+    End Function
+
+    Public Overrides ReadOnly Property ParameterUsesUnit(ByVal nIndex As Integer) As Boolean
+        Get
+            CheckIndex(nIndex)
+            Return False
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ParamAdjustable(ByVal nIndex As Integer) As Boolean
+        Get
+            CheckIndex(nIndex)
+            Return True
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ArrParameterValue() As Single()
+        Get
+            Return New Single() {mfBars}
+        End Get
+    End Property
+
+    Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
+        Return 0
+    End Function
+
+    Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
+        sErrorDescription = If(mfBars >= 1, "", "Bars must be at least 1.")
+        Return mfBars >= 1
+    End Function
+
+#End Region
+
+#Region " Lines "
+
+    Public Overrides ReadOnly Property NumLines() As Integer
+        Get
+            Return 1
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property LineName(ByVal nIndex As Integer) As String
+        Get
+            Return "N-Bar"
+        End Get
+    End Property
+
+    Public Overrides Property LineColor(ByVal nIndex As Integer) As Integer
+        Get
+            Return mnLineColor
+        End Get
+        Set(ByVal Value As Integer)
+            mnLineColor = Value
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property LineColorDefault(ByVal nIndex As Integer) As Integer
+        Get
+            Return &HFF
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property LineStyleDefault(ByVal nIndex As Integer) As enuLineStyle
+        Get
+            Return CType(0, enuLineStyle)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property LineWidthDefault(ByVal nIndex As Integer) As Short
+        Get
+            Return 1
+        End Get
+    End Property
+
+    Public Overrides Property LineStyle(ByVal nIndex As Integer) As enuLineStyle
+        Get
+            Return mnLineStyle
+        End Get
+        Set(ByVal Value As enuLineStyle)
+            mnLineStyle = Value
+        End Set
+    End Property
+
+    Public Overrides Property LineWidth(ByVal nIndex As Integer) As Short
+        Get
+            Return mnLineWidth
+        End Get
+        Set(ByVal Value As Short)
+            mnLineWidth = Value
+        End Set
+    End Property
+
+#End Region
+
+#Region " Symbol "
+
+    Public Overrides Sub SetSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
+        msSymbol = sSymbol
+        msCountry = sCountry
+        msExchange = sExchange
+        mnSymbolType = nSymbolType
+    End Sub
+
+    Public Overrides ReadOnly Property Symbol() As String
+        Get
+            Return msSymbol
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Country() As String
+        Get
+            Return msCountry
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Exchange() As String
+        Get
+            Return msExchange
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property SymbolType() As enuSymbolType
+        Get
+            Return mnSymbolType
+        End Get
+    End Property
+
+    Public Overrides Function CompareTo(ByVal oPlottable As INSPlottable) As Integer
+        Return String.Compare(Me.ShortNameParam, CType(oPlottable, CPlottableBase).ShortNameParam, StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    Public Overrides Sub Dispose()
+    End Sub
+
+#End Region
+
+#Region " Stop "
+
+    Public Overrides ReadOnly Property StopLossType() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides Property UseClosePrice() As Boolean
+        Get
+            Return mbUseClosePrice
+        End Get
+        Set(ByVal Value As Boolean)
+            mbUseClosePrice = Value
+        End Set
+    End Property
+
+    Public Overrides Property Unit() As enuPriceUnit
+        Get
+            Return mnUnit
+        End Get
+        Set(ByVal Value As enuPriceUnit)
+            mnUnit = Value
+        End Set
+    End Property
+
+    Public Overrides Property EntryCalcOption() As INSStops.enuEntryCalcOptions
+        Get
+            Return mnEntryCalcOption
+        End Get
+        Set(ByVal Value As INSStops.enuEntryCalcOptions)
+            mnEntryCalcOption = Value
+        End Set
+    End Property
+
+    Public Overrides Property Term() As enuTerm
+        Get
+            Return mnTerm
+        End Get
+        Set(ByVal Value As enuTerm)
+            mnTerm = Value
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property TermUsed() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property CalcOptionUsed() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property PriceBased() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ActiveOptionUsed() As Boolean
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public Overrides Property Active() As Boolean
+        Get
+            Return mbActive
+        End Get
+        Set(ByVal Value As Boolean)
+            mbActive = Value
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property Compiled() As Boolean
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property HasThreshold() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    ''' <summary>The trade exits on the close of bar lEntryRec + Bars, when that comes before the exit it has (tExitInfo.nExitBar; none: the last bar).</summary>
+    Public Overrides Sub CalculateExit(ByVal bLong As Boolean, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal fEntryValue As Single, ByVal bCloseThruStop As Boolean, ByRef anLongAdvisor() As Short, ByRef anShortAdvisor() As Short, ByRef tExitInfo As INSStops.TypeExitInfo)
+        Dim nExitRec As Integer = lEntryRec + CInt(mfBars)
+        Dim nLastRec As Integer = If(tExitInfo.nExitBar > lEntryRec, Math.Min(tExitInfo.nExitBar, oDP.NumRec - 1), oDP.NumRec - 1)
+        tExitInfo.bActive = mbActive
+        tExitInfo.nActiveBar = lEntryRec
+        tExitInfo.fThreshold = 0
+        If nExitRec > nLastRec Then Exit Sub
+        tExitInfo.nExitBar = nExitRec
+        tExitInfo.nSigExit = enuStops.enuStopNBar
+    End Sub
+
+    ''' <summary>The stop has no price level: the entry value.</summary>
+    Public Overrides Sub CalculateParam(ByVal fEntryValue As Single, ByRef fStopLevel As Single, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean)
+        fStopLevel = fEntryValue
+    End Sub
+
+    ''' <summary>The stop has no threshold.</summary>
+    Public Overrides Sub CalculateThreshold(ByVal fEntryValue As Single, ByRef fThreshold As Single, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean)
+        fThreshold = 0
+    End Sub
+
+    ''' <summary>The stop draws nothing: its exit is a bar, not a price.</summary>
+    Public Overrides Sub Plot(ByVal oDP As INSDP, ByVal oSignals As IOTSignals, ByVal oIndicators As INSIndicatorLib, ByVal oPlot As IOTSystemPlot, ByRef anLongAdvisor() As Short, ByRef anShortAdvisor() As Short)
+    End Sub
+
+#End Region
+
+End Class
