@@ -45,6 +45,12 @@ Public Module modDLLs
         If oTP IsNot Nothing Then dTickSize = oTP.TickSize
         oDP.Initialize(sSymbol, sCountry, sExchange, nSymbolType, dTickSize, nPeriodicity, nCompression, oTP, Nothing, Nothing, Nothing)
         If nInitialSize > 0 Then oDP.InitialSize = nInitialSize
+        ' Its profit data (the symbol's price factor, currency, tick value), which the orders' profits are reckoned with.
+        Dim oSymbol As INSSymbol = CType(New CDPMgr, IOTDPMgr).GetSymbolObject(oDP)
+        Dim oProfit As New CProfitData
+        oProfit.SetProfitData(oSymbol, oDP)
+        oDP.ProfitData = oProfit
+        oSymbol.Dispose()
         Return RegisterDP(oDP)
     End Function
 

@@ -76,7 +76,8 @@ Partial Class frmStrategyFinder
     Public Sub Initialize()
         moStrategyMgr = TryCast(OTUtility2008.modMain.goVote, OTVotingEngine2008.CStrategyManager)
         If OTUtility2008.modMain.goProfile IsNot Nothing Then msProfileName = OTUtility2008.modMain.goProfile.Name
-        msProfilePath = OTUtility2008.modAppUtils.AppPath & "\Profiles\" & msProfileName & OTUtility2008.modMain.PROFILE_EXT
+        ' The open profile's database, as the program opened it.
+        msProfilePath = If(OTUtility2008.modMain.goGlobals.gdbProfile Is Nothing, "", OTUtility2008.modMain.goGlobals.gdbProfile.Name)
         If OTUtility2008.modUtility.goDBResults() IsNot Nothing Then
             msResultsPath = OTUtility2008.modUtility.goDBResults().Name
         Else
@@ -110,7 +111,7 @@ Partial Class frmStrategyFinder
         End If
 
         InitializeDataTable()
-        If System.IO.File.Exists(msProfilePath) Then LoadUI(New CIni(msProfilePath, "Ini"))
+        If msProfilePath <> "" Then LoadUI(New CIni(msProfilePath, "Ini"))
 
         TranslateForm()
         SetRunState(False)
@@ -336,7 +337,7 @@ Partial Class frmStrategyFinder
                 e.Cancel = True
                 Exit Sub
             End If
-            If System.IO.File.Exists(msProfilePath) Then SaveUI(New CIni(msProfilePath, "Ini"))
+            If msProfilePath <> "" Then SaveUI(New CIni(msProfilePath, "Ini"))
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
@@ -460,11 +461,14 @@ Partial Class frmStrategyFinder
         oNode = oTree.Nodes.Add(cmbStrategy.Text)
         AddTreeNodes(CType(mcolList(cmbStrategy.Text), SortedList), oNode.Nodes)
         oNode.Expand()
+        ' The chosen node's path, kept as it is chosen: the tree forgets its selection once the dialog closes (Mono).
+        Dim sSelected As String = Nothing
+        AddHandler oTree.AfterSelect, Sub(sender As Object, e As TreeViewEventArgs) sSelected = e.Node.FullPath
 
         Try
             Do While frm.ShowDialog(Me) = DialogResult.OK
-                If oTree.SelectedNode IsNot Nothing Then
-                    sPath = oTree.SelectedNode.FullPath
+                If sSelected IsNot Nothing Then
+                    sPath = sSelected
                     oItem = FindListItem(mcolList, sPath.Split("\"c))
                     If oItem IsNot Nothing AndAlso Not TypeOf oItem Is SortedList AndAlso UBound(sPath.Split("\"c)) >= 2 Then
                         eType = CType(oItem, enuFieldType)
@@ -706,7 +710,7 @@ Partial Class frmStrategyFinder
                 Exit Sub
             End Try
         End If
-        If System.IO.File.Exists(msProfilePath) Then SaveUI(New CIni(msProfilePath, "Ini"))
+        If msProfilePath <> "" Then SaveUI(New CIni(msProfilePath, "Ini"))
         System.IO.Directory.CreateDirectory(OTUtility2008.modAppUtils.AppPath & SFDIR)
 
         moExperiment = NewExperiment()

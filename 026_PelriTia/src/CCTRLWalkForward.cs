@@ -41,7 +41,7 @@ namespace PelriTia {
         }
 
         global::System.String global::AlbeTix.IOTWalkForward.ProfileName { get { return CurrentProfileName(); } }
-        global::System.String global::AlbeTix.IOTWalkForward.ProfileDBPath { get { return global::OTUtility2008.modMain.goProfile == null ? "" : global::OTUtility2008.modMain.goProfile.ProfileDatabase; } }
+        global::System.String global::AlbeTix.IOTWalkForward.ProfileDBPath { get { var oDB = global::OTUtility2008.modMain.goGlobals.gdbProfile; return global::OTUtility2008.modMain.goProfile == null || oDB == null ? "" : oDB.Name; } }
         global::System.Boolean global::AlbeTix.IOTWalkForward.FloatingBackTestPeriod { get { return global::OTUtility2008.modMain.goProfile != null && global::OTUtility2008.modMain.goProfile.FloatingBTPeriod; } }
         global::System.Boolean global::AlbeTix.IOTWalkForward.LimitDataToFTBTPeriod { get { return global::OTUtility2008.modMain.goProfileIni != null && Convert.ToBoolean(global::OTUtility2008.modMain.goProfileIni.LoadData("Time Periods", "LimitDataToFTBTPeriod", false)); } }
         void global::AlbeTix.IOTWalkForward.OTStatus(ref global::System.Boolean @bInitialized, ref global::System.Boolean @bExisting) { @bInitialized = Callback != null && global::OTUtility2008.modMain.goGlobals.Mode != global::AlbeTix.enuMode.STARTUP_MODE; @bExisting = @bInitialized; }

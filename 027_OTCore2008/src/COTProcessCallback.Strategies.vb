@@ -33,6 +33,12 @@ Partial Public Class COTProcessCallback
                                              "[FuturesFL] INTEGER, [Funds] INTEGER, [FundsFL] INTEGER, [RequiredFL] INTEGER, [FenveLio] INTEGER)")
             End If
             goProfile.LoadPeriods()
+            ' The data server loads the bars of the profile's data periods, which the analysis reads.
+            If Not goDataServer Is Nothing Then
+                For nPeriod As Integer = 0 To oVote.NumPeriods - 1
+                    goDataServer.AddPCToLoad(oVote.Period(nPeriod).Periodicity, oVote.Period(nPeriod).Compression, oVote.Period(nPeriod).MinRecs, False)
+                Next nPeriod
+            End If
             oVote.LoadStrategies(ProfilePath(sProfile), goProfile.ProfileMode, Nothing, False)
             Call UpdateAllStrategyTables()
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
@@ -121,6 +127,7 @@ Partial Public Class COTProcessCallback
         Call AddFocusListRow(oAnalysis.Symbol, oAnalysis.Country, oAnalysis.Exchange, oAnalysis.SymbolType)
         Try
             If Not oAnalysis.DataObjectExists() Then oAnalysis.GetDataObject()
+            Call LoadSymbolBars(oAnalysis.Symbol, oAnalysis.Country, oAnalysis.Exchange, oAnalysis.SymbolType)
             If (nCommand And ANALYZE_COMMANDS) <> 0 Then
                 oAnalysis.RunAnalysis((nCommand And enuSymbolCommand.enuSymbolAnalyzeAsNeeded) = 0, (nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, nTrainingPass, goGlobals.GroupTrader)
                 oAnalysis.NotifyClients()
@@ -128,6 +135,18 @@ Partial Public Class COTProcessCallback
             Call frmFocusListRefreshRow(oAnalysis.Symbol, oAnalysis.Country, oAnalysis.Exchange, oAnalysis.SymbolType)
         Finally
             goAnalyzeServer.FreeReference(oAnalysis, Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>The symbol's bars of the profile's periods, loaded into its data object when it has none yet (as the data manager loads a reference's).</summary>
+    Private Sub LoadSymbolBars(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
+        Dim oData As OTProcess2008.CRTData
+        If goDataServer Is Nothing OrElse goVote.NumPeriods = 0 Then Exit Sub
+        oData = goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
+        Try
+            If oData.DPObject(goVote.Period(0).Periodicity, goVote.Period(0).Compression) Is Nothing Then oData.LoadData("", 0)
+        Finally
+            goDataServer.FreeReference(oData, Nothing)
         End Try
     End Sub
 

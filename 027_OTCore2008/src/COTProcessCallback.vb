@@ -228,6 +228,8 @@ Partial Public Class COTProcessCallback
         goGlobals.gcolProfiles.Item(sProfile) = goProfile
         goGlobals.gdbProfile = goDBEngine.OpenDatabase(ProfilePath(sProfile))
         Call OpenProfileData(sProfile)
+        ' The profile's results database (goDBResults), where the analysis keeps its orders and the portfolio simulation its statistics.
+        Call New CUtility().InitializeResults(sProfile)
         ' The symbol lists keep the profile's lists in its database (logged and skipped on failure).
         Call LoadStrategyManager(sProfile)
         Try
@@ -242,6 +244,8 @@ Partial Public Class COTProcessCallback
     ''' <summary>Closes the open profile's database and settings.</summary>
     Private Sub CloseProfile()
         Call CloseProfileData()
+        If Not goDBResults() Is Nothing Then goDBResults().Close()
+        Call New CUtility().SetDBResults(Nothing)
         If Not DordaZa.modMain.goSymbolListManager Is Nothing Then DordaZa.modMain.goSymbolListManager.TerminateProfile()
         If Not goGlobals.gdbProfile Is Nothing Then goGlobals.gdbProfile.Close()
         goGlobals.gdbProfile = Nothing
