@@ -45,12 +45,6 @@ Public Module modDLLs
         If oTP IsNot Nothing Then dTickSize = oTP.TickSize
         oDP.Initialize(sSymbol, sCountry, sExchange, nSymbolType, dTickSize, nPeriodicity, nCompression, oTP, Nothing, Nothing, Nothing)
         If nInitialSize > 0 Then oDP.InitialSize = nInitialSize
-        ' Its profit data (the symbol's price factor, currency, tick value), which the orders' profits are reckoned with.
-        Dim oSymbol As INSSymbol = CType(New CDPMgr, IOTDPMgr).GetSymbolObject(oDP)
-        Dim oProfit As New CProfitData
-        oProfit.SetProfitData(oSymbol, oDP)
-        oDP.ProfitData = oProfit
-        oSymbol.Dispose()
         Return RegisterDP(oDP)
     End Function
 
@@ -140,6 +134,8 @@ Public Module modDLLs
         If goTradePeriodMgr IsNot Nothing Then oTP = goTradePeriodMgr.GetReference(oSource.Symbol, oSource.Country, oSource.Exchange, nPeriodicity, nCompression, enuNSTimeZone.None, Nothing)
         lDP = AllocDP(oSource.Symbol, oSource.Country, oSource.Exchange, oSource.SymbolType, oTP, nPeriodicity, nCompression, 0)
         CompressBars(oSource, Entry(lDP).oDP, oTP)
+        ' The same symbol's profit data (price factor, currency, margin).
+        Entry(lDP).oDP.ProfitData = oSource.ProfitData
         AddDPToChain(lDP, lChain)
         Return lDP
     End Function

@@ -33,13 +33,13 @@ Partial Public Class COTProcessCallback
                                              "[FuturesFL] INTEGER, [Funds] INTEGER, [FundsFL] INTEGER, [RequiredFL] INTEGER, [FenveLio] INTEGER)")
             End If
             goProfile.LoadPeriods()
-            ' The data server loads the bars of the profile's data periods, which the analysis reads.
-            If Not goDataServer Is Nothing Then
-                For nPeriod As Integer = 0 To oVote.NumPeriods - 1
-                    goDataServer.AddPCToLoad(oVote.Period(nPeriod).Periodicity, oVote.Period(nPeriod).Compression, oVote.Period(nPeriod).MinRecs, False)
-                Next nPeriod
-            End If
+            ' The profile's results database (RESULTS\<profile>.otr): the strategies' back-test orders and the simulation's results.
+            Call New CUtility().InitializeResults(sProfile)
             oVote.LoadStrategies(ProfilePath(sProfile), goProfile.ProfileMode, Nothing, False)
+            ' The data server loads the analyzed data periods for every symbol it serves.
+            For nPeriod As Integer = 0 To oVote.NumPeriods - 1
+                If oVote.Period(nPeriod).Analyze AndAlso Not goDataServer Is Nothing Then goDataServer.AddPCToLoad(oVote.Period(nPeriod).Periodicity, oVote.Period(nPeriod).Compression, oVote.Period(nPeriod).MinRecs, False)
+            Next nPeriod
             Call UpdateAllStrategyTables()
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
@@ -127,7 +127,16 @@ Partial Public Class COTProcessCallback
         Call AddFocusListRow(oAnalysis.Symbol, oAnalysis.Country, oAnalysis.Exchange, oAnalysis.SymbolType)
         Try
             If Not oAnalysis.DataObjectExists() Then oAnalysis.GetDataObject()
-            Call LoadSymbolBars(oAnalysis.Symbol, oAnalysis.Country, oAnalysis.Exchange, oAnalysis.SymbolType)
+            ' Its bars of the analyzed periods, as a chart of the symbol loads them.
+            Dim oData As OTProcess2008.CRTData = goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
+            If goProfile.ProfileMode = enuProfileMode.enuEOD Then
+                Dim oSymbol As New OTProcess2008.CSymbol
+                oSymbol.Initialize(sSymbol, sCountry, sExchange, nSymbolType)
+                oData.LoadData(oSymbol.PathName, oSymbol.PathIndex)
+            Else
+                oData.LoadData("", 0)
+            End If
+            goDataServer.FreeReference(oData, Nothing)
             If (nCommand And ANALYZE_COMMANDS) <> 0 Then
                 oAnalysis.RunAnalysis((nCommand And enuSymbolCommand.enuSymbolAnalyzeAsNeeded) = 0, (nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, nTrainingPass, goGlobals.GroupTrader)
                 oAnalysis.NotifyClients()
@@ -135,18 +144,6 @@ Partial Public Class COTProcessCallback
             Call frmFocusListRefreshRow(oAnalysis.Symbol, oAnalysis.Country, oAnalysis.Exchange, oAnalysis.SymbolType)
         Finally
             goAnalyzeServer.FreeReference(oAnalysis, Nothing)
-        End Try
-    End Sub
-
-    ''' <summary>The symbol's bars of the profile's periods, loaded into its data object when it has none yet (as the data manager loads a reference's).</summary>
-    Private Sub LoadSymbolBars(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
-        Dim oData As OTProcess2008.CRTData
-        If goDataServer Is Nothing OrElse goVote.NumPeriods = 0 Then Exit Sub
-        oData = goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
-        Try
-            If oData.DPObject(goVote.Period(0).Periodicity, goVote.Period(0).Compression) Is Nothing Then oData.LoadData("", 0)
-        Finally
-            goDataServer.FreeReference(oData, Nothing)
         End Try
     End Sub
 
