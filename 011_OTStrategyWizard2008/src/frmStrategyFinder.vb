@@ -63,6 +63,8 @@ Partial Class frmStrategyFinder
     Public Sub New()
         MyBase.New()
         InitializeComponent()
+        ' Escape reaches the form (frmStrategyFinder_KeyDown) from whichever control has the focus.
+        Me.KeyPreview = True
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)

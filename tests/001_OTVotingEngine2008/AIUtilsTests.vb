@@ -45,4 +45,31 @@ Public Class AIUtilsTests
         Assert.Equal(0.5!, modAIUtils.HurstExponent(3, 2, oDP, 0), 4)
     End Sub
 
+    <Fact>
+    Public Sub TargetTradeExitsAfterTheNBarStopsBars()
+        Dim oDP As CDP = MakeDP()
+        Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "nn_" & Guid.NewGuid().ToString("N") & ".ots")
+        Dim oIni As New OTUtility2008.CIni(sPath, "Scoring")
+        Dim oTradePlans As CBlockTradePlans = Nothing, oStops As CBlockStops = Nothing
+        Dim oNBar As CStopBase = Nothing, oNPP As CStopBase = Nothing
+        Dim bTradePlan As Boolean, nExitRec As Integer, oOrder As COrderStrategy = Nothing
+        Try
+            ' The block's N-Bar stop (its target, enabled unless set otherwise) with 2 bars, as SaveStop keeps it.
+            oIni.SaveData("Stop NBar", "Param_0", 2)
+            modAIUtils.InitStops(oIni, sPath, oTradePlans, oStops, oNBar, oNPP, bTradePlan, True)
+            Assert.True(oNBar.Enabled And Not oNPP.Enabled)
+            Assert.True(modAIUtils.GetTargetOrders(True, 1, oDP, Nothing, bTradePlan, oTradePlans, oStops, New TypeAnalyzeSettings, Nothing, Nothing, Nothing, nExitRec, oOrder))
+            Assert.Equal(2, nExitRec)
+            Assert.Equal({1, 3}, {oOrder.nEntryRec, oOrder.nExitRec})
+            Assert.Equal(12.0!, oOrder.fExitValue)
+            ' Neither stop enabled, and the strategy has no Orders block: no target.
+            oIni.SaveData("Stop NBar", "Enabled", False)
+            modAIUtils.InitStops(oIni, sPath, oTradePlans, oStops, oNBar, oNPP, bTradePlan, True)
+            Assert.False(modAIUtils.GetTargetOrders(True, 1, oDP, Nothing, bTradePlan, oTradePlans, oStops, New TypeAnalyzeSettings, Nothing, Nothing, Nothing, nExitRec, oOrder))
+        Finally
+            oIni.Dispose()
+            IO.File.Delete(sPath)
+        End Try
+    End Sub
+
 End Class
