@@ -122,6 +122,10 @@ Friend Class CExperiment
 
             'Load old strategy
             oStrategyMgr.AddStrategy(sPath)
+
+            ' The new strategy joins the open profile (enabled there; loaded with the profile's strategies).
+            oStrategyMgr.EnableStrategy(sStratPath)
+            Return True
         End If
     End Function
 

@@ -9,7 +9,7 @@ Imports modMain = OTUtility2008.modMain
 ''' <summary>
 ''' Tools > Strategy Finder on a profile with bars of two symbols and a strategy whose Systems block runs a plug-in system
 ''' (the profile has no systems library): the search varies the system's parameter, runs each candidate through the
-''' walk-forward control (analysis, portfolio simulation) and ranks them; Create Strategy saves the chosen one.
+''' walk-forward control (analysis, portfolio simulation) and ranks them; Create Strategy adds the chosen one to the profile.
 ''' </summary>
 <Collection("OmniData globals")>
 Public Class StrategyFinderSearchTests
@@ -135,12 +135,13 @@ Public Class StrategyFinderSearchTests
                 Assert.Equal(afFitness.OrderByDescending(Function(f) f).ToArray(), afFitness)
                 Assert.True(Enumerable.Range(0, 3).All(Function(i) CSng(frm.Statistics(i)("BT NT")) > 0), String.Join(" | ", asShown))
                 Assert.Equal({"10", "15", "5"}, Enumerable.Range(0, 3).Select(Function(i) CStr(frm.Statistics(i)("Parameters"))).OrderBy(Function(s) s).ToArray())
-                ' Create Strategy on the best row: a new strategy file with that row's parameter value.
+                ' Create Strategy on the best row: a new strategy of the profile with that row's parameter value.
                 Dim sBest As String = CStr(frm.Statistics(0)("Parameters"))
                 frm.tdbStatistics.SelectedRows.Add(0)
                 GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.cmdCreateStrategy, {EventArgs.Empty})
                 Dim sNew As String = IO.Path.Combine(sStrategies, sProfile & "(" & sBest & ").ots")
                 Assert.True(IO.File.Exists(sNew), String.Join(" | ", asShown))
+                Assert.True(modMain.goVote.IsStrategyEnabled(sProfile & "(" & sBest & ")"))
                 Dim oIni4 As New CIni(sNew, "Systems")
                 Assert.Equal(sBest, oIni4.LoadData("Systems", "Params_0", ""))
                 oIni4.Dispose()
