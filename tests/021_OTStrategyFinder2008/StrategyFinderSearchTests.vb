@@ -15,7 +15,7 @@ Imports modMain = OTUtility2008.modMain
 Public Class StrategyFinderSearchTests
 
     <Fact>
-    Public Sub SearchOnTwoSymbolsRanksItsCandidatesFromTheBarsAndSavesTheChosenStrategy()
+    Public Sub SearchOnTwoSymbolsRanksItsCandidatesFromTheBarsAndAddsTheChosenStrategy()
         Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim sStrategies As String = IO.Path.Combine(modAppUtils.AppPath(), "Strategies")
         Dim sStrategy As String = IO.Path.Combine(sStrategies, sProfile & ".ots")
@@ -37,6 +37,8 @@ Public Class StrategyFinderSearchTests
         Dim oMainWindow As Reflection.FieldInfo = GetType(COTProcessCallback).Assembly.GetType("OTCore2008.modGlobals").GetField("gmdiMain", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
         oMainWindow.SetValue(Nothing, frmMain)
         GetType(COTProcessCallback).Assembly.GetType("OTCore2008.modMain").GetField("goChartTemplateMgr").SetValue(Nothing, New CChartTemplateMgr)
+        ' What the program's start makes (CreateLibraries): the script IDE, the toolbars, the indicator library and the
+        ' pattern manager (here with the pattern analysis off), the data and analyze servers.
         Dim oSavedIDE As OTVBA2008.CIDE = OTVBA2008.modGlobals.goIDE
         If oSavedIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
         Dim oSavedPatterns As OTPatternEngine2008.CPatternManager = OTProcess2008.modMain.goPatternMgr
