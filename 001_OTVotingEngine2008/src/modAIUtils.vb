@@ -472,18 +472,20 @@ Public Module modAIUtils
     Public Function VBATarget(ByVal bLong As Boolean, ByVal nRec As Integer, ByVal nExitRec As Integer, ByVal oDP As COTDPBase, ByVal sVBARootName As String) As Single
         Dim sName As String = sVBARootName & If(bLong, "TargetLong", "TargetShort")
         Dim nLast As Integer = LastRec(nRec, nExitRec, oDP)
-        If Not (oDP Is moTargetDP AndAlso sName = msTargetName) Then
+        If Not (oDP Is moTargetDP AndAlso sName = msTargetName AndAlso oDP.NumRec = mnTargetNumRec) Then
             mafTarget = New OTVBA2008.CVBAFuncFloat(sName).Calculate(oDP)
             moTargetDP = oDP
             msTargetName = sName
+            mnTargetNumRec = oDP.NumRec
         End If
         If mafTarget Is Nothing OrElse nLast >= mafTarget.Length Then Return Single.NaN
         Return mafTarget(nLast)
     End Function
 
-    ' The last target formula's values (VBATarget runs it once for all the records of a data object).
+    ' The last target formula's values (VBATarget runs it once for all the records of a data object's bars).
     Private moTargetDP As COTDPBase
     Private msTargetName As String
+    Private mnTargetNumRec As Integer
     Private mafTarget() As Single
 
 End Module
