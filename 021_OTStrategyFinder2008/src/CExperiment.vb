@@ -123,8 +123,10 @@ Friend Class CExperiment
             'Load old strategy
             oStrategyMgr.AddStrategy(sPath)
 
-            ' The new strategy joins the open profile (enabled there; loaded with the profile's strategies).
+            ' The new strategy joins the open profile (enabled there; loaded with the profile's strategies), and the
+            ' searched one stays enabled (removing a strategy disables it).
             oStrategyMgr.EnableStrategy(sStratPath)
+            oStrategyMgr.EnableStrategy(msStrategy)
             Return True
         End If
     End Function

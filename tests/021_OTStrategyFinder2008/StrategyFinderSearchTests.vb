@@ -143,7 +143,7 @@ Public Class StrategyFinderSearchTests
                 GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.cmdCreateStrategy, {EventArgs.Empty})
                 Dim sNew As String = IO.Path.Combine(sStrategies, sProfile & "(" & sBest & ").ots")
                 Assert.True(IO.File.Exists(sNew), String.Join(" | ", asShown))
-                Assert.True(modMain.goVote.IsStrategyEnabled(sProfile & "(" & sBest & ")"))
+                Assert.True(modMain.goVote.IsStrategyEnabled(sProfile & "(" & sBest & ")") And modMain.goVote.IsStrategyEnabled(sProfile))
                 Dim oIni4 As New CIni(sNew, "Systems")
                 Assert.Equal(sBest, oIni4.LoadData("Systems", "Params_0", ""))
                 oIni4.Dispose()
