@@ -116,9 +116,9 @@ Public MustInherit Class CSimulationMethodBase
             ctlStatistics.Add(modLocalize.TL("Starting Equity"), Format(oStats.dblStartingEquity, "#,##0.00"))
             ctlStatistics.Add(modLocalize.TL("Average Win"), Format(oStats.dblAvgWinDollar, "#,##0.00"))
             ctlStatistics.Add(modLocalize.TL("Average Loss"), Format(oStats.dblAveLossDollar, "#,##0.00"))
-            ctlStatistics.Add(modLocalize.TL("Average Gain %"), Format(oStats.fAvgGainPercent, "0.00"))
-            ctlStatistics.Add(modLocalize.TL("Gain Standard Deviation %"), Format(oStats.fGainStandardDeviation, "0.00"))
-            ctlStatistics.Add(modLocalize.TL("Maximum Drawdown %"), Format(oStats.fMaxDrawDownPercent, "0.00"))
+            ctlStatistics.Add(modLocalize.TL("Average Gain %"), Format(oStats.fAvgGainPercent * 100, "0.00"))
+            ctlStatistics.Add(modLocalize.TL("Gain Standard Deviation %"), Format(oStats.fGainStandardDeviation * 100, "0.00"))
+            ctlStatistics.Add(modLocalize.TL("Maximum Drawdown %"), Format(oStats.fMaxDrawDownPercent * 100, "0.00"))
         End If
         ctlStatistics.EndUpdate()
     End Sub
@@ -144,11 +144,11 @@ Public MustInherit Class CSimulationMethodBase
         Select Case eStat
             Case enuSimulationStat.ssMethodName : Return oStats.sMethodName
             Case enuSimulationStat.ssEndingEquity : Return Format(oStats.dblEndingEquity, "#,##0.00")
-            Case enuSimulationStat.ssTotalReturnPerc : Return Format(oStats.fROI, "0.00")
+            Case enuSimulationStat.ssTotalReturnPerc : Return Format(oStats.fROI * 100, "0.00")
             Case enuSimulationStat.ssReturnDrawdownRatio : Return Format(oStats.fReturnDrawDownRatio, "0.00")
             Case enuSimulationStat.ssTotalOrders : Return CStr(oStats.nNumberOfTrades)
-            Case enuSimulationStat.ssWinningOrders : Return CStr(CInt(Math.Round(oStats.nNumberOfTrades * oStats.dblHR / 100)))
-            Case enuSimulationStat.ssWinPercent : Return Format(oStats.dblHR, "0.00")
+            Case enuSimulationStat.ssWinningOrders : Return CStr(CInt(Math.Round(oStats.nNumberOfTrades * oStats.dblHR)))
+            Case enuSimulationStat.ssWinPercent : Return Format(oStats.dblHR * 100, "0.00")
             Case Else : Return ""
         End Select
     End Function

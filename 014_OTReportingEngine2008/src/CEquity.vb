@@ -389,15 +389,16 @@ Public Class CEquity
             .nNumberOfTrades = oRun.nNumPositionsClosed
             .dblAvgWinDollar = oRun.dAvgProfit
             .dblAveLossDollar = oRun.dAvgLoss
-            If oRun.nNumPositionsClosed > 0 Then .dblHR = oRun.nNumWinners / oRun.nNumPositionsClosed * 100
-            If oParams.dblStartingBalance <> 0 Then .fROI = CSng((oRun.dCurrentEquity - oParams.dblStartingBalance) / oParams.dblStartingBalance * 100)
-            .fMaxDrawDownPercent = CSng(dMaxDD * 100)
+            ' Rates are fractions (0.55 is 55%), as the strategy finder and the experiment read them.
+            If oRun.nNumPositionsClosed > 0 Then .dblHR = oRun.nNumWinners / oRun.nNumPositionsClosed
+            If oParams.dblStartingBalance <> 0 Then .fROI = CSng((oRun.dCurrentEquity - oParams.dblStartingBalance) / oParams.dblStartingBalance)
+            .fMaxDrawDownPercent = CSng(dMaxDD)
             If dMaxDD > 0 Then .fReturnDrawDownRatio = .fROI / .fMaxDrawDownPercent
             If oClosed.Count > 0 Then
                 Dim dSum, dSumSq As Double
                 For Each oTrade As CTrade In oClosed
                     Dim dGain As Double = 0
-                    If oTrade.dInvested > 0 Then dGain = CDbl(oTrades.Rows(oClosed.IndexOf(oTrade))("Profit")) / oTrade.dInvested * 100
+                    If oTrade.dInvested > 0 Then dGain = CDbl(oTrades.Rows(oClosed.IndexOf(oTrade))("Profit")) / oTrade.dInvested
                     dSum += dGain
                     dSumSq += dGain * dGain
                 Next
@@ -406,7 +407,7 @@ Public Class CEquity
             End If
         End With
 
-        If oParams.bWorstDrawdown AndAlso oStats.fMaxDrawDownPercent > Math.Abs(oParams.fWorstDrawdown) Then oRun.bConstraintsMet = False
+        If oParams.bWorstDrawdown AndAlso oStats.fMaxDrawDownPercent * 100 > Math.Abs(oParams.fWorstDrawdown) Then oRun.bConstraintsMet = False
         If oParams.bReturnDrawdownRatio AndAlso oStats.fReturnDrawDownRatio < oParams.fReturnDrawdownRatio Then oRun.bConstraintsMet = False
         If oParams.bProfitFactor AndAlso dSumLoss <> 0 AndAlso dSumProfit / Math.Abs(dSumLoss) < oParams.fProfitFactor Then oRun.bConstraintsMet = False
 
@@ -731,7 +732,7 @@ Public Class CEquity
             For Each oStats As CEquityStatistics In aoStats
                 If oStats Is Nothing Then Continue For
                 With oStats
-                    oTable.Rows.Add(.sMethodName, .dblStartingEquity, .dblEndingEquity, .fROI, .fMaxDrawDownPercent, .fReturnDrawDownRatio, .nNumberOfTrades, .dblHR, .dblAvgWinDollar, .dblAveLossDollar)
+                    oTable.Rows.Add(.sMethodName, .dblStartingEquity, .dblEndingEquity, .fROI * 100, .fMaxDrawDownPercent * 100, .fReturnDrawDownRatio, .nNumberOfTrades, .dblHR * 100, .dblAvgWinDollar, .dblAveLossDollar)
                 End With
             Next
         End If

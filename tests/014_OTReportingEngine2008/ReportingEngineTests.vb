@@ -75,8 +75,8 @@ Public Class ReportingEngineTests
         With aoStats(nMethod)
             Assert.Equal(99900.0, .dblEndingEquity, 3)
             Assert.Equal(2, .nNumberOfTrades)
-            Assert.Equal(50.0, .dblHR, 3)
-            Assert.Equal(CSng(300 / 100200 * 100), .fMaxDrawDownPercent, 3)
+            Assert.Equal(0.5, .dblHR, 3)
+            Assert.Equal(CSng(300 / 100200), .fMaxDrawDownPercent, 5)
         End With
         ' Optimal F sizes its first trade by the optimal f of the orders' own trades (one unit each).
         Assert.Equal(2, aoStats(oEquity.SimulationMethods.FindIndex(Function(m) m.Name = "Optimal F")).nNumberOfTrades)
