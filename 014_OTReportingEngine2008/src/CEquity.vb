@@ -310,6 +310,8 @@ Public Class CEquity
         oRun.bConstraintsMet = True
         dRealized = oParams.dblStartingBalance
         dPeak = dRealized
+        ' Until the method has closed trades of its own, optimal f is that of the orders' trades of one unit each.
+        oRun.dOptimalF = OptimalF(UnitProfits(aoOrders))
 
         For Each oOrder As CEquityOrder In SortOrders(aoOrders)
             If oMethod.Enabled Then
@@ -355,7 +357,7 @@ Public Class CEquity
                         If dProfit < oRun.dMaximumLoss Then oRun.dMaximumLoss = dProfit
                     End If
                     oProfits.Add(dProfit)
-                    oRun.dOptimalF = OptimalF(oProfits)
+                    If OptimalF(oProfits) > 0 Then oRun.dOptimalF = OptimalF(oProfits)
                     oClosed.Add(oTrade)
                     oTrades.Rows.Add(oOrder.sSymbol, oTrade.oEntry.dDate, oOrder.dDate, oTrade.oEntry.fCurrentPrice, oOrder.fCurrentPrice, oTrade.dQuantity, oTrade.oEntry.bLong, dProfit)
                     If oParams.bWorstTrade AndAlso oTrade.dInvested > 0 AndAlso (dProfit / oTrade.dInvested * 100) < -Math.Abs(oParams.fWorstTrade) Then oRun.bConstraintsMet = False
@@ -387,15 +389,16 @@ Public Class CEquity
             .nNumberOfTrades = oRun.nNumPositionsClosed
             .dblAvgWinDollar = oRun.dAvgProfit
             .dblAveLossDollar = oRun.dAvgLoss
-            If oRun.nNumPositionsClosed > 0 Then .dblHR = oRun.nNumWinners / oRun.nNumPositionsClosed * 100
-            If oParams.dblStartingBalance <> 0 Then .fROI = CSng((oRun.dCurrentEquity - oParams.dblStartingBalance) / oParams.dblStartingBalance * 100)
-            .fMaxDrawDownPercent = CSng(dMaxDD * 100)
+            ' Rates are fractions (0.55 is 55%), as the strategy finder and the experiment read them.
+            If oRun.nNumPositionsClosed > 0 Then .dblHR = oRun.nNumWinners / oRun.nNumPositionsClosed
+            If oParams.dblStartingBalance <> 0 Then .fROI = CSng((oRun.dCurrentEquity - oParams.dblStartingBalance) / oParams.dblStartingBalance)
+            .fMaxDrawDownPercent = CSng(dMaxDD)
             If dMaxDD > 0 Then .fReturnDrawDownRatio = .fROI / .fMaxDrawDownPercent
             If oClosed.Count > 0 Then
                 Dim dSum, dSumSq As Double
                 For Each oTrade As CTrade In oClosed
                     Dim dGain As Double = 0
-                    If oTrade.dInvested > 0 Then dGain = CDbl(oTrades.Rows(oClosed.IndexOf(oTrade))("Profit")) / oTrade.dInvested * 100
+                    If oTrade.dInvested > 0 Then dGain = CDbl(oTrades.Rows(oClosed.IndexOf(oTrade))("Profit")) / oTrade.dInvested
                     dSum += dGain
                     dSumSq += dGain * dGain
                 Next
@@ -404,7 +407,7 @@ Public Class CEquity
             End If
         End With
 
-        If oParams.bWorstDrawdown AndAlso oStats.fMaxDrawDownPercent > Math.Abs(oParams.fWorstDrawdown) Then oRun.bConstraintsMet = False
+        If oParams.bWorstDrawdown AndAlso oStats.fMaxDrawDownPercent * 100 > Math.Abs(oParams.fWorstDrawdown) Then oRun.bConstraintsMet = False
         If oParams.bReturnDrawdownRatio AndAlso oStats.fReturnDrawDownRatio < oParams.fReturnDrawdownRatio Then oRun.bConstraintsMet = False
         If oParams.bProfitFactor AndAlso dSumLoss <> 0 AndAlso dSumProfit / Math.Abs(dSumLoss) < oParams.fProfitFactor Then oRun.bConstraintsMet = False
 
@@ -433,6 +436,21 @@ Public Class CEquity
             If dTWR > dBestTWR Then dBestTWR = dTWR : dBestF = dF
         Next
         Return dBestF
+    End Function
+
+    ''' <summary>The profit of each entry and its symbol's next exit, one unit traded.</summary>
+    Private Shared Function UnitProfits(ByVal aoOrders() As CEquityOrder) As List(Of Double)
+        Dim oOpen As New Dictionary(Of String, CEquityOrder)(StringComparer.OrdinalIgnoreCase)
+        Dim oProfits As New List(Of Double)
+        For Each oOrder As CEquityOrder In SortOrders(aoOrders)
+            If oOrder.bNewPosition AndAlso Not oOpen.ContainsKey(oOrder.sSymbol) Then
+                oOpen(oOrder.sSymbol) = oOrder
+            ElseIf oOrder.bExit AndAlso oOpen.ContainsKey(oOrder.sSymbol) Then
+                oProfits.Add((oOrder.fCurrentPrice - oOpen(oOrder.sSymbol).fCurrentPrice) * If(oOpen(oOrder.sSymbol).bLong, 1, -1))
+                oOpen.Remove(oOrder.sSymbol)
+            End If
+        Next
+        Return oProfits
     End Function
 
     ''' <summary>Orders by date; on one date exits come before entries.</summary>
@@ -679,7 +697,13 @@ Public Class CEquity
         maoStats = aoStats
         If Not vCalcs Is Nothing Then
             For i As Integer = 0 To Math.Min(vCalcs.Length, aoRun.Length) - 1
-                If Not vCalcs(i) Is Nothing Then vCalcs(i).BooleanValue(1) = aoRun(i).bConstraintsMet
+                If Not vCalcs(i) Is Nothing Then
+                    vCalcs(i).BooleanValue(1) = aoRun(i).bConstraintsMet
+                    ' No curve: its dates, equity and amount invested are empty.
+                    vCalcs(i).SetArrayDateData(0, New Date() {})
+                    vCalcs(i).SetArraySingleData(1, New Single() {})
+                    vCalcs(i).SetArraySingleData(2, New Single() {})
+                End If
             Next
         End If
         Return True
@@ -708,7 +732,7 @@ Public Class CEquity
             For Each oStats As CEquityStatistics In aoStats
                 If oStats Is Nothing Then Continue For
                 With oStats
-                    oTable.Rows.Add(.sMethodName, .dblStartingEquity, .dblEndingEquity, .fROI, .fMaxDrawDownPercent, .fReturnDrawDownRatio, .nNumberOfTrades, .dblHR, .dblAvgWinDollar, .dblAveLossDollar)
+                    oTable.Rows.Add(.sMethodName, .dblStartingEquity, .dblEndingEquity, .fROI * 100, .fMaxDrawDownPercent * 100, .fReturnDrawDownRatio, .nNumberOfTrades, .dblHR * 100, .dblAvgWinDollar, .dblAveLossDollar)
                 End With
             Next
         End If
