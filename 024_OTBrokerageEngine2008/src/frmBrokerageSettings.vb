@@ -106,14 +106,18 @@ Friend Class frmBrokerageSettings
         bIgnorePaperWarnings = chkIgnorePaperWarnings.Checked
     End Sub
 
-    ''' <summary>A broker needs a unique name and a broker kind; one default at most.</summary>
+    ''' <summary>A broker needs a unique name and a broker kind; one default at most. A row left blank (the grid's new row once entered) is dropped.</summary>
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
         Dim colNames As New List(Of String)
         Dim nDefaults As Integer
         grdBrokers.EndEdit()
-        For Each oRow As DataRow In mdtBrokers.Rows
+        For Each oRow As DataRow In mdtBrokers.Select()
             If oRow.RowState = DataRowState.Deleted Then Continue For
             Dim sName As String = Trim(CStr(If(IsDBNull(oRow("Name")), "", oRow("Name"))))
+            If Len(sName) = 0 AndAlso Len(Trim(CStr(If(IsDBNull(oRow("Broker")), "", oRow("Broker"))))) = 0 Then
+                oRow.Delete()
+                Continue For
+            End If
             If Len(sName) = 0 OrElse IsDBNull(oRow("Broker")) OrElse colNames.Contains(UCase(sName)) Then
                 MsgBox(TL("Every broker needs a unique name and a broker."), MsgBoxStyle.Exclamation, Me.Text)
                 Exit Sub

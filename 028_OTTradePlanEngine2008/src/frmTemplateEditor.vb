@@ -6,7 +6,7 @@ Imports AlbeTix
 ''' Edits a trade plan template: its long and short plans in one ctlTradePlanEditor (the side
 ''' chosen above it), the "short mirrors long" choice, loading another template, Save As, and
 ''' the template manager. As a dialog OK closes with DialogResult.OK; otherwise OK raises
-''' OnUpdateTemplate. Built in code.
+''' OnUpdateTemplate and hides the editor. Built in code.
 ''' </summary>
 Friend Class frmTemplateEditor
     Inherits System.Windows.Forms.Form
@@ -178,6 +178,7 @@ Friend Class frmTemplateEditor
             Me.Hide()
         Else
             RaiseEvent OnUpdateTemplate()
+            Me.Hide()
         End If
     End Sub
 

@@ -812,11 +812,12 @@ Namespace C1.Win.C1TrueDBGrid
         Private Sub moView_CellValidating(ByVal sender As Object, ByVal e As DataGridViewCellValidatingEventArgs) Handles moView.CellValidating
             ' Edited text that differs from the cell's is about to be written: BeforeColUpdate may
             ' change or refuse it.
+            ' A check box was checked when it was clicked (Mono validates it again as it commits).
+            If e.ColumnIndex >= 0 AndAlso TypeOf moView.Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn Then Exit Sub
             mbUpdated = False
             If Not moView.IsCurrentCellInEditMode Then Exit Sub
             Dim oColumn As C1DataColumn = ColumnOf(e.ColumnIndex)
             If oColumn Is Nothing OrElse e.RowIndex < 0 OrElse e.RowIndex >= RowCount Then Exit Sub
-            If TypeOf moView.Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn Then Exit Sub
             If String.Equals(Convert.ToString(e.FormattedValue), FormatCell(e.RowIndex, oColumn)) Then Exit Sub
             Dim oNew As Object = e.FormattedValue
             If Not CheckUpdate(e.RowIndex, oColumn, oNew) Then
@@ -831,8 +832,19 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
 
         Private Sub moView_CurrentCellDirtyStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles moView.CurrentCellDirtyStateChanged
-            ' A check box is written as soon as it is clicked, as the True DBGrid does.
-            If Not moView.IsCurrentCellDirty OrElse TypeOf moView.CurrentCell IsNot DataGridViewCheckBoxCell Then Exit Sub
+            If moView.IsCurrentCellDirty Then CommitCheckBox()
+        End Sub
+
+        ''' <summary>Mono's grid marks no cell dirty when a check box is clicked: the click itself writes it.</summary>
+        Private Sub moView_CellContentClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles moView.CellContentClick
+            Dim oCell As DataGridViewCell = moView.CurrentCell
+            If oCell Is Nothing OrElse oCell.RowIndex <> e.RowIndex OrElse oCell.ColumnIndex <> e.ColumnIndex OrElse Not moView.IsCurrentCellInEditMode Then Exit Sub
+            If Not Object.Equals(oCell.EditedFormattedValue, oCell.FormattedValue) Then CommitCheckBox()
+        End Sub
+
+        ''' <summary>A check box is written as soon as it is clicked, as the True DBGrid does.</summary>
+        Private Sub CommitCheckBox()
+            If TypeOf moView.CurrentCell IsNot DataGridViewCheckBoxCell Then Exit Sub
             Dim oCell As DataGridViewCell = moView.CurrentCell
             Dim oColumn As C1DataColumn = ColumnOf(oCell.ColumnIndex)
             If oColumn Is Nothing OrElse oCell.RowIndex >= RowCount Then Exit Sub
