@@ -268,11 +268,11 @@ Public Interface IOrder
         enuOffsetUnitPoints
         enuOffsetVirtualLevel
     ' Further names that callers use (added for the callers; see albetix notes).
-    Absolute = 8
+    Absolute = enuOffsetUnitNone
     Nominal = enuOffsetUnitPoints
     ORDEROFFSETUNIT_DOLLARS = enuOffsetUnitPoints
     ORDEROFFSETUNIT_NONE = enuOffsetUnitNone
-    Pips = 40
+    Pips = enuOffsetVirtualLevel
     PriceUnit = ctActualValue
     Unit = 56
     ctATR = enuOffsetUnitATR

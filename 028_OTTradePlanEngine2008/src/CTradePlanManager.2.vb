@@ -138,8 +138,7 @@ Partial Public Class CTradePlanManager
 
         CLogUtils.LogIt(String.Format("{0}, {1}: CreateTradePlanAuto trade plan loaded (Template: {2}.", oDP.Symbol, oDP.Exchange, oPlan.TradePlanBase), CLogUtils.enuLogFrequency.enuLogOnce)
 
-        ' A negative quantity means size it automatically. Zero is not resized and passes through
-        ' as a zero quantity.
+        ' A negative quantity means size it automatically.
         If fQuantity < 0 Then
             If moOTUtility.GetSymbolInfo(oDP.Symbol, oDP.Country, oSymbol) = False Then
                 sError = TL("Symbol object could not be obtained for symbol '%1'.", oDP.Symbol)
@@ -162,6 +161,9 @@ Partial Public Class CTradePlanManager
 
             fQuantity = oTradeSize.GetDefaultMethodQuantity(oDP, nAutoLotSizing)
         End If
+
+        ' Zero takes the template's quantity.
+        If fQuantity = 0 Then fQuantity = oPlan.InitialQuantity
 
         ' The quantity is on the plan before SetupTradePlan and the validations run. It is
         ' assigned again in the With block before start.

@@ -319,7 +319,8 @@ Partial Public Class ctlTradePlanEditor
             chkUseOutOfSession.Checked = CBool(mdvOrderParams.Item(0)("UseOutOfSession"))
             chkAllorNone.Checked = CBool(mdvOrderParams.Item(0)("AllorNone"))
             chkTimeTrigger.Checked = CBool(mdvOrderParams.Item(0)("UseTimeTrigger"))
-            ctlTimePicker.Value = CDate(mdvOrderParams.Item(0)("TriggerTime"))
+            ' A condition added in the editor has no trigger time yet (before the picker's MinDate): the picker keeps its own.
+            If CDate(mdvOrderParams.Item(0)("TriggerTime")) >= ctlTimePicker.MinDate Then ctlTimePicker.Value = CDate(mdvOrderParams.Item(0)("TriggerTime"))
 
             '--- Enable open parameters
             chkUseOutOfSession.Enabled = Not bLocked AndAlso mdelAddParam Is Nothing

@@ -165,6 +165,28 @@ Public Class TradePlanEngineTests
     End Sub
 
 
+    ''' <summary>
+    ''' An entry as the brokerage toolbar makes it (quantity 0: the template's) fills on the next bar, as the portfolio update
+    ''' hands the bars to the paper broker and its plans, and the position's profit is taken from that bar's close.
+    ''' </summary>
+    <Fact>
+    Public Sub EntryFillsOnTheNextBarAndItsProfitComesFromTheBars()
+        Dim oManager As ITradePlanManager = moClient.TradePlanManager
+        Dim sError As String = ""
+        Assert.True(oManager.CreateTradePlanAuto(moBars, 3, 12, "", SaveTemplate(oManager), "Acct", IOrder.enuOrderAction.enuOAAutoBuy, 0, False, sError), sError)
+        Assert.Equal(100.0!, moClient.OpenOrderCollection.Orders(0).Quantity)
+
+        ' The next bar dips to the limit (0.5 under the 12 close): bought at 11.5, marked at the 12.1 close.
+        moBars.SetBars({{10, 11, 9, 10}, {10, 12, 10, 11}, {11, 12, 11, 11.5!}, {11.5!, 12.5!, 11.5!, 12}, {11.8!, 12.2!, 11.3!, 12.1!}})
+        For Each oVote As INSAnalyzeNotify In {DirectCast(moClient, INSAnalyzeNotify), DirectCast(oManager, INSAnalyzeNotify)}
+            oVote.NotifyVote("ABC", "", "", CType(0, enuSymbolType), enuPeriodicity.eDaily, 1, "", "", 0, 0, 0, 0, 0, 0)
+        Next
+        Dim oPosition As IPosition = moClient.OpenPositionCollection.Position("Acct", "ABC", "", "", CType(0, enuSymbolType))
+        Assert.Equal(11.5, oPosition.EntryPrice)
+        Assert.Equal((12.1 - 11.5) * 100, oPosition.CurrentPL, 2)
+        Assert.Equal(1, oManager.ActiveTradePlan("Acct", "ABC", "", "", CType(0, enuSymbolType)).CurrentStep)
+    End Sub
+
 
     ''' <summary>The pilot language's counts (INSBrokerage of the broker manager) follow the paper broker's plan, order and position.</summary>
     <Fact>
