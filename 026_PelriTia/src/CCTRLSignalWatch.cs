@@ -17,16 +17,16 @@ namespace PelriTia {
     [ProgId("OT2008.CCTRLSignalWatch")]
     public partial class CCTRLSignalWatch : global::AlbeTix.IOTSignalWatch {
         private static readonly object moLock = new object();
-        /// <summary>Subscribers by handle (analyze, order, alert, position, broker and fulcrum notifications).</summary>
-        private static readonly Dictionary<string, object> mcolSubscribers = new Dictionary<string, object>();
+        /// <summary>Subscribers by handle, each with the kind it subscribed to (analyze, order, alert, position, broker and fulcrum notifications).</summary>
+        private static readonly Dictionary<string, KeyValuePair<Type, object>> mcolSubscribers = new Dictionary<string, KeyValuePair<Type, object>>();
 
         private static global::AlbeTix.IOTProcessCallback Callback { get { return global::OTUtility2008.modMain.goOTProcessCallback; } }
 
         /// <summary>Registers oNotifee; an empty sHandle gets a new handle, which is returned.</summary>
-        private static string Subscribe(object oNotifee, string sHandle) {
+        private static string Subscribe<T>(T oNotifee, string sHandle) where T : class {
             if (oNotifee == null) throw new ArgumentNullException("oNotifee");
             if (string.IsNullOrEmpty(sHandle)) sHandle = Guid.NewGuid().ToString("N");
-            lock (moLock) { mcolSubscribers[sHandle] = oNotifee; }
+            lock (moLock) { mcolSubscribers[sHandle] = new KeyValuePair<Type, object>(typeof(T), oNotifee); }
             return sHandle;
         }
 
@@ -35,11 +35,12 @@ namespace PelriTia {
             lock (moLock) { mcolSubscribers.Remove(sHandle); }
         }
 
-        /// <summary>The subscribers of one kind (e.g. AlbeTix.INSAnalyzeNotify), for the parts that raise the notifications.</summary>
+        /// <summary>The subscribers of one kind (e.g. AlbeTix.INSAnalyzeNotify), for the parts that raise the notifications; an object that
+        /// subscribed to another kind is not told (the trade-plan manager subscribes to votes and, as the engine's own order listener, tells the signal watch of its orders).</summary>
         public static T[] Subscribers<T>() where T : class {
             lock (moLock) {
                 var colList = new List<T>();
-                foreach (object oItem in mcolSubscribers.Values) { T oNotifee = oItem as T; if (oNotifee != null) colList.Add(oNotifee); }
+                foreach (KeyValuePair<Type, object> oItem in mcolSubscribers.Values) { if (oItem.Key == typeof(T)) colList.Add((T)oItem.Value); }
                 return colList.ToArray();
             }
         }
