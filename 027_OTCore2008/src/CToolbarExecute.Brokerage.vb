@@ -32,8 +32,9 @@ Partial Friend Class CToolbarExecute
             MsgBox(TL("Open a chart of the symbol first."), MsgBoxStyle.Exclamation)
         Else
             sSymbol = gfrmActiveChart.Symbol
-            sCountry = gfrmActiveChart.Country
-            sExchange = gfrmActiveChart.Exchange
+            ' A symbol of an imported data file has no country or exchange: the brokerage keys them as empty text.
+            sCountry = If(gfrmActiveChart.Country, "")
+            sExchange = If(gfrmActiveChart.Exchange, "")
             nSymbolType = gfrmActiveChart.SymbolType
             Return True
         End If

@@ -1032,12 +1032,13 @@ Public Class CTradePlan
 		End Set
 	End Property
 
+	''' <summary>The symbol's country; a symbol of an imported data file has none (Nothing), kept as the empty text that the plan's table and comparisons take.</summary>
 	Private Property Country() As String Implements ITradePlan.Country
 		Get
 			Return msCountry
 		End Get
 		Set(ByVal value As String)
-			msCountry = value
+			msCountry = If(value, "")
 		End Set
 	End Property
 
@@ -1046,7 +1047,7 @@ Public Class CTradePlan
 			Return msExchange
 		End Get
 		Set(ByVal value As String)
-			msExchange = value
+			msExchange = If(value, "")
 		End Set
 	End Property
 
