@@ -280,6 +280,8 @@ Partial Public Class CRTData
             If .DP = 0 Then .DP = modDLLs.GetPeriodDP(mlDP, .Periodicity, .Compression)
             If .DP = 0 Then
                 .DP = modDLLs.AllocDP(msSymbol, msCountry, msExchange, mnSymbolType, .oTradePeriodPC, .Periodicity, .Compression, 0)
+                ' The new packet takes the symbol's data manager, profit data, group and name (its chart asks it for its symbol).
+                InitializeDP(CType(modDLLs.GetDPObject(.DP), OTVotingEngine2008.CDP), .Periodicity, .Compression)
                 mlDP = modDLLs.AddDPToChain(.DP, mlDP)
             End If
             oDP = modDLLs.GetDPObject(.DP)
