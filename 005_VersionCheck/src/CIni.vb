@@ -470,8 +470,9 @@ Partial Public Class CIni
   Public Sub Initialize(ByVal sPath As String, ByVal sTable As String, ByVal sPassword As String)
     Dim sNativeInfo As String = String.Empty
     Try
-      ' Dir returns an empty string when no file matches sPath.
-      If Len(Dir(sPath)) = 0 Then
+      ' The file is looked for as the database engine finds it (Dir matches case under Mono, so the lower-cased
+      ' profile name was not found and the existing profile database was created again).
+      If Not IO.File.Exists(JetEngine.CJetFile.ResolvePath(sPath)) Then
         If Not moDB Is Nothing Then
           moDB.Close()
           moDB = Nothing
