@@ -381,7 +381,8 @@ Friend Class CFulcrum
             IFulcrum_Country = msCountry
         End Get
         Set(ByVal Value As String)
-            msCountry = Value
+            ' A symbol of an imported data file has none (Nothing): kept as the empty text that the fulcrum's table takes.
+            msCountry = If(Value, "")
         End Set
     End Property
 
@@ -393,7 +394,7 @@ Friend Class CFulcrum
             IFulcrum_Exchange = msExchange
         End Get
         Set(ByVal Value As String)
-            msExchange = Value
+            msExchange = If(Value, "")
         End Set
     End Property
 
