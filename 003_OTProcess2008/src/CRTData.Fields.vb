@@ -283,6 +283,7 @@ Partial Public Class CRTData
                 ' The new packet takes the symbol's data manager, profit data, group and name (its chart asks it for its symbol).
                 InitializeDP(CType(modDLLs.GetDPObject(.DP), OTVotingEngine2008.CDP), .Periodicity, .Compression)
                 mlDP = modDLLs.AddDPToChain(.DP, mlDP)
+                CreateDPWithProfitData(.DP, True, oDP, msCountry, msExchange, mnSymbolType, 0, New CDPMgr, Nothing, Nothing)
             End If
             oDP = modDLLs.GetDPObject(.DP)
         End With
