@@ -25,6 +25,19 @@ Public Class CDrawFulcrum
         moPicture.Triangle(fX1 - fDX, fY1 + fDY, fX1 + fDX, fY1 + fDY, fX1, fY1, mnColor, mnColor)
     End Sub
 
+    ''' <summary>The two points as the fulcrum manager reads them (enuFulcrumProp): their bars' dates (user X is a bar's TBO) and prices.</summary>
+    Public Overrides Function GetProperties(ByVal nPropID As Short) As Object
+        Select Case nPropID
+            Case enuFulcrumProp.enuLinePropDate1, enuFulcrumProp.enuLinePropDate2
+                If moDP Is Nothing OrElse moDP.NumRec = 0 Then Return Date.MinValue
+                Dim fX As Single = mafX(If(nPropID = enuFulcrumProp.enuLinePropDate1, 0, 1))
+                Return moDP.Date(Math.Max(0, Math.Min(moDP.NumRec - 1, moDP.FindRecordByTBO(CInt(Math.Round(fX))))))
+            Case enuFulcrumProp.enuLinePropPrice1 : Return mafY(0)
+            Case enuFulcrumProp.enuLinePropPrice2 : Return mafY(1)
+        End Select
+        Return MyBase.GetProperties(nPropID)
+    End Function
+
     ''' <summary>The level, not the segment, is what a click hits.</summary>
     Protected Overrides Function HitTest(ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fWidth As Single) As Integer
         If mnState < 2 Then Return -1
