@@ -312,7 +312,7 @@ Public Interface IOrder
         enuBelowOpen
         enuAboveOpen
     ' Further names that callers use (added for the callers; see albetix notes).
-    Down = 12
+    Down = enuBelowEntry
     DownPercent = 13
     Up = enuAboveClose
     ctAboveClose = enuAboveClose

@@ -1057,7 +1057,7 @@ Friend Class CFulcrumManager
         If COrderUtils.CalculateFulcrumLevel(oDP, oFulcrum.Date1, oFulcrum.Date2, oFulcrum.Price1, oFulcrum.Price2, dCalcDate, oFulcrum.FulcrumLevel) = True Then
 
             If oFulcrum.FulcrumCushionActive = True Then
-                oFulcrum.FulcrumUpperCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.FulcrumCushion, IOrder.enuOffsetDirection.Up, oFulcrum.FulcrumCushionUnit, oFulcrum.FulcrumLevel, False)
+                oFulcrum.FulcrumUpperCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.FulcrumCushion, IOrder.enuOffsetDirection.ctAboveEntry, oFulcrum.FulcrumCushionUnit, oFulcrum.FulcrumLevel, False)
                 oFulcrum.FulcrumLowerCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.FulcrumCushion, IOrder.enuOffsetDirection.Down, oFulcrum.FulcrumCushionUnit, oFulcrum.FulcrumLevel, False)
             Else
                 oFulcrum.FulcrumUpperCushionLevel = oFulcrum.FulcrumLevel
@@ -1065,7 +1065,7 @@ Friend Class CFulcrumManager
             End If
 
             If oFulcrum.TradingCushionActive = True Then
-                oFulcrum.TradingUpperCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.TradingCushion, IOrder.enuOffsetDirection.Up, oFulcrum.TradingCushionUnit, oFulcrum.FulcrumLevel, False)
+                oFulcrum.TradingUpperCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.TradingCushion, IOrder.enuOffsetDirection.ctAboveEntry, oFulcrum.TradingCushionUnit, oFulcrum.FulcrumLevel, False)
                 oFulcrum.TradingLowerCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.TradingCushion, IOrder.enuOffsetDirection.Down, oFulcrum.TradingCushionUnit, oFulcrum.FulcrumLevel, False)
             Else
                 oFulcrum.TradingUpperCushionLevel = oFulcrum.FulcrumLevel
@@ -1377,12 +1377,12 @@ Friend Class CFulcrumManager
                     ' Cushion widths are taken at nActivatedRec for every bar, so the ATR used is
                     ' the one at activation; only the centre moves with the level.
                     fFulcrumLowerCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.FulcrumCushion, IOrder.enuOffsetDirection.Down, oFulcrum.FulcrumCushionUnit, fFulcrumLevel, False)
-                    fFulcrumUpperCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.FulcrumCushion, IOrder.enuOffsetDirection.Up, oFulcrum.FulcrumCushionUnit, fFulcrumLevel, False)
+                    fFulcrumUpperCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.FulcrumCushion, IOrder.enuOffsetDirection.ctAboveEntry, oFulcrum.FulcrumCushionUnit, fFulcrumLevel, False)
                 ElseIf oFulcrum.TradingCushionActive = True Then
                     ' Without a fulcrum cushion, the arming zone borrows the trading cushion's
                     ' width.
                     fFulcrumLowerCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.TradingCushion, IOrder.enuOffsetDirection.Down, oFulcrum.TradingCushionUnit, fFulcrumLevel, False)
-                    fFulcrumUpperCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.TradingCushion, IOrder.enuOffsetDirection.Up, oFulcrum.TradingCushionUnit, fFulcrumLevel, False)
+                    fFulcrumUpperCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.TradingCushion, IOrder.enuOffsetDirection.ctAboveEntry, oFulcrum.TradingCushionUnit, fFulcrumLevel, False)
                 Else
                     fFulcrumLowerCushionLevel = fFulcrumLevel
                     fFulcrumUpperCushionLevel = fFulcrumLevel
@@ -1390,7 +1390,7 @@ Friend Class CFulcrumManager
 
                 If oFulcrum.TradingCushionActive = True Then
                     ' Up offset: the long trading level sits above the fulcrum level.
-                    fTradingCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.TradingCushion, IOrder.enuOffsetDirection.Up, oFulcrum.TradingCushionUnit, fFulcrumLevel, False)
+                    fTradingCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.TradingCushion, IOrder.enuOffsetDirection.ctAboveEntry, oFulcrum.TradingCushionUnit, fFulcrumLevel, False)
                 Else
                     fTradingCushionLevel = fFulcrumLevel
                 End If
@@ -1488,10 +1488,10 @@ Friend Class CFulcrumManager
             If bFulcrumCalculated = True Then
                 If oFulcrum.FulcrumCushionActive = True Then
                     fFulcrumLowerCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.FulcrumCushion, IOrder.enuOffsetDirection.Down, oFulcrum.FulcrumCushionUnit, fFulcrumLevel, False)
-                    fFulcrumUpperCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.FulcrumCushion, IOrder.enuOffsetDirection.Up, oFulcrum.FulcrumCushionUnit, fFulcrumLevel, False)
+                    fFulcrumUpperCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.FulcrumCushion, IOrder.enuOffsetDirection.ctAboveEntry, oFulcrum.FulcrumCushionUnit, fFulcrumLevel, False)
                 ElseIf oFulcrum.TradingCushionActive = True Then
                     fFulcrumLowerCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.TradingCushion, IOrder.enuOffsetDirection.Down, oFulcrum.TradingCushionUnit, fFulcrumLevel, False)
-                    fFulcrumUpperCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.TradingCushion, IOrder.enuOffsetDirection.Up, oFulcrum.TradingCushionUnit, fFulcrumLevel, False)
+                    fFulcrumUpperCushionLevel = COrderUtils.GetPriceFromOffset(oDP, nActivatedRec, oFulcrum.ATRPeriods, oFulcrum.TradingCushion, IOrder.enuOffsetDirection.ctAboveEntry, oFulcrum.TradingCushionUnit, fFulcrumLevel, False)
                 Else
                     fFulcrumLowerCushionLevel = fFulcrumLevel
                     fFulcrumUpperCushionLevel = fFulcrumLevel
