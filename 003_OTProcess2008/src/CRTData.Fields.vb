@@ -302,7 +302,7 @@ Partial Public Class CRTData
 
         ValidateDP(nIndex, 0, DataNow())
         With maryPCS(nIndex)
-            nRecs = LoadRTData(False, .Periodicity, .Compression, nDataPeriodicity, nDataCompression, msDataPath, Date.MinValue, DataNow(), .MinRecs, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, dLastUpdated)
+            nRecs = LoadRTData(False, .Periodicity, .Compression, nDataPeriodicity, nDataCompression, msDataPath, #1/1/1970#, DataNow(), .MinRecs, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, dLastUpdated)
             If nRecs > 0 Then ConvertArraysToDP(nRecs, .DP, nDataPeriodicity, nDataCompression, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt)
             .InitialDataLoaded = nRecs > 0
             .DataOutdated = True

@@ -231,6 +231,31 @@ Public Class PriceDataTests
         End Try
     End Sub
 
+    ''' <summary>Saves n daily bars of sSymbol into the open profile's store, one per calendar day (weekends too), the last dated today.</summary>
+    Private Sub SaveCalendarDayBars(ByVal sSymbol As String, ByVal n As Integer)
+        Dim ad(n - 1) As Date, o(n - 1) As Single, h(n - 1) As Single, l(n - 1) As Single, c(n - 1) As Single, v(n - 1) As Single, oi(n - 1) As Single
+        For i As Integer = 0 To n - 1
+            ad(i) = Today.AddDays(i - n + 1) : o(i) = 50 : h(i) = 51 : l(i) = 49 : c(i) = 50 + i / 100.0F : v(i) = 1000
+        Next
+        moCallback.GetLoadSave("Nirvana", "").SaveData(sSymbol, "US", "", enuSymbolType.Stock, sSymbol, "", modMain.goProfile.ProfileMode, enuPeriodicity.Dailys, 1, True, n, ad, o, h, l, c, v, oi, n)
+    End Sub
+
+    <Fact>
+    Public Sub ATestProfileLoadsMoreCalendarDayBarsThanItsTimeframeKeepsUpToToday()
+        OpenNewProfile("TEST")
+        Try
+            SaveCalendarDayBars("CCC", 700)
+            Dim oRT As OTProcess2008.CRTData = OTProcess2008.modMain.goDataServer.GetReference("CCC", "US", "", enuSymbolType.Stock, Nothing)
+            OTProcess2008.modMain.goDataServer.AddPCToLoad(enuPeriodicity.Dailys, 1, 500, False)
+            oRT.LoadData("", 0)
+            Dim oDP As IOTDP = oRT.DPObject(enuPeriodicity.Dailys, 1)
+            Assert.InRange(oDP.NumRec, 1, 500)
+            Assert.Equal(Today, oDP.Date(oDP.NumRec - 1).Date)
+        Finally
+            CloseProfile()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TheOpenProfileAsTheWorldFindsSymbolsAndGroupsThroughTheProgram()
         Dim sBase As String = Nothing, sName As String = Nothing, sCountry As String = Nothing, sExchange As String = Nothing, sGroup As String = Nothing
