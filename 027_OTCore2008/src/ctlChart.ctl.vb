@@ -1600,6 +1600,7 @@ Partial Public Class ctlChart
             If (moAnalysis Is Nothing = True) Or (moData Is Nothing = True) Or (moSymbol Is Nothing = True) Then Exit Sub
 
             Call EndPlot()
+            moDP = moData.DPObject(mnPeriodicity, mnCompression)
             Call StartPlot(True, True)
             Call UpdateSignalPlots()
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
