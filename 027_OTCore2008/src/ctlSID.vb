@@ -228,8 +228,9 @@ Public Class ctlSID
     Private mbCrossHairs As Boolean
     Private mnCrossHairsX As Integer
 
+    ''' <summary>The row's bounds within its frame, where the chart has just placed it (nLeft and nTop are offsets from there).</summary>
     Public Sub SetSIDSize(ByVal nLeft As Integer, ByVal nTop As Integer, ByVal nWidth As Integer, ByVal nHeight As Integer)
-        Me.SetBounds(nLeft, nTop, nWidth, nHeight)
+        Me.SetBounds(Me.Left + nLeft, Me.Top + nTop, nWidth, nHeight)
     End Sub
 
     Private Sub moTree_NodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles moTree.NodeMouseClick

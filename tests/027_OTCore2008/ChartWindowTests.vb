@@ -56,4 +56,19 @@ Public Class ChartWindowTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub SignalRowStandsInItsFrameBelowThePricesNotOverTheTitle()
+        Dim nFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Using oChart As New ctlChart
+            ' A chart with its symbol: its signal row (SID) follows its frame (picSID) at the chart's bottom.
+            GetType(ctlChart).GetField("moSymbol", nFlags).SetValue(oChart, New OTProcess2008.CSymbol)
+            Dim picSID As Windows.Forms.Control = CType(GetType(ctlChart).GetProperty("picSID", nFlags).GetValue(oChart), Windows.Forms.Control)
+            Dim oSID As Windows.Forms.Control = CType(GetType(ctlChart).GetProperty("SID", nFlags).GetValue(oChart), Windows.Forms.Control)
+            oChart.Size = New Drawing.Size(554, 327)
+            picSID.Height = 40
+            Assert.NotEqual(0, picSID.Top)
+            Assert.Equal(picSID.Bounds, oSID.Bounds)
+        End Using
+    End Sub
+
 End Class
