@@ -257,6 +257,50 @@ Public Class PriceDataTests
     End Sub
 
     <Fact>
+    Public Sub AChartKeepsItsBarsWhenItIsReloadedAfterItsData()
+        Dim oTemplates As Reflection.FieldInfo = GetType(COTProcessCallback).Assembly.GetType("OTCore2008.modMain").GetField("goChartTemplateMgr")
+        Dim oSavedTemplates As Object = oTemplates.GetValue(Nothing)
+        Dim oSavedAnalyze As OTProcess2008.CAnalyzeServer = OTProcess2008.modMain.goAnalyzeServer
+        Dim oSavedIDE As OTVBA2008.CIDE = OTVBA2008.modGlobals.goIDE
+        Dim oSavedBroker As IBrokerManager = modMain.goBrokerManager
+        Dim oSavedCallback As IOTProcessCallback = modMain.goOTProcessCallback
+        Dim sScripts As String = IO.Path.Combine(modAppUtils.AppPath(), "VBA"), bScripts As Boolean = IO.Directory.Exists(sScripts)
+        ' What the program's start makes for a chart: the chart templates, the script IDE, the brokerage (its chart plots), the analysis.
+        IO.Directory.CreateDirectory(sScripts)
+        If oSavedIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
+        If oSavedBroker Is Nothing Then modMain.goBrokerManager = CFake.Make(Of IBrokerManager)(Function(s, a) Nothing)
+        OpenNewProfile("TEST")
+        Try
+            modMain.goOTProcessCallback = moCallback
+            oTemplates.SetValue(Nothing, New CChartTemplateMgr)
+            OTProcess2008.modMain.goAnalyzeServer = New OTProcess2008.CAnalyzeServer
+            SaveCalendarDayBars("AAA", 300)
+            OTProcess2008.modMain.goDataServer.AddPCToLoad(enuPeriodicity.Dailys, 1, 0, False)
+            Using oChart As New ctlChart
+                oChart.PeriodicityCompression(enuPeriodicity.Dailys, 1)
+                Dim oSymbol As New OTProcess2008.CSymbol
+                oSymbol.Symbol = "AAA"
+                oChart.SymbolObject = oSymbol
+                Dim nBars As Integer = oChart.NumBars
+                Assert.NotEqual(0, nBars)
+
+                ' What File > Import > Data File does after storing a file's bars.
+                OTProcess2008.modMain.goDataServer.ReloadAllData(False, False)
+                oChart.ReLoad()
+                Assert.Equal(nBars, oChart.NumBars)
+            End Using
+        Finally
+            oTemplates.SetValue(Nothing, oSavedTemplates)
+            OTProcess2008.modMain.goAnalyzeServer = oSavedAnalyze
+            OTVBA2008.modGlobals.goIDE = oSavedIDE
+            modMain.goBrokerManager = oSavedBroker
+            modMain.goOTProcessCallback = oSavedCallback
+            If Not bScripts Then IO.Directory.Delete(sScripts, True)
+            CloseProfile()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheOpenProfileAsTheWorldFindsSymbolsAndGroupsThroughTheProgram()
         Dim sBase As String = Nothing, sName As String = Nothing, sCountry As String = Nothing, sExchange As String = Nothing, sGroup As String = Nothing
         Dim nType As enuSymbolType
