@@ -280,6 +280,8 @@ Partial Public Class CRTData
             If .DP = 0 Then .DP = modDLLs.GetPeriodDP(mlDP, .Periodicity, .Compression)
             If .DP = 0 Then
                 .DP = modDLLs.AllocDP(msSymbol, msCountry, msExchange, mnSymbolType, .oTradePeriodPC, .Periodicity, .Compression, 0)
+                ' The new packet takes the symbol's data manager, profit data, group and name (its chart asks it for its symbol).
+                InitializeDP(CType(modDLLs.GetDPObject(.DP), OTVotingEngine2008.CDP), .Periodicity, .Compression)
                 mlDP = modDLLs.AddDPToChain(.DP, mlDP)
                 CreateDPWithProfitData(.DP, True, oDP, msCountry, msExchange, mnSymbolType, 0, New CDPMgr, Nothing, Nothing)
             End If
@@ -303,7 +305,7 @@ Partial Public Class CRTData
 
         ValidateDP(nIndex, 0, DataNow())
         With maryPCS(nIndex)
-            nRecs = LoadRTData(False, .Periodicity, .Compression, nDataPeriodicity, nDataCompression, msDataPath, Date.MinValue, DataNow(), .MinRecs, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, dLastUpdated)
+            nRecs = LoadRTData(False, .Periodicity, .Compression, nDataPeriodicity, nDataCompression, msDataPath, #1/1/1970#, DataNow(), .MinRecs, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, dLastUpdated)
             If nRecs > 0 Then ConvertArraysToDP(nRecs, .DP, nDataPeriodicity, nDataCompression, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt)
             .InitialDataLoaded = nRecs > 0
             .DataOutdated = True

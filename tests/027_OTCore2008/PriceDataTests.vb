@@ -231,6 +231,75 @@ Public Class PriceDataTests
         End Try
     End Sub
 
+    ''' <summary>Saves n daily bars of sSymbol into the open profile's store, one per calendar day (weekends too), the last dated today.</summary>
+    Private Sub SaveCalendarDayBars(ByVal sSymbol As String, ByVal n As Integer)
+        Dim ad(n - 1) As Date, o(n - 1) As Single, h(n - 1) As Single, l(n - 1) As Single, c(n - 1) As Single, v(n - 1) As Single, oi(n - 1) As Single
+        For i As Integer = 0 To n - 1
+            ad(i) = Today.AddDays(i - n + 1) : o(i) = 50 : h(i) = 51 : l(i) = 49 : c(i) = 50 + i / 100.0F : v(i) = 1000
+        Next
+        moCallback.GetLoadSave("Nirvana", "").SaveData(sSymbol, "US", "", enuSymbolType.Stock, sSymbol, "", modMain.goProfile.ProfileMode, enuPeriodicity.Dailys, 1, True, n, ad, o, h, l, c, v, oi, n)
+    End Sub
+
+    <Fact>
+    Public Sub ATestProfileLoadsMoreCalendarDayBarsThanItsTimeframeKeepsUpToToday()
+        OpenNewProfile("TEST")
+        Try
+            SaveCalendarDayBars("CCC", 700)
+            Dim oRT As OTProcess2008.CRTData = OTProcess2008.modMain.goDataServer.GetReference("CCC", "US", "", enuSymbolType.Stock, Nothing)
+            OTProcess2008.modMain.goDataServer.AddPCToLoad(enuPeriodicity.Dailys, 1, 500, False)
+            oRT.LoadData("", 0)
+            Dim oDP As IOTDP = oRT.DPObject(enuPeriodicity.Dailys, 1)
+            Assert.InRange(oDP.NumRec, 1, 500)
+            Assert.Equal(Today, oDP.Date(oDP.NumRec - 1).Date)
+        Finally
+            CloseProfile()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AChartKeepsItsBarsWhenItIsReloadedAfterItsData()
+        Dim oTemplates As Reflection.FieldInfo = GetType(COTProcessCallback).Assembly.GetType("OTCore2008.modMain").GetField("goChartTemplateMgr")
+        Dim oSavedTemplates As Object = oTemplates.GetValue(Nothing)
+        Dim oSavedAnalyze As OTProcess2008.CAnalyzeServer = OTProcess2008.modMain.goAnalyzeServer
+        Dim oSavedIDE As OTVBA2008.CIDE = OTVBA2008.modGlobals.goIDE
+        Dim oSavedBroker As IBrokerManager = modMain.goBrokerManager
+        Dim oSavedCallback As IOTProcessCallback = modMain.goOTProcessCallback
+        Dim sScripts As String = IO.Path.Combine(modAppUtils.AppPath(), "VBA"), bScripts As Boolean = IO.Directory.Exists(sScripts)
+        ' What the program's start makes for a chart: the chart templates, the script IDE, the brokerage (its chart plots), the analysis.
+        IO.Directory.CreateDirectory(sScripts)
+        If oSavedIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
+        If oSavedBroker Is Nothing Then modMain.goBrokerManager = CFake.Make(Of IBrokerManager)(Function(s, a) Nothing)
+        OpenNewProfile("TEST")
+        Try
+            modMain.goOTProcessCallback = moCallback
+            oTemplates.SetValue(Nothing, New CChartTemplateMgr)
+            OTProcess2008.modMain.goAnalyzeServer = New OTProcess2008.CAnalyzeServer
+            SaveCalendarDayBars("AAA", 300)
+            OTProcess2008.modMain.goDataServer.AddPCToLoad(enuPeriodicity.Dailys, 1, 0, False)
+            Using oChart As New ctlChart
+                oChart.PeriodicityCompression(enuPeriodicity.Dailys, 1)
+                Dim oSymbol As New OTProcess2008.CSymbol
+                oSymbol.Symbol = "AAA"
+                oChart.SymbolObject = oSymbol
+                Dim nBars As Integer = oChart.NumBars
+                Assert.NotEqual(0, nBars)
+
+                ' What File > Import > Data File does after storing a file's bars.
+                OTProcess2008.modMain.goDataServer.ReloadAllData(False, False)
+                oChart.ReLoad()
+                Assert.Equal(nBars, oChart.NumBars)
+            End Using
+        Finally
+            oTemplates.SetValue(Nothing, oSavedTemplates)
+            OTProcess2008.modMain.goAnalyzeServer = oSavedAnalyze
+            OTVBA2008.modGlobals.goIDE = oSavedIDE
+            modMain.goBrokerManager = oSavedBroker
+            modMain.goOTProcessCallback = oSavedCallback
+            If Not bScripts Then IO.Directory.Delete(sScripts, True)
+            CloseProfile()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TheOpenProfileAsTheWorldFindsSymbolsAndGroupsThroughTheProgram()
         Dim sBase As String = Nothing, sName As String = Nothing, sCountry As String = Nothing, sExchange As String = Nothing, sGroup As String = Nothing
