@@ -7,9 +7,7 @@ namespace PelriTia {
     /// The main program's signal-watch control (AlbeTix.IOTSignalWatch), created by ProgID
     /// (027 Debug > Pattern Manager Tool, the pilot language's StartOT). It acts through the main
     /// program's process callback (OTUtility2008.modMain.goOTProcessCallback), which the program
-    /// sets at its start; it keeps the notification subscriptions of its clients. Members the
-    /// callers of the first commit do not use are large jobs of the main program and throw
-    /// NotImplementedException.
+    /// sets at its start; it keeps the notification subscriptions of its clients.
     /// </summary>
     [ComVisible(true)]
     [Guid(modGUIDs.CCTRLSignalWatchClassID)]

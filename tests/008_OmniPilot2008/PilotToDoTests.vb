@@ -5,7 +5,8 @@ Imports modMain = OTUtility2008.modMain
 
 ''' <summary>
 ''' A pilot script run in the IDE against the main program: it opens a TEST profile, adds two symbols to the focus
-''' list's list, reads their bars and runs the To Do list's analysis; what it read is printed to the IDE's log.
+''' list's list, reads their bars, runs the To Do list's analysis and buys one of them through a trade plan of the
+''' paper broker; what it read is printed to the IDE's log.
 ''' </summary>
 <Collection("OmniData globals")>
 Public Class PilotToDoTests
@@ -21,7 +22,7 @@ Public Class PilotToDoTests
     End Sub
 
     <Fact>
-    Public Sub ScriptOpensAProfileReadsBarsOfAddedSymbolsAndAnalyzesThem()
+    Public Sub ScriptOpensAProfileReadsBarsOfAddedSymbolsAnalyzesAndBuys()
         Dim sRoot As String = IO.Path.Combine(IO.Path.GetTempPath(), "pilot" & Guid.NewGuid().ToString("N"))
         Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim sScript As String = OTUtility2008.modAppUtils.AppPath() & "\VBA\OmniPilot\PilotToDo.txt"
@@ -42,7 +43,7 @@ Public Class PilotToDoTests
                                     Next
                                 End Sub
         oTimer.Start()
-        ' The program's start: the symbol lists over its OmniData folder, the data and analyze servers and the callback.
+        ' The program's start: the symbol lists over its OmniData folder, the data server, the callback and the brokerage.
         CSymbolListManager.CreateSystemListsDatabase(CFileDatabase.GetSymbolsDatabaseName(sRoot, "US", enuSymbolType.enuStock, False))
         DordaZa.modMain.gsRootPath = sRoot
         gsPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
@@ -57,12 +58,18 @@ Public Class PilotToDoTests
         OTProcess2008.modMain.goPatternMgr = New OTPatternEngine2008.CPatternManager With {.PatternsEnabled = False}
         Dim oCallback As New OTCore2008.COTProcessCallback
         modMain.goOTProcessCallback = oCallback
+        Dim oSignalWatch As New PelriTia.CCTRLSignalWatch
+        IO.File.Delete(OTBrokerageUtility2008.CDBUtils.BrokerageDBPath)
+        Dim oManager As IBrokerManager = New OTBrokerageEngine2008.CBrokerManager
+        Dim oSavedManager As IBrokerManager = modMain.goBrokerManager
+        modMain.goBrokerManager = oManager
+        oManager.Initialize(oSignalWatch, New OTProcess2008.CDPMgr, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, 0)
         modMain.goGlobals.Mode = enuMode.WELCOME_MODE
         ' The main window's time frame at its start.
         Dim nSavedPeriodicity As enuPeriodicity = modMain.goGlobals.MainPeriodicity, nSavedCompression As Short = modMain.goGlobals.MainCompression
         modMain.goGlobals.MainPeriodicity = enuPeriodicity.DAILY
         modMain.goGlobals.MainCompression = 1
-        ' The user's TEST profile with the bars of two symbols.
+        ' The user's TEST profile with the bars of two symbols, and a trade plan template of the paper broker.
         Assert.True(oCallback.CreateProfile(sProfile, "Stocks", "TEST"))
         oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
         oCallback.ProcessCommands(True, False)
@@ -70,6 +77,11 @@ Public Class PilotToDoTests
         SaveBars("BBB", 50)
         oCallback.CmdRequest(enuCommandId.enuCloseProfile, Nothing, enuProcessRequire.None)
         oCallback.ProcessCommands(True, False)
+        Dim oTemplate As ITradePlanTemplate = oManager.DefaultBroker.TradePlanManager.EmptyTemplate
+        oTemplate.TemplateName = "Pilot" & sProfile
+        oTemplate.LongPlan = TradePlanTemplateTests.TwoStepPlan()
+        oTemplate.ShortPlan = TradePlanTemplateTests.TwoStepPlan()
+        Assert.True(oManager.DefaultBroker.TradePlanManager.SaveTemplate(oTemplate, ""))
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sScript))
         IO.File.WriteAllText(sScript, OTVBA2008.CIDE.GetScriptDirective(enumVBAScriptType.enuOmniPilot) & vbCrLf &
             "Sub Main()" & vbCrLf &
@@ -82,6 +94,8 @@ Public Class PilotToDoTests
             "    ToDoList.Analyze()" & vbCrLf &
             "    _LogActionOP(""Analyzed "" & goWalkForward.GetFLField(""AAA"", ""US"", """", enuSymbolType.Stock, """", ""Symbol"", False) & "" "" & goWalkForward.GetFLField(""BBB"", ""US"", """", enuSymbolType.Stock, """", ""Symbol"", False), _CMisc.enuLogImportance.enuInformation)" & vbCrLf &
             "    _LogActionOP(""Tag "" & goSignalWatch.SetFieldLong(""AAA"", ""US"", ""Tag"", 7) & "" "" & goSignalWatch(""AAA"", ""Tag"") & "" "" & goSignalWatch.SetFieldLong(""ZZZ"", ""US"", ""Tag"", 7), _CMisc.enuLogImportance.enuInformation)" & vbCrLf &
+            "    Broker.AddAccount(""Pilot"", 10000)" & vbCrLf &
+            "    _LogActionOP(""Bought "" & Broker.Buy(""AAA"", ""US"", """ & oTemplate.TemplateName & """, 10), _CMisc.enuLogImportance.enuInformation)" & vbCrLf &
             "End Sub" & vbCrLf)
         Dim frmIDE As New OmniPilot2008.frmMain
         Try
@@ -96,10 +110,16 @@ Public Class PilotToDoTests
             Assert.Contains("Analyzed AAA BBB", sPrinted)
             ' A column of a symbol's focus-list row is set and read back; a symbol without a row is refused.
             Assert.Contains("Tag True 7 False", sPrinted)
+            Assert.Contains("Bought True", sPrinted)
+            Dim asSymbols() As String = Nothing, asCountries() As String = Nothing, asExchanges() As String = Nothing, anTypes() As enuSymbolType = Nothing
+            Assert.Equal(1, DirectCast(oManager, INSBrokerage).ActiveTradeplanSymbols("Paper", "Pilot", asSymbols, asCountries, asExchanges, anTypes))
+            Assert.Equal("AAA", asSymbols(0))
         Finally
             oTimer.Stop()
             frmIDE.Close()
             IO.File.Delete(sScript)
+            oManager.Shutdown()
+            modMain.goBrokerManager = oSavedManager
             modMain.goOTProcessCallback = Nothing
             modMain.goGlobals.Mode = enuMode.STARTUP_MODE
             modMain.goGlobals.MainPeriodicity = nSavedPeriodicity
