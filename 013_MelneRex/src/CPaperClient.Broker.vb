@@ -994,6 +994,8 @@ Partial Public Class CPaperClient
                            ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByVal sStrategy As String, _
                            ByVal nCurrentSignal As Integer, ByVal nCurrentAdv As Short, ByVal nPreviousSignal As Integer, ByVal nPreviousAdv As Short, _
                            ByVal nCurrentSignalUnMasked As Integer, ByVal nPreviousSignalUnMasked As Integer) Implements INSAnalyzeNotify.NotifyVote
+        ' The saved trade plans are restored before this update fills their orders, so each plan hears of its own order's fill.
+        If moTradePlanManager Is Nothing Then moTradePlanManager = IBrokerClient_TradePlanManager
         If mcolOpenOrders.ContainsOrderEx("", sSymbol, sCountry, sExchange, nSymbolType) OrElse mcolOpenOrders.NumOrders > 0 OrElse mcolOpenPositions.NumPositions > 0 Then
             ProcessSymbolPortfolio(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression)
         End If

@@ -48,7 +48,8 @@ Partial Public Class COTProcessCallback
 
     ''' <summary>
     ''' Edit > Strategy (bStrategy True): the strategy manager's settings (ranking, voting, exits), then the flowchart
-    ''' of the strategy the charts show. View > To Do List (False): the strategy manager alone.
+    ''' of the strategy the charts show. View > To Do List (False): the strategy manager, then the To Do list's default steps
+    ''' (as RunToDoDefault): the portfolio updated (the paper broker fills its orders on the bars), the focus list analyzed.
     ''' </summary>
     Private Sub EditStrategy(ByVal bStrategy As Boolean)
         Dim oVote As OTVotingEngine2008.CStrategyManager = TryCast(goVote, OTVotingEngine2008.CStrategyManager)
@@ -56,7 +57,8 @@ Partial Public Class COTProcessCallback
         If oVote.EditSettings(goProfile.Name, "") Then Call StrategiesChanged()
         If bStrategy Then
             Call EditStrategyFlowchart(goVote.BestStrategy)
-        ElseIf MsgBox(TL("Analyze the symbols of the focus list now?"), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, TL("To Do List")) = MsgBoxResult.Yes Then
+        ElseIf MsgBox(TL("Update the portfolio and analyze the symbols of the focus list now?"), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, TL("To Do List")) = MsgBoxResult.Yes Then
+            Call CmdRequest(enuCommandId.enuUpdatePortfolio, Nothing, enuProcessRequire.AllowOnlyOnce)
             Call QueueFocusListAnalysis()
         End If
     End Sub

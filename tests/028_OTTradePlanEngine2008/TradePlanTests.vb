@@ -188,6 +188,23 @@ Public Class TradePlanEngineTests
     End Sub
 
 
+    ''' <summary>
+    ''' After the program starts again (a new paper client over the same database), the portfolio update's next bar fills the
+    ''' saved plan's entry and the plan goes on to its next step: it is restored before the fill, not removed as a mismatch.
+    ''' </summary>
+    <Fact>
+    Public Sub SavedPlanGoesOnWhenItsEntryFillsAfterTheProgramStartsAgain()
+        Dim sError As String = ""
+        Assert.True(moClient.TradePlanManager.CreateTradePlanAuto(moBars, 3, 12, "", SaveTemplate(moClient.TradePlanManager), "Acct", IOrder.enuOrderAction.enuOAAutoBuy, 0, False, sError), sError)
+        moClient.Dispose()
+        Dim oClient As IBrokerClient = New MelneRex.CPaperClient(moBars.DataManager(), CFake.Make(Of IAnalyzeManager)(Function(s, a) Nothing), moUtility, New OTBrokerageUtility2008.CNotificationManager, moDB, "Paper", enuMode.LiveUpdateMode)
+        moBars.SetBars({{10, 11, 9, 10}, {10, 12, 10, 11}, {11, 12, 11, 11.5!}, {11.5!, 12.5!, 11.5!, 12}, {11.8!, 12.2!, 11.3!, 12.1!}})
+        DirectCast(oClient, INSAnalyzeNotify).NotifyVote("ABC", "", "", CType(0, enuSymbolType), enuPeriodicity.eDaily, 1, "", "", 0, 0, 0, 0, 0, 0)
+        Assert.Equal(1, oClient.OpenPositionCollection.NumPositions)
+        Assert.Equal(1, oClient.TradePlanManager.ActiveTradePlan("Acct", "ABC", "", "", CType(0, enuSymbolType)).CurrentStep)
+        oClient.Dispose()
+    End Sub
+
     ''' <summary>The pilot language's counts (INSBrokerage of the broker manager) follow the paper broker's plan, order and position.</summary>
     <Fact>
     Public Sub BrokerageCountsFollowThePlanItsOrderAndPosition()
