@@ -1235,6 +1235,7 @@ Partial Public Class CPaperClient
         Dim oNew As IAccount = mcolAccounts.Account(oAccount.AccountName)
         oNew.TaxType = oAccount.TaxType
         oNew.RequireNotificationConfirmation = oAccount.RequireNotificationConfirmation
+        oNew.CurrentBP = oAccount.CurrentBP
         UpdateAccount(oNew, True)
     End Sub
 
