@@ -261,4 +261,23 @@ Public Class PaperClientTests
         Assert.Equal(7.5, Position(oClient).CurrentCommission)
     End Sub
 
+    <Fact>
+    Public Sub AnAccountAddedInTheBrokerManagerKeepsTheBuyingPowerOfItsSetup()
+        Dim oClient As IBrokerClient = MakeClient(Nothing)
+        Dim colAnswers As New Dictionary(Of Type, Action(Of Windows.Forms.Form))
+        colAnswers.Add(GetType(OTBrokerageUI2008.frmAccountSetup), Sub(f)
+                                                                       f.Controls.Find("txtAccountName", True)(0).Text = "Margin"
+                                                                       f.Controls.Find("txtAccountNumber", True)(0).Text = "M1"
+                                                                       DirectCast(f.Controls.Find("cmdOk", True)(0), Windows.Forms.Button).PerformClick()
+                                                                   End Sub)
+        Dim oTimer As Windows.Forms.Timer = PriceDataTests.AnswerDialogs(colAnswers)
+        Try
+            ' The Broker Manager's Add Account (a setup of 10000 at a 50% margin).
+            oClient.GetType().GetMethod("moNSManager_OnAccountAdd", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oClient, Nothing)
+        Finally
+            oTimer.Stop()
+        End Try
+        Assert.Equal(10000 / 0.5, oClient.AccountCollection.Account("Margin").CurrentBP)
+    End Sub
+
 End Class
