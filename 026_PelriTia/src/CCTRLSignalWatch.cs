@@ -7,9 +7,7 @@ namespace PelriTia {
     /// The main program's signal-watch control (AlbeTix.IOTSignalWatch), created by ProgID
     /// (027 Debug > Pattern Manager Tool, the pilot language's StartOT). It acts through the main
     /// program's process callback (OTUtility2008.modMain.goOTProcessCallback), which the program
-    /// sets at its start; it keeps the notification subscriptions of its clients. Members the
-    /// callers of the first commit do not use are large jobs of the main program and throw
-    /// NotImplementedException.
+    /// sets at its start; it keeps the notification subscriptions of its clients.
     /// </summary>
     [ComVisible(true)]
     [Guid(modGUIDs.CCTRLSignalWatchClassID)]
@@ -47,21 +45,12 @@ namespace PelriTia {
         global::AlbeTix.enuPeriodicity global::AlbeTix.IOTSignalWatch.Periodicity { get { return global::OTUtility2008.modMain.goGlobals.MainPeriodicity; } }
         global::System.Int16 global::AlbeTix.IOTSignalWatch.Compression { get { return global::OTUtility2008.modMain.goGlobals.MainCompression; } }
         global::AlbeTix.enuMode global::AlbeTix.IOTSignalWatch.Mode { get { return global::OTUtility2008.modMain.goGlobals.Mode; } set { CCTRLWalkForward.RequireCallback().CmdRequest(global::AlbeTix.enuCommandId.enuModeChangeProgramatically, value, global::AlbeTix.enuProcessRequire.PROCESS_APPMESSAGE); } }
-        global::System.DateTime global::AlbeTix.IOTSignalWatch.ChartDate { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
-        global::System.Int16 global::AlbeTix.IOTSignalWatch.ChartBars { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
-        global::System.Single global::AlbeTix.IOTSignalWatch.SIDHeight { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
         global::System.String global::AlbeTix.IOTSignalWatch.ProfileName { get { return CCTRLWalkForward.CurrentProfileName(); } }
         global::System.String global::AlbeTix.IOTSignalWatch.AppPath { get { return global::OTUtility2008.modAppUtils.AppPath(); } }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.Initialized { get { return Callback != null; } }
         global::System.Int32 global::AlbeTix.IOTSignalWatch.CommandCount { get { return Callback == null ? 0 : Callback.ProcessSymbolCmdCount(); } }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.OpenProfile(global::System.String @sProfileName, global::System.Boolean @bBypassQueue) { return CCTRLWalkForward.OpenProfileByName(@sProfileName, @bBypassQueue); }
         void global::AlbeTix.IOTSignalWatch.CloseProfile() { var oCallback = CCTRLWalkForward.RequireCallback(); oCallback.CmdRequest(global::AlbeTix.enuCommandId.enuCloseProfile, null, global::AlbeTix.enuProcessRequire.PROCESS_APPMESSAGE); oCallback.ProcessCommands(true, false); }
-        void global::AlbeTix.IOTSignalWatch.SetupChart(global::System.String @sFont, global::System.Single @fFontSize, global::AlbeTix.enuChartType @nChartType, global::AlbeTix.enuChartColorScheme @nColorScheme, global::System.Int32 @lWidth, global::System.Int32 @lHeight) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.AddSignalToChart(global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.DateTime @dSigDate, global::AlbeTix.enuSignals @nSignal) { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.IsCharted(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.ReplaceChart(global::System.String @Symbol) { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.CurrentOrderDetails(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, ref global::System.DateTime @dSignalDate, ref global::System.DateTime @dEntryDate, ref global::System.Int32 @nAdvisor, ref global::System.String @sClosestStop, ref global::System.Single @fClosestStopLevel) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.CloseCharts() { throw new NotImplementedException(); }
         private static global::OTToolbars2008.CToolBars ToolBars { get { return global::OTToolbars2008.modMain.goToolBars; } }
 
         /// <summary>The brokerage toolbar lists the brokers with sBroker (null: the default broker) selected, and the default broker's connection.</summary>
@@ -82,7 +71,6 @@ namespace PelriTia {
         }
 
         void global::AlbeTix.IOTSignalWatch.MainWindowDetails(ref global::AlbeTix.IWindowInfo @oWindow) { @oWindow = global::OTUtility2008.modMain.goMainWindow; }
-        void global::AlbeTix.IOTSignalWatch.MainChartDetails(ref global::AlbeTix.IWindowInfo @oWindow) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.CloseOT() { CCTRLWalkForward.RequestShutdown(global::AlbeTix.enumShutdownMethod.enuExitOT); }
         void global::AlbeTix.IOTSignalWatch.SubscribeAnalyzeNotification(global::AlbeTix.INSAnalyzeNotify @oNotifee, ref global::System.String @sHandle) { @sHandle = Subscribe(@oNotifee, @sHandle); }
         void global::AlbeTix.IOTSignalWatch.UnSubscribeAnalyzeNotification(global::System.String @sHandle) { Unsubscribe(@sHandle); }
@@ -96,31 +84,16 @@ namespace PelriTia {
         void global::AlbeTix.IOTSignalWatch.UnSubscribePositionNotification(global::System.String @sHandle) { Unsubscribe(@sHandle); }
         void global::AlbeTix.IOTSignalWatch.SubscribeBrokerNotification(global::AlbeTix.IBrokerEventsNotify @oNotifee, ref global::System.String @sHandle) { @sHandle = Subscribe(@oNotifee, @sHandle); }
         void global::AlbeTix.IOTSignalWatch.UnSubscribeBrokerNotification(global::System.String @sHandle) { Unsubscribe(@sHandle); }
-        global::AlbeTix.INSPlottable global::AlbeTix.IOTSignalWatch.CreatePlottable(global::System.String @sProgID) { throw new NotImplementedException(); }
-        global::AlbeTix.INSIndicatorLib global::AlbeTix.IOTSignalWatch.IndicatorLib() { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.CancelProcess() { if (global::AlbeTix.modMain.goProcess != null) global::AlbeTix.modMain.goProcess.CancelProcess(); }
         global::System.Boolean global::AlbeTix.IOTSignalWatch.ProcessIsCancellable() { return global::AlbeTix.modMain.goProcess != null && global::AlbeTix.modMain.goProcess.ProcessIsCancelable; }
         void global::AlbeTix.IOTSignalWatch.RefreshChart(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType) { CCTRLWalkForward.RequireCallback().ChartBookReload(false, @sSymbol); }
         void global::AlbeTix.IOTSignalWatch.RefreshCharts() { CCTRLWalkForward.RequireCallback().ChartBookReload(true, ""); }
         /// <summary>The symbol from the open profile's symbols (the program's OTProcess2008.CSymbol, found by its full name as CreateObject finds a class).</summary>
         global::AlbeTix.INSSymbol global::AlbeTix.IOTSignalWatch.GetSymbol(global::System.String @sSymbol, global::System.String @sCountry) { var oSymbol = (global::AlbeTix.INSSymbol)global::System.Activator.CreateInstance(global::System.Type.GetType("OTProcess2008.CSymbol, OTProcess2008", true)); oSymbol.Initialize(@sSymbol, @sCountry, "", default(global::AlbeTix.enuSymbolType)); return oSymbol; }
-        void global::AlbeTix.IOTSignalWatch.EnableTrendlineAlert(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lAlertID, global::System.Boolean @bEnable, global::System.Int16 @nAlertLine) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.RemoveTrendlineAlert(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lAlertID, global::System.Boolean @bRemoveChart) { if (@bRemoveChart) CCTRLWalkForward.RequireCallback().ChartBookReload(false, @sSymbol); }
-        void global::AlbeTix.IOTSignalWatch.RemoveFulcrum(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::System.Int32 @lFulcrumID) { throw new NotImplementedException(); }
-        global::System.Int32 global::AlbeTix.IOTSignalWatch.LoadedPCs(ref global::AlbeTix.enuPeriodicity[] @anPeriodicities, ref global::System.Int16[] @anCompressions) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.SetBroker(global::System.String @sBroker) { ShowBrokers(@sBroker); }
         void global::AlbeTix.IOTSignalWatch.NotificationsAlert(global::System.Boolean @bEnable) { if (ToolBars != null) ToolBars.BrokerNotificationsAlert(@bEnable); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.AddGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.IOTGraph @oGraph) { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.ChangeGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.IOTGraph @oGraph) { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.DeleteGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.IOTGraph @oGraph) { throw new NotImplementedException(); }
-        global::AlbeTix.IOTGraph global::AlbeTix.IOTSignalWatch.GetGraph(global::System.String @sSymbol, global::System.String @sCountry, global::System.String @sExchange, global::AlbeTix.enuSymbolType @nSymbolType, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::AlbeTix.enuGraphType @nGraphType, global::System.Int32 @nTag) { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.RefreshBrokerList() { ShowBrokers(null); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.CreatePage(global::System.String @sPageName) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.DeletePage(global::System.String @sPageName) { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.AddChart(global::System.String @sPageName, global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.Int16 @nChartWidth, global::System.Int16 @nChartHeight, global::System.Int32 @nNumBars) { throw new NotImplementedException(); }
-        void global::AlbeTix.IOTSignalWatch.SaveChart(global::System.String @sPageName, global::System.String @sSymbol, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.String @sPath) { throw new NotImplementedException(); }
-        global::System.Int32 global::AlbeTix.IOTSignalWatch.MainHandle() { throw new NotImplementedException(); }
-        global::System.Boolean global::AlbeTix.IOTSignalWatch.ResetOpenPositions() { throw new NotImplementedException(); }
         void global::AlbeTix.IOTSignalWatch.BrokerDisconnected() { ShowConnection(false); }
         void global::AlbeTix.IOTSignalWatch.BrokerReconnected() { ShowConnection(true); }
     }
