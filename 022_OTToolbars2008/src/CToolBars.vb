@@ -314,6 +314,8 @@ Public Class CToolBars
         If gfrmToolbars Is Nothing OrElse gfrmToolbars.IsDisposed Then gfrmToolbars = New frmToolBars
         gfrmToolbars.Initialize(Me)
         gfrmToolbars.ShowDialog(CallbackMDIForm())
+        ' Laid out again once the dialog is closed: its OK laid the toolbars out while the dialog kept the main window (and so their buttons) disabled.
+        Redraw()
     End Sub
 
     Public Sub AdvanceDateSetDate(ByVal sDate As String) Implements INSToolbarUpdate.AdvanceDateSetDate

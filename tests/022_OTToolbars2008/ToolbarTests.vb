@@ -53,4 +53,34 @@ Public Class ToolbarTests
         Assert.False(oToolBar.AllowedAt(enuMode.WORD, enuTB_Align.TB_ALIGN_TOP))
     End Sub
 
+    <Fact>
+    Public Sub ToolbarsAreEnabledAgainAfterViewToolbarsOK()
+        ' While View > Toolbars is open the main window's menu is disabled; its OK lays the toolbars out then.
+        Dim oSavedIni As CIni = OTUtility2008.modMain.goGlobals.goIni
+        Dim oSavedInfo As INSToolbarsInfo = OTToolbars2008.modMain.goOTCallBack
+        Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".otd")
+        Dim fnDialogOpen As Func(Of Boolean) = Function() System.Windows.Forms.Application.OpenForms.OfType(Of frmToolBars)().Any(Function(f) f.Visible)
+        Dim oTimer As New System.Windows.Forms.Timer With {.Interval = 200}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each oForm As frmToolBars In System.Windows.Forms.Application.OpenForms.OfType(Of frmToolBars)().ToList()
+                                        oTimer.Stop()
+                                        DirectCast(oForm.AcceptButton, System.Windows.Forms.Button).PerformClick()
+                                    Next
+                                End Sub
+        OTUtility2008.modMain.goGlobals.goIni = New CIni(sPath, "INI")
+        OTToolbars2008.modMain.goOTCallBack = CFake.Make(Of INSToolbarsInfo)(Function(s, a) If(s = "get_MDIMenuEnabled", CObj(Not fnDialogOpen()), Nothing))
+        Try
+            Dim oToolBars As New CToolBars
+            oTimer.Start()
+            oToolBars.ShowToolbarsForm()
+            Assert.True(oToolBars.Forms.OfType(Of frmTBStrategy)().Single().cmbStrategy.Enabled)
+        Finally
+            oTimer.Dispose()
+            OTToolbars2008.modMain.goOTCallBack = oSavedInfo
+            OTUtility2008.modMain.goGlobals.goIni.Dispose()
+            OTUtility2008.modMain.goGlobals.goIni = oSavedIni
+            IO.File.Delete(sPath)
+        End Try
+    End Sub
+
 End Class
