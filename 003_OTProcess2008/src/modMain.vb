@@ -16,7 +16,7 @@ Public Module modMain
     Public goCOTData As CCOTData
     Public goSeasonality As CSeasonality
     Friend goSecurity As New CSecurity
-    Public goOmniScans As DordaZa.COmniScans
+    Public goOmniScans As New DordaZa.COmniScans
     Public goDataSymbolObject As New CSymbol
     Public goSymbolMgr As New CSymbolMgr
     Public goGraphicalObjects As New CGraphicalObjects

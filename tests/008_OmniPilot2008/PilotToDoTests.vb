@@ -89,7 +89,7 @@ Public Class PilotToDoTests
             "    For Each sSymbol As String In New String() {""AAA"", ""BBB""}" & vbCrLf &
             "        goSignalWatch.AddSymbol(sSymbol, ""US"", """", enuSymbolType.Stock)" & vbCrLf &
             "        Dim oDP As IOTDP = goWalkForward.GetDP(sSymbol, ""US"", """", enuSymbolType.Stock)" & vbCrLf &
-            "        _LogActionOP(""Read "" & sSymbol & "" "" & goSignalWatch.FLList & "" "" & oDP.NumRec & "" "" & oDP.Close(0) & "" "" & goSignalWatch(sSymbol, ""Close"") & "" "" & CDate(goSignalWatch(sSymbol, ""Date"")).ToString(""yyyy-MM-dd""), _CMisc.enuLogImportance.enuInformation)" & vbCrLf &
+            "        _LogActionOP(""Read "" & sSymbol & "" "" & goSignalWatch.FLList & "" "" & goSignalWatch.InList(""My Symbols"", sSymbol, ""US"", """", enuSymbolType.Stock) & "" "" & oDP.NumRec & "" "" & oDP.Close(0) & "" "" & goSignalWatch(sSymbol, ""Close"") & "" "" & CDate(goSignalWatch(sSymbol, ""Date"")).ToString(""yyyy-MM-dd""), _CMisc.enuLogImportance.enuInformation)" & vbCrLf &
             "    Next" & vbCrLf &
             "    ToDoList.Analyze()" & vbCrLf &
             "    _LogActionOP(""Analyzed "" & goWalkForward.GetFLField(""AAA"", ""US"", """", enuSymbolType.Stock, """", ""Symbol"", False) & "" "" & goWalkForward.GetFLField(""BBB"", ""US"", """", enuSymbolType.Stock, """", ""Symbol"", False), _CMisc.enuLogImportance.enuInformation)" & vbCrLf &
@@ -103,9 +103,10 @@ Public Class PilotToDoTests
             Assert.True(OmniPilot2008.modMain.goIDE.RunScript(sScript, "Main"))
             ' What the script printed, as the IDE's Runtime page shows it.
             Dim sPrinted As String = frmIDE.Controls.OfType(Of System.Windows.Forms.TabControl)().First().TabPages(1).Controls(0).Text
-            ' 20 daily bars from 16 Nov to 11 Dec 2026, closes rising by 1 from 10 (AAA) and 50 (BBB).
-            Assert.Contains("Read AAA My Symbols 20 10 29 2026-12-11", sPrinted)
-            Assert.Contains("Read BBB My Symbols 20 50 69 2026-12-11", sPrinted)
+            ' 20 daily bars from 16 Nov to 11 Dec 2026, closes rising by 1 from 10 (AAA) and 50 (BBB). InList asks the
+            ' OmniScan lists, which are not installed here (no database upgrade has written their version): False.
+            Assert.Contains("Read AAA My Symbols False 20 10 29 2026-12-11", sPrinted)
+            Assert.Contains("Read BBB My Symbols False 20 50 69 2026-12-11", sPrinted)
             Assert.Equal(New String() {"AAA", "BBB"}, goSymbolListManager.FindListByID(CSymbolListManager.MYSYMBOLS_LIST_ID).StaticSymbols.Cast(Of String)().ToArray())
             Assert.Contains("Analyzed AAA BBB", sPrinted)
             ' A column of a symbol's focus-list row is set and read back; a symbol without a row is refused.
