@@ -20,13 +20,20 @@ Partial Public Class COTProcessCallback
     Private Const MODE_STARTING_CAPITAL As Double = 10000
     Private Const GAME_DEFAULT_QUANTITY As Single = 100
 
-    ''' <summary>Leaves the current mode and enters nMode; a mode that needs the brokerage licence is refused without it.</summary>
+    ''' <summary>Leaves the current mode and enters nMode; a mode that needs a licence (the brokerage's, the hot strategy finder's) is refused without it.</summary>
     Private Sub ChangeMode(ByVal nMode As enuMode)
         Select Case nMode
             Case enuMode.REMOTE_MODE, enuMode.AUTO_MODE
                 ' Remote and automatic trading send orders to a broker.
                 If Not goSecurity.AuthorizedBrokerage Then
                     MsgBox(TL("You are not authorized to use the %1 mode: it needs the brokerage licence.", ModeName(nMode)), MsgBoxStyle.Exclamation, TL("Mode"))
+                    Call ShowMode()
+                    Exit Sub
+                End If
+            Case enuMode.HOT_STRATEGY_FINDER_MODE
+                ' The hot strategy finder has a licence of its own.
+                If Not goSecurity.AuthorizedHotStrategyFinder Then
+                    MsgBox(TL("You are not authorized to use the %1 mode.", ModeName(nMode)), MsgBoxStyle.Exclamation, TL("Mode"))
                     Call ShowMode()
                     Exit Sub
                 End If

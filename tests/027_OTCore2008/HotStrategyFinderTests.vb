@@ -5,7 +5,10 @@ Imports OTCore2008
 Imports OTUtility2008
 Imports modMain = OTUtility2008.modMain
 
-''' <summary>The hot strategy finder, a mode of the program: entered with the mode-change command on a profile with a strategy, its Run ranks the strategy.</summary>
+''' <summary>
+''' The hot strategy finder, a mode of the program: the mode-change command answers its licence refusal (the licence is
+''' off here); behind the licence, on a profile with a strategy, its Run ranks the strategy.
+''' </summary>
 Public Class HotStrategyFinderTests
 
     <Fact>
@@ -13,6 +16,8 @@ Public Class HotStrategyFinderTests
         Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim sStrategy As String = IO.Path.Combine(modAppUtils.AppPath(), "Strategies", sProfile & ".ots")
         Dim oSavedIni As CIni = modMain.goGlobals.goIni
+        Dim oSavedSecurity As OTCore2008.CSecurity = OTCore2008.modMain.goSecurity
+        OTCore2008.modMain.goSecurity = New OTCore2008.CSecurity
         Dim oCallback As New COTProcessCallback
         Dim asShown As New List(Of String)
         StrategyTests.StartObjects()
@@ -55,6 +60,11 @@ Public Class HotStrategyFinderTests
 
             oCallback.CmdRequest(enuCommandId.enuModeChange, enuMode.HOT_STRATEGY_FINDER_MODE, enuProcessRequire.None)
             oCallback.ProcessCommands(True, False)
+            Assert.True(modMain.goGlobals.Mode <> enuMode.HOT_STRATEGY_FINDER_MODE AndAlso asShown.Contains("Mode"), modMain.goGlobals.Mode & ": " & String.Join(" | ", asShown))
+            Assert.Empty(frmMain.MdiChildren.OfType(Of frmHotStrategyFinder)())
+            ' Behind the licence: the mode's own start.
+            modMain.goGlobals.Mode = enuMode.HOT_STRATEGY_FINDER_MODE
+            GetType(COTProcessCallback).GetMethod("EnterMode", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oCallback, {enuMode.HOT_STRATEGY_FINDER_MODE})
             Assert.True(modMain.goGlobals.Mode = enuMode.HOT_STRATEGY_FINDER_MODE, String.Join(" | ", asShown))
             Dim oFinder As Form = frmMain.MdiChildren.OfType(Of frmHotStrategyFinder)().Single()
             ' Its Run button (clicked as the user does; the window stands in the main window's client area)
@@ -87,6 +97,7 @@ Public Class HotStrategyFinderTests
             modMain.goProfile = Nothing
             modMain.goProfileIni = Nothing
             modMain.goGlobals.goIni = oSavedIni
+            OTCore2008.modMain.goSecurity = oSavedSecurity
             modMain.goGlobals.Mode = enuMode.STARTUP_MODE
             modMain.goOTProcessCallback = Nothing
             For Each sFile As String In {IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"), IO.Path.Combine(modAppUtils.AppPath(), "Profiles", "StrategyFinder.otp"), IO.Path.Combine(modAppUtils.AppPath(), "RESULTS", "StrategyFinder" & RESULTS_EXT), sStrategy}
