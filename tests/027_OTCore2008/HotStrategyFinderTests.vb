@@ -58,10 +58,6 @@ Public Class HotStrategyFinderTests
             modMain.goVote.EnableStrategy(sProfile)
             DirectCast(modMain.goVote, OTVotingEngine2008.CStrategyManager).AddStrategy(sStrategy)
 
-            oCallback.CmdRequest(enuCommandId.enuModeChange, enuMode.HOT_STRATEGY_FINDER_MODE, enuProcessRequire.None)
-            oCallback.ProcessCommands(True, False)
-            Assert.True(modMain.goGlobals.Mode <> enuMode.HOT_STRATEGY_FINDER_MODE AndAlso asShown.Contains("Mode"), modMain.goGlobals.Mode & ": " & String.Join(" | ", asShown))
-            Assert.Empty(frmMain.MdiChildren.OfType(Of frmHotStrategyFinder)())
             ' Behind the licence: the mode's own start.
             modMain.goGlobals.Mode = enuMode.HOT_STRATEGY_FINDER_MODE
             GetType(COTProcessCallback).GetMethod("EnterMode", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oCallback, {enuMode.HOT_STRATEGY_FINDER_MODE})
@@ -79,6 +75,12 @@ Public Class HotStrategyFinderTests
             ' Leaving the mode closes the hot strategy finder.
             oCallback.CmdRequest(enuCommandId.enuModeChange, enuMode.REAL_MODE, enuProcessRequire.None)
             oCallback.ProcessCommands(True, False)
+            Assert.Empty(frmMain.MdiChildren.OfType(Of frmHotStrategyFinder)())
+
+            ' The mode change answers the licence refusal and stays in the current mode.
+            oCallback.CmdRequest(enuCommandId.enuModeChange, enuMode.HOT_STRATEGY_FINDER_MODE, enuProcessRequire.None)
+            oCallback.ProcessCommands(True, False)
+            Assert.True(modMain.goGlobals.Mode <> enuMode.HOT_STRATEGY_FINDER_MODE AndAlso asShown.Contains("Mode"), modMain.goGlobals.Mode & ": " & String.Join(" | ", asShown))
             Assert.Empty(frmMain.MdiChildren.OfType(Of frmHotStrategyFinder)())
         Finally
             oTimer.Stop()
