@@ -30,7 +30,8 @@ Public Class HotStrategyFinderTests
         Dim oSavedBroker As IBrokerManager = modMain.goBrokerManager
         If oSavedBroker Is Nothing Then modMain.goBrokerManager = CFake.Make(Of IBrokerManager)(Function(s, a) Nothing)
         Dim oSavedIDE As OTVBA2008.CIDE = OTVBA2008.modGlobals.goIDE
-        If oSavedIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
+        ' A script IDE of its own: the chart templates that earlier tests left listening to theirs would redraw their charts.
+        OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
         Dim sScripts As String = IO.Path.Combine(modAppUtils.AppPath(), "VBA")
         Dim bScripts As Boolean = IO.Directory.Exists(sScripts)
         IO.Directory.CreateDirectory(sScripts)
