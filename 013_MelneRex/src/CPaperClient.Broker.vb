@@ -826,10 +826,10 @@ Partial Public Class CPaperClient
         If oAccount.RequireNotificationConfirmation Then AddOpenConfirmation(oOrder)
     End Sub
 
-    ''' <summary>The open P/L of a position at its last price.</summary>
+    ''' <summary>The open P/L of a position at its last price, net of its commission (the brokerage reports show CurrentPL as Net PL).</summary>
     Private Shared Sub UpdatePositionPL(ByVal oPosition As IPosition)
         Dim dFactor As Double = If(oPosition.PriceFactor > 0, oPosition.PriceFactor, 1)
-        oPosition.CurrentPL = (oPosition.LastPrice - oPosition.EntryPrice) * oPosition.AggregateQuantity * dFactor
+        oPosition.CurrentPL = (oPosition.LastPrice - oPosition.EntryPrice) * oPosition.AggregateQuantity * dFactor - oPosition.CurrentCommission
     End Sub
 
     ''' <summary>Marks the symbol's open positions (all accounts) at dPrice and saves them with their accounts.</summary>

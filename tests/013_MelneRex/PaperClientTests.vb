@@ -259,6 +259,8 @@ Public Class PaperClientTests
         oClient.ProcessSymbolPortfolio("ABC", "", "", CType(0, enuSymbolType), enuPeriodicity.Daily, 1)
         Assert.Equal(10000 - 120 - 7.5, oClient.DefaultAccount.CurrentCash)
         Assert.Equal(7.5, Position(oClient).CurrentCommission)
+        ' Bought at the 12 open, marked at the 12 close: the open P/L is the commission paid.
+        Assert.Equal(-7.5, Position(oClient).CurrentPL)
     End Sub
 
     <Fact>
