@@ -7,21 +7,10 @@ Option Explicit On
 ''' (non-mechanical) exit.
 ''' </summary>
 <Serializable()> Public Class CStops_NextPivotPoint
-    Inherits CStopBase
+    Inherits CStopSettingsBase
 
-    Private mnLineColor As Integer = &HFF
-    Private mnLineStyle As enuLineStyle
-    Private mnLineWidth As Short = 1
     Private mbEnabled As Boolean = True
     Private mbActive As Boolean = True
-    Private mbUseClosePrice As Boolean
-    Private mnUnit As enuPriceUnit
-    Private mnEntryCalcOption As INSStops.enuEntryCalcOptions
-    Private mnTerm As enuTerm = enuTerm.enuTermShort
-    Private msSymbol As String = ""
-    Private msCountry As String = ""
-    Private msExchange As String = ""
-    Private mnSymbolType As enuSymbolType
 
     Public Overrides ReadOnly Property LibraryID() As Integer
         Get
@@ -219,104 +208,11 @@ Option Explicit On
 
 #Region " Lines "
 
-    Public Overrides ReadOnly Property NumLines() As Integer
-        Get
-            Return 1
-        End Get
-    End Property
-
     Public Overrides ReadOnly Property LineName(ByVal nIndex As Integer) As String
         Get
             Return "Next Pivot Point"
         End Get
     End Property
-
-    Public Overrides Property LineColor(ByVal nIndex As Integer) As Integer
-        Get
-            Return mnLineColor
-        End Get
-        Set(ByVal Value As Integer)
-            mnLineColor = Value
-        End Set
-    End Property
-
-    Public Overrides ReadOnly Property LineColorDefault(ByVal nIndex As Integer) As Integer
-        Get
-            Return &HFF
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property LineStyleDefault(ByVal nIndex As Integer) As enuLineStyle
-        Get
-            Return CType(0, enuLineStyle)
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property LineWidthDefault(ByVal nIndex As Integer) As Short
-        Get
-            Return 1
-        End Get
-    End Property
-
-    Public Overrides Property LineStyle(ByVal nIndex As Integer) As enuLineStyle
-        Get
-            Return mnLineStyle
-        End Get
-        Set(ByVal Value As enuLineStyle)
-            mnLineStyle = Value
-        End Set
-    End Property
-
-    Public Overrides Property LineWidth(ByVal nIndex As Integer) As Short
-        Get
-            Return mnLineWidth
-        End Get
-        Set(ByVal Value As Short)
-            mnLineWidth = Value
-        End Set
-    End Property
-
-#End Region
-
-#Region " Symbol "
-
-    Public Overrides Sub SetSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
-        msSymbol = sSymbol
-        msCountry = sCountry
-        msExchange = sExchange
-        mnSymbolType = nSymbolType
-    End Sub
-
-    Public Overrides ReadOnly Property Symbol() As String
-        Get
-            Return msSymbol
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property Country() As String
-        Get
-            Return msCountry
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property Exchange() As String
-        Get
-            Return msExchange
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property SymbolType() As enuSymbolType
-        Get
-            Return mnSymbolType
-        End Get
-    End Property
-
-    Public Overrides Function CompareTo(ByVal oPlottable As INSPlottable) As Integer
-        Return String.Compare(Me.ShortNameParam, CType(oPlottable, CPlottableBase).ShortNameParam, StringComparison.OrdinalIgnoreCase)
-    End Function
-
-    Public Overrides Sub Dispose()
-    End Sub
 
 #End Region
 
@@ -326,42 +222,6 @@ Option Explicit On
         Get
             Return False
         End Get
-    End Property
-
-    Public Overrides Property UseClosePrice() As Boolean
-        Get
-            Return mbUseClosePrice
-        End Get
-        Set(ByVal Value As Boolean)
-            mbUseClosePrice = Value
-        End Set
-    End Property
-
-    Public Overrides Property Unit() As enuPriceUnit
-        Get
-            Return mnUnit
-        End Get
-        Set(ByVal Value As enuPriceUnit)
-            mnUnit = Value
-        End Set
-    End Property
-
-    Public Overrides Property EntryCalcOption() As INSStops.enuEntryCalcOptions
-        Get
-            Return mnEntryCalcOption
-        End Get
-        Set(ByVal Value As INSStops.enuEntryCalcOptions)
-            mnEntryCalcOption = Value
-        End Set
-    End Property
-
-    Public Overrides Property Term() As enuTerm
-        Get
-            Return mnTerm
-        End Get
-        Set(ByVal Value As enuTerm)
-            mnTerm = Value
-        End Set
     End Property
 
     Public Overrides ReadOnly Property TermUsed() As Boolean
