@@ -171,10 +171,16 @@ Public Class CAlertManager
         Return oAlert.AlertID
     End Function
 
-    ''' <summary>Asks the alert's price again; nRTField gives back the field it watches.</summary>
+    ''' <summary>Asks the alert's price again; nRTField gives back the field it watches. For an id it does not hold (a chart's
+    ''' "Add Alert..." gives 0), the price asked makes a new price alert of oSymbol.</summary>
     Public Sub EditAlert(ByVal nAlertID As Integer, ByRef nRTField As IAlertManager.enuAlertType, ByVal oSymbol As INSSymbol) Implements IAlertManager.EditAlert
         Dim oAlert As IAlert = Nothing
-        If Not mcolAlerts.TryGetValue(nAlertID, oAlert) Then Exit Sub
+        If Not mcolAlerts.TryGetValue(nAlertID, oAlert) Then
+            If oSymbol Is Nothing Then Exit Sub
+            Dim sLimit As String = InputBox(TL("Alert price of %1:", oSymbol.Symbol), TL("Add Alert"))
+            If IsNumeric(sLimit) AndAlso AddRegularAlert(oSymbol, CSng(sLimit), nAlertID) Then nRTField = mcolAlerts(nAlertID).RTField
+            Exit Sub
+        End If
         Dim sPrice As String = InputBox(TL("Alert price of %1:", oAlert.Symbol), TL("Edit Alert"), CStr(oAlert.Limit))
         If IsNumeric(sPrice) Then
             oAlert.Limit = CSng(sPrice)

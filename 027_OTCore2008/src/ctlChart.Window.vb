@@ -31,6 +31,7 @@ Partial Public Class ctlChart
     ''' <summary>What a chart menu item does: sItemId names it, or the indicator, system or template it adds.</summary>
     Private Sub ChartMenuClick(ByVal sParentId As String, ByVal sItemId As String)
         Select Case sItemId
+            Case "mnuAddAlert" : OTUtility2008.modMain.goAlertManager.EditAlert(0, IAlertManager.enuAlertType.ALERT_rtLast, moSymbol)
             Case "mnuPrint" : Call PrintChart(True)
             Case "mnuReloadData" : Call ReLoad()
             Case "mnuPaneInsert" : moChart.PaneInsert(moChart.ChartZoneFromPoint(mfMouseX, mfMouseY))

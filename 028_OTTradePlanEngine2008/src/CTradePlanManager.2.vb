@@ -128,6 +128,11 @@ Partial Public Class CTradePlanManager
             ' We don't have a template name
             oTemplate = DetermineTemplate(msDefaultTemplate, sProfile, oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, oDP.Periodicity, oDP.Compression)
         End If
+        ' No default template yet (a new install has none): as in the real-mode setup, the user is sent to make one.
+        If oTemplate Is Nothing Then
+            sError = TL("Could not load default trade plan template '%1'. " & vbCrLf & "Go to Edit-->Trade Plans and select a new default template.", msDefaultTemplate)
+            Return False
+        End If
         ' Because of the order action check above, anything other than AutoBuy here is AutoSell.
         If nOrderAction = IOrder.enuOrderAction.enuOAAutoBuy Then
             ' Buy order

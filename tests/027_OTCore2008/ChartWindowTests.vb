@@ -71,4 +71,44 @@ Public Class ChartWindowTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AddAlertOfTheChartMenuAddsAPriceAlertOfTheChartsSymbolAtThePriceAsked()
+        Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "chartalert" & Guid.NewGuid().ToString("N") & ".otd")
+        Call New OTBrokerageEngine2008.CBrokerSettings(sPath).Dispose()
+        Dim oSaved As IAlertManager = modMain.goAlertManager
+        Dim oAlerts As New OTBrokerageEngine2008.CAlertManager(Nothing, Nothing, Nothing, sPath)
+        ' The price box is answered 42.5 (any other box is closed).
+        Dim oTimer As Windows.Forms.Timer = PriceDataTests.AnswerDialogs(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
+            {GetType(Windows.Forms.Form), Sub(f)
+                                              For Each oBox As Windows.Forms.TextBox In f.Controls.OfType(Of Windows.Forms.TextBox)()
+                                                  oBox.Text = "42.5"
+                                                  f.DialogResult = Windows.Forms.DialogResult.OK
+                                              Next
+                                              f.Close()
+                                          End Sub}})
+        modMain.goAlertManager = oAlerts
+        Try
+            Using oChart As New ctlChart
+                Dim oSymbol As New OTProcess2008.CSymbol
+                oSymbol.Symbol = "TST"
+                GetType(ctlChart).GetField("moSymbol", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(oChart, oSymbol)
+                oChart.moChartMenu_Click("mnuChartMenu", "mnuAddAlert")
+            End Using
+        Finally
+            oTimer.Stop()
+            modMain.goAlertManager = oSaved
+            oAlerts.Dispose()
+        End Try
+
+        Dim oDB As dao.Database = OTUtility2008.goDBEngine.OpenDatabase(sPath)
+        Dim oRS As dao.Recordset = oDB.OpenRecordset("SELECT [Symbol], [Limit], [Trendline] FROM [Alerts]")
+        Assert.Equal("TST", CStr(oRS.Fields("Symbol").Value))
+        Assert.Equal(42.5F, CSng(oRS.Fields("Limit").Value))
+        Assert.False(CBool(oRS.Fields("Trendline").Value))
+        oRS.MoveNext()
+        Assert.True(oRS.EOF)
+        oRS.Close()
+        oDB.Close()
+    End Sub
+
 End Class

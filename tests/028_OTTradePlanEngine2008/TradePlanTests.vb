@@ -188,6 +188,20 @@ Public Class TradePlanEngineTests
     End Sub
 
 
+    ''' <summary>The toolbar's entry (no template named) on a new install, which has no default template yet, is refused with the way to make one.</summary>
+    <Fact>
+    Public Sub EntryWithoutADefaultTemplateSendsTheUserToMakeOne()
+        Dim sError As String = ""
+        ' No strategy's signal plan is looked for (none is open).
+        With New OTUtility2008.CIni(OTBrokerageUtility2008.CDBUtils.BrokerageDBPath(), OTBrokerageUtility2008.CDBUtils.INITableName())
+            .SaveData("Trade Plan Settings", "Use Signal Plan", False)
+            .Dispose()
+        End With
+        Assert.False(moClient.TradePlanManager.CreateTradePlanAuto(moBars, 3, 12, "", "", "Acct", IOrder.enuOrderAction.enuOAAutoBuy, 0, False, sError))
+        Assert.Contains("Go to Edit-->Trade Plans", sError)
+        Assert.Equal(0, moClient.OpenOrderCollection.NumOrders)
+    End Sub
+
     ''' <summary>
     ''' After the program starts again (a new paper client over the same database), the portfolio update's next bar fills the
     ''' saved plan's entry and the plan goes on to its next step: it is restored before the fill, not removed as a mismatch.
