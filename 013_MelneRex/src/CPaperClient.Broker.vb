@@ -1069,12 +1069,14 @@ Partial Public Class CPaperClient
         Return CloseSide(0, sError)
     End Function
 
-    ''' <summary>A position may be closed when no order of it is waiting to be filled.</summary>
+    ''' <summary>A position may be closed when no order of it is still on its way (entered or replaced, not yet live): its live
+    ''' orders are cancelled by the close (the trade-plan manager's CloseTradePlan cancels them next).</summary>
     Private Function SafeToClosePosition(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, _
                                          ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef sError As String) As Boolean Implements IBrokerClient.SafeToClosePosition
         For Each oOrder As IOrder In mcolOpenOrders.Orders
             If StrComp(oOrder.Symbol, sSymbol, CompareMethod.Text) = 0 AndAlso StrComp(oOrder.Country, sCountry, CompareMethod.Text) = 0 _
-               AndAlso StrComp(oOrder.Exchange, sExchange, CompareMethod.Text) = 0 AndAlso oOrder.SymbolType = nSymbolType Then
+               AndAlso StrComp(oOrder.Exchange, sExchange, CompareMethod.Text) = 0 AndAlso oOrder.SymbolType = nSymbolType _
+               AndAlso (oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderEnter OrElse oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderReplacePlaced) Then
                 sError = TL("An order for '%1' is still open.", sSymbol)
                 Return False
             End If

@@ -188,6 +188,24 @@ Public Class TradePlanEngineTests
     End Sub
 
 
+    ''' <summary>The toolbar's Close on a plan that holds its position and its working stop: the stop is cancelled and the position closed.</summary>
+    <Fact>
+    Public Sub PlanHoldingAPositionAndItsStopIsClosed()
+        Dim oManager As ITradePlanManager = moClient.TradePlanManager
+        Dim sError As String = ""
+        Assert.True(oManager.CreateTradePlanAuto(moBars, 3, 12, "", SaveTemplate(oManager), "Acct", IOrder.enuOrderAction.enuOAAutoBuy, 100, False, sError), sError)
+        Tick(11.4!, Now.AddSeconds(1))
+        Assert.Equal(1, moClient.OpenOrderCollection.NumOrders)
+
+        ' The stop gives way to the market order that closes the position on the next tick.
+        Assert.True(oManager.CloseTradePlan("ABC", "", "", CType(0, enuSymbolType), sError), sError)
+        Assert.Equal(IOrder.enuOrderType.enuMarket, moClient.OpenOrderCollection.Orders(0).OrderType)
+        Assert.Equal(1, moClient.OpenOrderCollection.NumOrders)
+        Tick(11.6!, Now.AddSeconds(2))
+        Assert.Equal(0, moClient.OpenPositionCollection.NumPositions)
+        Assert.Equal((11.6 - 11.4) * 100, moClient.HistPositionCollection.Positions(0).RealizedPL, 2)
+    End Sub
+
     ''' <summary>The toolbar's entry (no template named) on a new install, which has no default template yet, is refused with the way to make one.</summary>
     <Fact>
     Public Sub EntryWithoutADefaultTemplateSendsTheUserToMakeOne()
