@@ -101,10 +101,8 @@ Partial Public Class ctlChart
         Dim sMsg As String = ""
         Dim sName As String = Trim(InputBox(TL("Enter the name for the template"), TL("Save Template As")))
         If Len(sName) = 0 Then Exit Sub
-        If Not modMain.goChartTemplateMgr.ValidTemplateName(sName, sMsg) Then
+        If Not modMain.goChartTemplateMgr.ValidNewTemplateName(sName, sMsg) Then
             MsgBox(sMsg, MsgBoxStyle.Exclamation)
-        ElseIf Not modMain.goChartTemplateMgr.GetTemplate(sName, False) Is Nothing Then
-            MsgBox(TL("The template '%1' already exists!", sName), MsgBoxStyle.Exclamation)
         Else
             modMain.goChartTemplateMgr.Duplicate(moChart.Template, sName)
             Call ApplyMenuTemplate(sName)
