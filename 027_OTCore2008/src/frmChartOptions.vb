@@ -66,10 +66,11 @@ Partial Friend Class frmChartOptions
         moTemplateMgr = oTemplateMgr
         msSettingsPath = sSettingsPath
         mnCategory = nCategory
-        ' Opened to manage the templates (Edit > Templates), the form saves the template under a new name.
+        ' Opened to manage the templates (Edit > Templates), the form saves the template under a new name,
+        ' and renames or deletes the selected one.
         cmdSaveAs.Visible = (nCategory = CChartTemplateMgr.enuTemplateCategory.enuDefault)
-        cmdRename.Visible = cmdSaveAs.Visible
-        cmdDelete.Visible = cmdSaveAs.Visible
+        cmdRename.Visible = (nCategory = CChartTemplateMgr.enuTemplateCategory.enuDefault)
+        cmdDelete.Visible = (nCategory = CChartTemplateMgr.enuTemplateCategory.enuDefault)
 
         moGridStops = New OTUtility2008.CGrid(tdbStops, OTUtility2008.CGrid.enuMultiSelect.flexMultiSelectRows, False)
         moGridIndicators = New OTUtility2008.CGrid(tdbIndicators, OTUtility2008.CGrid.enuMultiSelect.flexMultiSelectRows, False)

@@ -835,8 +835,14 @@ Namespace C1.Win.C1TrueDBGrid
             If moView.IsCurrentCellDirty Then CommitCheckBox()
         End Sub
 
-        ''' <summary>Mono's grid marks no cell dirty when a check box is clicked: the click itself writes it.</summary>
+        ''' <summary>Mono's grid marks no cell dirty when a check box is clicked: the click itself writes it.
+        ''' Mono's check box also flips what it shows when BeforeColEdit refused the edit (the handler sets
+        ''' the value itself): it shows its value again.</summary>
         Private Sub moView_CellContentClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles moView.CellContentClick
+            If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 AndAlso Not moView.IsCurrentCellInEditMode AndAlso TypeOf moView(e.ColumnIndex, e.RowIndex) Is DataGridViewCheckBoxCell Then
+                DirectCast(moView(e.ColumnIndex, e.RowIndex), IDataGridViewEditingCell).EditingCellValueChanged = False
+                moView.InvalidateCell(e.ColumnIndex, e.RowIndex)
+            End If
             Dim oCell As DataGridViewCell = moView.CurrentCell
             If oCell Is Nothing OrElse oCell.RowIndex <> e.RowIndex OrElse oCell.ColumnIndex <> e.ColumnIndex OrElse Not moView.IsCurrentCellInEditMode Then Exit Sub
             If Not Object.Equals(oCell.EditedFormattedValue, oCell.FormattedValue) Then CommitCheckBox()
