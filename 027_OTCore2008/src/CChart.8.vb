@@ -114,6 +114,10 @@ Partial Public Class CChart
             Dim eArea As enuChartArea
 
 
+            ' A plot of no pane (-1: the options form adds its plots so) is drawn in area 1, where it is kept below;
+            ' drawn in -1, its figures had no scale.
+            If nChartZone = CType(-1, AlbeTix.enuPCDChartZone) Then nChartZone = CType(1, AlbeTix.enuPCDChartZone)
+
             'Create a new IOTSystemPlotEx to represent this
             oSystemPlot = Me.SetupSystemPlot(oPlottable, sProgID, oPlottable.ShortNameParam, oPlottable.PlotType, "AddPlottable2: " & sProgID & " (" & mtSymbolInfo.sSymbol & ")", nChartZone)
             oSystemPlot.Name = oPlottable.ShortNameParam
