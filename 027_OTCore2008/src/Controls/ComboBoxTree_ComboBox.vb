@@ -272,10 +272,19 @@ Namespace Controls
 			End Try
 		End Sub
 		
+		''' <summary>Whether the tree was open when the mouse went down: Mono opens it on that press and
+		''' raises Click as the button comes up, which then must not close it again.</summary>
+		Private WasDroppedDown As Boolean = False
+		
+		Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+			WasDroppedDown = DroppedDown
+			MyBase.OnMouseDown(e)
+		End Sub
+		
 		Protected Overrides Sub OnClick(ByVal e As EventArgs)
 			Dim strNativeStackTrace As String = String.Empty
 			Try
-				If DroppedDown Then
+				If DroppedDown AndAlso WasDroppedDown Then
 					' Clicking the combo while open closes the tree; focus moves to the form and
 					' back so the combo ends up focused.
 					DroppedDown = False
