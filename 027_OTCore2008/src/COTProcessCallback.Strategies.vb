@@ -171,11 +171,13 @@ Partial Public Class COTProcessCallback
 
     ''' <summary>
     ''' The profile's FocusList table, where the analysis keeps each symbol's signals: the symbol's key, its static lists,
-    ''' the date of its signals and the signal fields of every timeframe (added when a timeframe is new).
+    ''' the date of its signals and the signal fields of every timeframe (added when a timeframe is new, also to the
+    ''' strategies' FocusList_ tables made from it).
     ''' </summary>
     Private Sub EnsureFocusListTable()
         Dim oDB As dao.Database = goGlobals.gdbProfile
         Dim sField As String
+        Dim asTables As New List(Of String)
         If oDB Is Nothing OrElse goVote Is Nothing Then Exit Sub
         If Not DAOTableExists(oDB, "FocusList") Then
             oDB.Execute("CREATE TABLE [FocusList] ([Symbol] TEXT(20), [Country] TEXT(10), [ExchangeName] TEXT(50), [Type] INTEGER, [StaticLists] MEMO, [Tag] INTEGER, [SigRunDate] DATETIME)")
@@ -183,15 +185,20 @@ Partial Public Class COTProcessCallback
             oDB.Execute("CREATE INDEX [SymbolKey] ON [FocusList] ([Symbol])")
             oDB.TableDefs.Refresh()
         End If
-        For nPeriod As Integer = 0 To goVote.NumPeriods - 1
-            For Each sSignalField As String In masSignalFields
-                sField = goVote.Period(nPeriod).FieldPrefix() & sSignalField
-                If Not DAOFieldExists(oDB.TableDefs("FocusList"), sField.Substring(0, sField.IndexOf(" "c))) Then
-                    oDB.Execute("ALTER TABLE [FocusList] ADD COLUMN [" & sField.Replace(" ", "] ") & "")
-                    oDB.TableDefs.Refresh()
-                End If
-            Next sSignalField
-        Next nPeriod
+        For nIndex As Integer = 0 To oDB.TableDefs.Count - 1
+            If StrComp(oDB.TableDefs(nIndex).Name, "FocusList", CompareMethod.Text) = 0 OrElse oDB.TableDefs(nIndex).Name.StartsWith("FocusList_", StringComparison.OrdinalIgnoreCase) Then asTables.Add(oDB.TableDefs(nIndex).Name)
+        Next nIndex
+        For Each sTable As String In asTables
+            For nPeriod As Integer = 0 To goVote.NumPeriods - 1
+                For Each sSignalField As String In masSignalFields
+                    sField = goVote.Period(nPeriod).FieldPrefix() & sSignalField
+                    If Not DAOFieldExists(oDB.TableDefs(sTable), sField.Substring(0, sField.IndexOf(" "c))) Then
+                        oDB.Execute("ALTER TABLE [" & sTable & "] ADD COLUMN [" & sField.Replace(" ", "] ") & "")
+                        oDB.TableDefs.Refresh()
+                    End If
+                Next sSignalField
+            Next nPeriod
+        Next sTable
     End Sub
 
     ''' <summary>The symbol's row of the FocusList table, added when it has none.</summary>

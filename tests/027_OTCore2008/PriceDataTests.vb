@@ -143,6 +143,8 @@ Public Class PriceDataTests
             Assert.Equal(CInt(enuPeriodicity.Minute), CInt(rs.Fields("Periodicity").Value))
             Assert.Equal(500, CInt(rs.Fields("Bars").Value))
             rs.Close()
+            ' The strategies' focus-list table, made before the period was added, gets its signal fields for the analysis.
+            Assert.Contains(modMain.goGlobals.gdbProfile.TableDefs("FocusList_All Strategies").Fields.Cast(Of dao.Field)(), Function(f) f.Name = "m15_SIG")
         Finally
             CloseProfile()
         End Try
