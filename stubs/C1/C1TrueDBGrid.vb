@@ -467,6 +467,8 @@ Namespace C1.Win.C1TrueDBGrid
                     oView.HeaderText = oColumn.Caption
                     oView.SortMode = DataGridViewColumnSortMode.Programmatic
                     oView.Visible = oDisplay.Visible
+                    ' A C1 column may be as narrow as 2 (the options form keeps its hidden columns at 1); the view's least is 5.
+                    oView.MinimumWidth = 2
                     oView.Width = Math.Max(oDisplay.StoredWidth, 2)
                     oColumn.ViewColumn = oView
                     moView.Columns.Add(oView)
