@@ -90,11 +90,12 @@ Public Structure TypeBarInfo
 End Structure
 
 ''' <summary>
-''' The user scales of a chart picture (IOTPicture.UserScales, WithinArea, YUserToDev): the price
-''' area's scale is 0 (as CChart's enuChartAreaPrice). Used by 028 CTradePlanPlotManager.
+''' The user scales of a chart picture (IOTPicture.UserScales, WithinArea, YUserToDev): the chevron
+''' strip beside the price scale, whose user Y is the price (CChart's enuChartAreaChevron). Used by
+''' 028 CTradePlanPlotManager, which draws a trade plan's chevrons there.
 ''' </summary>
 Public Enum enuUserScales
-    UserScaleAgY = 0
+    UserScaleAgY = enuPCDChartZone.enuChartZoneChevron
 End Enum
 
 ''' <summary>

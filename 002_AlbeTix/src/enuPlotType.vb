@@ -41,7 +41,8 @@ Public Enum enuPlotType
     enuPlotTrades = 28
     enuPlotTypeAccount = 29
     enuPlotTypeCustom = 30
-    enuPlotTypeFeedback = 31
+    ' The chart's trade-plan plot (CChart.DrawTradePlans), which PlotPlotObject hands to the broker manager to draw.
+    enuPlotTypeFeedback = enuPlotTypeTradePlans
     enuPlotTypePattern = enuPlotTypePatterns
     enuPlotTypePrice = 32
     enuPlotTypeScale = 33

@@ -368,8 +368,9 @@ Partial Public Class CChart
     End Property
 
     Public Sub IOTGraphManager_AddGraph(ByVal oGraph As IOTGraph, ByVal nChartZone As enuPCDChartZone) Implements AlbeTix.IOTGraphManager.AddGraph
-        ' The graph draws on the chart's surface, in the zone given, from the chart's data.
-        oGraph.Initialize(moPicture, Me, moDP)
+        ' The graph draws through the chart (its scales and buffers; the trade plans' chevrons read its template), in the
+        ' zone given, from the chart's data, as the chart's own graphs do.
+        oGraph.Initialize(Me, Me, moDP)
         oGraph.GraphScale = nChartZone
         If Not mcolGraphs.Contains(oGraph) Then mcolGraphs.Add(oGraph)
         Call SetDirty("AddGraph")

@@ -613,7 +613,8 @@ Partial Public Class CChart
 
     Private Function IOTPicture_GetGraphFont() As Object Implements AlbeTix.IOTPicture.GetGraphFont
         'Return the font used for printing graph title and legend...
-        IOTPicture_GetGraphFont = moGraphFont
+        ' Unless one was set on the chart itself, that is the font the chart pairs with its canvas (DrawChartIntoBuffers).
+        IOTPicture_GetGraphFont = If(moGraphFont, moPicture.GetGraphFont)
     End Function
 
     Private Sub IOTPicture_SetGraphFont(ByVal oFont As Object) Implements AlbeTix.IOTPicture.SetGraphFont

@@ -552,9 +552,11 @@ Partial Public Class CChartTemplate
         End Get
     End Property
 
-    ''' <summary>The settings of a new template: the normal colour scheme, price 60 % and volume 20 % of the height, no plots.</summary>
+    ''' <summary>The settings of a new template: the normal colour scheme, price 60 % and volume 20 % of the height, only the trade-plan plot.</summary>
     Public Sub Reset()
         mcolPlots.Clear()
+        ' Every chart draws the trade plans of its symbol (their chevrons) through this plot.
+        Call DisplayTradePlans()
         mnNumRTStats = 0
         manRTStats = New AlbeTix.enuChartField() {}
         mfPricePercHeight = 0.6F
@@ -754,6 +756,7 @@ Partial Public Class CChartTemplate
         Call LoadColorPanes(oIni)
         mcolPlots.Clear()
         If oIni.LoadData(INI_SECT_PLOTS, "NumPlots", 0) > 0 Then Call LoadPlots(oIni)
+        Call DisplayTradePlans()
         mbDirty = False
     End Sub
 

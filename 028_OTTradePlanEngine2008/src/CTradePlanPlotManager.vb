@@ -1243,7 +1243,7 @@ Public Class CTradePlanPlotManager
         Dim fXpos, fScaleTop, fScaleBottom, fX, fZero As Single
         ' The marker colour is the configured brokerage marker colour (white if unset) passed
         ' through ReverseColor and made opaque.
-        Dim nLineToColor As Integer = CUtility.ReverseColor(moTemplate.GetDisplaySettings.LineColor("ChartOptions", "ColorTPMarkersBrokerage", Color.White.ToArgb)) Or &HFF000000
+        Dim nLineToColor As Integer = CUtility.ReverseColor(DirectCast(moTemplate.GetDisplaySettings, INSDisplaySettings).LineColor("ChartOptions", "ColorTPMarkersBrokerage", Color.White.ToArgb)) Or &HFF000000
         Dim nStep As Integer
 
         ' Plot the step start dates of the current plan.

@@ -28,12 +28,12 @@ Public Class ChartTemplateTests
         Dim colPlots As New CPlotTemplateCollectionCore
         oLoaded.GetPlots(colPlots)
 
-        Assert.Equal(1, colPlots.Count)
-        Assert.Equal(enuPCDChartZone.enuChartZonePlot1, colPlots.Item(0).PlotArea)
-        Assert.Equal(enuPlotType.Indicator, colPlots.Item(0).Type)
-        Assert.IsType(Of OTIndi2008.CChandeMomentum)(colPlots.Item(0).Plottable)
-        Assert.Equal(5.0F, colPlots.Item(0).Plottable.ParameterValue(0))
-        Assert.Equal(&HFF, colPlots.Item(0).Plottable.LineColor(0))
+        ' After the trade-plan plot that every template holds.
+        Assert.Equal({enuPlotType.TradePlan, enuPlotType.Indicator}, Enumerable.Range(0, colPlots.Count).Select(Function(i) colPlots.Item(i).Type).ToArray())
+        Assert.Equal(enuPCDChartZone.enuChartZonePlot1, colPlots.Item(1).PlotArea)
+        Assert.IsType(Of OTIndi2008.CChandeMomentum)(colPlots.Item(1).Plottable)
+        Assert.Equal(5.0F, colPlots.Item(1).Plottable.ParameterValue(0))
+        Assert.Equal(&HFF, colPlots.Item(1).Plottable.LineColor(0))
     End Sub
 
     <Fact>

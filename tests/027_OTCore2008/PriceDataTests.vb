@@ -300,6 +300,83 @@ Public Class PriceDataTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The chart of a symbol with a trade plan shows the plan's chevrons: the chart template's trade-plan plot hands the chart to the
+    ''' brokerage, whose paper broker's plan manager marks the entry limit (0.5 under the last close) and its stop in the strip beside
+    ''' the prices.
+    ''' </summary>
+    <Fact>
+    Public Sub AChartShowsTheChevronsOfItsSymbolsTradePlan()
+        Dim oSavedAnalyze As OTProcess2008.CAnalyzeServer = OTProcess2008.modMain.goAnalyzeServer
+        Dim oSavedBroker As IBrokerManager = modMain.goBrokerManager
+        Dim oSavedCallback As IOTProcessCallback = modMain.goOTProcessCallback
+        Dim oPatterns As Reflection.FieldInfo = GetType(CChart).Assembly.GetType("OTCore2008.modMain").GetField("goPatternMgr", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim oSavedPatterns As Object = oPatterns.GetValue(Nothing)
+        Dim oSignalWatch As New PelriTia.CCTRLSignalWatch
+        Dim oBrokers As IBrokerManager = New OTBrokerageEngine2008.CBrokerManager
+        IO.File.Delete(OTBrokerageUtility2008.CDBUtils.BrokerageDBPath)
+        OpenNewProfile("TEST")
+        Try
+            ' The program's start: the analysis, the brokerage with its paper broker; then a paper account.
+            modMain.goOTProcessCallback = moCallback
+            OTProcess2008.modMain.goAnalyzeServer = New OTProcess2008.CAnalyzeServer
+            modMain.goBrokerManager = oBrokers
+            oBrokers.Initialize(oSignalWatch, New OTProcess2008.CDPMgr, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, 0)
+            Dim oPaper As IBrokerClient = oBrokers.DefaultBroker
+            Dim sError As String = ""
+            Assert.True(oPaper.AddAccount("Acct", "A1", 10000, Nothing, 0.5, True, sError), sError)
+            SaveCalendarDayBars("AAA", 300)
+            OTProcess2008.modMain.goDataServer.AddPCToLoad(enuPeriodicity.Dailys, 1, 0, False)
+
+            ' A plan from a template, on the symbol's last bar.
+            Dim oTemplate As ITradePlanTemplate = oPaper.TradePlanManager.EmptyTemplate
+            oTemplate.TemplateName = "Chevrons" & Guid.NewGuid().ToString("N")
+            oTemplate.LongPlan = TradePlanTemplateTests.TwoStepPlan()
+            oTemplate.ShortPlan = TradePlanTemplateTests.TwoStepPlan()
+            Assert.True(oPaper.TradePlanManager.SaveTemplate(oTemplate, sError), sError)
+            Dim oRTData As IOTRTData = Nothing
+            Dim oDPMgr As IOTDPMgr = New OTProcess2008.CDPMgr
+            Dim oDP As CNSDPBase = oDPMgr.GetDataReference("AAA", "US", "", enuSymbolType.Stock, New tSymbol, enuPeriodicity.Dailys, 1, False, oRTData)
+            Assert.True(oPaper.TradePlanManager.CreateTradePlanAuto(oDP, oDP.NumRec - 1, oDP.Close(oDP.NumRec - 1), modMain.goProfile.Name, oTemplate.TemplateName, "Acct", IOrder.enuOrderAction.enuOAAutoBuy, 100, False, sError), sError)
+
+            ' The symbol's chart, as its chart control joins it, with the profile's analysis of the symbol.
+            oPatterns.SetValue(Nothing, New OTPatternEngine2008.CPatternManager)
+            Using oBox As New PictureBox With {.Size = New Drawing.Size(600, 400)}
+                Dim oGDI As New CGDIPlus
+                oGDI.Initialize(oBox)
+                Dim oChart As New CChart
+                Dim tSymbol As tSymbol
+                tSymbol.sSymbol = "AAA" : tSymbol.sCountry = "US" : tSymbol.sExchange = "" : tSymbol.nSymbolType = enuSymbolType.Stock
+                oChart.Template = New CChartTemplate
+                oChart.Initialize(Nothing, oDP, OTProcess2008.modMain.goAnalyzeServer.GetReference("AAA", "US", "", enuSymbolType.Stock, oChart), tSymbol, tSymbol, enuPeriodicity.Dailys, 1)
+                oChart.ApplyTemplate(False, True, CChartTemplate.enuTemplateUpdate.enuAllPlots)
+                oChart.RightDate = oDP.Date(oDP.NumRec - 1)
+                oChart.NumRec = 60
+                CType(oGDI, IOTGraphManager).AddGraph(oChart, enuPCDChartZone.enuChartZone_Unknown)
+                oGDI.Render()
+
+                ' In the strip beside the price scale, the plan's levels (the entry limit and the stop 2 under it) are marked;
+                ' a level between them is not.
+                Dim fClose As Single = oDP.Close(oDP.NumRec - 1)
+                Dim fnStrip As Func(Of Single, Integer) = Function(fPrice)
+                                                             Dim fX, fY As Single
+                                                             oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaChevron, True, 0, fPrice, fX, fY)
+                                                             Return oGDI.Frame.GetPixel(CInt(fX) + 8, CInt(fY)).ToArgb()
+                                                         End Function
+                Assert.NotEqual(fnStrip(fClose - 1.5F), fnStrip(fClose - 0.5F))
+                Assert.NotEqual(fnStrip(fClose - 1.5F), fnStrip(fClose - 2.5F))
+            End Using
+            oDPMgr.FreeDataReference(oRTData)
+        Finally
+            oBrokers.Shutdown()
+            oPatterns.SetValue(Nothing, oSavedPatterns)
+            OTProcess2008.modMain.goAnalyzeServer = oSavedAnalyze
+            modMain.goBrokerManager = oSavedBroker
+            modMain.goOTProcessCallback = oSavedCallback
+            CloseProfile()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TheOpenProfileAsTheWorldFindsSymbolsAndGroupsThroughTheProgram()
         Dim sBase As String = Nothing, sName As String = Nothing, sCountry As String = Nothing, sExchange As String = Nothing, sGroup As String = Nothing
