@@ -31,6 +31,7 @@ Partial Public Class ctlChart
     ''' <summary>What a chart menu item does: sItemId names it, or the indicator, system or template it adds.</summary>
     Private Sub ChartMenuClick(ByVal sParentId As String, ByVal sItemId As String)
         Select Case sItemId
+            Case "mnuAddAlert" : OTUtility2008.modMain.goAlertManager.EditAlert(0, IAlertManager.enuAlertType.ALERT_rtLast, moSymbol)
             Case "mnuPrint" : Call PrintChart(True)
             Case "mnuReloadData" : Call ReLoad()
             Case "mnuPaneInsert" : moChart.PaneInsert(moChart.ChartZoneFromPoint(mfMouseX, mfMouseY))
@@ -101,10 +102,8 @@ Partial Public Class ctlChart
         Dim sMsg As String = ""
         Dim sName As String = Trim(InputBox(TL("Enter the name for the template"), TL("Save Template As")))
         If Len(sName) = 0 Then Exit Sub
-        If Not modMain.goChartTemplateMgr.ValidTemplateName(sName, sMsg) Then
+        If Not modMain.goChartTemplateMgr.ValidNewTemplateName(sName, sMsg) Then
             MsgBox(sMsg, MsgBoxStyle.Exclamation)
-        ElseIf Not modMain.goChartTemplateMgr.GetTemplate(sName, False) Is Nothing Then
-            MsgBox(TL("The template '%1' already exists!", sName), MsgBoxStyle.Exclamation)
         Else
             modMain.goChartTemplateMgr.Duplicate(moChart.Template, sName)
             Call ApplyMenuTemplate(sName)
