@@ -1627,6 +1627,8 @@ Partial Public Class ctlChart
 
         SID.SetRedraw(True)
         If bRefresh = True Then
+            ' The chart is drawn again with the template's plots (as RightDateEx renders), e.g. a trade plan just attached.
+            moGDI.Render()
             SID.Refresh()
         End If
 
