@@ -186,6 +186,25 @@ Imports OTUtility2008.modSignals
     End Sub
 
 
+    ''' <summary>The stops on the chart: each active stop draws the orders in view (entry to exit) as its trades.</summary>
+    Public Overrides Sub Plot(ByVal sUniqueId As String, ByVal sName As String, ByVal oDP As CNSDPBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal oSymbol As INSSymbol, ByVal oResult As CVotingResultBase, ByVal oSignals As CVotingSignalsBase, ByVal oPlot As CSystemPlotExBase, ByVal oDisplaySettings As INSDisplaySettings)
+        Dim aoOrders() As COrderStrategy = Nothing
+        Dim anSig() As Integer = Nothing
+        Dim anLongScore() As Short = Nothing
+        Dim anShortScore() As Short = Nothing
+        Dim oTrades As New CSignals
+        If oSignals Is Nothing OrElse oSignals.GetOrders(nPeriodicity, nCompression, aoOrders) = 0 Then Exit Sub
+        oSignals.VotedSignalsRange(nPeriodicity, nCompression, 0, oDP.NumRec, anSig, anLongScore, anShortScore)
+        For Each oOrder As COrderStrategy In aoOrders
+            If oOrder.nExitRec < lStartRec OrElse oOrder.nEntryRec >= lStartRec + lNumRec Then Continue For
+            oTrades.AddSignal(If(oOrder.bLong, enuSignals.enuSignalsLong, enuSignals.enuSignalsShort), oOrder.fEntryValue, oOrder.nEntryRec)
+            oTrades.AddSignal(enuSignals.enuSignalsExit, oOrder.nExitRec)
+        Next oOrder
+        For Each oStop As CStopBase In CreateStops(mdtStops, mdtParameters, oDP)
+            oStop.Plot(oDP, oTrades, goIndiLib, oPlot, anLongScore, anShortScore)
+        Next oStop
+    End Sub
+
     Public Overrides Function Name() As String
         Return "Orders"
     End Function

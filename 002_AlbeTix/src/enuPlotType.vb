@@ -38,8 +38,10 @@ Public Enum enuPlotType
     enuPlotStrategy = 25
     enuPlotSystem = enuPlotTypeSystem
     enuPlotTradePlan = enuPlotTypeTradePlans
-    enuPlotTrades = 28
-    enuPlotTypeAccount = 29
+    ' The stops plot that the chart hands the strategy manager (CStrategyManager.Plot), which its strategies draw.
+    enuPlotTrades = enuPlotTypeStops
+    ' The chart's stops plot (CChart.DrawStops), whose stop levels PlotPlotObject has the strategy manager draw.
+    enuPlotTypeAccount = enuPlotTypeStops
     enuPlotTypeCustom = 30
     ' The chart's trade-plan plot (CChart.DrawTradePlans), which PlotPlotObject hands to the broker manager to draw.
     enuPlotTypeFeedback = enuPlotTypeTradePlans

@@ -270,6 +270,7 @@ Partial Public Class CChartTemplate
         End Get
         Set(ByVal Value As Boolean)
             mbShowStops = Value
+            Call DisplayStops()
             mbDirty = True
         End Set
     End Property
@@ -552,7 +553,7 @@ Partial Public Class CChartTemplate
         End Get
     End Property
 
-    ''' <summary>The settings of a new template: the normal colour scheme, price 60 % and volume 20 % of the height, only the trade-plan plot.</summary>
+    ''' <summary>The settings of a new template: the normal colour scheme, price 60 % and volume 20 % of the height, the trade-plan plot and (stops shown) the stop plot.</summary>
     Public Sub Reset()
         mcolPlots.Clear()
         ' Every chart draws the trade plans of its symbol (their chevrons) through this plot.
@@ -576,6 +577,7 @@ Partial Public Class CChartTemplate
         mbSignalsVisible = True
         mbPlotVotedSignals = True
         mbShowStops = True
+        Call DisplayStops()
         mbShowReinforcedSignals = True
         mbShowEntryDelays = False
         mbShowExitDelays = False
@@ -757,6 +759,7 @@ Partial Public Class CChartTemplate
         mcolPlots.Clear()
         If oIni.LoadData(INI_SECT_PLOTS, "NumPlots", 0) > 0 Then Call LoadPlots(oIni)
         Call DisplayTradePlans()
+        Call DisplayStops()
         mbDirty = False
     End Sub
 

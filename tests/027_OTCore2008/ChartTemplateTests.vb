@@ -28,12 +28,12 @@ Public Class ChartTemplateTests
         Dim colPlots As New CPlotTemplateCollectionCore
         oLoaded.GetPlots(colPlots)
 
-        ' After the trade-plan plot that every template holds.
-        Assert.Equal({enuPlotType.TradePlan, enuPlotType.Indicator}, Enumerable.Range(0, colPlots.Count).Select(Function(i) colPlots.Item(i).Type).ToArray())
-        Assert.Equal(enuPCDChartZone.enuChartZonePlot1, colPlots.Item(1).PlotArea)
-        Assert.IsType(Of OTIndi2008.CChandeMomentum)(colPlots.Item(1).Plottable)
-        Assert.Equal(5.0F, colPlots.Item(1).Plottable.ParameterValue(0))
-        Assert.Equal(&HFF, colPlots.Item(1).Plottable.LineColor(0))
+        ' After the stop plot (stops shown) and the trade-plan plot that every template holds.
+        Assert.Equal({enuPlotType.Stop, enuPlotType.TradePlan, enuPlotType.Indicator}, Enumerable.Range(0, colPlots.Count).Select(Function(i) colPlots.Item(i).Type).ToArray())
+        Assert.Equal(enuPCDChartZone.enuChartZonePlot1, colPlots.Item(2).PlotArea)
+        Assert.IsType(Of OTIndi2008.CChandeMomentum)(colPlots.Item(2).Plottable)
+        Assert.Equal(5.0F, colPlots.Item(2).Plottable.ParameterValue(0))
+        Assert.Equal(&HFF, colPlots.Item(2).Plottable.LineColor(0))
     End Sub
 
     <Fact>
@@ -42,10 +42,12 @@ Public Class ChartTemplateTests
         Dim colOriginal As New CPlotTemplateCollectionCore, colClone As New CPlotTemplateCollectionCore
         oTemplate.GetPlots(colOriginal)
         oTemplate.Clone().GetPlots(colClone)
+        ' (beside the clone's stop plot, as it shows stops)
+        Dim oIndicator As OTUtility2008.CPlotTemplate = Enumerable.Range(0, colClone.Count).Select(Function(i) colClone.Item(i)).Single(Function(o) o.Type = enuPlotType.Indicator)
 
-        Assert.NotSame(colOriginal.Item(0).Plottable, colClone.Item(0).Plottable)
-        Assert.Equal(5.0F, colClone.Item(0).Plottable.ParameterValue(0))
-        colClone.Item(0).Plottable.ParameterValue(0) = 9
+        Assert.NotSame(colOriginal.Item(0).Plottable, oIndicator.Plottable)
+        Assert.Equal(5.0F, oIndicator.Plottable.ParameterValue(0))
+        oIndicator.Plottable.ParameterValue(0) = 9
         Assert.Equal(5.0F, colOriginal.Item(0).Plottable.ParameterValue(0))
     End Sub
 

@@ -216,14 +216,14 @@ Public Class PatternTests
     Public Sub AChartTemplatesPatternPlotIsSavedAndLoadedBack()
         Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "PatternTests" & Guid.NewGuid().ToString("N") & ".otd")
         Dim oTemplate As CChartTemplate = New CChartTemplate
-        ' The toolbar's power gives the template its pattern plot, which has no plottable of its own (as its trade-plan plot).
+        ' The toolbar's power gives the template its pattern plot, which has no plottable of its own (as its stop and trade-plan plots).
         oTemplate.PatternPowerToolbar = enuPatternPower.enuPatternPower2
         oTemplate.SaveAs(sPath, "INI")
         Dim oLoaded As New CChartTemplate(New CIni(sPath, "INI"))
         GetType(CChartTemplate).GetMethod("Load", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oLoaded, New Object() {New CIni(sPath, "INI")})
         Dim colPlots As New CPlotTemplateCollectionCore
         oLoaded.GetPlots(colPlots)
-        Assert.Equal({enuPlotType.Pattern, enuPlotType.TradePlan}, Enumerable.Range(0, colPlots.Count).Select(Function(i) colPlots.Item(i).Type).ToArray())
+        Assert.Equal({enuPlotType.Pattern, enuPlotType.Stop, enuPlotType.TradePlan}, Enumerable.Range(0, colPlots.Count).Select(Function(i) colPlots.Item(i).Type).ToArray())
         Assert.Equal(enuPatternPower.enuPatternPower2, oLoaded.PatternPowerToolbar)
         IO.File.Delete(sPath)
     End Sub

@@ -176,7 +176,7 @@ Public Class SimulationTests
         End Sub
     End Class
 
-    ''' <summary>A strategy file: Orders, fed by a Voting block over a Systems block running the plug-in system.</summary>
+    ''' <summary>A strategy file: Orders (with a stop), fed by a Voting block over a Systems block running the plug-in system.</summary>
     Private Shared Sub WriteStrategy(ByVal sPath As String)
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sPath))
         goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
@@ -192,14 +192,23 @@ Public Class SimulationTests
         oIni.SaveData("Systems", "Count", 1)
         oIni.SaveData("Systems", "ProgID_0", GetType(RisingCloseSystem).FullName)
         oIni.Dispose()
+        ' The Orders block's exits, as its editor saves them: no reversing signals, the next pivot point's stop.
+        oIni = New CIni(sPath, "Orders1")
+        oIni.SaveData("Exits", "ReversingSignals", False)
+        oIni.SaveData("Stops", "Count", 1)
+        oIni.SaveData("Stops", "ProgID_0", "OTStops2008.CStops_NextPivotPoint")
+        oIni.Dispose()
     End Sub
 
     Private Shared Function AllControls(ByVal oParent As Control) As IEnumerable(Of Control)
         Return oParent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(AllControls(c)))
     End Function
 
-    <Fact>
-    Public Sub SimulationReplaysTheStrategyOrdersOfTwoSymbolsAnalyzedFromTheirBars()
+    ''' <summary>
+    ''' oTest runs with a TEST profile whose strategy (WriteStrategy) the analysis ran over two symbols' daily bars up to the
+    ''' last market day (AAA zigzags upwards, BBB downwards), under the main window, with modal boxes closed into asShown.
+    ''' </summary>
+    Private Shared Sub WithAnalyzedStrategy(ByVal oTest As Action(Of mdiMain, COTProcessCallback, List(Of String)))
         Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim sStrategy As String = IO.Path.Combine(modAppUtils.AppPath(), "Strategies", sProfile & ".ots")
         Dim oSavedIni As CIni = modMain.goGlobals.goIni
@@ -213,7 +222,8 @@ Public Class SimulationTests
         IO.Directory.CreateDirectory(sRoot)
         StrategyTests.StartObjects()
         modMain.goGlobals.goIni = New CIni(IO.Path.Combine(sRoot, "OT.otd"), "INI")
-        AlbeTix.modOTError.InitError(sRoot, "SimulationTests.log")
+        ' (in the temporary folder, which outlives this test's: a first log named stays the log of the assemblies that name none)
+        AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "SimulationTests.log")
         ' The focus list's symbol lists as the program's start opens them, over this test's OmniData folder.
         DordaZa.CSymbolListManager.CreateSystemListsDatabase(DordaZa.CFileDatabase.GetSymbolsDatabaseName(sRoot, "US", enuSymbolType.enuStock, False))
         DordaZa.modMain.gsRootPath = sRoot
@@ -300,36 +310,7 @@ Public Class SimulationTests
             Next
             oCallback.ProcessCommands(False, True)
             oCallback.ProcessCommands(False, True)
-
-            oCallback.CmdRequest(enuCommandId.enuModeChange, enuMode.SIMULATION_MODE, enuProcessRequire.None)
-            oCallback.ProcessCommands(True, False)
-            Assert.True(modMain.goGlobals.Mode = enuMode.SIMULATION_MODE, "mode " & String.Join(" | ", asShown))
-            Dim oSimulation As Form = frmMain.MdiChildren.Single(Function(f) f.GetType().Name = "frmPortfolioSimulation")
-            Dim oClick As Reflection.MethodInfo = GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            oClick.Invoke(oSimulation.Controls.Find("cmdEditSettings", True)(0), {EventArgs.Empty})
-            oClick.Invoke(oSimulation.Controls.Find("cmdRunAnalysis", True)(0), {EventArgs.Empty})
-            Application.DoEvents()
-            Assert.DoesNotContain(asShown, Function(sShown) sShown.StartsWith("No Orders!"))
-            ' Each method's statistics and trades: "Fixed Trade Size" (100 shares a trade) traded both symbols' orders.
-            Dim oField As Func(Of String, Object) = Function(sName) oSimulation.GetType().GetField(sName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oSimulation)
-            Dim oEquity As OTReportingEngine2008.CEquity = DirectCast(oField("moEquity"), OTReportingEngine2008.CEquity)
-            Dim nMethod As Integer = oEquity.SimulationMethods.FindIndex(Function(m) m.Name = "Fixed Trade Size")
-            Dim oStats As CEquityStatistics = DirectCast(oField("maoStats"), CEquityStatistics())(nMethod)
-            Dim oTrades As DataSet = Nothing
-            oEquity.ViewTradeReport(nMethod, oEquity.EquityParameters, True, oTrades)
-            Dim colSymbols As New SortedSet(Of String)(oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Symbol"))))
-            Assert.Equal({"AAA", "BBB"}, colSymbols.ToArray())
-            Assert.Equal(oTrades.Tables("Fixed Trade Size").Rows.Count, oStats.nNumberOfTrades)
-            Dim dProfit As Double = oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)().Sum(Function(r) CDbl(r("Profit")))
-            Assert.Equal(100000 + dProfit, oStats.dblEndingEquity, 3)
-            ' The statistics box shows the method's statistics.
-            oSimulation.GetType().GetMethod("DisplayStatistics", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oSimulation, {nMethod})
-            Assert.Contains(vbTab & oStats.nNumberOfTrades & vbCrLf, oField("_ctlStatistics").ToString())
-            ' Its equity curve, on the dates of the orders: the last point is the ending equity on the last exit's date.
-            Dim oChart As INSChart = DirectCast(DirectCast(oField("maoChart"), IOTGraph())(oEquity.SimulationMethods.Count), INSChart)
-            Dim oCurve As CCalculationsBase = DirectCast(oChart.DPEx(enuPeriodicity.Dailys, 1), OTVotingEngine2008.CDP).GetDPCalculation(enuDPCalculationType.eCalcEquityVS, -1, New Single() {nMethod})
-            Assert.Equal(CSng(oStats.dblEndingEquity), oCurve.ArraySingleData(1).Last())
-            Assert.Equal(oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)().Max(Function(r) CDate(r("ExitDate"))), oCurve.ArrayDateData(0).Last())
+            oTest(frmMain, oCallback, asShown)
         Finally
             oTimer.Stop()
             DordaZa.modDataGlobal.TerminateOmniScans()
@@ -367,6 +348,79 @@ Public Class SimulationTests
             If IO.Directory.Exists(oCallback.ProfileDataFolder(sProfile)) Then IO.Directory.Delete(oCallback.ProfileDataFolder(sProfile), True)
             IO.Directory.Delete(sRoot, True)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub SimulationReplaysTheStrategyOrdersOfTwoSymbolsAnalyzedFromTheirBars()
+        WithAnalyzedStrategy(
+            Sub(frmMain As mdiMain, oCallback As COTProcessCallback, asShown As List(Of String))
+                oCallback.CmdRequest(enuCommandId.enuModeChange, enuMode.SIMULATION_MODE, enuProcessRequire.None)
+                oCallback.ProcessCommands(True, False)
+                Assert.True(modMain.goGlobals.Mode = enuMode.SIMULATION_MODE, "mode " & String.Join(" | ", asShown))
+                Dim oSimulation As Form = frmMain.MdiChildren.Single(Function(f) f.GetType().Name = "frmPortfolioSimulation")
+                Dim oClick As Reflection.MethodInfo = GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                oClick.Invoke(oSimulation.Controls.Find("cmdEditSettings", True)(0), {EventArgs.Empty})
+                oClick.Invoke(oSimulation.Controls.Find("cmdRunAnalysis", True)(0), {EventArgs.Empty})
+                Application.DoEvents()
+                Assert.DoesNotContain(asShown, Function(sShown) sShown.StartsWith("No Orders!"))
+                ' Each method's statistics and trades: "Fixed Trade Size" (100 shares a trade) traded both symbols' orders.
+                Dim oField As Func(Of String, Object) = Function(sName) oSimulation.GetType().GetField(sName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oSimulation)
+                Dim oEquity As OTReportingEngine2008.CEquity = DirectCast(oField("moEquity"), OTReportingEngine2008.CEquity)
+                Dim nMethod As Integer = oEquity.SimulationMethods.FindIndex(Function(m) m.Name = "Fixed Trade Size")
+                Dim oStats As CEquityStatistics = DirectCast(oField("maoStats"), CEquityStatistics())(nMethod)
+                Dim oTrades As DataSet = Nothing
+                oEquity.ViewTradeReport(nMethod, oEquity.EquityParameters, True, oTrades)
+                Dim colSymbols As New SortedSet(Of String)(oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Symbol"))))
+                Assert.Equal({"AAA", "BBB"}, colSymbols.ToArray())
+                Assert.Equal(oTrades.Tables("Fixed Trade Size").Rows.Count, oStats.nNumberOfTrades)
+                Dim dProfit As Double = oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)().Sum(Function(r) CDbl(r("Profit")))
+                Assert.Equal(100000 + dProfit, oStats.dblEndingEquity, 3)
+                ' The statistics box shows the method's statistics.
+                oSimulation.GetType().GetMethod("DisplayStatistics", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oSimulation, {nMethod})
+                Assert.Contains(vbTab & oStats.nNumberOfTrades & vbCrLf, oField("_ctlStatistics").ToString())
+                ' Its equity curve, on the dates of the orders: the last point is the ending equity on the last exit's date.
+                Dim oChart As INSChart = DirectCast(DirectCast(oField("maoChart"), IOTGraph())(oEquity.SimulationMethods.Count), INSChart)
+                Dim oCurve As CCalculationsBase = DirectCast(oChart.DPEx(enuPeriodicity.Dailys, 1), OTVotingEngine2008.CDP).GetDPCalculation(enuDPCalculationType.eCalcEquityVS, -1, New Single() {nMethod})
+                Assert.Equal(CSng(oStats.dblEndingEquity), oCurve.ArraySingleData(1).Last())
+                Assert.Equal(oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)().Max(Function(r) CDate(r("ExitDate"))), oCurve.ArrayDateData(0).Last())
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Chart Options' Stops tab: while the chart's template shows stops, the chart of an analyzed symbol draws the stop of
+    ''' the strategy's Orders block on its orders; without, it has no stops plot.
+    ''' </summary>
+    <Fact>
+    Public Sub AChartShowsTheStopsOfTheAnalyzedStrategyWhileItsTemplateShowsStops()
+        WithAnalyzedStrategy(
+            Sub(frmMain As mdiMain, oCallback As COTProcessCallback, asShown As List(Of String))
+                Dim oSavedObjects As OTProcess2008.CGraphicalObjects = OTProcess2008.modMain.goGraphicalObjects
+                If oSavedObjects Is Nothing Then OTProcess2008.modMain.goGraphicalObjects = New OTProcess2008.CGraphicalObjects
+                Dim oRTData As IOTRTData = Nothing
+                Dim oDPMgr As IOTDPMgr = New OTProcess2008.CDPMgr
+                Dim oDP As CNSDPBase = oDPMgr.GetDataReference("AAA", "US", "", enuSymbolType.Stock, New tSymbol, enuPeriodicity.Dailys, 1, False, oRTData)
+                Dim tSymbol As tSymbol
+                tSymbol.sSymbol = "AAA" : tSymbol.sCountry = "US" : tSymbol.sExchange = "" : tSymbol.nSymbolType = enuSymbolType.Stock
+                Dim oChart As New CChart
+                Try
+                    oChart.Initialize(DirectCast(oRTData, OTProcess2008.CRTData), oDP, OTProcess2008.modMain.goAnalyzeServer.GetReference("AAA", "US", "", enuSymbolType.Stock, oChart), tSymbol, tSymbol, enuPeriodicity.Dailys, 1)
+                    ' The symbol analyzed again while its chart is open (the chart keeps the analysis).
+                    oCallback.CmdRequestAddSymbolToAnalyze("", "", "AAA", "US", "", enuSymbolType.Stock, enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolRunStrategies, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.None, enuNeuralNetworkPass._None)
+                    oCallback.ProcessCommands(False, True)
+                    ' The figures of the chart's stops plots.
+                    Dim fnStops As Func(Of Integer()) = Function() DirectCast(GetType(CChart).GetField("mcolPlots", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oChart), List(Of IOTSystemPlotEx)) _
+                        .Where(Function(p) p.PlotType = enuPlotType.enuPlotStops).Select(Function(p) DirectCast(p.GetType().GetField("moGraphs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(p), ICollection).Count).ToArray()
+                    oChart.Template = New CChartTemplate With {.ShowStops = True}
+                    Assert.Single(fnStops())
+                    Assert.True(fnStops()(0) > 0)
+                    oChart.Template.ShowStops = False
+                    oChart.ApplyTemplate(False, True, CChartTemplate.enuTemplateUpdate.enuAllPlots)
+                    Assert.Empty(fnStops())
+                Finally
+                    oDPMgr.FreeDataReference(oRTData)
+                    OTProcess2008.modMain.goGraphicalObjects = oSavedObjects
+                End Try
+            End Sub)
     End Sub
 
 End Class
