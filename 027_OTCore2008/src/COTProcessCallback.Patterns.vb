@@ -24,8 +24,6 @@ Partial Public Class COTProcessCallback
     ''' </summary>
     Private Sub EnsurePatternTables()
         Dim oDB As dao.Database = goGlobals.gdbProfile
-        Dim asTables As New List(Of String)
-        Dim sField As String
         If oDB Is Nothing OrElse goVote Is Nothing Then Exit Sub
         For nPower As Integer = enuPatternPower.enuPatternPowerOff To enuPatternPower.PowerPotentialC
             If Not DAOTableExists(oDB, PAT_STATS_TABLE & nPower) Then
@@ -34,20 +32,7 @@ Partial Public Class COTProcessCallback
             End If
         Next nPower
         oDB.TableDefs.Refresh()
-        For nIndex As Integer = 0 To oDB.TableDefs.Count - 1
-            If StrComp(oDB.TableDefs(nIndex).Name, "FocusList", CompareMethod.Text) = 0 OrElse oDB.TableDefs(nIndex).Name.StartsWith("FocusList_", StringComparison.OrdinalIgnoreCase) Then asTables.Add(oDB.TableDefs(nIndex).Name)
-        Next nIndex
-        For Each sTable As String In asTables
-            For nPeriod As Integer = 0 To goVote.NumPeriods - 1
-                For Each sPatternField As String In masPatternFields
-                    sField = goVote.Period(nPeriod).FieldPrefix() & sPatternField
-                    If Not DAOFieldExists(oDB.TableDefs(sTable), sField.Substring(0, sField.IndexOf(" "c))) Then
-                        oDB.Execute("ALTER TABLE [" & sTable & "] ADD COLUMN [" & sField.Replace(" ", "] "))
-                        oDB.TableDefs.Refresh()
-                    End If
-                Next sPatternField
-            Next nPeriod
-        Next sTable
+        Call AddFocusListFields(oDB, masPatternFields)
     End Sub
 
 End Class

@@ -176,8 +176,6 @@ Partial Public Class COTProcessCallback
     ''' </summary>
     Private Sub EnsureFocusListTable()
         Dim oDB As dao.Database = goGlobals.gdbProfile
-        Dim sField As String
-        Dim asTables As New List(Of String)
         If oDB Is Nothing OrElse goVote Is Nothing Then Exit Sub
         If Not DAOTableExists(oDB, "FocusList") Then
             oDB.Execute("CREATE TABLE [FocusList] ([Symbol] TEXT(20), [Country] TEXT(10), [ExchangeName] TEXT(50), [Type] INTEGER, [StaticLists] MEMO, [Tag] INTEGER, [SigRunDate] DATETIME)")
@@ -185,18 +183,25 @@ Partial Public Class COTProcessCallback
             oDB.Execute("CREATE INDEX [SymbolKey] ON [FocusList] ([Symbol])")
             oDB.TableDefs.Refresh()
         End If
+        Call AddFocusListFields(oDB, masSignalFields)
+    End Sub
+
+    ''' <summary>The fields asFields (name and type) of every timeframe, added where missing to the FocusList table and the strategies' FocusList_ tables.</summary>
+    Private Sub AddFocusListFields(ByVal oDB As dao.Database, ByVal asFields() As String)
+        Dim sField As String
+        Dim asTables As New List(Of String)
         For nIndex As Integer = 0 To oDB.TableDefs.Count - 1
             If StrComp(oDB.TableDefs(nIndex).Name, "FocusList", CompareMethod.Text) = 0 OrElse oDB.TableDefs(nIndex).Name.StartsWith("FocusList_", StringComparison.OrdinalIgnoreCase) Then asTables.Add(oDB.TableDefs(nIndex).Name)
         Next nIndex
         For Each sTable As String In asTables
             For nPeriod As Integer = 0 To goVote.NumPeriods - 1
-                For Each sSignalField As String In masSignalFields
-                    sField = goVote.Period(nPeriod).FieldPrefix() & sSignalField
+                For Each sFieldDef As String In asFields
+                    sField = goVote.Period(nPeriod).FieldPrefix() & sFieldDef
                     If Not DAOFieldExists(oDB.TableDefs(sTable), sField.Substring(0, sField.IndexOf(" "c))) Then
-                        oDB.Execute("ALTER TABLE [" & sTable & "] ADD COLUMN [" & sField.Replace(" ", "] ") & "")
+                        oDB.Execute("ALTER TABLE [" & sTable & "] ADD COLUMN [" & sField.Replace(" ", "] "))
                         oDB.TableDefs.Refresh()
                     End If
-                Next sSignalField
+                Next sFieldDef
             Next nPeriod
         Next sTable
     End Sub
