@@ -71,14 +71,14 @@ Partial Public Class CChart
             If (nUpdateFlags And CChartTemplate.enuTemplateUpdate.enuAllPlots) <> 0 Then
                 ' Remembers the selected indicator, system, stop or strategy plot as
                 ' Name_ShortNameParam and passes it to AddAllPlots. If several plots are selected,
-                ' the last one wins; if none is, it stays Nothing.
+                ' the last one wins; if none is, it stays Nothing. The chart's stops plot has no plottable to remember.
                 For Each oPlot In mcolPlots
                     If oPlot.Selected Then
                         Select Case oPlot.PlotType
                             Case AlbeTix.enuPlotType.enuPlotPrice
                             Case AlbeTix.enuPlotType.enuPlotIndicator, AlbeTix.enuPlotType.enuPlotSystem, AlbeTix.enuPlotType.enuPlotStop, AlbeTix.enuPlotType.enuPlotStrategy
                                 oPlottable = CType(oPlot.GetChild(), AlbeTix.INSPlottable)
-                                sSelectedPlot = oPlottable.Name & "_" & oPlottable.ShortNameParam
+                                If Not oPlottable Is Nothing Then sSelectedPlot = oPlottable.Name & "_" & oPlottable.ShortNameParam
                             Case AlbeTix.enuPlotType.enuPlotVoting
                             Case AlbeTix.enuPlotType.enuPlotSignal
                         End Select

@@ -414,6 +414,8 @@ Public Class SimulationTests
                     Assert.Single(fnStops())
                     Assert.True(fnStops()(0) > 0)
                     oChart.Template.ShowStops = False
+                    ' (with the stops plot selected, as the chart's plot selection marks it: it has no plottable)
+                    DirectCast(GetType(CChart).GetField("mcolPlots", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oChart), List(Of IOTSystemPlotEx)).Single(Function(p) p.PlotType = enuPlotType.enuPlotStops).Selected = True
                     oChart.ApplyTemplate(False, True, CChartTemplate.enuTemplateUpdate.enuAllPlots)
                     Assert.Empty(fnStops())
                 Finally
