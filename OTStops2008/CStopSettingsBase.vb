@@ -2,7 +2,8 @@ Option Strict Off
 Option Explicit On
 
 ''' <summary>
-''' What the stops of this library keep alike: one plot line with its colour, style and width, the symbol the
+''' What the stops of this library keep alike: enabled and active, free (not proprietary), compiled, drawn as stops,
+''' with no threshold and not a stop-loss; one plot line with its colour, style and width, the symbol the
 ''' stop is set on, and the stop settings that the trade plans set (close price, unit, entry calculation, term).
 ''' </summary>
 <Serializable()> Public MustInherit Class CStopSettingsBase
@@ -19,6 +20,79 @@ Option Explicit On
     Protected msCountry As String = ""
     Protected msExchange As String = ""
     Protected mnSymbolType As enuSymbolType
+    Protected mbEnabled As Boolean = True
+    Protected mbActive As Boolean = True
+
+    Public Overrides ReadOnly Property Proprietary() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides Property Enabled() As Boolean
+        Get
+            Return mbEnabled
+        End Get
+        Set(ByVal Value As Boolean)
+            mbEnabled = Value
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property SignalsBased() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property PlotType() As enuPlotType
+        Get
+            Return enuPlotType.enuPlotTypeStops
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property StopLossType() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property CalcOptionUsed() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ActiveOptionUsed() As Boolean
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public Overrides Property Active() As Boolean
+        Get
+            Return mbActive
+        End Get
+        Set(ByVal Value As Boolean)
+            mbActive = Value
+        End Set
+    End Property
+
+    Public Overrides ReadOnly Property Compiled() As Boolean
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property HasThreshold() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    ''' <summary>The stop has no threshold.</summary>
+    Public Overrides Sub CalculateThreshold(ByVal fEntryValue As Single, ByRef fThreshold As Single, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean)
+        fThreshold = 0
+    End Sub
 
     Public Overrides ReadOnly Property NumLines() As Integer
         Get

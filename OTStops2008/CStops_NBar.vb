@@ -8,8 +8,6 @@ Option Explicit On
 <Serializable()> Public Class CStops_NBar
     Inherits CStopSettingsBase
 
-    Private mbEnabled As Boolean = True
-    Private mbActive As Boolean = True
     Private mfBars As Single = 10
 
     Public Overrides ReadOnly Property LibraryID() As Integer
@@ -51,33 +49,6 @@ Option Explicit On
     Public Overrides ReadOnly Property Summary() As String
         Get
             Return "Exits a given number of bars after the entry."
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property Proprietary() As Boolean
-        Get
-            Return False
-        End Get
-    End Property
-
-    Public Overrides Property Enabled() As Boolean
-        Get
-            Return mbEnabled
-        End Get
-        Set(ByVal Value As Boolean)
-            mbEnabled = Value
-        End Set
-    End Property
-
-    Public Overrides ReadOnly Property SignalsBased() As Boolean
-        Get
-            Return False
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property PlotType() As enuPlotType
-        Get
-            Return enuPlotType.enuPlotTypeStops
         End Get
     End Property
 
@@ -230,52 +201,13 @@ Option Explicit On
 
 #Region " Stop "
 
-    Public Overrides ReadOnly Property StopLossType() As Boolean
-        Get
-            Return False
-        End Get
-    End Property
-
     Public Overrides ReadOnly Property TermUsed() As Boolean
         Get
             Return False
         End Get
     End Property
 
-    Public Overrides ReadOnly Property CalcOptionUsed() As Boolean
-        Get
-            Return False
-        End Get
-    End Property
-
     Public Overrides ReadOnly Property PriceBased() As Boolean
-        Get
-            Return False
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property ActiveOptionUsed() As Boolean
-        Get
-            Return True
-        End Get
-    End Property
-
-    Public Overrides Property Active() As Boolean
-        Get
-            Return mbActive
-        End Get
-        Set(ByVal Value As Boolean)
-            mbActive = Value
-        End Set
-    End Property
-
-    Public Overrides ReadOnly Property Compiled() As Boolean
-        Get
-            Return True
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property HasThreshold() As Boolean
         Get
             Return False
         End Get
@@ -296,11 +228,6 @@ Option Explicit On
     ''' <summary>The stop has no price level: the entry value.</summary>
     Public Overrides Sub CalculateParam(ByVal fEntryValue As Single, ByRef fStopLevel As Single, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean)
         fStopLevel = fEntryValue
-    End Sub
-
-    ''' <summary>The stop has no threshold.</summary>
-    Public Overrides Sub CalculateThreshold(ByVal fEntryValue As Single, ByRef fThreshold As Single, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean)
-        fThreshold = 0
     End Sub
 
     ''' <summary>The stop draws nothing: its exit is a bar, not a price.</summary>

@@ -9,8 +9,6 @@ Option Explicit On
 <Serializable()> Public Class CStops_NextPivotPoint
     Inherits CStopSettingsBase
 
-    Private mbEnabled As Boolean = True
-    Private mbActive As Boolean = True
 
     Public Overrides ReadOnly Property LibraryID() As Integer
         Get
@@ -51,33 +49,6 @@ Option Explicit On
     Public Overrides ReadOnly Property Summary() As String
         Get
             Return "Exits at the next pivot point of the chosen term."
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property Proprietary() As Boolean
-        Get
-            Return False
-        End Get
-    End Property
-
-    Public Overrides Property Enabled() As Boolean
-        Get
-            Return mbEnabled
-        End Get
-        Set(ByVal Value As Boolean)
-            mbEnabled = Value
-        End Set
-    End Property
-
-    Public Overrides ReadOnly Property SignalsBased() As Boolean
-        Get
-            Return False
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property PlotType() As enuPlotType
-        Get
-            Return enuPlotType.enuPlotTypeStops
         End Get
     End Property
 
@@ -218,54 +189,15 @@ Option Explicit On
 
 #Region " Stop "
 
-    Public Overrides ReadOnly Property StopLossType() As Boolean
-        Get
-            Return False
-        End Get
-    End Property
-
     Public Overrides ReadOnly Property TermUsed() As Boolean
         Get
             Return True
         End Get
     End Property
 
-    Public Overrides ReadOnly Property CalcOptionUsed() As Boolean
-        Get
-            Return False
-        End Get
-    End Property
-
     Public Overrides ReadOnly Property PriceBased() As Boolean
         Get
             Return True
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property ActiveOptionUsed() As Boolean
-        Get
-            Return True
-        End Get
-    End Property
-
-    Public Overrides Property Active() As Boolean
-        Get
-            Return mbActive
-        End Get
-        Set(ByVal Value As Boolean)
-            mbActive = Value
-        End Set
-    End Property
-
-    Public Overrides ReadOnly Property Compiled() As Boolean
-        Get
-            Return True
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property HasThreshold() As Boolean
-        Get
-            Return False
         End Get
     End Property
 
@@ -307,11 +239,6 @@ Option Explicit On
         Dim nPivot As Integer = -1
         If Not oPivots Is Nothing AndAlso lEndRec >= 0 AndAlso lEndRec < oDP.NumRec Then nPivot = oPivots.IntegerData(If(bLong, 1S, 0S), lEndRec)
         fStopLevel = If(nPivot < 0, fEntryValue, If(bLong, oDP.High(nPivot), oDP.Low(nPivot)))
-    End Sub
-
-    ''' <summary>The stop has no threshold.</summary>
-    Public Overrides Sub CalculateThreshold(ByVal fEntryValue As Single, ByRef fThreshold As Single, ByVal oDP As INSDP, ByVal oIndicators As INSIndicatorLib, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean)
-        fThreshold = 0
     End Sub
 
     ''' <summary>Each trade of oSignals gets a line at its exit pivot's price, from its entry to the bar that exits it.</summary>
