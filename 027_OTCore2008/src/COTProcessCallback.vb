@@ -214,6 +214,8 @@ Partial Public Class COTProcessCallback
     ''' <summary>Makes sProfile the open profile (goProfile, goProfileIni, gdbProfile) and opens its symbol lists.</summary>
     Private Sub LoadProfile(ByVal sProfile As String)
         Dim sStack As String = String.Empty
+        ' The database opens first: a file that is not one leaves the open profile (or none) as it was.
+        Dim oDB As dao.Database = goDBEngine.OpenDatabase(ProfilePath(sProfile))
         Call CloseProfile()
         goProfile = New CProfile
         goProfile.Name = sProfile
@@ -221,7 +223,7 @@ Partial Public Class COTProcessCallback
         goProfileIni = New CIni(ProfilePath(sProfile), "Ini")
         goProfile.SetProfileIni(goProfileIni)
         goGlobals.gcolProfiles.Item(sProfile) = goProfile
-        goGlobals.gdbProfile = goDBEngine.OpenDatabase(ProfilePath(sProfile))
+        goGlobals.gdbProfile = oDB
         Call OpenProfileData(sProfile)
         ' The symbol lists keep the profile's lists in its database (logged and skipped on failure).
         Call LoadStrategyManager(sProfile)
