@@ -76,8 +76,8 @@ Partial Public Class COTProcessCallback
     End Sub
 
     ''' <summary>
-    ''' Checks the database (it opens and lists its tables through DAO; a damaged one is an error) and compacts it
-    ''' (modDBUtils.DBCompact, which logs why it failed); False when the compaction fails, as for a database in use.
+    ''' Checks the database (it opens and lists its tables through DAO; why a damaged one fails is logged) and compacts it
+    ''' (modDBUtils.DBCompact, which logs why it failed); False when it is damaged or the compaction fails, as for a database in use.
     ''' </summary>
     Friend Function RepairDatabase(ByVal sPath As String) As Boolean
         Dim sStack As String = String.Empty
@@ -87,7 +87,7 @@ Partial Public Class COTProcessCallback
             oDB.Close()
             Return modDBUtils.DBCompact(sPath)
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
-            Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
+            Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True, True)
         End Try
     End Function
 

@@ -135,7 +135,7 @@ Public Class MaintenanceTests
 
                                      Dim sDamaged As String = IO.Path.GetTempFileName()
                                      IO.File.WriteAllText(sDamaged, "not a database")
-                                     Assert.ThrowsAny(Of Exception)(Function() oCallback.RepairDatabase(sDamaged))
+                                     Assert.False(oCallback.RepairDatabase(sDamaged))
                                  End Sub)
     End Sub
 
