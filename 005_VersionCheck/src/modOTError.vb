@@ -490,8 +490,8 @@ Public Module modOTError
 
     ''' <summary>
     ''' Every output stays "N/A" unless the first non-blank line starts with "at " after its indent. The routine
-    ''' is taken from the first frame outside system, c1, microsoft, mono and the LogError entry points of
-    ''' this module.
+    ''' is taken from the first frame outside system, c1, microsoft, mono and the LogError entry points and
+    ''' GetInnerExceptionInfo (whose throw restarts an inner exception's stack) of this module.
     ''' </summary>
     Private Sub ParseStack(ByVal sFullStack As String, ByRef sAssembly As String, ByRef sModule As String, ByRef sRoutine As String, ByRef sCallStack As String)
         Dim nIdx As Integer
@@ -564,7 +564,7 @@ Public Module modOTError
                         Not (asParts(0).ToLower() = "system" OrElse asParts(0).ToLower() = "c1" OrElse asParts(0).ToLower() = "microsoft" OrElse asParts(0).ToLower() = "mono") Then
                     If Not (asParts(1).ToLower() = "modoterror" AndAlso _
                             (asParts(2).ToLower() = "logerror" OrElse asParts(2).ToLower() = "logerrorinternal" OrElse _
-                            asParts(2).ToLower() = "logcompleteerror") _
+                            asParts(2).ToLower() = "logcompleteerror" OrElse asParts(2).ToLower() = "getinnerexceptioninfo") _
                             ) Then
                         nStart = nIdx
                     End If

@@ -28,4 +28,26 @@ Public Class ErrorLogTests
         Assert.False(IO.File.Exists(IO.Path.Combine(sFolder, "NSData.log")))
     End Sub
 
+    <Fact>
+    Public Sub InnerExceptionLoggedAgainNamesTheRoutineWhereItHappened()
+        Dim sFolder As String = NewLogFolder()
+        AlbeTix.modOTError.InitError(sFolder, "Inner.log")
+        Dim oOuter As Exception = Nothing
+        Try
+            Try
+                Throw New InvalidOperationException("inner")
+            Catch ex As Exception
+                Throw New ApplicationException("outer", ex)
+            End Try
+        Catch ex As Exception
+            oOuter = ex
+        End Try
+        ' Logged where it was caught, then again (as a caller does once the first log has thrown it on).
+        AlbeTix.modOTError.LogError(oOuter, 0, "outer", oOuter.StackTrace, True, True)
+        AlbeTix.modOTError.LogError(oOuter, 0, "outer", oOuter.StackTrace, True, True)
+        Dim asRoutines() As String = IO.File.ReadAllLines(IO.Path.Combine(sFolder, "Inner.log")).Where(Function(s) s.StartsWith("Occured in routine")).ToArray()
+        Assert.Equal(2, asRoutines.Length)
+        Assert.Equal(asRoutines(0), asRoutines(1))
+    End Sub
+
 End Class
