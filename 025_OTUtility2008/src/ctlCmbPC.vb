@@ -5,7 +5,7 @@ Option Explicit On
 Public Class ctlCmbPC
     Inherits AlbeTix.ctlBase
 
-    Friend WithEvents cmbPC As New ComboBox
+    Public WithEvents cmbPC As New ComboBox
 
     Public Sub New()
         MyBase.New()

@@ -43,6 +43,7 @@ Partial Friend Class frmPortfolioSimulationSettings
             ctlCmbPC1.Location = lblctlCmbPC1.Location
             ctlCmbPC1.Size = lblctlCmbPC1.Size
             tabTradeSource.Controls.Add(ctlCmbPC1)
+            Call FillList(ctlCmbPC1.cmbPC, Array.ConvertAll(maoPeriods, Function(oPeriod As CPeriod) CPeriod.GetDescription(oPeriod.Periodicity, oPeriod.Compression)), CPeriod.GetDescription(moParameters.nPeriodicity, moParameters.nCompression))
 
             Call FillList(cmbAccount, masAccounts, moParameters.sAccount)
             Call FillList(cmbStrategy, masStrategies, moParameters.sStrategy)
@@ -228,6 +229,7 @@ Partial Friend Class frmPortfolioSimulationSettings
                 .sList = cmbList.Text
                 .sSymbol = cmbSymbol.Text
                 .sStrategy = cmbStrategy.Text
+                If ctlCmbPC1.cmbPC.SelectedIndex >= 0 Then CPeriod.GetTimeframe(ctlCmbPC1.cmbPC.Text, CPeriod.enuCPeriodDescription.cpdDefault, .nPeriodicity, .nCompression)
                 .dblStartingBalance = CDbl(txtStartingBalance.Text)
                 .nLeverage = CInt(txtLeverage.Text)
                 .nAllocationMode = IIf(optAllocationTotal.Checked, enuAllocationMode.eTotalAllocation, enuAllocationMode.ePerTradeAllocation)

@@ -425,4 +425,22 @@ Public Class SimulationTests
             End Sub)
     End Sub
 
+    ''' <summary>Edit Settings' Trade Source > TimeFrame: the periods handed in, the parameters' period shown, the chosen one handed back on OK.</summary>
+    <Fact>
+    Public Sub TheSettingsTimeFrameListsThePeriodsAndHandsBackTheChosenOne()
+        Dim oParameters As New CEquityParameters With {.nPeriodicity = enuPeriodicity.Dailys, .nCompression = 1, .nLeverage = 1, .nTradeSource = enuSymbolSource.enuSymbolList}
+        Using oForm As New frmPortfolioSimulationSettings
+            oForm.Initialize(oParameters, 0, Nothing, Nothing, Nothing, Nothing, {New CPeriod(enuPeriodicity.Dailys, 1), New CPeriod(enuPeriodicity.weeklys, 1)})
+            oForm.Show()
+            Dim oList As ComboBox = AllControls(oForm).OfType(Of ctlCmbPC)().Single().cmbPC
+            Assert.Equal({"DAILY", "WEEKLY"}, oList.Items.Cast(Of String)().ToArray())
+            Assert.Equal("DAILY", oList.Text)
+            oList.SelectedIndex = 1
+            DirectCast(oForm.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+            oForm.GetParameters(oParameters, 0)
+        End Using
+        Assert.Equal(enuPeriodicity.weeklys, oParameters.nPeriodicity)
+        Assert.Equal(1S, oParameters.nCompression)
+    End Sub
+
 End Class
