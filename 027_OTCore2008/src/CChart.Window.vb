@@ -21,8 +21,7 @@ Partial Public Class CChart
     ''' <summary>The chart's data in another periodicity (its own when it has no data server object).</summary>
     Private Function ChartDP(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As IOTDP
         If Not moRTData Is Nothing Then Return moRTData.DPObject(nPeriodicity, nCompression)
-        If nPeriodicity = mnPeriodicity AndAlso nCompression = mnCompression Then Return moDP
-        Return Nothing
+        Return moDP
     End Function
 
     ''' <summary>The chart draws its data in another periodicity.</summary>
