@@ -181,11 +181,32 @@ Friend Class frmFocusList
         oQuery.Parameters("parSymbol").Value = oItem.Text
         oRS = oQuery.OpenRecordset(dao.RecordsetTypeEnum.dbOpenSnapshot)
         If Not oRS.EOF Then
-            If DAOFieldExists(oDB.TableDefs("FocusList"), sField) Then oItem.SubItems(COL_SIGNALS).Text = CStr(ScreenForNull(oRS.Fields(sField).Value, ""))
+            If DAOFieldExists(oDB.TableDefs("FocusList"), sField) Then oItem.SubItems(COL_SIGNALS).Text = SignalText(ScreenForNull(oRS.Fields(sField).Value, ""))
             If DAOFieldExists(oDB.TableDefs("FocusList"), "SigRunDate") Then oItem.SubItems(COL_SIGNALS_DATE).Text = CStr(ScreenForNull(oRS.Fields("SigRunDate").Value, ""))
         End If
         oRS.Close()
     End Sub
+
+    ''' <summary>
+    ''' A stored signal (MaskSignal's id, modSignals' ID_ constants) by the name modSignals gives it: the entry and exit
+    ''' orders by SigOrderName, the others by their constant's name; no signal (ID_NOSIG) and an empty field show empty.
+    ''' </summary>
+    Private Shared Function SignalText(ByVal vSig As Object) As String
+        If Not IsNumeric(vSig) Then Return ""
+        Select Case CInt(vSig)
+            Case ID_LONG : Return TL("Long")
+            Case ID_SHORT : Return TL("Short")
+            Case ID_XLONG : Return SigOrderName(SIG_ORDER_EXIT_LONG)
+            Case ID_XSHORT : Return SigOrderName(SIG_ORDER_EXIT_SHORT)
+            Case ID_ENTER_LONG : Return SigOrderName(SIG_ORDER_ENTER_LONG)
+            Case ID_ENTER_SHORT : Return SigOrderName(SIG_ORDER_ENTER_SHORT)
+            Case ID_EXIT : Return TL("Exit")
+            Case ID_IN_LONG : Return TL("In Long")
+            Case ID_IN_SHORT : Return TL("In Short")
+            Case ID_DASH : Return "-"
+            Case Else : Return ""
+        End Select
+    End Function
 
     Public Sub SetDateOfSignals(ByVal dDate As Date)
         lblSignals.Text = TL("Signals of %1", CStr(dDate))

@@ -443,4 +443,19 @@ Public Class SimulationTests
         Assert.Equal(1S, oParameters.nCompression)
     End Sub
 
+    ''' <summary>The focus list's Signals column names the analyzed symbols' signals (modSignals' names), not their stored codes.</summary>
+    <Fact>
+    Public Sub TheFocusListNamesTheSignalsOfTheAnalyzedSymbols()
+        WithAnalyzedStrategy(
+            Sub(frmMain As mdiMain, oCallback As COTProcessCallback, asShown As List(Of String))
+                ' (the daily period, the main window's at the program's start)
+                modMain.goGlobals.MainPeriodicity = enuPeriodicity.DAILY : modMain.goGlobals.MainCompression = 1
+                oCallback.FLVisible = True
+                Dim oList As ListView = AllControls(Application.OpenForms.OfType(Of frmFocusList)().Single()).OfType(Of ListView)().First(Function(o) o.Columns.Count = 5 AndAlso o.Columns(3).Text = "Signals")
+                Dim asSignals As String() = oList.Items.Cast(Of ListViewItem)().Select(Function(oItem) oItem.Text & ":" & oItem.SubItems(3).Text).ToArray()
+                oCallback.FLVisible = False
+                Assert.Equal({"AAA:In Long", "BBB:In Short"}, asSignals)
+            End Sub)
+    End Sub
+
 End Class
