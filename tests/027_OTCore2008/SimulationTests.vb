@@ -425,4 +425,37 @@ Public Class SimulationTests
             End Sub)
     End Sub
 
+    ''' <summary>Edit Settings' Trade Source > TimeFrame: the periods handed in, the parameters' period shown, the chosen one handed back on OK.</summary>
+    <Fact>
+    Public Sub TheSettingsTimeFrameListsThePeriodsAndHandsBackTheChosenOne()
+        Dim oParameters As New CEquityParameters With {.nPeriodicity = enuPeriodicity.Dailys, .nCompression = 1, .nLeverage = 1, .nTradeSource = enuSymbolSource.enuSymbolList}
+        Using oForm As New frmPortfolioSimulationSettings
+            oForm.Initialize(oParameters, 0, Nothing, Nothing, Nothing, Nothing, {New CPeriod(enuPeriodicity.Dailys, 1), New CPeriod(enuPeriodicity.weeklys, 1)})
+            oForm.Show()
+            Dim oList As ComboBox = AllControls(oForm).OfType(Of ctlCmbPC)().Single().cmbPC
+            Assert.Equal({"DAILY", "WEEKLY"}, oList.Items.Cast(Of String)().ToArray())
+            Assert.Equal("DAILY", oList.Text)
+            oList.SelectedIndex = 1
+            DirectCast(oForm.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+            oForm.GetParameters(oParameters, 0)
+        End Using
+        Assert.Equal(enuPeriodicity.weeklys, oParameters.nPeriodicity)
+        Assert.Equal(1S, oParameters.nCompression)
+    End Sub
+
+    ''' <summary>The focus list's Signals column names the analyzed symbols' signals (modSignals' names), not their stored codes.</summary>
+    <Fact>
+    Public Sub TheFocusListNamesTheSignalsOfTheAnalyzedSymbols()
+        WithAnalyzedStrategy(
+            Sub(frmMain As mdiMain, oCallback As COTProcessCallback, asShown As List(Of String))
+                ' (the daily period, the main window's at the program's start)
+                modMain.goGlobals.MainPeriodicity = enuPeriodicity.DAILY : modMain.goGlobals.MainCompression = 1
+                oCallback.FLVisible = True
+                Dim oList As ListView = AllControls(Application.OpenForms.OfType(Of frmFocusList)().Single()).OfType(Of ListView)().First(Function(o) o.Columns.Count = 5 AndAlso o.Columns(3).Text = "Signals")
+                Dim asSignals As String() = oList.Items.Cast(Of ListViewItem)().Select(Function(oItem) oItem.Text & ":" & oItem.SubItems(3).Text).ToArray()
+                oCallback.FLVisible = False
+                Assert.Equal({"AAA:In Long", "BBB:In Short"}, asSignals)
+            End Sub)
+    End Sub
+
 End Class
