@@ -27,7 +27,7 @@ Public Interface IOrder
         enuCover
     ' Further names that callers use (added for the callers; see albetix notes).
     ActionBuy = enuBuy
-    ActionSell = enuSell
+    ActionSell = enuSellShort
     Buy = enuBuy
     Buy_To_Cover = enuCover
     Cover = enuCover

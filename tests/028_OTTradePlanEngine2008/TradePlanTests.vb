@@ -237,6 +237,22 @@ Public Class TradePlanEngineTests
         oClient.Dispose()
     End Sub
 
+    ''' <summary>A pilot script's Broker.Sell hands the plan manager IOrder's ActionSell: it enters the template's short plan, as the toolbar's Short does.</summary>
+    <Fact>
+    Public Sub SellOfAPilotScriptEntersTheShortPlan()
+        Dim oManager As ITradePlanManager = moClient.TradePlanManager
+        Dim oTemplate As ITradePlanTemplate = oManager.EmptyTemplate
+        Dim sError As String = ""
+        oTemplate.TemplateName = "Short" & Guid.NewGuid().ToString("N")
+        oTemplate.LongPlan = TradePlanTemplateTests.TwoStepPlan()
+        oTemplate.ShortPlan = TradePlanTemplateTests.TwoStepPlan()
+        oTemplate.ShortPlan.Steps(0).Conditions(0).OrderAction = IOrder.enuOrderAction.enuSellShort
+        Assert.True(oManager.SaveTemplate(oTemplate, sError), sError)
+
+        Assert.True(oManager.CreateTradePlanAuto(moBars, 3, 12, "", oTemplate.TemplateName, "Acct", IOrder.enuOrderAction.ActionSell, 100, False, sError), sError)
+        Assert.Equal(IOrder.enuOrderAction.enuSellShort, moClient.OpenOrderCollection.Orders(0).OrderAction)
+    End Sub
+
     ''' <summary>The pilot language's counts (INSBrokerage of the broker manager) follow the paper broker's plan, order and position.</summary>
     <Fact>
     Public Sub BrokerageCountsFollowThePlanItsOrderAndPosition()
