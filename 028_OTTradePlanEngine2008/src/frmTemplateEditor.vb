@@ -177,6 +177,11 @@ Friend Class frmTemplateEditor
             Me.DialogResult = DialogResult.OK
             Me.Hide()
         Else
+            ' A template without a name (as New makes it) is named first, as Save As does.
+            If moTemplate IsNot Nothing AndAlso moTemplate.TemplateName = "" Then
+                RaiseEvent OnSaveAsTemplate()
+                If moTemplate.TemplateName = "" Then Exit Sub
+            End If
             RaiseEvent OnUpdateTemplate()
             Me.Hide()
         End If

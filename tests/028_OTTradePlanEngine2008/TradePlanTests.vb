@@ -1,6 +1,7 @@
 Imports Xunit
 Imports AlbeTix
 Imports OTTradePlanEngine2008
+Imports System.Windows.Forms
 
 Public Class TradePlanTemplateTests
 
@@ -251,6 +252,39 @@ Public Class TradePlanEngineTests
 
         Assert.True(oManager.CreateTradePlanAuto(moBars, 3, 12, "", oTemplate.TemplateName, "Acct", IOrder.enuOrderAction.ActionSell, 100, False, sError), sError)
         Assert.Equal(IOrder.enuOrderAction.enuSellShort, moClient.OpenOrderCollection.Orders(0).OrderAction)
+    End Sub
+
+    ''' <summary>
+    ''' Edit > Tradeplans > New, then OK on the new template, which has no name yet: its name is asked as Save As asks it (the
+    ''' name dialog is answered as it comes) and the template is saved under that name.
+    ''' </summary>
+    <Fact>
+    Public Sub OkOnANewTemplateAsksItsNameAndSavesIt()
+        Dim sName As String = "New" & Guid.NewGuid().ToString("N")
+        Dim sError As String = ""
+        Dim fnButton = Function(oForm As Form, sText As String) oForm.Controls.Cast(Of Control)().SelectMany(Function(c) c.Controls.Cast(Of Control)().Concat({c})).OfType(Of Button)().First(Function(b) b.Text = sText)
+        Dim fnForm = Function(sType As String) Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.GetType().Name = sType)
+        Dim oTimer As New Timer With {.Interval = 100}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim oDialog As Form = fnForm("frmTemplate")
+                                    If oDialog Is Nothing Then Exit Sub
+                                    oDialog.Controls.OfType(Of TextBox)().First().Text = sName
+                                    fnButton(oDialog, "&OK").PerformClick()
+                                End Sub
+        Assert.True(moClient.TradePlanManager.ManageTemplates(False, sError), sError)
+        Dim oTemplates As Form = fnForm("frmTemplateManager")
+        Try
+            fnButton(oTemplates, "&New").PerformClick()
+            Dim oEditor As Form = fnForm("frmTemplateEditor")
+            oTimer.Start()
+            fnButton(oEditor, "&OK").PerformClick()
+
+            Assert.NotNull(moClient.TradePlanManager.TradePlanTemplate(sName))
+            Assert.False(oEditor.Visible)
+        Finally
+            oTimer.Stop()
+            oTemplates.Close()
+        End Try
     End Sub
 
     ''' <summary>The pilot language's counts (INSBrokerage of the broker manager) follow the paper broker's plan, order and position.</summary>
