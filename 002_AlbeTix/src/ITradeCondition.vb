@@ -43,8 +43,8 @@ Public Interface ITradeCondition
     ConditionNone = enuUndefined
     ConditionOrder = enuOrder
     ConditionStop = enuVirtual
-    ConditionSwitch = 12
-    ConditionThreeButton = 13
+    ConditionSwitch = enuOrder
+    ConditionThreeButton = enuBoth
     ConditionTrigger = enuVirtual
     DataCompare = 15
     DepBreak_Adjustable = 16

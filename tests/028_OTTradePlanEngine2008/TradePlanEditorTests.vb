@@ -7,14 +7,14 @@ Imports OTTradePlanEngine2008
 ''' <summary>The trade-plan editor, as Edit > Tradeplans > New shows it: checking an order type in its orders grid sets the condition's order type.</summary>
 Public Class TradePlanEditorTests
 
-    <Fact>
-    Public Sub CheckingAnOrderTypeSetsTheConditionsOrderType()
+    ''' <summary>A plan as New makes it: the buy of 100% (no order type yet) in the first step, an empty second step; shown in the editor on oForm.</summary>
+    Private Shared Function ShowNewPlan(ByVal oForm As Form, ByRef oPlan As ITradePlan) As ctlTradePlanEditor
         AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "TradePlanEditorTests.log")
         AlbeTix.modOTError.SilentReport = True
         OTUtility2008.modUtility.VerifyDBEngine()
         ' The brokerage folder beside the program, as the program's start makes it (the editor keeps its settings there).
         IO.Directory.CreateDirectory(IO.Path.Combine(OTUtility2008.modAppUtils.AppPath(), "Brokerage"))
-        Dim oPlan As ITradePlan = New CTradePlan
+        oPlan = New CTradePlan
         Dim oFirst As ITradeStep = New CTradeStep
         Dim oCondition As ITradeCondition = New CTradeCondition
         oCondition.ConditionType = ITradeCondition.enuConditionType.Independent
@@ -25,17 +25,24 @@ Public Class TradePlanEditorTests
         oPlan.AddTradeStep(oFirst)
         oPlan.AddTradeStep(New CTradeStep)
         oPlan.InitialQuantity = 100
-        Dim oSupport As IOrderSupport = OTBrokerageUtility2008.COrderUtils.GetBaseOrderSupport()
 
         Dim oEditor As New ctlTradePlanEditor
-        Dim oForm As New Form
         oForm.Controls.Add(oEditor)
         oForm.Show()
+        Dim nFlags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        GetType(ctlTradePlanEditor).GetMethod("Initialize", nFlags).Invoke(oEditor, New Object() {OTBrokerageUtility2008.COrderUtils.GetBaseOrderSupport(), New SortedList, 0.0R, Nothing})
+        GetType(ctlTradePlanEditor).GetMethod("EditTradePlan", nFlags).Invoke(oEditor, New Object() {oPlan, 0, 0, False})
+        Application.DoEvents()
+        Return oEditor
+    End Function
+
+    <Fact>
+    Public Sub CheckingAnOrderTypeSetsTheConditionsOrderType()
+        Dim oForm As New Form
+        Dim oPlan As ITradePlan = Nothing
         Try
+            Dim oEditor As ctlTradePlanEditor = ShowNewPlan(oForm, oPlan)
             Dim nFlags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-            GetType(ctlTradePlanEditor).GetMethod("Initialize", nFlags).Invoke(oEditor, New Object() {oSupport, New SortedList, 0.0R, Nothing})
-            GetType(ctlTradePlanEditor).GetMethod("EditTradePlan", nFlags).Invoke(oEditor, New Object() {oPlan, 0, 0, False})
-            Application.DoEvents()
 
             ' The user ticks the Enabled box of the Market row in the orders grid.
             Dim oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid = CType(oEditor.Controls.Find("tdbOrders", True)(0), C1.Win.C1TrueDBGrid.C1TrueDBGrid)
@@ -57,7 +64,22 @@ Public Class TradePlanEditorTests
             Application.DoEvents()
 
             Assert.Equal(IOrder.enuOrderType.enuMarket, oPlan.Steps(0).Conditions(0).OrderType)
-            Assert.True(oSupport.IsOrderTypeSupported(oPlan.Steps(0).Conditions(0).OrderType))
+            Assert.True(OTBrokerageUtility2008.COrderUtils.GetBaseOrderSupport().IsOrderTypeSupported(oPlan.Steps(0).Conditions(0).OrderType))
+        Finally
+            oForm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>A plan shown anew, as a saved template is loaded, keeps its buy condition's own percent (100) in its row, not its step's (0).</summary>
+    <Fact>
+    Public Sub APlanShownAnewKeepsItsBuyConditionsPercent()
+        Dim oForm As New Form
+        Try
+            Dim oEditor As ctlTradePlanEditor = ShowNewPlan(oForm, Nothing)
+            Dim oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid = CType(oEditor.Controls.Find("tdbTPView", True)(0), C1.Win.C1TrueDBGrid.C1TrueDBGrid)
+            ' Row 0 is the first step, row 1 its buy condition.
+            Assert.Equal(-1, CInt(oGrid.Columns("ConditionNumber").CellValue(0)))
+            Assert.Equal(100.0!, CSng(oGrid.Columns("Percent").CellValue(1)))
         Finally
             oForm.Close()
         End Try
