@@ -54,7 +54,7 @@ Public Class OrderObject
     <Editor.COTLanguageFunctions(), Editor.CProperty("IsSell", "", _CATEGORY, "", "", "", Editor.CProperty.enuLongsShorts._SHORT, _NAMESPACE)>
     Public ReadOnly Property IsSell As Boolean
         Get
-            Return moOrder.OrderAction = IOrder.enuOrderAction.ActionSell
+            Return moOrder.OrderAction = IOrder.enuOrderAction.enuSell
         End Get
     End Property
 
