@@ -245,4 +245,17 @@ Friend Class frmFocusList
         Call ShowList(sListID)
     End Sub
 
+    ''' <summary>A static list's count, which the scans control asks for as it shows the list: the symbols the list holds.</summary>
+    Private Sub ctlScans_UpdateSymbolCount(ByVal sListID As String) Handles ctlScans.UpdateSymbolCount
+        Dim atSymbols() As modNSDataStorage.TypeSymbol = Nothing
+        Dim nNumSymbols As Integer
+        Dim oList As CSymbolList = DordaZa.modMain.goSymbolListManager.FindListByID(sListID)
+        If Not oList Is Nothing AndAlso oList.GetSymbols(atSymbols, nNumSymbols) Then ctlScans.UpdateListCount(sListID, nNumSymbols)
+    End Sub
+
+    ''' <summary>The scans control's messages (Delete List's question, compile errors, refusals) show here; the user's answer goes back in nResult.</summary>
+    Private Sub ctlScans_MessageBox(ByVal sMessage As String, ByVal nButtons As Integer, ByVal sTitle As String, ByRef nResult As Integer) Handles ctlScans.MessageBox
+        nResult = MsgBox(sMessage, CType(nButtons, MsgBoxStyle), sTitle)
+    End Sub
+
 End Class
