@@ -647,6 +647,22 @@ Imports AlbeTix
             For Each oMember As CNSSymbol In modMain.goGroupsManager.Groups(msListID).Symbols
                 oSymbols.Add(New TypeSymbol(oMember.Symbol, oMember.Country, oMember.Exchange, oMember.SymbolType))
             Next
+        ElseIf msListID = CSymbolListManager.ALL_ANALYZED_LIST_ID Then
+            ' All Analyzed: the symbols the analysis keeps in the profile's FocusList table (which COrders reads for
+            ' list "1"), and those of the analyzed scans (its SQLText).
+            Dim oProfile As dao.Database = OTUtility2008.modMain.goGlobals.gdbProfile
+            If oProfile IsNot Nothing AndAlso DAOTableExists(oProfile, "FocusList") Then
+                Dim oRS As dao.Recordset = oProfile.OpenRecordset("SELECT [Symbol], [Country], [ExchangeName], [Type] FROM [FocusList] ORDER BY [Symbol]", dao.RecordsetTypeEnum.dbOpenSnapshot)
+                Do While Not oRS.EOF
+                    oSymbols.Add(New TypeSymbol(CStr(oRS.Fields("Symbol").Value), CStr(ScreenForNull(oRS.Fields("Country").Value, "US")), CStr(ScreenForNull(oRS.Fields("ExchangeName").Value, "")), CType(CInt(ScreenForNull(oRS.Fields("Type").Value, 0)), enuSymbolType)))
+                    oRS.MoveNext()
+                Loop
+                oRS.Close()
+            End If
+            If msSQLText.Length > 0 Then modMain.goSymbolListManager.GetSymbolsDAO(modMain.goSymbolListManager.DAOSystemLists, enuSymbolType.enuStock, msSQLText, atSymbols, nNumSymbols)
+            For Each tScanned As TypeSymbol In atSymbols.Take(nNumSymbols)
+                If Not oSymbols.Exists(Function(t As TypeSymbol) String.Compare(t.sSymbol, tScanned.sSymbol, True) = 0) Then oSymbols.Add(tScanned)
+            Next tScanned
         ElseIf msSQLText.Length > 0 Then
             modMain.goSymbolListManager.GetSymbolsDAO(modMain.goSymbolListManager.DAOSystemLists, enuSymbolType.enuStock, msSQLText, atSymbols, nNumSymbols)
             Return True

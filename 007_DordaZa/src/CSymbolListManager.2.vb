@@ -125,6 +125,9 @@ NEXT_LIST:
 
             oList = FindListByID("1")
             oList.SQLText = GetScanListsAnalyzedSQL()
+            Dim atSymbols() As modNSDataStorage.TypeSymbol = Nothing
+            Dim nNumSymbols As Integer
+            If oList.GetSymbols(atSymbols, nNumSymbols) Then UpdateListCount(oList.ListID, nNumSymbols)
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)

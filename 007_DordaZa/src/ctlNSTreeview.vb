@@ -43,6 +43,7 @@ Public Class CNSTreeNodeSymbolList
     Public Sub New(ByVal oSymbolList As CSymbolList)
         MyBase.New(oSymbolList.ListName)
         moSymbolList = oSymbolList
+        RefreshText()
     End Sub
 
     Public ReadOnly Property SymbolList() As CSymbolList
