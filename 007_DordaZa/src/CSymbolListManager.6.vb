@@ -435,6 +435,10 @@ Partial Public Class CSymbolListManager
             oRS.MoveNext()
         Loop
         oRS.Close()
+        ' A scan's start lists that are lists of the profile (My Symbols) are found only now that these are loaded.
+        For Each oList In GetLists(False, "")
+            If oList.IsOmniScan AndAlso oList.Script.Length > 0 Then LoadOmniScript(oList.Script, oList, False)
+        Next oList
     End Sub
 
     ''' <summary>
