@@ -150,6 +150,12 @@ Friend Class frmFocusList
             Next nIndex
         End If
         lvSymbols.EndUpdate()
+        ' The analysis adds its symbols to the FocusList table, which All Analyzed lists: the scans tree shows its new count.
+        Dim oAllAnalyzed As CSymbolList = If(ctlScans.IsInitialized, DordaZa.modMain.goSymbolListManager.FindListByID(CSymbolListManager.ALL_ANALYZED_LIST_ID), Nothing)
+        If oAllAnalyzed Is Nothing Then Exit Sub
+        nNumSymbols = oAllAnalyzed.Count
+        DordaZa.modMain.goSymbolListManager.UpdateAllAnalyzedList()
+        If oAllAnalyzed.Count <> nNumSymbols Then ctlScans.Reload()
     End Sub
 
     ''' <summary>The row of sSymbol, or Nothing.</summary>

@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports Xunit
 Imports AlbeTix
 Imports OTCore2008
@@ -7,7 +8,8 @@ Imports modMain = OTUtility2008.modMain
 
 ''' <summary>
 ''' File > Import > Symbol List > Browse: the lists (*.otp) of another installation's Profiles folder become lists of
-''' the open profile, kept when the profile is opened again; a symbol is added once.
+''' the open profile, kept when the profile is opened again; a symbol is added once. The focus list hosts the scans
+''' control: its questions (Delete List), its lists' counts and All Analyzed, and a scan over the symbols database.
 ''' </summary>
 <Collection("OmniData globals")>
 Public Class FocusListTests
@@ -22,18 +24,18 @@ Public Class FocusListTests
         oDB.Close()
     End Sub
 
-    <Fact>
-    Public Sub BrowsedListsAreAddedToTheProfileAndKept()
+    ''' <summary>
+    ''' The OmniScan lists as the program's start opens them (StartSymbolLists), over a test OmniData folder sRoot, and a
+    ''' new profile opened through the callback; closed and deleted after the test.
+    ''' </summary>
+    Private Shared Sub WithListsProfile(ByVal oTest As Action(Of COTProcessCallback, String))
         Dim sRoot As String = IO.Path.Combine(IO.Path.GetTempPath(), "fl" & Guid.NewGuid().ToString("N"))
         Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim oSavedIni As CIni = modMain.goGlobals.goIni
-        IO.Directory.CreateDirectory(IO.Path.Combine(sRoot, "Other", "Profiles"))
-        WriteList(IO.Path.Combine(sRoot, "Other", "Profiles", "Tech.otp"), New String() {"AAPL", "MSFT"})
-        WriteList(IO.Path.Combine(sRoot, "Other", "Profiles", "Energy.otp"), New String() {"XOM"})
+        IO.Directory.CreateDirectory(sRoot)
         modMain.goGlobals.goIni = New CIni(IO.Path.Combine(sRoot, "OT.otd"), "INI")
         AlbeTix.modOTError.InitError(sRoot, "FocusListTests.log")
         StrategyTests.StartObjects()
-        ' The OmniScan lists as the program's start opens them (StartSymbolLists), over this test's OmniData folder.
         CSymbolListManager.CreateSystemListsDatabase(CFileDatabase.GetSymbolsDatabaseName(sRoot, "US", enuSymbolType.enuStock, False))
         DordaZa.modMain.gsRootPath = sRoot
         gsPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
@@ -45,18 +47,7 @@ Public Class FocusListTests
             Assert.True(oCallback.CreateProfile(sProfile))
             oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
             oCallback.ProcessCommands(True, False)
-            oCallback.ImportSymbolListByPath(IO.Path.Combine(sRoot, "Other") & "\Profiles", True)
-            Dim sTech As String = goSymbolListManager.FindListByName("Tech").ListID
-            Assert.False(oCallback.frmFocusListSymbolExists("NVDA", False, sTech))
-            Assert.True(oCallback.frmFocusListSymbolExists("NVDA", True, sTech))
-
-            ' Closed and opened again: both lists and their symbols come back from the profile.
-            oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
-            oCallback.ProcessCommands(True, False)
-            Dim oTech As CSymbolList = goSymbolListManager.FindListByName("Tech")
-            Assert.True(oTech.IsStatic)
-            Assert.Equal(New String() {"AAPL", "MSFT", "NVDA"}, oTech.StaticSymbols.Cast(Of String)().OrderBy(Function(s) s).ToArray())
-            Assert.True(oCallback.frmFocusListSymbolExists("XOM", False, goSymbolListManager.FindListByName("Energy").ListID))
+            oTest(oCallback, sRoot)
         Finally
             modDataGlobal.TerminateOmniScans()
             modDataGlobal.TerminateDataGlobals()
@@ -69,6 +60,112 @@ Public Class FocusListTests
             modMain.goProfileIni = Nothing
             modMain.goGlobals.goIni = oSavedIni
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub BrowsedListsAreAddedToTheProfileAndKept()
+        WithListsProfile(Sub(oCallback, sRoot)
+                             IO.Directory.CreateDirectory(IO.Path.Combine(sRoot, "Other", "Profiles"))
+                             WriteList(IO.Path.Combine(sRoot, "Other", "Profiles", "Tech.otp"), New String() {"AAPL", "MSFT"})
+                             WriteList(IO.Path.Combine(sRoot, "Other", "Profiles", "Energy.otp"), New String() {"XOM"})
+                             oCallback.ImportSymbolListByPath(IO.Path.Combine(sRoot, "Other") & "\Profiles", True)
+                             Dim sTech As String = goSymbolListManager.FindListByName("Tech").ListID
+                             Assert.False(oCallback.frmFocusListSymbolExists("NVDA", False, sTech))
+                             Assert.True(oCallback.frmFocusListSymbolExists("NVDA", True, sTech))
+
+                             ' Closed and opened again: both lists and their symbols come back from the profile.
+                             oCallback.CmdRequest(enuCommandId.enuSelectProfile, modMain.goProfile.Name, enuProcessRequire.None)
+                             oCallback.ProcessCommands(True, False)
+                             Dim oTech As CSymbolList = goSymbolListManager.FindListByName("Tech")
+                             Assert.True(oTech.IsStatic)
+                             Assert.Equal(New String() {"AAPL", "MSFT", "NVDA"}, oTech.StaticSymbols.Cast(Of String)().OrderBy(Function(s) s).ToArray())
+                             Assert.True(oCallback.frmFocusListSymbolExists("XOM", False, goSymbolListManager.FindListByName("Energy").ListID))
+                         End Sub)
+    End Sub
+
+    ''' <summary>The focus list's window hosting the scans control (registered with the data library as the program's start does).</summary>
+    Private Shared Function ShownFocusList() As frmFocusList
+        If modFocusList.goNSDataLib Is Nothing Then modFocusList.goNSDataLib = New CNSDataLib
+        Dim oForm As New frmFocusList
+        oForm.Show()
+        Return oForm
+    End Function
+
+    Private Shared Sub CloseFocusList(ByVal oForm As frmFocusList)
+        modFocusList.goNSDataLib.OmniScansControl = Nothing
+        oForm.Dispose()
+    End Sub
+
+    ''' <summary>Delete List asks through the focus list, which hosts the scans control: No keeps the list, Yes deletes it.</summary>
+    <Fact>
+    Public Sub DeleteListAsksAndDeletesOnYes()
+        WithListsProfile(Sub(oCallback, sRoot)
+                             Dim oList As CSymbolList = goSymbolListManager.AddSymbolList(goSymbolListManager.GetMySymbolsFolder(), enuListType.enuStaticSymbolList, "")
+                             Dim sAnswer As String = "No"
+                             Dim colQuestions As New List(Of String)
+                             Dim oTimer As Timer = PriceDataTests.AnswerDialogs(New Dictionary(Of Type, Action(Of Form)) From {{GetType(Form), Sub(f)
+                                                                                                                                             colQuestions.Add(String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
+                                                                                                                                             f.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = sAnswer).PerformClick()
+                                                                                                                                         End Sub}})
+                             Dim oForm As frmFocusList = ShownFocusList()
+                             Try
+                                 Assert.False(goSymbolListManager.DeleteList(oList))
+                                 Assert.NotNull(goSymbolListManager.FindListByID(oList.ListID))
+                                 sAnswer = "Yes"
+                                 Assert.True(goSymbolListManager.DeleteList(oList))
+                             Finally
+                                 oTimer.Stop()
+                                 CloseFocusList(oForm)
+                             End Try
+                             Assert.Equal(2, colQuestions.Count)
+                             Assert.Null(goSymbolListManager.FindListByID(oList.ListID))
+                             Assert.True(modMain.goGlobals.gdbProfile.OpenRecordset("SELECT [ListID] FROM [Lists] WHERE [ListID] = " & oList.ListID).EOF)
+                         End Sub)
+    End Sub
+
+    ''' <summary>The texts of the scans tree's nodes.</summary>
+    Private Shared Function TreeTexts(ByVal oParent As Control) As List(Of String)
+        Dim colTexts As New List(Of String)
+        Dim oAdd As Action(Of TreeNodeCollection) = Sub(colNodes)
+                                                        For Each oNode As TreeNode In colNodes
+                                                            colTexts.Add(oNode.Text)
+                                                            oAdd(oNode.Nodes)
+                                                        Next
+                                                    End Sub
+        For Each oChild As Control In oParent.Controls
+            If TypeOf oChild Is TreeView Then oAdd(DirectCast(oChild, TreeView).Nodes) Else colTexts.AddRange(TreeTexts(oChild))
+        Next
+        Return colTexts
+    End Function
+
+    ''' <summary>
+    ''' The scans tree counts My Symbols (the focus list answers the control's UpdateSymbolCount) and All Analyzed, which
+    ''' lists the symbols the analysis keeps in the profile's FocusList table.
+    ''' </summary>
+    <Fact>
+    Public Sub MySymbolsCountAndAllAnalyzedSymbolsShow()
+        WithListsProfile(Sub(oCallback, sRoot)
+                             For Each sSymbol As String In {"AAA", "BBB", "CCC"}
+                                 Assert.True(oCallback.frmFocusListSymbolExists(sSymbol, True, ""))
+                             Next
+                             Dim oForm As frmFocusList = ShownFocusList()
+                             Try
+                                 ' The analysis of two of them leaves their rows (COTProcessCallback.AddFocusListRow), then the focus list
+                                 ' shows its data again (frmFocusListDataChanged).
+                                 For Each sSymbol As String In {"AAA", "BBB"}
+                                     modMain.goGlobals.gdbProfile.Execute("INSERT INTO [FocusList] ([Symbol], [Country], [ExchangeName], [Type], [StaticLists], [Tag]) VALUES ('" & sSymbol & "', 'US', '', 1, '', 0)")
+                                 Next
+                                 oForm.ReloadSymbols()
+                                 Assert.Contains("My Symbols (3)", TreeTexts(oForm))
+                                 Assert.Contains("All Analyzed (2)", TreeTexts(oForm))
+                             Finally
+                                 CloseFocusList(oForm)
+                             End Try
+                             Dim atSymbols() As modNSDataStorage.TypeSymbol = Nothing
+                             Dim nNumSymbols As Integer
+                             Assert.True(goSymbolListManager.FindListByID(CSymbolListManager.ALL_ANALYZED_LIST_ID).GetSymbols(atSymbols, nNumSymbols))
+                             Assert.Equal(New String() {"AAA", "BBB"}, atSymbols.Take(nNumSymbols).Select(Function(t) t.sSymbol).ToArray())
+                         End Sub)
     End Sub
 
 End Class
