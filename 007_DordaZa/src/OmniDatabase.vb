@@ -157,7 +157,7 @@ Partial Public Class CFileDatabase
     Call ParseShareString(sLockedBy, sMachines, nCurrentShare, dAccessDate)
     Call RemoveThisMachineFromShare(sMachines)
     If sMachines.Length = 0 Then
-      Call WPPS("OpenFiles", tInfo.Name, 0, tInfo.DirectoryName & "\OpenFiles.INI")
+      Call WPPS("OpenFiles", tInfo.Name, Nothing, tInfo.DirectoryName & "\OpenFiles.INI")
     Else
       Call WPPS("OpenFiles", tInfo.Name, BuildShareString(sMachines, nCurrentShare, Now), tInfo.DirectoryName & "\OpenFiles.INI")
     End If
@@ -175,7 +175,7 @@ Partial Public Class CFileDatabase
             Call RemoveThisMachineFromShare(sMachines)
             If sMachines.Length = 0 Then
                 LogMsg("UnlockAllFiles", "Unlocked the file {0}, locked by {1}", sFile, sLockedBy)
-                Call WPPS("OpenFiles", sFile, 0, sPath & "\OpenFiles.INI")
+                Call WPPS("OpenFiles", sFile, Nothing, sPath & "\OpenFiles.INI")
             Else
                 ' The original access date is kept, not Now, so the machines still holding the
                 ' file do not get a fresh 120-second window.
