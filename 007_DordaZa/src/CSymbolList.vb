@@ -335,10 +335,9 @@ Imports AlbeTix
 
     Public Shared ReadOnly Property ListFileName(ByVal sListName As String) As String
         Get
-            Dim sFile As String = sListName
-            For Each cInvalid As Char In IO.Path.GetInvalidFileNameChars()
-                sFile = sFile.Replace(cInvalid, "_"c)
-            Next
+            ' Its technical formulas are compiled by the script IDE, which takes only names of letters, digits and "_".
+            Dim sFile As String = System.Text.RegularExpressions.Regex.Replace(sListName, "[^A-Za-z0-9_]", "_")
+            If sFile.Length = 0 OrElse Char.IsDigit(sFile.Chars(0)) Then sFile = "_" & sFile
             Return sFile
         End Get
     End Property
