@@ -36,10 +36,15 @@ Public Class FocusListTests
         modMain.goGlobals.goIni = New CIni(IO.Path.Combine(sRoot, "OT.otd"), "INI")
         AlbeTix.modOTError.InitError(sRoot, "FocusListTests.log")
         StrategyTests.StartObjects()
+        Dim oSecurity As New DordaZa.CSecurity
+        oSecurity.Initialize()
+        modFocusList.goNSDataLib = New CNSDataLib
+        modFocusList.goNSDataLib.Initialize(New OTProcess2008.CDPMgr, New OTIndi2008.CIndicatorLib, oSecurity, IntPtr.Zero)
         CSymbolListManager.CreateSystemListsDatabase(CFileDatabase.GetSymbolsDatabaseName(sRoot, "US", enuSymbolType.enuStock, False))
         DordaZa.modMain.gsRootPath = sRoot
         gsPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
         modDataGlobal.gsCountry = "US"
+        modDataGlobal.TerminateDataGlobals()
         modDataGlobal.InitializeDataGlobals(False)
         Assert.True(modDataGlobal.InitializeOmniScans(enuSymbolType.enuStock, True, True, False))
         Dim oCallback As New COTProcessCallback
@@ -50,6 +55,8 @@ Public Class FocusListTests
             oTest(oCallback, sRoot)
         Finally
             modDataGlobal.TerminateOmniScans()
+            modFocusList.goNSDataLib.Terminate()
+            modFocusList.goNSDataLib = Nothing
             modDataGlobal.TerminateDataGlobals()
             goSymbolListManager = Nothing
             If modMain.goGlobals.gdbProfile IsNot Nothing Then modMain.goGlobals.gdbProfile.Close()
@@ -85,7 +92,6 @@ Public Class FocusListTests
 
     ''' <summary>The focus list's window hosting the scans control (registered with the data library as the program's start does).</summary>
     Private Shared Function ShownFocusList() As frmFocusList
-        If modFocusList.goNSDataLib Is Nothing Then modFocusList.goNSDataLib = New CNSDataLib
         Dim oForm As New frmFocusList
         oForm.Show()
         Return oForm
@@ -165,6 +171,72 @@ Public Class FocusListTests
                              Dim nNumSymbols As Integer
                              Assert.True(goSymbolListManager.FindListByID(CSymbolListManager.ALL_ANALYZED_LIST_ID).GetSymbols(atSymbols, nNumSymbols))
                              Assert.Equal(New String() {"AAA", "BBB"}, atSymbols.Take(nNumSymbols).Select(Function(t) t.sSymbol).ToArray())
+                         End Sub)
+    End Sub
+
+    ''' <summary>A scan over My Symbols with a technical rule, in the My Scans folder.</summary>
+    Private Shared Function NewScan(ByVal sRule As String) As CSymbolList
+        Dim oScan As CSymbolList = goSymbolListManager.AddSymbolList(goSymbolListManager.FindFolderByName("My Scans"), enuListType.enuCustomList, "")
+        Assert.True(goSymbolListManager.AddStartList(oScan, CSymbolListManager.MYSYMBOLS_LIST_ID))
+        oScan.CriteriaRules.AddRule_TechnicalFormula(sRule)
+        Return oScan
+    End Function
+
+    ''' <summary>A scan's start list (My Symbols, a list of the profile) and rule come back after a restart.</summary>
+    <Fact>
+    Public Sub ScanKeepsItsStartListAfterARestart()
+        WithListsProfile(Sub(oCallback, sRoot)
+                             Assert.True(oCallback.frmFocusListSymbolExists("AAA", True, ""))
+                             Dim oScan As CSymbolList = NewScan("C > 55")
+                             goSymbolListManager.AnalyzeList(oScan, True, "")
+
+                             ' The program starts again (its lists first) and opens the profile.
+                             modDataGlobal.TerminateOmniScans()
+                             Assert.True(modDataGlobal.InitializeOmniScans(enuSymbolType.enuStock, True, True, False))
+                             oCallback.CmdRequest(enuCommandId.enuSelectProfile, modMain.goProfile.Name, enuProcessRequire.None)
+                             oCallback.ProcessCommands(True, False)
+                             Dim oBack As CSymbolList = goSymbolListManager.FindListByID(oScan.ListID)
+                             Assert.Equal(CSymbolListManager.MYSYMBOLS_LIST_ID, oBack.StartLists.Cast(Of CSymbolList)().Single().ListID)
+                             Assert.Equal("C > 55", oBack.CriteriaRules(0).RuleText)
+                         End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Behind the subscription (the symbols database's rows and their history as its download leaves them), the scan
+    ''' "C > 55" over My Symbols marks and counts just the symbols whose last close is above 55.
+    ''' </summary>
+    <Fact>
+    Public Sub ScanMarksTheSymbolsItsRuleKeeps()
+        WithListsProfile(Sub(oCallback, sRoot)
+                             For Each sSymbol As String In {"AAA", "BBB"}
+                                 Assert.True(oCallback.frmFocusListSymbolExists(sSymbol, True, ""))
+                             Next
+                             For Each oRow In {Tuple.Create("AAA", 60.0F), Tuple.Create("BBB", 50.0F), Tuple.Create("CCC", 70.0F)}
+                                 goSymbolListManager.DAOSystemLists.Execute("INSERT INTO [Symbols] ([Symbol], [Country], [Exchange], [Type], [Status], [LastClose]) VALUES ('" & oRow.Item1 & "', 'US', 'NYSE', 1, 'A', " & oRow.Item2 & ")")
+                                 Dim atBars(59) As modNSDataStorage.TypeBar
+                                 For i As Integer = 0 To 59
+                                     atBars(i).dDate = Today.AddDays(i - 59)
+                                     atBars(i).tQuote.SetQuote(oRow.Item2, oRow.Item2 + 1, oRow.Item2 - 1, oRow.Item2, 1000)
+                                 Next
+                                 modDataGlobal.goDBCD.SaveHistory(New modNSDataStorage.TypeSymbol(oRow.Item1, "US", "NYSE", enuSymbolType.enuStock), atBars, 60, False)
+                             Next
+                             Dim oCache As New COneHistoryFile
+                             oCache.Initialize(True)
+                             oCache.Create()
+                             ' The script IDE compiles the rule, its global project built as at the program's start (modStart).
+                             If AlbeTix.modMain.goProcess Is Nothing Then AlbeTix.modMain.goProcess = CFake.Make(Of IOTProcessStatus)(Function(s, a) Nothing)
+                             If AlbeTix.modMain.goMouse Is Nothing Then AlbeTix.modMain.goMouse = CFake.Make(Of INSMouse)(Function(s, a) Nothing)
+                             If OTVBA2008.modGlobals.goIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
+                             OTVBA2008.modGlobals.goIDE.InitCompileGlobals()
+
+                             Dim oScan As CSymbolList = NewScan("C > 55")
+                             Dim sErrors As String = ""
+                             Assert.True(goSymbolListManager.AnalyzeList(oScan, True, sErrors), sErrors)
+                             Assert.Equal(1, oScan.Count)
+                             Dim atSymbols() As modNSDataStorage.TypeSymbol = Nothing
+                             Dim nNumSymbols As Integer
+                             Assert.True(oScan.GetSymbols(atSymbols, nNumSymbols))
+                             Assert.Equal("AAA", atSymbols.Take(nNumSymbols).Single().sSymbol)
                          End Sub)
     End Sub
 
