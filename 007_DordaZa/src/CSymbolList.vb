@@ -153,7 +153,8 @@ Imports AlbeTix
     End Property
 
     ''' <summary>
-    ''' The IDs of the start lists, joined with "|".
+    ''' What the list is computed from, as the scans are analyzed (COmniScans.AnalyzeSymbolLists, the tree's check): "D"
+    ''' or "M" (bars, for technical rules), "F" (fundamentals). The start lists are kept in the list's script.
     ''' </summary>
     Public Property BasedOn() As String
         Get
@@ -382,8 +383,9 @@ Imports AlbeTix
         mbIsAlwaysAnalyzed = False
         mbIsQueryBased = (nListType = enuListType.enuCustomList)
         If nListType = enuListType.enuCustomList Then
-            ' A scan's result is its column in Symbols.
+            ' A scan's result is its column in Symbols; it is computed from the daily bars.
             msSQLText = String.Format("[{0}] <> 0", ListShortName)
+            msBasedOn = "D"
         Else
             ' Static lists and groups tag their members in the profile's FocusList.StaticLists.
             msSQLText = "[FocusList].[StaticLists] LIKE '*|" & Replace(msListID, "'", "''") & "|*'"
@@ -392,7 +394,6 @@ Imports AlbeTix
 
     Public Sub AddStartList(ByVal oStartList As CSymbolList)
         If Not mcolStartLists.Contains(oStartList) Then mcolStartLists.AddList(oStartList)
-        msBasedOn = JoinStartListIDs()
     End Sub
 
     ''' <summary>
@@ -401,7 +402,6 @@ Imports AlbeTix
     Public Function DeleteStartList(ByVal oStartList As CSymbolList) As Boolean
         If Not mcolStartLists.Contains(oStartList) Then Return False
         mcolStartLists.Remove(oStartList)
-        msBasedOn = JoinStartListIDs()
         Return True
     End Function
 
@@ -443,14 +443,6 @@ Imports AlbeTix
             If oChild IsNot Nothing Then Return oChild
         Next
         Return Nothing
-    End Function
-
-    Private Function JoinStartListIDs() As String
-        Dim asIDs As New List(Of String)
-        For Each oList As CSymbolList In mcolStartLists
-            asIDs.Add(oList.ListID)
-        Next
-        Return String.Join("|", asIDs.ToArray())
     End Function
 
     ''' <summary>
