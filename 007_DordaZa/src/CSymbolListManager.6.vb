@@ -253,7 +253,7 @@ Partial Public Class CSymbolListManager
 
     ''' <summary>
     ''' Reads the list (its start lists, static symbols and criteria rules) from its script, the
-    ''' XML CreateOmniScript writes; an empty script gives the start lists of BasedOn. With
+    ''' XML CreateOmniScript writes; an empty script gives none. With
     ''' bCompile the list is compiled afterwards. False when the script cannot be read.
     ''' </summary>
     Public Function LoadOmniScript(ByVal sScript As String, ByVal oSymbolList As CSymbolList, ByVal bCompile As Boolean) As Boolean
@@ -266,12 +266,7 @@ Partial Public Class CSymbolListManager
             oSymbolList.StartLists.Clear()
             oSymbolList.StaticSymbols.Clear()
             oSymbolList.CriteriaRules.Clear()
-            If sScript Is Nothing OrElse sScript.Trim.Length = 0 Then
-                For Each sID As String In oSymbolList.BasedOn.Split("|"c)
-                    oStart = FindListByID(sID)
-                    If sID.Length > 0 AndAlso oStart IsNot Nothing Then oSymbolList.StartLists.AddList(oStart)
-                Next
-            Else
+            If sScript IsNot Nothing AndAlso sScript.Trim.Length > 0 Then
                 oDoc.LoadXml(sScript)
                 For Each oNode As System.Xml.XmlElement In oDoc.DocumentElement.ChildNodes
                     Select Case oNode.Name
@@ -437,7 +432,7 @@ Partial Public Class CSymbolListManager
         oRS.Close()
         ' A scan's start lists that are lists of the profile (My Symbols) are found only now that these are loaded.
         For Each oList In GetLists(False, "")
-            If oList.IsOmniScan AndAlso oList.Script.Length > 0 Then LoadOmniScript(oList.Script, oList, False)
+            If oList.IsOmniScan AndAlso Not String.IsNullOrEmpty(oList.Script) Then LoadOmniScript(oList.Script, oList, False)
         Next oList
     End Sub
 
