@@ -153,7 +153,8 @@ Imports AlbeTix
     End Property
 
     ''' <summary>
-    ''' The IDs of the start lists, joined with "|".
+    ''' What the list is computed from, as the scans are analyzed (COmniScans.AnalyzeSymbolLists, the tree's check): "D"
+    ''' or "M" (bars, for technical rules), "F" (fundamentals). The start lists are kept in the list's script.
     ''' </summary>
     Public Property BasedOn() As String
         Get
@@ -335,10 +336,9 @@ Imports AlbeTix
 
     Public Shared ReadOnly Property ListFileName(ByVal sListName As String) As String
         Get
-            Dim sFile As String = sListName
-            For Each cInvalid As Char In IO.Path.GetInvalidFileNameChars()
-                sFile = sFile.Replace(cInvalid, "_"c)
-            Next
+            ' Its technical formulas are compiled by the script IDE, which takes only names of letters, digits and "_".
+            Dim sFile As String = System.Text.RegularExpressions.Regex.Replace(sListName, "[^A-Za-z0-9_]", "_")
+            If sFile.Length = 0 OrElse Char.IsDigit(sFile.Chars(0)) Then sFile = "_" & sFile
             Return sFile
         End Get
     End Property
@@ -383,8 +383,9 @@ Imports AlbeTix
         mbIsAlwaysAnalyzed = False
         mbIsQueryBased = (nListType = enuListType.enuCustomList)
         If nListType = enuListType.enuCustomList Then
-            ' A scan's result is its column in Symbols.
+            ' A scan's result is its column in Symbols; it is computed from the daily bars.
             msSQLText = String.Format("[{0}] <> 0", ListShortName)
+            msBasedOn = "D"
         Else
             ' Static lists and groups tag their members in the profile's FocusList.StaticLists.
             msSQLText = "[FocusList].[StaticLists] LIKE '*|" & Replace(msListID, "'", "''") & "|*'"
@@ -393,7 +394,6 @@ Imports AlbeTix
 
     Public Sub AddStartList(ByVal oStartList As CSymbolList)
         If Not mcolStartLists.Contains(oStartList) Then mcolStartLists.AddList(oStartList)
-        msBasedOn = JoinStartListIDs()
     End Sub
 
     ''' <summary>
@@ -402,7 +402,6 @@ Imports AlbeTix
     Public Function DeleteStartList(ByVal oStartList As CSymbolList) As Boolean
         If Not mcolStartLists.Contains(oStartList) Then Return False
         mcolStartLists.Remove(oStartList)
-        msBasedOn = JoinStartListIDs()
         Return True
     End Function
 
@@ -444,14 +443,6 @@ Imports AlbeTix
             If oChild IsNot Nothing Then Return oChild
         Next
         Return Nothing
-    End Function
-
-    Private Function JoinStartListIDs() As String
-        Dim asIDs As New List(Of String)
-        For Each oList As CSymbolList In mcolStartLists
-            asIDs.Add(oList.ListID)
-        Next
-        Return String.Join("|", asIDs.ToArray())
     End Function
 
     ''' <summary>
@@ -647,6 +638,22 @@ Imports AlbeTix
             For Each oMember As CNSSymbol In modMain.goGroupsManager.Groups(msListID).Symbols
                 oSymbols.Add(New TypeSymbol(oMember.Symbol, oMember.Country, oMember.Exchange, oMember.SymbolType))
             Next
+        ElseIf msListID = CSymbolListManager.ALL_ANALYZED_LIST_ID Then
+            ' All Analyzed: the symbols the analysis keeps in the profile's FocusList table (which COrders reads for
+            ' list "1"), and those of the analyzed scans (its SQLText).
+            Dim oProfile As dao.Database = OTUtility2008.modMain.goGlobals.gdbProfile
+            If oProfile IsNot Nothing AndAlso DAOTableExists(oProfile, "FocusList") Then
+                Dim oRS As dao.Recordset = oProfile.OpenRecordset("SELECT [Symbol], [Country], [ExchangeName], [Type] FROM [FocusList] ORDER BY [Symbol]", dao.RecordsetTypeEnum.dbOpenSnapshot)
+                Do While Not oRS.EOF
+                    oSymbols.Add(New TypeSymbol(CStr(oRS.Fields("Symbol").Value), CStr(ScreenForNull(oRS.Fields("Country").Value, "US")), CStr(ScreenForNull(oRS.Fields("ExchangeName").Value, "")), CType(CInt(ScreenForNull(oRS.Fields("Type").Value, 0)), enuSymbolType)))
+                    oRS.MoveNext()
+                Loop
+                oRS.Close()
+            End If
+            If msSQLText.Length > 0 Then modMain.goSymbolListManager.GetSymbolsDAO(modMain.goSymbolListManager.DAOSystemLists, enuSymbolType.enuStock, msSQLText, atSymbols, nNumSymbols)
+            For Each tScanned As TypeSymbol In atSymbols.Take(nNumSymbols)
+                If Not oSymbols.Exists(Function(t As TypeSymbol) String.Compare(t.sSymbol, tScanned.sSymbol, True) = 0) Then oSymbols.Add(tScanned)
+            Next tScanned
         ElseIf msSQLText.Length > 0 Then
             modMain.goSymbolListManager.GetSymbolsDAO(modMain.goSymbolListManager.DAOSystemLists, enuSymbolType.enuStock, msSQLText, atSymbols, nNumSymbols)
             Return True
