@@ -134,30 +134,6 @@ Public Class CChartTemplateMgr
         Return (Len(sMsg) = 0)
     End Function
 
-    ''' <summary>The template sName saved as sNewName beside its file, which goes; the default follows it.</summary>
-    Public Sub Rename(ByVal sName As String, ByVal sNewName As String)
-        Dim oTemplate As CChartTemplate = GetTemplate(sName, False)
-        If oTemplate Is Nothing Then Exit Sub
-        Dim bDefault As Boolean = (StrComp(sName, DefaultTemplate, CompareMethod.Text) = 0)
-        Dim sPath As String = TemplatePath(sName)
-        oTemplate.SaveAs(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(sPath), sNewName & TEMPLATEEXTENSION), TEMPLATE_TABLE)
-        System.IO.File.Delete(sPath)
-        mcolTemplates.Remove(sName)
-        mcolTemplates(sNewName) = oTemplate
-        moTree = New CDirectoryTree(msFolder, TEMPLATEEXTENSION)
-        If bDefault Then DefaultTemplate = sNewName
-    End Sub
-
-    ''' <summary>The template sName's file deleted; when it was the default, the default is the standard one again.</summary>
-    Public Sub Delete(ByVal sName As String)
-        Dim oItem As CDirectoryTree = moTree.Find(sName)
-        If oItem Is Nothing Then Exit Sub
-        System.IO.File.Delete(oItem.Path)
-        mcolTemplates.Remove(sName)
-        moTree = New CDirectoryTree(msFolder, TEMPLATEEXTENSION)
-        If StrComp(sName, DefaultTemplate, CompareMethod.Text) = 0 Then DefaultTemplate = DEFAULT_TEMPLATE
-    End Sub
-
     ''' <summary>Saves a copy of oTemplate as the template sNewName.</summary>
     Public Sub Duplicate(ByVal oTemplate As CChartTemplate, ByVal sNewName As String)
         Dim oCopy As CChartTemplate = oTemplate.Clone()

@@ -146,8 +146,6 @@ Partial Class frmChartOptions
 		Me.cmbField01 = New System.Windows.Forms.ComboBox
 		Me.lblRTStat1 = New System.Windows.Forms.Label
 		Me.cmdSaveAs = New System.Windows.Forms.Button
-		Me.cmdRename = New System.Windows.Forms.Button
-		Me.cmdDelete = New System.Windows.Forms.Button
 		Me.ColorDialog1 = New System.Windows.Forms.ColorDialog
 		Me.FontDialog1 = New System.Windows.Forms.FontDialog
 		Me.cmbTemplates = New OTCore2008.Controls.ComboBoxTree
@@ -1663,26 +1661,6 @@ Partial Class frmChartOptions
 		Me.cmdSaveAs.Text = "&Save As"
 		Me.cmdSaveAs.Visible = False
 		'
-		'cmdRename
-		'
-		Me.cmdRename.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-		Me.cmdRename.Location = New System.Drawing.Point(176, 543)
-		Me.cmdRename.Name = "cmdRename"
-		Me.cmdRename.Size = New System.Drawing.Size(64, 24)
-		Me.cmdRename.TabIndex = 5
-		Me.cmdRename.Text = "&Rename"
-		Me.cmdRename.Visible = False
-		'
-		'cmdDelete
-		'
-		Me.cmdDelete.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-		Me.cmdDelete.Location = New System.Drawing.Point(108, 543)
-		Me.cmdDelete.Name = "cmdDelete"
-		Me.cmdDelete.Size = New System.Drawing.Size(64, 24)
-		Me.cmdDelete.TabIndex = 6
-		Me.cmdDelete.Text = "&Delete"
-		Me.cmdDelete.Visible = False
-		'
 		'ColorDialog1
 		'
 		Me.ColorDialog1.AnyColor = True
@@ -1711,8 +1689,6 @@ Partial Class frmChartOptions
 		Me.ClientSize = New System.Drawing.Size(380, 575)
 		Me.Controls.Add(Me.cmbTemplates)
 		Me.Controls.Add(Me.cmdSaveAs)
-		Me.Controls.Add(Me.cmdRename)
-		Me.Controls.Add(Me.cmdDelete)
 		Me.Controls.Add(Me.tabsMain)
 		Me.Controls.Add(Me.cmdClose)
 		Me.MinimumSize = New System.Drawing.Size(388, 602)

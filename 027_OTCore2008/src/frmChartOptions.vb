@@ -66,11 +66,8 @@ Partial Friend Class frmChartOptions
         moTemplateMgr = oTemplateMgr
         msSettingsPath = sSettingsPath
         mnCategory = nCategory
-        ' Opened to manage the templates (Edit > Templates), the form saves the template under a new name,
-        ' and renames or deletes the selected one.
+        ' Opened to manage the templates (Edit > Templates), the form saves the template under a new name.
         cmdSaveAs.Visible = (nCategory = CChartTemplateMgr.enuTemplateCategory.enuDefault)
-        cmdRename.Visible = (nCategory = CChartTemplateMgr.enuTemplateCategory.enuDefault)
-        cmdDelete.Visible = (nCategory = CChartTemplateMgr.enuTemplateCategory.enuDefault)
 
         moGridStops = New OTUtility2008.CGrid(tdbStops, OTUtility2008.CGrid.enuMultiSelect.flexMultiSelectRows, False)
         moGridIndicators = New OTUtility2008.CGrid(tdbIndicators, OTUtility2008.CGrid.enuMultiSelect.flexMultiSelectRows, False)
@@ -263,49 +260,6 @@ Partial Friend Class frmChartOptions
         End Try
     End Sub
 
-    ''' <summary>The named template selected in the list, or "" for none or the chart's own template.</summary>
-    Private Function SelectedTemplateName() As String
-        If moTemplateMgr Is Nothing OrElse cmbTemplates.SelectedNode Is Nothing Then Return ""
-        If cmbTemplates.SelectedNode.Text.CompareTo(msCustomTemplate) = 0 Then Return ""
-        Return cmbTemplates.SelectedNode.Text
-    End Function
-
-    Private Sub cmdRename_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdRename.Click
-        Dim sMessage As String = String.Empty
-        Try
-            Dim sName As String = SelectedTemplateName()
-            If sName.Length = 0 Then Exit Sub
-            Dim sNewName As String = InputBox(TL("Enter the new name for the template"), TL("Renaming template"), sName).Trim()
-            If sNewName.Length = 0 Then Exit Sub
-            Dim sMsg As String = ""
-            If Not moTemplateMgr.ValidNewTemplateName(sNewName, sMsg) Then
-                MessageBox.Show(Me, sMsg, TL("Can't rename"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                Exit Sub
-            End If
-            moTemplateMgr.Rename(sName, sNewName)
-            Call ShowTemplate(moTemplateMgr.GetTemplate(sNewName, False))
-        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sMessage)
-            AlbeTix.modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & _
-                                     vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sMessage, True)
-        End Try
-    End Sub
-
-    Private Sub cmdDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
-        Dim sMessage As String = String.Empty
-        Try
-            Dim sName As String = SelectedTemplateName()
-            If sName.Length = 0 Then Exit Sub
-            If MessageBox.Show(Me, TL("Delete the template '%1'?", sName), TL("Deleting template"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Sub
-            ' The deleted template is not saved again when the form shows another one or closes.
-            moTemplate = Nothing
-            moTemplateMgr.Delete(sName)
-            Call ShowTemplate(moTemplateMgr.DefaultTemplateObj)
-        Catch exc As Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, sMessage)
-            AlbeTix.modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & _
-                                     vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sMessage, True)
-        End Try
-    End Sub
-
     ''' <summary>The list of templates read again, with oTemplate selected and its settings shown.</summary>
     Private Sub ShowTemplate(ByVal oTemplate As CChartTemplate)
         Dim oIni As New OTUtility2008.CIni(msSettingsPath, "Ini")
@@ -460,10 +414,6 @@ Partial Friend Class frmChartOptions
         cmdSaveAs.Text = TL("&Save As")
         Me.cmdClose.Text = TL("&Close")
         ToolTip1.SetToolTip(cmdSaveAs, TL("Save the template under a new name."))
-        cmdRename.Text = TL("&Rename")
-        cmdDelete.Text = TL("&Delete")
-        ToolTip1.SetToolTip(cmdRename, TL("Rename the selected template."))
-        ToolTip1.SetToolTip(cmdDelete, TL("Delete the selected template."))
         ToolTip1.SetToolTip(cmdClose, TL("Closes the form."))
         ToolTip1.SetToolTip(Me.cmbTemplates, TL("Select the template to edit."))
 

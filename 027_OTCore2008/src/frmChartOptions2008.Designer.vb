@@ -26,8 +26,6 @@ Partial Class frmChartOptions
     Friend WithEvents lblChartStyle As System.Windows.Forms.Label
     Friend WithEvents cmbChartStyle As System.Windows.Forms.ComboBox
     Friend WithEvents cmdSaveAs As System.Windows.Forms.Button
-    Friend WithEvents cmdRename As System.Windows.Forms.Button
-    Friend WithEvents cmdDelete As System.Windows.Forms.Button
     Friend WithEvents ColorDialog1 As System.Windows.Forms.ColorDialog
     Friend WithEvents chkDefaultTemplate As System.Windows.Forms.CheckBox
     Friend WithEvents tabStatistics As System.Windows.Forms.TabPage

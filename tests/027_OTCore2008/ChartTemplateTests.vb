@@ -79,36 +79,4 @@ Public Class ChartTemplateTests
         Assert.False(IO.File.Exists(sScript))
     End Sub
 
-    <Fact>
-    Public Sub TemplateIsRenamedAndDeletedAsEditTemplatesDoesIt()
-        Dim oSavedIni As OTUtility2008.CIni = OTUtility2008.modMain.goGlobals.goIni
-        OTUtility2008.modMain.goGlobals.goIni = New OTUtility2008.CIni(IO.Path.Combine(IO.Path.GetTempPath(), "ChartTemplateTests" & Guid.NewGuid().ToString("N") & ".otd"), "INI")
-        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8), sNewName As String = "R" & sName
-        Try
-            ' Edit > Templates: Save As makes the template, which is then the default for new charts.
-            Dim oMgr As New CChartTemplateMgr
-            oMgr.Duplicate(New CChartTemplate, sName)
-            oMgr.DefaultTemplate = sName
-            Dim sPath As String = oMgr.TemplateTree.Find(sName).Path, sMsg As String = ""
-            Assert.False(oMgr.ValidNewTemplateName(sName, sMsg))
-            Assert.True(oMgr.ValidNewTemplateName(sNewName, sMsg))
-
-            oMgr.Rename(sName, sNewName)
-            Assert.False(IO.File.Exists(sPath))
-            Assert.Null(oMgr.TemplateTree.Find(sName))
-            Assert.True(IO.File.Exists(oMgr.TemplateTree.Find(sNewName).Path))
-            Assert.Equal(sNewName, oMgr.GetTemplate(sNewName, False).Name)
-            Assert.Equal(sNewName, oMgr.DefaultTemplate)
-
-            sPath = oMgr.TemplateTree.Find(sNewName).Path
-            oMgr.Delete(sNewName)
-            Assert.False(IO.File.Exists(sPath))
-            Assert.Null(oMgr.TemplateTree.Find(sNewName))
-            Assert.Null(oMgr.GetTemplate(sNewName, False))
-            Assert.Equal("Default", oMgr.DefaultTemplate)
-        Finally
-            OTUtility2008.modMain.goGlobals.goIni = oSavedIni
-        End Try
-    End Sub
-
 End Class
