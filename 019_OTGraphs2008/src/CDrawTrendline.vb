@@ -220,6 +220,18 @@ Public Class CDrawTrendline
         Return HitTest(fX, fY, fOri_X, fWidth) >= 0
     End Function
 
+    ''' <summary>The line's colour, style and width in its settings dialog; a change is kept with the chart's graphs and drawn.</summary>
+    Public Overrides Function DoSettings(ByVal oParent As Object) As Boolean
+        Using oForm As New frmTrendlineSettings
+            If Not oForm.ShowMe(mnColor, mnLineStyle, mnLineWidth) Then Return False
+        End Using
+        If Not moPicture Is Nothing Then
+            moPicture.GraphChange(Me)
+            moPicture.Refresh()
+        End If
+        Return True
+    End Function
+
     ''' <summary>The chart zone (scale) and the graph type by their property IDs.</summary>
     Public Overrides Function GetProperties(ByVal nPropID As Short) As Object
         Select Case nPropID

@@ -57,6 +57,54 @@ Public Class ChartWindowTests
     End Sub
 
     <Fact>
+    Public Sub PropertiesOfASelectedTrendLineSetItsColourAndWidthAndTheChartDrawsThem()
+        Dim sDb As String = IO.Path.Combine(IO.Path.GetTempPath(), "chartwindow" & Guid.NewGuid().ToString("N") & ".otp")
+        Dim oSavedDb As dao.Database = modMain.goGlobals.gdbProfile
+        Call New CIni(sDb, "Ini").Dispose()
+        modUtility.VerifyDBEngine()
+        modMain.goGlobals.gdbProfile = OTUtility2008.modGlobals.goDBEngine.OpenDatabase(sDb)
+        OTProcess2008.modMain.goGraphicalObjects = New OTProcess2008.CGraphicalObjects
+        ' The settings dialog is answered red, 3 wide, OK.
+        Dim oTimer As Windows.Forms.Timer = PriceDataTests.AnswerDialogs(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
+            {GetType(OTGraphs2008.frmTrendlineSettings), Sub(f)
+                                                            f.Controls.OfType(Of Windows.Forms.Button)().First().BackColor = Drawing.Color.Red
+                                                            f.Controls.OfType(Of Windows.Forms.NumericUpDown)().Single().Value = 3
+                                                            DirectCast(f.AcceptButton, Windows.Forms.Button).PerformClick()
+                                                        End Sub}})
+        Try
+            Using oForm As New Windows.Forms.Form, oBox As New Windows.Forms.PictureBox
+                oBox.Size = New Drawing.Size(600, 400)
+                oForm.Controls.Add(oBox)
+                Dim oDP As OTVotingEngine2008.CDP = ChartDrawingTests.RisingBars()
+                Dim oChart As CChart = Nothing
+                Dim oData As New OTProcess2008.CRTData
+                oData.Symbol = "TST" : oData.Country = "US" : oData.Exchange = "NYSE" : oData.SymbolType = enuSymbolType.enuSymbolTypeStock
+                Dim oGDI As CGDIPlus = ChartDrawingTests.DrawChart(oBox, oDP, oChart, oData)
+                Dim oManager As IOTGraphManager = oGDI
+                Dim fX1, fY1, fX2, fY2, fX, fY As Single
+                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(4), 15, fX1, fY1)
+                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(14), 15, fX2, fY2)
+                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(9), 15, fX, fY)
+                ' A level line drawn with the trend line tool, selected as it is drawn.
+                GetType(CChart).Assembly.GetType("OTCore2008.modMain").GetMethod("DrawCommand").Invoke(Nothing, New Object() {Nothing, oChart, enuDrawCommand.enuDrawSegment})
+                oManager.MouseDown(enuMouseButtons.enuLeftButton, 0, fX1, fY1)
+                oManager.MouseMove(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
+                oManager.MouseUp(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
+
+                ' Properties... (the chart menu's MenuGraphProperties) edits the selected line; the chart draws it red and wider.
+                Assert.True(oChart.EditActiveGraph())
+                oGDI.Render()
+                Assert.Equal(Drawing.Color.Red.ToArgb(), oGDI.Frame.GetPixel(CInt(fX), CInt(fY) + 2).ToArgb())
+            End Using
+        Finally
+            oTimer.Stop()
+            modMain.goGlobals.gdbProfile.Close()
+            modMain.goGlobals.gdbProfile = oSavedDb
+            IO.File.Delete(sDb)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SignalRowStandsInItsFrameBelowThePricesNotOverTheTitle()
         Dim nFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Using oChart As New ctlChart
