@@ -21,6 +21,7 @@ Public Class CChartTemplateMgr
         enuTrades
         enuStatistics
         enuPatterns
+        enuColorCharts
     End Enum
 
     ''' <summary>What a change on a chart does to its template: ask, update the template, or make the chart's own copy.</summary>

@@ -39,6 +39,7 @@ Partial Public Class ctlChart
             Case "mnuPaneSizeEqual" : moChart.PaneSizeEqual()
             Case "mnuTemplateSaveAs" : Call SaveMenuTemplateAs()
             Case "mnuTemplateManage" : modMain.goChartTemplateMgr.EditTemplate(moChart.Template, AppPath() & OTMDB, CChartTemplateMgr.enuTemplateCategory.enuChart, goGlobals.Mode)
+            Case "mnuColorChart" : modMain.goChartTemplateMgr.EditTemplate(moChart.Template, AppPath() & OTMDB, CChartTemplateMgr.enuTemplateCategory.enuColorCharts, goGlobals.Mode)
             Case "mnuAlert" : modMain.DrawCommand(Me, moChart, enuDrawCommand.enuDrawAlert)
             Case "mnuSupport" : modMain.DrawCommand(Me, moChart, enuDrawCommand.enuDrawSupport)
             Case "mnuSegment" : modMain.DrawCommand(Me, moChart, enuDrawCommand.enuDrawSegment)

@@ -479,6 +479,8 @@ Partial Friend Class frmChartOptions
                 Return "tabStatistics"
             Case CChartTemplateMgr.enuTemplateCategory.enuTrades
                 Return "tabTrades"
+            Case CChartTemplateMgr.enuTemplateCategory.enuColorCharts
+                Return "tabColorCharts"
             Case CChartTemplateMgr.enuTemplateCategory.enuChart, CChartTemplateMgr.enuTemplateCategory.enuDefault
                 Return "tabChart"
             Case Else

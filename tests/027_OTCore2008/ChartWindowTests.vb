@@ -105,6 +105,49 @@ Public Class ChartWindowTests
     End Sub
 
     <Fact>
+    Public Sub AddColorChartOfTheChartMenuOpensTheColourChartRulesOfTheChartsTemplate()
+        Dim oSavedTemplates As CChartTemplateMgr = OTCore2008.modMain.goChartTemplateMgr
+        Dim oSavedSecurity As OTCore2008.CSecurity = OTCore2008.modMain.goSecurity
+        Dim oEngine As Reflection.FieldInfo = GetType(CChart).Assembly.GetType("OTCore2008.modMain").GetField("goVotingEngineLib", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        Dim oSavedEngine As Object = oEngine.GetValue(Nothing)
+        Dim oSavedIni As CIni = modMain.goGlobals.goIni
+        modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), "chartwindow" & Guid.NewGuid().ToString("N") & ".otd"), "INI")
+        OTCore2008.modMain.goChartTemplateMgr = New CChartTemplateMgr
+        OTCore2008.modMain.goSecurity = New OTCore2008.CSecurity
+        oEngine.SetValue(Nothing, Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(OTVotingEngine2008.CVotingEngineLib)))
+        ' No indicator, system or stop library is installed here.
+        Dim acolSaved() As SortedList = {OTVotingEngine2008.modSDK.gcolAllStops, OTVotingEngine2008.modSDK.gcolAllIndicators, OTVotingEngine2008.modSDK.gcolAllSystems}
+        OTVotingEngine2008.modSDK.gcolAllStops = New SortedList : OTVotingEngine2008.modSDK.gcolAllIndicators = New SortedList : OTVotingEngine2008.modSDK.gcolAllSystems = New SortedList
+        ' Chart Options is noted (its tab and the template it edits) and closed.
+        Dim sTab As String = "", oEdited As CChartTemplate = Nothing, sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim oTimer As Windows.Forms.Timer = PriceDataTests.AnswerDialogs(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
+            {GetType(CChart).Assembly.GetType("OTCore2008.frmChartOptions"), Sub(f)
+                                                                               sTab = f.Controls.OfType(Of Windows.Forms.TabControl)().Single().SelectedTab.Name
+                                                                               oEdited = DirectCast(f.GetType().GetProperty("moTemplate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), CChartTemplate)
+                                                                               f.Close()
+                                                                           End Sub}})
+        Try
+            Using oChart As New ctlChart
+                ' A chart of a template saved with Edit > Templates' Save As.
+                OTCore2008.modMain.goChartTemplateMgr.Duplicate(New CChartTemplate, sName)
+                Dim oTemplate As CChartTemplate = OTCore2008.modMain.goChartTemplateMgr.GetTemplate(sName, False)
+                oChart.Chart.Template = oTemplate
+                oChart.moChartMenu_Click("mnuChartMenu", "mnuColorChart")
+                Assert.Equal("tabColorCharts", sTab)
+                Assert.Same(oTemplate, oEdited)
+            End Using
+        Finally
+            oTimer.Stop()
+            IO.File.Delete(OTCore2008.modMain.goChartTemplateMgr.TemplateTree.Find(sName).Path)
+            OTCore2008.modMain.goChartTemplateMgr = oSavedTemplates
+            OTCore2008.modMain.goSecurity = oSavedSecurity
+            oEngine.SetValue(Nothing, oSavedEngine)
+            modMain.goGlobals.goIni = oSavedIni
+            OTVotingEngine2008.modSDK.gcolAllStops = acolSaved(0) : OTVotingEngine2008.modSDK.gcolAllIndicators = acolSaved(1) : OTVotingEngine2008.modSDK.gcolAllSystems = acolSaved(2)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SignalRowStandsInItsFrameBelowThePricesNotOverTheTitle()
         Dim nFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Using oChart As New ctlChart
