@@ -697,6 +697,8 @@ Partial Friend Class frmChartOptions
         ' The timestamp is set after every close of the dialog; nothing checks what the user did
         ' there.
         moTemplate.ColorChartLastModified = Now
+        ' The template's open charts draw again with its rules as they are now compiled.
+        moTemplate.Refresh()
 
     End Sub
 

@@ -104,38 +104,31 @@ Public Class ChartWindowTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub AddColorChartOfTheChartMenuOpensTheColourChartRulesOfTheChartsTemplate()
+    ''' <summary>
+    ''' Runs fnRun on a template saved with Edit > Templates' Save As, with what the program's start makes for Chart
+    ''' Options (the templates, no indicator, system or stop library, a script IDE); colAnswers answer its dialogs.
+    ''' </summary>
+    Private Shared Sub WithChartOptions(ByVal colAnswers As Dictionary(Of Type, Action(Of Windows.Forms.Form)), ByVal fnRun As Action(Of CChartTemplate))
         Dim oSavedTemplates As CChartTemplateMgr = OTCore2008.modMain.goChartTemplateMgr
         Dim oSavedSecurity As OTCore2008.CSecurity = OTCore2008.modMain.goSecurity
         Dim oEngine As Reflection.FieldInfo = GetType(CChart).Assembly.GetType("OTCore2008.modMain").GetField("goVotingEngineLib", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
         Dim oSavedEngine As Object = oEngine.GetValue(Nothing)
         Dim oSavedIni As CIni = modMain.goGlobals.goIni
+        Dim oSavedIDE As OTVBA2008.CIDE = OTVBA2008.modGlobals.goIDE, oSavedProcess As IOTProcessStatus = AlbeTix.modMain.goProcess
+        Dim acolSaved() As SortedList = {OTVotingEngine2008.modSDK.gcolAllStops, OTVotingEngine2008.modSDK.gcolAllIndicators, OTVotingEngine2008.modSDK.gcolAllSystems}
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
         modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), "chartwindow" & Guid.NewGuid().ToString("N") & ".otd"), "INI")
         OTCore2008.modMain.goChartTemplateMgr = New CChartTemplateMgr
         OTCore2008.modMain.goSecurity = New OTCore2008.CSecurity
         oEngine.SetValue(Nothing, Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(OTVotingEngine2008.CVotingEngineLib)))
-        ' No indicator, system or stop library is installed here.
-        Dim acolSaved() As SortedList = {OTVotingEngine2008.modSDK.gcolAllStops, OTVotingEngine2008.modSDK.gcolAllIndicators, OTVotingEngine2008.modSDK.gcolAllSystems}
         OTVotingEngine2008.modSDK.gcolAllStops = New SortedList : OTVotingEngine2008.modSDK.gcolAllIndicators = New SortedList : OTVotingEngine2008.modSDK.gcolAllSystems = New SortedList
-        ' Chart Options is noted (its tab and the template it edits) and closed.
-        Dim sTab As String = "", oEdited As CChartTemplate = Nothing, sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim oTimer As Windows.Forms.Timer = PriceDataTests.AnswerDialogs(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
-            {GetType(CChart).Assembly.GetType("OTCore2008.frmChartOptions"), Sub(f)
-                                                                               sTab = f.Controls.OfType(Of Windows.Forms.TabControl)().Single().SelectedTab.Name
-                                                                               oEdited = DirectCast(f.GetType().GetProperty("moTemplate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), CChartTemplate)
-                                                                               f.Close()
-                                                                           End Sub}})
+        OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
+        AlbeTix.modMain.goProcess = CFake.Make(Of IOTProcessStatus)(Function(sMember, aoArgs) Nothing)
+        AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "ChartWindowTests.log")
+        Dim oTimer As Windows.Forms.Timer = PriceDataTests.AnswerDialogs(colAnswers)
         Try
-            Using oChart As New ctlChart
-                ' A chart of a template saved with Edit > Templates' Save As.
-                OTCore2008.modMain.goChartTemplateMgr.Duplicate(New CChartTemplate, sName)
-                Dim oTemplate As CChartTemplate = OTCore2008.modMain.goChartTemplateMgr.GetTemplate(sName, False)
-                oChart.Chart.Template = oTemplate
-                oChart.moChartMenu_Click("mnuChartMenu", "mnuColorChart")
-                Assert.Equal("tabColorCharts", sTab)
-                Assert.Same(oTemplate, oEdited)
-            End Using
+            OTCore2008.modMain.goChartTemplateMgr.Duplicate(New CChartTemplate, sName)
+            fnRun(OTCore2008.modMain.goChartTemplateMgr.GetTemplate(sName, False))
         Finally
             oTimer.Stop()
             IO.File.Delete(OTCore2008.modMain.goChartTemplateMgr.TemplateTree.Find(sName).Path)
@@ -144,7 +137,62 @@ Public Class ChartWindowTests
             oEngine.SetValue(Nothing, oSavedEngine)
             modMain.goGlobals.goIni = oSavedIni
             OTVotingEngine2008.modSDK.gcolAllStops = acolSaved(0) : OTVotingEngine2008.modSDK.gcolAllIndicators = acolSaved(1) : OTVotingEngine2008.modSDK.gcolAllSystems = acolSaved(2)
+            OTVBA2008.modGlobals.goIDE = oSavedIDE
+            AlbeTix.modMain.goProcess = oSavedProcess
         End Try
+    End Sub
+
+    ''' <summary>Chart Options' form type (Friend to OTCore2008).</summary>
+    Private Shared ReadOnly ChartOptionsForm As Type = GetType(CChart).Assembly.GetType("OTCore2008.frmChartOptions")
+
+    <Fact>
+    Public Sub AddColorChartOfTheChartMenuOpensTheColourChartRulesOfTheChartsTemplate()
+        ' Chart Options is noted (its tab and the template it edits) and closed.
+        Dim sTab As String = "", oEdited As CChartTemplate = Nothing
+        WithChartOptions(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
+            {ChartOptionsForm, Sub(f)
+                                   sTab = f.Controls.OfType(Of Windows.Forms.TabControl)().Single().SelectedTab.Name
+                                   oEdited = DirectCast(f.GetType().GetProperty("moTemplate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), CChartTemplate)
+                                   f.Close()
+                               End Sub}},
+            Sub(oTemplate)
+                Using oChart As New ctlChart
+                    oChart.Chart.Template = oTemplate
+                    oChart.moChartMenu_Click("mnuChartMenu", "mnuColorChart")
+                End Using
+                Assert.Equal("tabColorCharts", sTab)
+                Assert.Same(oTemplate, oEdited)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AColourChartRuleAddedInChartOptionsIsDrawnOnTheTemplatesOpenChartsAtOnce()
+        ' Chart Options: Add on the price pane; the rule dialog: "Close > 35", OK; then Chart Options closes.
+        Dim nShown As Integer, nRedrawnWithRule As Integer
+        WithChartOptions(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
+            {ChartOptionsForm, Sub(f)
+                                   nShown += 1
+                                   If nShown = 1 Then DirectCast(f.Controls.Find("cmdPaneAddRule", True).Single(), Windows.Forms.Button).PerformClick() Else f.Close()
+                               End Sub},
+            {GetType(frmColorChartRule), Sub(f)
+                                             f.Controls.OfType(Of Windows.Forms.TextBox)().First().Text = "Close > 35"
+                                             DirectCast(f.AcceptButton, Windows.Forms.Button).PerformClick()
+                                         End Sub},
+            {GetType(Windows.Forms.Form), Sub(f) f.Close()}},
+            Sub(oTemplate)
+                ' The program's start compiles the global scripts (none here), which the colour chart's scripts link to.
+                Dim sLog As String = ""
+                IO.Directory.CreateDirectory(IO.Path.Combine(modAppUtils.AppPath(), "VBA"))
+                OTVBA2008.modGlobals.goIDE.Compile(enuVBACompileProject.enuGlobal, "", False, False, False, False, Now, sLog)
+                ' The template's open charts redraw on Apply (CChart.moTemplate_Apply).
+                AddHandler oTemplate.Apply, Sub(bRefresh As Boolean)
+                                                Dim oPane As CColorPane = oTemplate.ColorChart.Item(oTemplate.ColorChart.GetPaneIndex(enuPCDChartZone.ePCDChartTop))
+                                                If oPane.Item(oPane.GetAreaIndex("Bar")).NumCriteriaRules = 1 Then nRedrawnWithRule += 1
+                                            End Sub
+                OTCore2008.modMain.goChartTemplateMgr.EditTemplate(oTemplate, modAppUtils.AppPath() & "\OT.otd", CChartTemplateMgr.enuTemplateCategory.enuColorCharts, modMain.goGlobals.Mode)
+            End Sub)
+        Assert.Equal(2, nShown)
+        Assert.Equal(1, nRedrawnWithRule)
     End Sub
 
     <Fact>
