@@ -196,6 +196,32 @@ Public Class ChartWindowTests
     End Sub
 
     <Fact>
+    Public Sub TheTemplateListOfChartOptionsShowsTheTemplatesWithoutABlankFirstRow()
+        ' The list is opened as a click on its arrow opens it; what shows is noted, and both close.
+        Dim bListShown As Boolean = True, bTreeShown As Boolean, sFirst As String = ""
+        WithChartOptions(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
+            {ChartOptionsForm, Sub(f)
+                                   Dim oList As Windows.Forms.Control = f.Controls.Find("cmbTemplates", True).Single()
+                                   Dim oCombo As Windows.Forms.ComboBox = oList.Controls.OfType(Of Windows.Forms.ComboBox)().Single()
+                                   Dim oTree As Windows.Forms.TreeView = DirectCast(oCombo.GetType().GetProperty("TreeView", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oCombo), Windows.Forms.TreeView)
+                                   oCombo.DroppedDown = True
+                                   For i As Integer = 1 To 5 : Windows.Forms.Application.DoEvents() : Next
+                                   bListShown = oCombo.DroppedDown
+                                   bTreeShown = oTree.Visible
+                                   sFirst = oTree.Nodes(0).Text
+                                   oTree.Hide()
+                                   f.Close()
+                               End Sub}},
+            Sub(oTemplate)
+                OTCore2008.modMain.goChartTemplateMgr.EditTemplate(oTemplate, modAppUtils.AppPath() & "\OT.otd", CChartTemplateMgr.enuTemplateCategory.enuDefault, modMain.goGlobals.Mode)
+                ' Only the tree of templates shows, not the combo box's own one-row list over its first row.
+                Assert.False(bListShown)
+                Assert.True(bTreeShown)
+                Assert.Equal(OTCore2008.modMain.goChartTemplateMgr.TemplateTree.Item(0).Name, sFirst)
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub SignalRowStandsInItsFrameBelowThePricesNotOverTheTitle()
         Dim nFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Using oChart As New ctlChart

@@ -231,6 +231,8 @@ Namespace Controls
 				If Not DroppedDown Then
 					DroppedDown = True
 				End If
+				' Mono sends no WM_CTLCOLORLISTBOX (see WndProc): its own list, opened before this, is closed once it is up.
+				BeginInvoke(New MethodInvoker(Sub() MyBase.DroppedDown = False))
 				
 			Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNativeStackTrace)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeStackTrace, True)
