@@ -57,6 +57,171 @@ Public Class ChartWindowTests
     End Sub
 
     <Fact>
+    Public Sub PropertiesOfASelectedTrendLineSetItsColourAndWidthAndTheChartDrawsThem()
+        Dim sDb As String = IO.Path.Combine(IO.Path.GetTempPath(), "chartwindow" & Guid.NewGuid().ToString("N") & ".otp")
+        Dim oSavedDb As dao.Database = modMain.goGlobals.gdbProfile
+        Call New CIni(sDb, "Ini").Dispose()
+        modUtility.VerifyDBEngine()
+        modMain.goGlobals.gdbProfile = OTUtility2008.modGlobals.goDBEngine.OpenDatabase(sDb)
+        OTProcess2008.modMain.goGraphicalObjects = New OTProcess2008.CGraphicalObjects
+        ' The settings dialog is answered red, 3 wide, OK.
+        Dim oTimer As Windows.Forms.Timer = PriceDataTests.AnswerDialogs(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
+            {GetType(OTGraphs2008.frmTrendlineSettings), Sub(f)
+                                                            f.Controls.OfType(Of Windows.Forms.Button)().First().BackColor = Drawing.Color.Red
+                                                            f.Controls.OfType(Of Windows.Forms.NumericUpDown)().Single().Value = 3
+                                                            DirectCast(f.AcceptButton, Windows.Forms.Button).PerformClick()
+                                                        End Sub}})
+        Try
+            Using oForm As New Windows.Forms.Form, oBox As New Windows.Forms.PictureBox
+                oBox.Size = New Drawing.Size(600, 400)
+                oForm.Controls.Add(oBox)
+                Dim oDP As OTVotingEngine2008.CDP = ChartDrawingTests.RisingBars()
+                Dim oChart As CChart = Nothing
+                Dim oData As New OTProcess2008.CRTData
+                oData.Symbol = "TST" : oData.Country = "US" : oData.Exchange = "NYSE" : oData.SymbolType = enuSymbolType.enuSymbolTypeStock
+                Dim oGDI As CGDIPlus = ChartDrawingTests.DrawChart(oBox, oDP, oChart, oData)
+                Dim oManager As IOTGraphManager = oGDI
+                Dim fX1, fY1, fX2, fY2, fX, fY As Single
+                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(4), 15, fX1, fY1)
+                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(14), 15, fX2, fY2)
+                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(9), 15, fX, fY)
+                ' A level line drawn with the trend line tool, selected as it is drawn.
+                GetType(CChart).Assembly.GetType("OTCore2008.modMain").GetMethod("DrawCommand").Invoke(Nothing, New Object() {Nothing, oChart, enuDrawCommand.enuDrawSegment})
+                oManager.MouseDown(enuMouseButtons.enuLeftButton, 0, fX1, fY1)
+                oManager.MouseMove(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
+                oManager.MouseUp(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
+
+                ' Properties... (the chart menu's MenuGraphProperties) edits the selected line; the chart draws it red and wider.
+                Assert.True(oChart.EditActiveGraph())
+                oGDI.Render()
+                Assert.Equal(Drawing.Color.Red.ToArgb(), oGDI.Frame.GetPixel(CInt(fX), CInt(fY) + 2).ToArgb())
+            End Using
+        Finally
+            oTimer.Stop()
+            modMain.goGlobals.gdbProfile.Close()
+            modMain.goGlobals.gdbProfile = oSavedDb
+            IO.File.Delete(sDb)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Runs fnRun on a template saved with Edit > Templates' Save As, with what the program's start makes for Chart
+    ''' Options (the templates, no indicator, system or stop library, a script IDE); colAnswers answer its dialogs.
+    ''' </summary>
+    Private Shared Sub WithChartOptions(ByVal colAnswers As Dictionary(Of Type, Action(Of Windows.Forms.Form)), ByVal fnRun As Action(Of CChartTemplate))
+        Dim oSavedTemplates As CChartTemplateMgr = OTCore2008.modMain.goChartTemplateMgr
+        Dim oSavedSecurity As OTCore2008.CSecurity = OTCore2008.modMain.goSecurity
+        Dim oEngine As Reflection.FieldInfo = GetType(CChart).Assembly.GetType("OTCore2008.modMain").GetField("goVotingEngineLib", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        Dim oSavedEngine As Object = oEngine.GetValue(Nothing)
+        Dim oSavedIni As CIni = modMain.goGlobals.goIni
+        Dim oSavedIDE As OTVBA2008.CIDE = OTVBA2008.modGlobals.goIDE, oSavedProcess As IOTProcessStatus = AlbeTix.modMain.goProcess
+        Dim acolSaved() As SortedList = {OTVotingEngine2008.modSDK.gcolAllStops, OTVotingEngine2008.modSDK.gcolAllIndicators, OTVotingEngine2008.modSDK.gcolAllSystems}
+        Dim sName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), "chartwindow" & Guid.NewGuid().ToString("N") & ".otd"), "INI")
+        OTCore2008.modMain.goChartTemplateMgr = New CChartTemplateMgr
+        OTCore2008.modMain.goSecurity = New OTCore2008.CSecurity
+        oEngine.SetValue(Nothing, Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(OTVotingEngine2008.CVotingEngineLib)))
+        OTVotingEngine2008.modSDK.gcolAllStops = New SortedList : OTVotingEngine2008.modSDK.gcolAllIndicators = New SortedList : OTVotingEngine2008.modSDK.gcolAllSystems = New SortedList
+        OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
+        AlbeTix.modMain.goProcess = CFake.Make(Of IOTProcessStatus)(Function(sMember, aoArgs) Nothing)
+        AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "ChartWindowTests.log")
+        Dim oTimer As Windows.Forms.Timer = PriceDataTests.AnswerDialogs(colAnswers)
+        Try
+            OTCore2008.modMain.goChartTemplateMgr.Duplicate(New CChartTemplate, sName)
+            fnRun(OTCore2008.modMain.goChartTemplateMgr.GetTemplate(sName, False))
+        Finally
+            oTimer.Stop()
+            IO.File.Delete(OTCore2008.modMain.goChartTemplateMgr.TemplateTree.Find(sName).Path)
+            OTCore2008.modMain.goChartTemplateMgr = oSavedTemplates
+            OTCore2008.modMain.goSecurity = oSavedSecurity
+            oEngine.SetValue(Nothing, oSavedEngine)
+            modMain.goGlobals.goIni = oSavedIni
+            OTVotingEngine2008.modSDK.gcolAllStops = acolSaved(0) : OTVotingEngine2008.modSDK.gcolAllIndicators = acolSaved(1) : OTVotingEngine2008.modSDK.gcolAllSystems = acolSaved(2)
+            OTVBA2008.modGlobals.goIDE = oSavedIDE
+            AlbeTix.modMain.goProcess = oSavedProcess
+        End Try
+    End Sub
+
+    ''' <summary>Chart Options' form type (Friend to OTCore2008).</summary>
+    Private Shared ReadOnly ChartOptionsForm As Type = GetType(CChart).Assembly.GetType("OTCore2008.frmChartOptions")
+
+    <Fact>
+    Public Sub AddColorChartOfTheChartMenuOpensTheColourChartRulesOfTheChartsTemplate()
+        ' Chart Options is noted (its tab and the template it edits) and closed.
+        Dim sTab As String = "", oEdited As CChartTemplate = Nothing
+        WithChartOptions(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
+            {ChartOptionsForm, Sub(f)
+                                   sTab = f.Controls.OfType(Of Windows.Forms.TabControl)().Single().SelectedTab.Name
+                                   oEdited = DirectCast(f.GetType().GetProperty("moTemplate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), CChartTemplate)
+                                   f.Close()
+                               End Sub}},
+            Sub(oTemplate)
+                Using oChart As New ctlChart
+                    oChart.Chart.Template = oTemplate
+                    oChart.moChartMenu_Click("mnuChartMenu", "mnuColorChart")
+                End Using
+                Assert.Equal("tabColorCharts", sTab)
+                Assert.Same(oTemplate, oEdited)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AColourChartRuleAddedInChartOptionsIsDrawnOnTheTemplatesOpenChartsAtOnce()
+        ' Chart Options: Add on the price pane; the rule dialog: "Close > 35", OK; then Chart Options closes.
+        Dim nShown As Integer, nRedrawnWithRule As Integer
+        WithChartOptions(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
+            {ChartOptionsForm, Sub(f)
+                                   nShown += 1
+                                   If nShown = 1 Then DirectCast(f.Controls.Find("cmdPaneAddRule", True).Single(), Windows.Forms.Button).PerformClick() Else f.Close()
+                               End Sub},
+            {GetType(frmColorChartRule), Sub(f)
+                                             f.Controls.OfType(Of Windows.Forms.TextBox)().First().Text = "Close > 35"
+                                             DirectCast(f.AcceptButton, Windows.Forms.Button).PerformClick()
+                                         End Sub},
+            {GetType(Windows.Forms.Form), Sub(f) f.Close()}},
+            Sub(oTemplate)
+                ' The program's start compiles the global scripts (none here), which the colour chart's scripts link to.
+                Dim sLog As String = ""
+                IO.Directory.CreateDirectory(IO.Path.Combine(modAppUtils.AppPath(), "VBA"))
+                OTVBA2008.modGlobals.goIDE.Compile(enuVBACompileProject.enuGlobal, "", False, False, False, False, Now, sLog)
+                ' The template's open charts redraw on Apply (CChart.moTemplate_Apply).
+                AddHandler oTemplate.Apply, Sub(bRefresh As Boolean)
+                                                Dim oPane As CColorPane = oTemplate.ColorChart.Item(oTemplate.ColorChart.GetPaneIndex(enuPCDChartZone.ePCDChartTop))
+                                                If oPane.Item(oPane.GetAreaIndex("Bar")).NumCriteriaRules = 1 Then nRedrawnWithRule += 1
+                                            End Sub
+                OTCore2008.modMain.goChartTemplateMgr.EditTemplate(oTemplate, modAppUtils.AppPath() & "\OT.otd", CChartTemplateMgr.enuTemplateCategory.enuColorCharts, modMain.goGlobals.Mode)
+            End Sub)
+        Assert.Equal(2, nShown)
+        Assert.Equal(1, nRedrawnWithRule)
+    End Sub
+
+    <Fact>
+    Public Sub TheTemplateListOfChartOptionsShowsTheTemplatesWithoutABlankFirstRow()
+        ' The list is opened as a click on its arrow opens it; what shows is noted, and both close.
+        Dim bListShown As Boolean = True, bTreeShown As Boolean, sFirst As String = ""
+        WithChartOptions(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
+            {ChartOptionsForm, Sub(f)
+                                   Dim oList As Windows.Forms.Control = f.Controls.Find("cmbTemplates", True).Single()
+                                   Dim oCombo As Windows.Forms.ComboBox = oList.Controls.OfType(Of Windows.Forms.ComboBox)().Single()
+                                   Dim oTree As Windows.Forms.TreeView = DirectCast(oCombo.GetType().GetProperty("TreeView", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oCombo), Windows.Forms.TreeView)
+                                   oCombo.DroppedDown = True
+                                   For i As Integer = 1 To 5 : Windows.Forms.Application.DoEvents() : Next
+                                   bListShown = oCombo.DroppedDown
+                                   bTreeShown = oTree.Visible
+                                   sFirst = oTree.Nodes(0).Text
+                                   oTree.Hide()
+                                   f.Close()
+                               End Sub}},
+            Sub(oTemplate)
+                OTCore2008.modMain.goChartTemplateMgr.EditTemplate(oTemplate, modAppUtils.AppPath() & "\OT.otd", CChartTemplateMgr.enuTemplateCategory.enuDefault, modMain.goGlobals.Mode)
+                ' Only the tree of templates shows, not the combo box's own one-row list over its first row.
+                Assert.False(bListShown)
+                Assert.True(bTreeShown)
+                Assert.Equal(OTCore2008.modMain.goChartTemplateMgr.TemplateTree.Item(0).Name, sFirst)
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub SignalRowStandsInItsFrameBelowThePricesNotOverTheTitle()
         Dim nFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Using oChart As New ctlChart
