@@ -132,28 +132,28 @@ Public Class StrategyTests
         End Try
     End Sub
 
-    ''' <summary>Edit > Strategy's vote settings: 'Use reinforcing signals' keeps what OK left it at when the profile is opened again.</summary>
+    ''' <summary>Edit > Strategy's vote settings: 'Use reinforcing signals' keeps what OK left it at, ticked or not, when the profile is opened again.</summary>
     <Fact>
     Public Sub TheReinforcingSignalsChoiceIsKeptWhenTheProfileIsOpenedAgain()
         WithProfile(Sub(oCallback, sProfile)
                         Dim abShown As New List(Of Boolean)
                         Using oTimer As New System.Windows.Forms.Timer With {.Interval = 200}
-                            ' Each time: the box as shown, then unticked and OK.
+                            ' Each time: the box as shown, then OK; the first OK leaves it as shown, the second unticks it.
                             AddHandler oTimer.Tick, Sub()
                                                         For Each oDialog As OTVotingEngine2008.frmStrategyManager In System.Windows.Forms.Application.OpenForms.OfType(Of OTVotingEngine2008.frmStrategyManager)().ToList()
                                                             abShown.Add(oDialog.chkUseReinforcingSignals.Checked)
-                                                            oDialog.chkUseReinforcingSignals.Checked = False
+                                                            If abShown.Count = 2 Then oDialog.chkUseReinforcingSignals.Checked = False
                                                             oDialog.DialogResult = System.Windows.Forms.DialogResult.OK
                                                         Next
                                                     End Sub
                             oTimer.Start()
-                            For nOpen As Integer = 1 To 2
+                            For nOpen As Integer = 1 To 3
                                 DirectCast(modMain.goVote, OTVotingEngine2008.CStrategyManager).EditSettings(sProfile, "")
                                 oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
                                 oCallback.ProcessCommands(True, False)
                             Next
                         End Using
-                        Assert.Equal({True, False}, abShown.ToArray())
+                        Assert.Equal({True, True, False}, abShown.ToArray())
                     End Sub)
     End Sub
 End Class
