@@ -146,16 +146,16 @@ Imports OTUtility2008
     Public Overrides Function EditSettingsEx(ByVal sProfileName As String, ByVal sPath As String, ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter) As Boolean
         Dim oForm As New frmStrategyManager
         Dim bOK As Boolean
-        Dim b1, b2 As Boolean
         oForm.Text = Description()
         moRanking.InitUI(oForm.ctlBlockSystemRanking1, True, delAddParam)
         moVote.InitUI(oForm.ctlBlockVoting1, True, True, False)
-        oForm.SetValues(False, False)
+        ' The exit and reinforcing choices are the strategy manager's (its own settings dialog), not this block's.
+        oForm.chkExitOnReversingSignals.Visible = False
+        oForm.chkUseReinforcingSignals.Visible = False
         bOK = oForm.ShowDialog() = System.Windows.Forms.DialogResult.OK
         If bOK Then
             moRanking.GetValuesFromUI(oForm.ctlBlockSystemRanking1)
             moVote.GetValuesFromUI(oForm.ctlBlockVoting1)
-            oForm.GetValues(b1, b2)
             SaveSettings(sPath, True)
         End If
         oForm.Dispose()

@@ -111,4 +111,21 @@ Public Class VotingEngineTests
         Assert.Equal(oDP.Date(7), oDP.ConvertTBOToDate(oDP.TBO(7), P, 1))
     End Sub
 
+    ''' <summary>The flowchart's Vote block shows its ranking and voting without the strategy manager's reinforcing choice (shown there unticked, whatever the manager kept).</summary>
+    <Fact>
+    Public Sub TheVoteBlocksSettingsLeaveTheReinforcingChoiceToTheStrategyManager()
+        Dim abShown As New List(Of Boolean)
+        Using oTimer As New System.Windows.Forms.Timer With {.Interval = 200}
+            AddHandler oTimer.Tick, Sub()
+                                        For Each oDialog As frmStrategyManager In System.Windows.Forms.Application.OpenForms.OfType(Of frmStrategyManager)().ToList()
+                                            abShown.Add(oDialog.chkUseReinforcingSignals.Visible)
+                                            oDialog.DialogResult = System.Windows.Forms.DialogResult.Cancel
+                                        Next
+                                    End Sub
+            oTimer.Start()
+            Assert.False(New CBlockClassicOTVoting().EditSettingsEx("", "", Nothing))
+        End Using
+        Assert.Equal({False}, abShown.ToArray())
+    End Sub
+
 End Class
