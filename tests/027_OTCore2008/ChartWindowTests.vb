@@ -7,47 +7,37 @@ Imports modMain = OTUtility2008.modMain
 ''' <summary>The chart window's mouse and keys: a trend line drawn with the drawing tool and deleted, as the chart's renderer hands them on.</summary>
 Public Class ChartWindowTests
 
-    <Fact>
-    Public Sub TrendLineIsDrawnWithTheMouseAndDeletedWithTheDeleteKey()
+    ''' <summary>
+    ''' Draws a trend line with the chart's drawing tool (the drawing toolbar's and the chart menu's DrawCommand, the program's own
+    ''' module) from the price 15 at bar 4 to fPrice at bar 14 of a chart of a symbol the data server holds (its drawings are kept
+    ''' with the symbol), and runs fnRun on the chart, its renderer, its bars and the line's end.
+    ''' </summary>
+    Private Shared Sub WithTrendLine(ByVal fPrice As Single, ByVal fnRun As Action(Of CChart, CGDIPlus, OTVotingEngine2008.CDP, Single, Single))
         Dim sDb As String = IO.Path.Combine(IO.Path.GetTempPath(), "chartwindow" & Guid.NewGuid().ToString("N") & ".otp")
         Dim oSavedDb As dao.Database = modMain.goGlobals.gdbProfile
         Call New CIni(sDb, "Ini").Dispose()
         modUtility.VerifyDBEngine()
         modMain.goGlobals.gdbProfile = OTUtility2008.modGlobals.goDBEngine.OpenDatabase(sDb)
         OTProcess2008.modMain.goGraphicalObjects = New OTProcess2008.CGraphicalObjects
-        ' The chart's drawing tools (the drawing toolbar's and the chart menu's DrawCommand, the program's own module).
-        Dim oDrawCommand As Reflection.MethodInfo = GetType(CChart).Assembly.GetType("OTCore2008.modMain").GetMethod("DrawCommand")
         Try
             Using oForm As New Windows.Forms.Form, oBox As New Windows.Forms.PictureBox
                 oBox.Size = New Drawing.Size(600, 400)
                 oForm.Controls.Add(oBox)
                 Dim oDP As OTVotingEngine2008.CDP = ChartDrawingTests.RisingBars()
                 Dim oChart As CChart = Nothing
-                ' The chart of a symbol the data server holds (its drawings are kept with the symbol).
                 Dim oData As New OTProcess2008.CRTData
                 oData.Symbol = "TST" : oData.Country = "US" : oData.Exchange = "NYSE" : oData.SymbolType = enuSymbolType.enuSymbolTypeStock
                 Dim oGDI As CGDIPlus = ChartDrawingTests.DrawChart(oBox, oDP, oChart, oData)
                 Dim oManager As IOTGraphManager = oGDI
                 Dim fX1, fY1, fX2, fY2 As Single
                 oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(4), 15, fX1, fY1)
-                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(14), 25, fX2, fY2)
-
+                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(14), fPrice, fX2, fY2)
                 ' The trend line tool, then a press, a drag and a release on the prices draw the line, which the chart keeps.
-                oDrawCommand.Invoke(Nothing, New Object() {Nothing, oChart, enuDrawCommand.enuDrawSegment})
+                GetType(CChart).Assembly.GetType("OTCore2008.modMain").GetMethod("DrawCommand").Invoke(Nothing, New Object() {Nothing, oChart, enuDrawCommand.enuDrawSegment})
                 oManager.MouseDown(enuMouseButtons.enuLeftButton, 0, fX1, fY1)
                 oManager.MouseMove(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
                 oManager.MouseUp(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
-                Dim oLines As List(Of IOTGraph) = oChart.Graphs.FindAll(Function(oGraph As IOTGraph) oGraph.Type = enuGraphType.enuTrendline)
-                Assert.Equal(1, oLines.Count)
-                Assert.False(oLines(0).IsEmpty)
-
-                ' The pointer picks the line at its end; Delete deletes it.
-                oDrawCommand.Invoke(Nothing, New Object() {Nothing, oChart, enuDrawCommand.enuDrawPointer})
-                oManager.MouseDown(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
-                oManager.MouseUp(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
-                Assert.Same(oLines(0), DirectCast(oChart, IOTGraphManager).SelectedGraph)
-                Assert.True(oManager.KeyDown(CShort(Windows.Forms.Keys.Delete), 0))
-                Assert.DoesNotContain(oLines(0), oChart.Graphs)
+                fnRun(oChart, oGDI, oDP, fX2, fY2)
             End Using
         Finally
             modMain.goGlobals.gdbProfile.Close()
@@ -57,13 +47,25 @@ Public Class ChartWindowTests
     End Sub
 
     <Fact>
+    Public Sub TrendLineIsDrawnWithTheMouseAndDeletedWithTheDeleteKey()
+        WithTrendLine(25, Sub(oChart, oGDI, oDP, fX2, fY2)
+                              Dim oManager As IOTGraphManager = oGDI
+                              Dim oLines As List(Of IOTGraph) = oChart.Graphs.FindAll(Function(oGraph As IOTGraph) oGraph.Type = enuGraphType.enuTrendline)
+                              Assert.Equal(1, oLines.Count)
+                              Assert.False(oLines(0).IsEmpty)
+
+                              ' The pointer picks the line at its end; Delete deletes it.
+                              GetType(CChart).Assembly.GetType("OTCore2008.modMain").GetMethod("DrawCommand").Invoke(Nothing, New Object() {Nothing, oChart, enuDrawCommand.enuDrawPointer})
+                              oManager.MouseDown(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
+                              oManager.MouseUp(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
+                              Assert.Same(oLines(0), DirectCast(oChart, IOTGraphManager).SelectedGraph)
+                              Assert.True(oManager.KeyDown(CShort(Windows.Forms.Keys.Delete), 0))
+                              Assert.DoesNotContain(oLines(0), oChart.Graphs)
+                          End Sub)
+    End Sub
+
+    <Fact>
     Public Sub PropertiesOfASelectedTrendLineSetItsColourAndWidthAndTheChartDrawsThem()
-        Dim sDb As String = IO.Path.Combine(IO.Path.GetTempPath(), "chartwindow" & Guid.NewGuid().ToString("N") & ".otp")
-        Dim oSavedDb As dao.Database = modMain.goGlobals.gdbProfile
-        Call New CIni(sDb, "Ini").Dispose()
-        modUtility.VerifyDBEngine()
-        modMain.goGlobals.gdbProfile = OTUtility2008.modGlobals.goDBEngine.OpenDatabase(sDb)
-        OTProcess2008.modMain.goGraphicalObjects = New OTProcess2008.CGraphicalObjects
         ' The settings dialog is answered red, 3 wide, OK.
         Dim oTimer As Windows.Forms.Timer = PriceDataTests.AnswerDialogs(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
             {GetType(OTGraphs2008.frmTrendlineSettings), Sub(f)
@@ -72,35 +74,17 @@ Public Class ChartWindowTests
                                                             DirectCast(f.AcceptButton, Windows.Forms.Button).PerformClick()
                                                         End Sub}})
         Try
-            Using oForm As New Windows.Forms.Form, oBox As New Windows.Forms.PictureBox
-                oBox.Size = New Drawing.Size(600, 400)
-                oForm.Controls.Add(oBox)
-                Dim oDP As OTVotingEngine2008.CDP = ChartDrawingTests.RisingBars()
-                Dim oChart As CChart = Nothing
-                Dim oData As New OTProcess2008.CRTData
-                oData.Symbol = "TST" : oData.Country = "US" : oData.Exchange = "NYSE" : oData.SymbolType = enuSymbolType.enuSymbolTypeStock
-                Dim oGDI As CGDIPlus = ChartDrawingTests.DrawChart(oBox, oDP, oChart, oData)
-                Dim oManager As IOTGraphManager = oGDI
-                Dim fX1, fY1, fX2, fY2, fX, fY As Single
-                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(4), 15, fX1, fY1)
-                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(14), 15, fX2, fY2)
-                oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(9), 15, fX, fY)
-                ' A level line drawn with the trend line tool, selected as it is drawn.
-                GetType(CChart).Assembly.GetType("OTCore2008.modMain").GetMethod("DrawCommand").Invoke(Nothing, New Object() {Nothing, oChart, enuDrawCommand.enuDrawSegment})
-                oManager.MouseDown(enuMouseButtons.enuLeftButton, 0, fX1, fY1)
-                oManager.MouseMove(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
-                oManager.MouseUp(enuMouseButtons.enuLeftButton, 0, fX2, fY2)
-
-                ' Properties... (the chart menu's MenuGraphProperties) edits the selected line; the chart draws it red and wider.
-                Assert.True(oChart.EditActiveGraph())
-                oGDI.Render()
-                Assert.Equal(Drawing.Color.Red.ToArgb(), oGDI.Frame.GetPixel(CInt(fX), CInt(fY) + 2).ToArgb())
-            End Using
+            ' A level line drawn with the trend line tool, selected as it is drawn.
+            WithTrendLine(15, Sub(oChart, oGDI, oDP, fX2, fY2)
+                                  Dim fX, fY As Single
+                                  oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(9), 15, fX, fY)
+                                  ' Properties... (the chart menu's MenuGraphProperties) edits the selected line; the chart draws it red and wider.
+                                  Assert.True(oChart.EditActiveGraph())
+                                  oGDI.Render()
+                                  Assert.Equal(Drawing.Color.Red.ToArgb(), oGDI.Frame.GetPixel(CInt(fX), CInt(fY) + 2).ToArgb())
+                              End Sub)
         Finally
             oTimer.Stop()
-            modMain.goGlobals.gdbProfile.Close()
-            modMain.goGlobals.gdbProfile = oSavedDb
-            IO.File.Delete(sDb)
         End Try
     End Sub
 
