@@ -34,33 +34,20 @@ Public Class ProfileTests
     End Sub
     <Fact>
     Public Sub ProfileThatIsNotADatabaseLeavesTheOpenProfileOpen()
-        Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim sText As String = IO.Path.Combine(modAppUtils.AppPath(), "Profiles", "x" & sProfile & ".otp")
-        Dim oSavedIni As CIni = modMain.goGlobals.goIni
         Dim bSavedSilent As Boolean = AlbeTix.modOTError.SilentReport
-        modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), sProfile & ".otd"), "INI")
-        AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "ProfileTests.log")
         AlbeTix.modOTError.SilentReport = True
-        StrategyTests.StartObjects()
-        Dim oCallback As New COTProcessCallback
-        Try
-            Assert.True(oCallback.CreateProfile(sProfile))
-            IO.File.WriteAllText(sText, "a text file, not a database")
-            oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
-            oCallback.CmdRequest(enuCommandId.enuSelectProfile, "x" & sProfile, enuProcessRequire.None)
-            oCallback.ProcessCommands(True, False)
-            Assert.Equal(sProfile, modMain.goProfile.Description)
-            Assert.Equal(sProfile, modMain.goGlobals.goIni.LoadData("Profiles", "MRU1", ""))
-        Finally
-            If modMain.goGlobals.gdbProfile IsNot Nothing Then modMain.goGlobals.gdbProfile.Close()
-            modMain.goGlobals.gdbProfile = Nothing
-            If modMain.goProfile IsNot Nothing Then modMain.goProfile.Dispose()
-            IO.File.Delete(IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"))
-            IO.File.Delete(sText)
-            modMain.goProfile = Nothing
-            modMain.goProfileIni = Nothing
-            modMain.goGlobals.goIni = oSavedIni
-            AlbeTix.modOTError.SilentReport = bSavedSilent
-        End Try
+        StrategyTests.WithProfile(Sub(oCallback, sProfile)
+                                      Dim sText As String = IO.Path.Combine(modAppUtils.AppPath(), "Profiles", "x" & sProfile & ".otp")
+                                      Try
+                                          IO.File.WriteAllText(sText, "a text file, not a database")
+                                          oCallback.CmdRequest(enuCommandId.enuSelectProfile, "x" & sProfile, enuProcessRequire.None)
+                                          oCallback.ProcessCommands(True, False)
+                                          Assert.Equal(sProfile, modMain.goProfile.Description)
+                                          Assert.Equal(sProfile, modMain.goGlobals.goIni.LoadData("Profiles", "MRU1", ""))
+                                      Finally
+                                          IO.File.Delete(sText)
+                                          AlbeTix.modOTError.SilentReport = bSavedSilent
+                                      End Try
+                                  End Sub)
     End Sub
 End Class

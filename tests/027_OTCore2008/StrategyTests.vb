@@ -26,7 +26,7 @@ Public Class StrategyTests
     End Sub
 
     ''' <summary>Makes and opens a new profile through the callback, runs the test, then closes and deletes it.</summary>
-    Private Shared Sub WithProfile(ByVal oTest As Action(Of COTProcessCallback, String))
+    Friend Shared Sub WithProfile(ByVal oTest As Action(Of COTProcessCallback, String))
         Dim sProfile As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim oSavedIni As CIni = modMain.goGlobals.goIni
         modMain.goGlobals.goIni = New CIni(IO.Path.Combine(IO.Path.GetTempPath(), sProfile & ".otd"), "INI")
