@@ -214,14 +214,24 @@ Partial Public Class COTProcessCallback
     ''' <summary>Makes sProfile the open profile (goProfile, goProfileIni, gdbProfile) and opens its symbol lists.</summary>
     Private Sub LoadProfile(ByVal sProfile As String)
         Dim sStack As String = String.Empty
-        ' The database opens first: a file that is not one leaves the open profile (or none) as it was.
+        ' The database and the profile's settings load first: a file that is not a profile leaves the open profile (or none) as it was.
         Dim oDB As dao.Database = goDBEngine.OpenDatabase(ProfilePath(sProfile))
+        Dim oProfile As New CProfile
+        Dim oIni As CIni
+        Try
+            oProfile.Name = sProfile
+            ' The file as it stands in the Profiles folder.
+            oIni = New CIni(ProfilePath(sProfile), "Ini")
+            oProfile.SetProfileIni(oIni)
+            Dim bRT As Boolean = oProfile.IsRTProfile ' the first setting read loads them all
+        Catch
+            oProfile.Dispose()
+            oDB.Close()
+            Throw
+        End Try
         Call CloseProfile()
-        goProfile = New CProfile
-        goProfile.Name = sProfile
-        ' The file as it stands in the Profiles folder.
-        goProfileIni = New CIni(ProfilePath(sProfile), "Ini")
-        goProfile.SetProfileIni(goProfileIni)
+        goProfile = oProfile
+        goProfileIni = oIni
         goGlobals.gcolProfiles.Item(sProfile) = goProfile
         goGlobals.gdbProfile = oDB
         Call OpenProfileData(sProfile)

@@ -33,19 +33,27 @@ Public Class ProfileTests
         End Try
     End Sub
     <Fact>
-    Public Sub ProfileThatIsNotADatabaseLeavesTheOpenProfileOpen()
+    Public Sub ProfileThatCannotBeOpenedLeavesTheOpenProfileOpen()
         Dim bSavedSilent As Boolean = AlbeTix.modOTError.SilentReport
         AlbeTix.modOTError.SilentReport = True
         StrategyTests.WithProfile(Sub(oCallback, sProfile)
                                       Dim sText As String = IO.Path.Combine(modAppUtils.AppPath(), "Profiles", "x" & sProfile & ".otp")
+                                      Dim sOther As String = IO.Path.Combine(modAppUtils.AppPath(), "Profiles", "y" & sProfile & ".otp")
                                       Try
                                           IO.File.WriteAllText(sText, "a text file, not a database")
-                                          oCallback.CmdRequest(enuCommandId.enuSelectProfile, "x" & sProfile, enuProcessRequire.None)
-                                          oCallback.ProcessCommands(True, False)
-                                          Assert.Equal(sProfile, modMain.goProfile.Description)
-                                          Assert.Equal(sProfile, modMain.goGlobals.goIni.LoadData("Profiles", "MRU1", ""))
+                                          ' A database whose Ini table holds no settings.
+                                          Dim oDB As dao.Database = New dao.DBEngine().CreateDatabase(sOther, ";LANGID=0x0409;CP=1252;COUNTRY=0")
+                                          oDB.Execute("CREATE TABLE Ini (Other INTEGER)")
+                                          oDB.Close()
+                                          For Each sBad As String In {"x" & sProfile, "y" & sProfile}
+                                              oCallback.CmdRequest(enuCommandId.enuSelectProfile, sBad, enuProcessRequire.None)
+                                              oCallback.ProcessCommands(True, False)
+                                              Assert.Equal(sProfile, modMain.goProfile.Description)
+                                              Assert.Equal(sProfile, modMain.goGlobals.goIni.LoadData("Profiles", "MRU1", ""))
+                                          Next
                                       Finally
                                           IO.File.Delete(sText)
+                                          IO.File.Delete(sOther)
                                           AlbeTix.modOTError.SilentReport = bSavedSilent
                                       End Try
                                   End Sub)
