@@ -100,7 +100,7 @@ Partial Public Class COTProcessCallback
         End Select
     End Sub
 
-    ''' <summary>Exit: charts closed, the window's place kept, the servers stopped, then the program ends.</summary>
+    ''' <summary>Exit: charts and the portfolio simulation closed, the window's place kept, the servers stopped, then the program ends.</summary>
     Private Sub Shutdown()
         Dim sStack As String = String.Empty
         mbExiting = True
@@ -110,6 +110,7 @@ Partial Public Class COTProcessCallback
             goGlobals.gbExit = True
             If Not gmdiMain Is Nothing Then gmdiMain.SaveFormPosition()
             Call CloseAllCharts()
+            Call ClosePortfolioSimulation()
             If Not goAnalyzeServer Is Nothing Then goAnalyzeServer.Terminate()
             If Not goDataServer Is Nothing Then goDataServer.Terminate()
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)

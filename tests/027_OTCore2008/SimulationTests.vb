@@ -265,9 +265,10 @@ Public Class SimulationTests
         AddHandler oTimer.Tick, Sub()
                                     For Each oForm As Form In Application.OpenForms.Cast(Of Form)().ToList()
                                         If oForm.GetType().Name = "frmPortfolioSimulationSettings" Then
-                                            ' The settings: the strategy's orders over the focus list.
+                                            ' The settings: the strategy's orders over the focus list, on the weekly period.
                                             DirectCast(oForm.Controls.Find("optFocusList", True)(0), RadioButton).Checked = True
                                             oForm.Controls.Find("cmbStrategy", True)(0).Text = sProfile
+                                            With AllControls(oForm).OfType(Of ctlCmbPC)().Single().cmbPC : .SelectedIndex = .Items.IndexOf("WEEKLY") : End With
                                             DirectCast(oForm.Controls.Find("cmdOK", True)(0), Button).PerformClick()
                                         ElseIf oForm.GetType().Name = "MessageBoxForm" OrElse oForm.Modal Then
                                             asShown.Add(oForm.Text & ":" & String.Join("/", AllControls(oForm).Select(Function(c) c.Text))) : oForm.Close()
@@ -351,7 +352,7 @@ Public Class SimulationTests
     End Sub
 
     <Fact>
-    Public Sub SimulationReplaysTheStrategyOrdersOfTwoSymbolsAnalyzedFromTheirBars()
+    Public Sub SimulationReplaysTheStrategyOrdersOfTwoSymbolsAnalyzedFromTheirBarsOnTheWeeklyPeriodChosen()
         WithAnalyzedStrategy(
             Sub(frmMain As mdiMain, oCallback As COTProcessCallback, asShown As List(Of String))
                 oCallback.CmdRequest(enuCommandId.enuModeChange, enuMode.SIMULATION_MODE, enuProcessRequire.None)
@@ -373,6 +374,9 @@ Public Class SimulationTests
                 Dim colSymbols As New SortedSet(Of String)(oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Symbol"))))
                 Assert.Equal({"AAA", "BBB"}, colSymbols.ToArray())
                 Assert.Equal(oTrades.Tables("Fixed Trade Size").Rows.Count, oStats.nNumberOfTrades)
+                ' The run's period is the weekly one chosen: its trades fall on weekly bars' dates (the weeks' Fridays).
+                Assert.Equal(enuPeriodicity.weeklys, oEquity.EquityParameters.nPeriodicity)
+                Assert.All(oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)(), Sub(r) Assert.Equal({DayOfWeek.Friday, DayOfWeek.Friday}, {CDate(r("EntryDate")).DayOfWeek, CDate(r("ExitDate")).DayOfWeek}))
                 Dim dProfit As Double = oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)().Sum(Function(r) CDbl(r("Profit")))
                 Assert.Equal(100000 + dProfit, oStats.dblEndingEquity, 3)
                 ' The statistics box shows the method's statistics.
@@ -380,7 +384,7 @@ Public Class SimulationTests
                 Assert.Contains(vbTab & oStats.nNumberOfTrades & vbCrLf, oField("_ctlStatistics").ToString())
                 ' Its equity curve, on the dates of the orders: the last point is the ending equity on the last exit's date.
                 Dim oChart As INSChart = DirectCast(DirectCast(oField("maoChart"), IOTGraph())(oEquity.SimulationMethods.Count), INSChart)
-                Dim oCurve As CCalculationsBase = DirectCast(oChart.DPEx(enuPeriodicity.Dailys, 1), OTVotingEngine2008.CDP).GetDPCalculation(enuDPCalculationType.eCalcEquityVS, -1, New Single() {nMethod})
+                Dim oCurve As CCalculationsBase = DirectCast(oChart.DPEx(enuPeriodicity.weeklys, 1), OTVotingEngine2008.CDP).GetDPCalculation(enuDPCalculationType.eCalcEquityVS, -1, New Single() {nMethod})
                 Assert.Equal(CSng(oStats.dblEndingEquity), oCurve.ArraySingleData(1).Last())
                 Assert.Equal(oTrades.Tables("Fixed Trade Size").Rows.Cast(Of DataRow)().Max(Function(r) CDate(r("ExitDate"))), oCurve.ArrayDateData(0).Last())
             End Sub)
