@@ -8,7 +8,7 @@ Imports AlbeTix
 ''' which the script compiler turns into the functions the chart calls.
 ''' </summary>
 Public Class frmColorChartRule
-    Inherits System.Windows.Forms.Form
+    Inherits OTGraphs2008.frmSettingsDialog
 
     Private msTemplate As String
     Private moColorChart As CColorChart
@@ -17,9 +17,6 @@ Public Class frmColorChartRule
     Private cmbArea As New System.Windows.Forms.ComboBox
     Private txtRule As New System.Windows.Forms.TextBox
     Private txtSymbol As New System.Windows.Forms.TextBox
-    Private WithEvents cmdColor As New System.Windows.Forms.Button
-    Private cmdOK As New System.Windows.Forms.Button
-    Private cmdCancel As New System.Windows.Forms.Button
 
     Public Sub New(ByVal sTemplate As String, ByVal oColorChart As CColorChart)
         MyBase.New()
@@ -30,43 +27,13 @@ Public Class frmColorChartRule
 
     ''' <summary>The dialog's controls: pane, area, rule script, symbol, colour, OK and Cancel.</summary>
     Private Sub InitializeComponent()
-        Dim asLabels() As String = {TL("Pane"), TL("Area"), TL("Rule"), TL("Symbol"), TL("Color")}
-        Dim aoControls() As System.Windows.Forms.Control = {cmbPane, cmbArea, txtRule, txtSymbol, cmdColor}
-        Dim nTop As Integer = 8
         Me.Text = TL("Color Chart Rule")
-        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
-        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.ClientSize = New System.Drawing.Size(400, 250)
         cmbPane.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         cmbArea.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         txtRule.Multiline = True
         txtRule.Height = 70
-        For nIndex As Integer = 0 To aoControls.Length - 1
-            Dim lblCaption As New System.Windows.Forms.Label
-            lblCaption.Text = asLabels(nIndex)
-            lblCaption.SetBounds(8, nTop + 3, 70, 20)
-            aoControls(nIndex).SetBounds(80, nTop, 310, IIf(aoControls(nIndex) Is txtRule, 70, 22))
-            Me.Controls.Add(lblCaption)
-            Me.Controls.Add(aoControls(nIndex))
-            nTop = aoControls(nIndex).Bottom + 6
-        Next nIndex
-        cmdOK.Text = TL("OK")
-        cmdOK.DialogResult = System.Windows.Forms.DialogResult.OK
-        cmdOK.SetBounds(230, nTop + 6, 75, 24)
-        cmdCancel.Text = TL("Cancel")
-        cmdCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        cmdCancel.SetBounds(315, nTop + 6, 75, 24)
-        Me.Controls.Add(cmdOK)
-        Me.Controls.Add(cmdCancel)
-        Me.AcceptButton = cmdOK
-        Me.CancelButton = cmdCancel
-    End Sub
-
-    Private Sub cmdColor_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdColor.Click
-        Using dlgColor As New System.Windows.Forms.ColorDialog
-            dlgColor.Color = cmdColor.BackColor
-            If dlgColor.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then cmdColor.BackColor = dlgColor.Color
-        End Using
+        LayoutRows(70, New String() {TL("Pane"), TL("Area"), TL("Rule"), TL("Symbol"), TL("Color")}, New System.Windows.Forms.Control() {cmbPane, cmbArea, txtRule, txtSymbol, cmdColor})
     End Sub
 
     ''' <summary>The areas of the chosen pane, the ones a rule may colour.</summary>
