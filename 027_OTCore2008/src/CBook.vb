@@ -27,11 +27,12 @@ Public Class CBook
         Return UCase(sSymbol) & ";" & UCase(sExchange) & ";" & CInt(nPeriodicity) & ";" & nCompression
     End Function
 
-    ''' <summary>The chart window shows sSymbol: its symbol object is made and set, which loads its bars.</summary>
+    ''' <summary>The chart window shows sSymbol: its symbol object is made with the country, exchange and type the focus list's list (and so the analysis) gives it, and set, which loads its bars.</summary>
     Public Sub SetChartSymbol(ByVal fChart As frmChart, ByVal sSymbol As String)
         Dim oSymbol As New OTProcess2008.CSymbol
         If fChart Is Nothing OrElse Len(Trim(sSymbol)) = 0 Then Exit Sub
-        oSymbol.Symbol = sSymbol
+        Dim tSym As tSymbol = DirectCast(goOTProcessCallback, COTProcessCallback).FocusListSymbols().Find(Function(t As tSymbol) StrComp(t.sSymbol, Trim(sSymbol), CompareMethod.Text) = 0)
+        oSymbol.Initialize(sSymbol, tSym.sCountry, tSym.sExchange, tSym.nSymbolType)
         fChart.SymbolObject = oSymbol
     End Sub
 

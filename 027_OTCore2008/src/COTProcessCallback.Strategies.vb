@@ -158,7 +158,7 @@ Partial Public Class COTProcessCallback
     End Function
 
     ''' <summary>The symbols of the list the focus list shows (else My Symbols), in its order.</summary>
-    Private Function FocusListSymbols() As List(Of tSymbol)
+    Friend Function FocusListSymbols() As List(Of tSymbol)
         Dim oList As DordaZa.CSymbolList = If(FocusListMade() AndAlso Not mfrmFocusList.SelectedList Is Nothing, mfrmFocusList.SelectedList, StaticList(""))
         Dim atSymbols() As tSymbol = Nothing
         Dim nNumSymbols As Integer

@@ -447,6 +447,20 @@ Public Class SimulationTests
         Assert.Equal(1S, oParameters.nCompression)
     End Sub
 
+    ''' <summary>A chart asked for from the focus list by its symbol's text has the symbol as the analysis keeps it: its FocusList row's country, exchange and type, which signal updates and the simulation's orders match.</summary>
+    <Fact>
+    Public Sub AChartOpenedFromTheFocusListHasItsSymbolsCountryExchangeAndType()
+        WithAnalyzedStrategy(
+            Sub(frmMain As mdiMain, oCallback As COTProcessCallback, asShown As List(Of String))
+                oCallback.CmdRequest(enuCommandId.enuFL_SetQuickChart, "AAA", enuProcessRequire.PROCESS_APPMESSAGE)
+                oCallback.ProcessCommands(True, False)
+                Dim oSymbol As OTProcess2008.CSymbol = frmMain.MdiChildren.OfType(Of frmChart)().Single().SymbolObject
+                Dim rs As dao.Recordset = modMain.goGlobals.gdbProfile.OpenRecordset("SELECT [Country], [ExchangeName], [Type] FROM [FocusList] WHERE [Symbol] = 'AAA'", dao.RecordsetTypeEnum.dbOpenSnapshot)
+                Assert.Equal({CStr(rs.Fields("Country").Value), CStr(rs.Fields("ExchangeName").Value), CStr(rs.Fields("Type").Value)}, {oSymbol.Country, oSymbol.Exchange, CStr(CInt(oSymbol.SymType))})
+                rs.Close()
+            End Sub)
+    End Sub
+
     ''' <summary>The focus list's Signals column names the analyzed symbols' signals (modSignals' names), not their stored codes.</summary>
     <Fact>
     Public Sub TheFocusListNamesTheSignalsOfTheAnalyzedSymbols()
