@@ -36,11 +36,15 @@ Friend Class frmTemplate
         sName = Trim(txtName.Text)
     End Sub
 
-    ''' <summary>The name becomes a file name (TradePlans\name.ott): it must be given and hold no path characters.</summary>
+    ''' <summary>The name becomes a file name (TradePlans\name.ott): it must be given, hold no path characters and be no template's yet.</summary>
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
         Dim sName As String = Trim(txtName.Text)
         If sName = "" OrElse sName.IndexOfAny(IO.Path.GetInvalidFileNameChars) >= 0 Then
             MessageBox.Show(Me, TL("Enter a valid template name."), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Exit Sub
+        End If
+        If IO.File.Exists(CTradePlanUtils.TemplatePath & sName & CTradePlanUtils.TemplateExtension) Then
+            MessageBox.Show(Me, TL("The template '%1' already exists!", sName), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
         Me.DialogResult = DialogResult.OK

@@ -287,6 +287,44 @@ Public Class TradePlanEngineTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The name of a template that exists is refused in the name dialog with a message; the new template stays in the
+    ''' editor, saves under the next name given, and the existing template's file is not touched.
+    ''' </summary>
+    <Fact>
+    Public Sub NameOfAnExistingTemplateIsRefusedAndTheNextNameSaves()
+        Dim sOld As String = SaveTemplate(moClient.TradePlanManager)
+        Dim sFile As String = OTUtility2008.modAppUtils.AppPath() & "\TradePlans\" & sOld & ".ott"
+        Dim abOld() As Byte = IO.File.ReadAllBytes(sFile)
+        Dim sName As String = "New" & Guid.NewGuid().ToString("N")
+        Dim asShown As New List(Of String)
+        Dim fnButton = Function(oForm As Form, sText As String) oForm.Controls.Cast(Of Control)().SelectMany(Function(c) c.Controls.Cast(Of Control)().Concat({c})).OfType(Of Button)().First(Function(b) b.Text = sText)
+        Dim fnForm = Function(sType As String) Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.GetType().Name = sType)
+        ' The name dialog is given the existing name, then (after the message box) the new one.
+        Dim oTimer As Timer = PriceDataTests.AnswerDialogs(New Dictionary(Of Type, Action(Of Form)) From {
+            {GetType(Form), Sub(oBox)
+                                asShown.Add(oBox.Text)
+                                oBox.Close()
+                            End Sub},
+            {GetType(CTradePlan).Assembly.GetType("OTTradePlanEngine2008.frmTemplate"), Sub(oDialog)
+                                                                                          oDialog.Controls.OfType(Of TextBox)().First().Text = If(asShown.Count = 0, sOld, sName)
+                                                                                          fnButton(oDialog, "&OK").PerformClick()
+                                                                                      End Sub}})
+        Dim sError As String = ""
+        Assert.True(moClient.TradePlanManager.ManageTemplates(False, sError), sError)
+        Dim oTemplates As Form = fnForm("frmTemplateManager")
+        Try
+            fnButton(oTemplates, "&New").PerformClick()
+            fnButton(fnForm("frmTemplateEditor"), "&OK").PerformClick()
+        Finally
+            oTimer.Stop()
+            oTemplates.Close()
+        End Try
+        Assert.Equal({"Save Template As"}, asShown)
+        Assert.NotNull(moClient.TradePlanManager.TradePlanTemplate(sName))
+        Assert.Equal(abOld, IO.File.ReadAllBytes(sFile))
+    End Sub
+
     ''' <summary>The pilot language's counts (INSBrokerage of the broker manager) follow the paper broker's plan, order and position.</summary>
     <Fact>
     Public Sub BrokerageCountsFollowThePlanItsOrderAndPosition()
