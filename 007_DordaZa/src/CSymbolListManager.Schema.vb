@@ -25,7 +25,8 @@ Partial Public Class CSymbolListManager
                 "[Periodicity] LONG, [Compression] LONG, [LastEdited] DATETIME, [LastCalculated] DATETIME, [SQLText] MEMO, [Script] MEMO)"}, _
             New String() {"IndustryGroups", "CREATE TABLE [IndustryGroups] ([GroupID] LONG, [GroupName] TEXT(100))"}, _
             New String() {"FundamentalCriteria", "CREATE TABLE [FundamentalCriteria] ([ShortName] TEXT(20), [Name] TEXT(100))"}, _
-            New String() {"CriteriaLibrary", "CREATE TABLE [CriteriaLibrary] ([Name] TEXT(50), [RuleText] MEMO)"}, _
+            New String() {"CriteriaLibrary", "CREATE TABLE [CriteriaLibrary] ([Name] TEXT(50), [RuleText] MEMO, [Description] TEXT(255), [SQLText] MEMO, [RuleType] LONG, " & _
+                "[FieldShortName] TEXT(20), [FieldDisplayName] TEXT(100), [LowerValue] DOUBLE, [UpperValue] DOUBLE, [IsUsingPercentage] BIT)"}, _
             New String() {"Version", "CREATE TABLE [Version] ([Number] TEXT(20))"}}
 
         System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(sDatabase.Replace("\"c, System.IO.Path.DirectorySeparatorChar)))
@@ -36,6 +37,8 @@ Partial Public Class CSymbolListManager
         End If
         Try
             For Each asTable As String() In asTables
+                ' A criteria library of an older start holds only Name and RuleText, which no saved rule could fill: it is made again.
+                If asTable(0) = "CriteriaLibrary" AndAlso DAOTableExists(oDB, asTable(0)) AndAlso Not DAOFieldExists(oDB, asTable(0), "Description") Then oDB.Execute("DROP TABLE [CriteriaLibrary]")
                 If DAOTableExists(oDB, asTable(0)) Then Continue For
                 oDB.Execute(asTable(1))
                 Select Case asTable(0)

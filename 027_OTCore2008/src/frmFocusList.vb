@@ -27,6 +27,8 @@ Friend Class frmFocusList
     Private ReadOnly lblSignals As New Label
     Private WithEvents ctlScans As ctlOmniScans
     Private mbLoading As Boolean
+    Private mbReloadingScans As Boolean
+    Private mbScansChanged As Boolean
 
     Public Sub New()
         Dim pgList As New TabPage(TL("Focus List"))
@@ -99,8 +101,26 @@ Friend Class frmFocusList
 
     ''' <summary>The lists and the scans control's tree read again (a profile opened, lists imported).</summary>
     Public Sub ReloadLists()
-        If ctlScans.IsInitialized Then ctlScans.Reload()
+        If ctlScans.IsInitialized Then Call ReloadScans()
         Call LoadLists()
+    End Sub
+
+    ''' <summary>
+    ''' The scans tree built again. Its build lets clicks run (DoEvents once a list, also inside an analysis): a rebuild
+    ''' they ask for (Add Symbol) follows the one under way instead of clearing the tree it is building.
+    ''' </summary>
+    Private Sub ReloadScans()
+        mbScansChanged = True
+        If mbReloadingScans Then Exit Sub
+        mbReloadingScans = True
+        Try
+            Do While mbScansChanged
+                mbScansChanged = False
+                ctlScans.Reload()
+            Loop
+        Finally
+            mbReloadingScans = False
+        End Try
     End Sub
 
     ''' <summary>Lists every list of the manager (the profile's static lists and the scan lists) and keeps the one shown.</summary>
@@ -155,7 +175,7 @@ Friend Class frmFocusList
         If oAllAnalyzed Is Nothing Then Exit Sub
         nNumSymbols = oAllAnalyzed.Count
         DordaZa.modMain.goSymbolListManager.UpdateAllAnalyzedList()
-        If oAllAnalyzed.Count <> nNumSymbols Then ctlScans.Reload()
+        If oAllAnalyzed.Count <> nNumSymbols Then Call ReloadScans()
     End Sub
 
     ''' <summary>The row of sSymbol, or Nothing.</summary>

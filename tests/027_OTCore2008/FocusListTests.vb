@@ -174,6 +174,55 @@ Public Class FocusListTests
                          End Sub)
     End Sub
 
+    ''' <summary>
+    ''' An Add Symbol clicked as an analysis makes the focus list rebuild the scans tree (the click runs in the rebuild's
+    ''' DoEvents) adds its symbol with no error: the tree shows it, each list once.
+    ''' </summary>
+    <Fact>
+    Public Sub AddSymbolDuringTheAnalysisRebuildIsAdded()
+        WithListsProfile(Sub(oCallback, sRoot)
+                             For Each sSymbol As String In {"AAA", "BBB", "CCC"}
+                                 Assert.True(oCallback.frmFocusListSymbolExists(sSymbol, True, ""))
+                             Next
+                             oCallback.FLVisible = True
+                             Dim oForm As frmFocusList = DirectCast(GetType(COTProcessCallback).GetField("mfrmFocusList", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oCallback), frmFocusList)
+                             Try
+                                 modMain.goGlobals.gdbProfile.Execute("INSERT INTO [FocusList] ([Symbol], [Country], [ExchangeName], [Type], [StaticLists], [Tag]) VALUES ('AAA', 'US', '', 1, '', 0)")
+                                 oForm.BeginInvoke(Sub() oCallback.AddNewSymbol(enuSymbolType.enuStock, "DDD", "US", ""))
+                                 oCallback.frmFocusListDataChanged()
+                                 Assert.Equal(New String() {"OmniScan Lists", "All Analyzed (1)", "Positions", "My Scans", "My Symbols", "My Symbols (4)"}, TreeTexts(oForm))
+                             Finally
+                                 CloseFocusList(oForm)
+                             End Try
+                         End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' A rule saved to the criteria library (Save To Library) is in the library after a restart, also where the lists
+    ''' database was made by an earlier start, whose criteria library held only Name and RuleText.
+    ''' </summary>
+    <Fact>
+    Public Sub LibraryRuleIsKeptAfterARestart()
+        WithListsProfile(Sub(oCallback, sRoot)
+                             Dim sDatabase As String = CFileDatabase.GetSymbolsDatabaseName(sRoot, "US", enuSymbolType.enuStock, False)
+                             modDataGlobal.TerminateOmniScans()
+                             Dim oDB As dao.Database = New dao.DBEngine().OpenDatabase(sDatabase, False)
+                             oDB.Execute("DROP TABLE [CriteriaLibrary]")
+                             oDB.Execute("CREATE TABLE [CriteriaLibrary] ([Name] TEXT(50), [RuleText] MEMO)")
+                             oDB.Close()
+                             CSymbolListManager.CreateSystemListsDatabase(sDatabase)
+                             Assert.True(modDataGlobal.InitializeOmniScans(enuSymbolType.enuStock, True, True, False))
+                             CCriteriaRuleLibrary.GetInstance().AddSavedRule("Above55", New CCriteriaRule("", "C > 55", enuCriteriaRuleType.enuTechnicalFormula), "")
+
+                             modDataGlobal.TerminateOmniScans()
+                             CSymbolListManager.CreateSystemListsDatabase(sDatabase)
+                             Assert.True(modDataGlobal.InitializeOmniScans(enuSymbolType.enuStock, True, True, False))
+                             Dim oRule As CCriteriaRule = CCriteriaRuleLibrary.GetInstance().GetRuleByName("Above55")
+                             Assert.Equal("C > 55", oRule.RuleText)
+                             Assert.True(oRule.IsTechnicalRule)
+                         End Sub)
+    End Sub
+
     ''' <summary>A scan over My Symbols with a technical rule, in the My Scans folder.</summary>
     Private Shared Function NewScan(ByVal sRule As String) As CSymbolList
         Dim oScan As CSymbolList = goSymbolListManager.AddSymbolList(goSymbolListManager.FindFolderByName("My Scans"), enuListType.enuCustomList, "")
