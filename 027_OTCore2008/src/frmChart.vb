@@ -122,6 +122,16 @@ Public Class frmChart
 
     End Sub
 
+    ''' <summary>
+    ''' Mono gives the focus (WM_SETFOCUS) to a chart brought to the front (its title bar, its chart area, Window > its
+    ''' name, OpenChart's Activate) but raises no Activated for it when that focus goes straight on to a control in it; the
+    ''' chart is then activated here once, after the activation, unless its Activated has made it the active chart.
+    ''' </summary>
+    Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
+        MyBase.WndProc(m)
+        If m.Msg = &H7 AndAlso Not gmdiMain Is Nothing AndAlso gmdiMain.IsHandleCreated Then gmdiMain.BeginInvoke(Sub() If gmdiMain.ActiveMdiChild Is Me AndAlso Not gfrmActiveChart Is Me Then Form_Activate(Me, EventArgs.Empty))
+    End Sub
+
     Private Sub Form_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
         Dim sThisProcedure As String = String.Empty

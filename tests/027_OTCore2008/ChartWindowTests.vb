@@ -260,4 +260,46 @@ Public Class ChartWindowTests
         oDB.Close()
     End Sub
 
+    <Fact>
+    Public Sub AChartBroughtToTheFrontFromTheWindowMenuBecomesTheActiveChart()
+        Dim oCore As Reflection.Assembly = GetType(CBook).Assembly
+        Dim fiMain As Reflection.FieldInfo = oCore.GetType("OTCore2008.modGlobals").GetField("gmdiMain", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim fiActive As Reflection.FieldInfo = oCore.GetType("OTCore2008.modMain").GetField("gfrmActiveChart", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim oSavedToolBars As OTToolbars2008.CToolBars = OTToolbars2008.modMain.goToolBars
+        Dim oSavedCallback As IOTProcessCallback = modMain.goOTProcessCallback
+        Dim nSavedPeriodicity As enuPeriodicity = modMain.goGlobals.MainPeriodicity, nSavedCompression As Short = modMain.goGlobals.MainCompression
+        AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "ChartWindowTests.log")
+        StrategyTests.StartObjects()
+        OTToolbars2008.modMain.goToolBars = New OTToolbars2008.CToolBars
+        modMain.goOTProcessCallback = New COTProcessCallback
+        ' The main window's periodicity as its Initialize sets it.
+        modMain.goGlobals.MainPeriodicity = enuPeriodicity.DAILY : modMain.goGlobals.MainCompression = 1
+        Try
+            Using frmMain As New mdiMain
+                fiMain.SetValue(Nothing, frmMain)
+                frmMain.Show()
+                ' Two charts opened as OpenChart opens them, the second in front; the first keeps its chart control as its focused
+                ' control (as a click in its chart leaves it under Mono), so the focus goes straight on to it when it comes forward.
+                Dim fFirst As New frmChart With {.MdiParent = frmMain, .Text = "AAA"}, fSecond As New frmChart With {.MdiParent = frmMain, .Text = "BBB"}
+                fFirst.Show()
+                fSecond.Show()
+                fFirst.ActiveControl = fFirst.ctlChart
+                Windows.Forms.Application.DoEvents()
+                Assert.Same(fSecond, fiActive.GetValue(Nothing))
+
+                ' Window > the first chart's entry brings it to the front: it becomes the active chart the toolbars act on.
+                frmMain.MainMenuStrip.MdiWindowListItem.DropDownItems.OfType(Of Windows.Forms.ToolStripMenuItem)().Single(Function(o) o.Text.EndsWith("AAA")).PerformClick()
+                Windows.Forms.Application.DoEvents()
+                Assert.Same(fFirst, frmMain.ActiveMdiChild)
+                Assert.Same(fFirst, fiActive.GetValue(Nothing))
+            End Using
+        Finally
+            fiMain.SetValue(Nothing, Nothing)
+            fiActive.SetValue(Nothing, Nothing)
+            modMain.goOTProcessCallback = oSavedCallback
+            modMain.goGlobals.MainPeriodicity = nSavedPeriodicity : modMain.goGlobals.MainCompression = nSavedCompression
+            OTToolbars2008.modMain.goToolBars = oSavedToolBars
+        End Try
+    End Sub
+
 End Class
