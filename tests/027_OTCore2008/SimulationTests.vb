@@ -241,7 +241,8 @@ Public Class SimulationTests
         Dim oSavedToolBars As OTToolbars2008.CToolBars = OTToolbars2008.modMain.goToolBars
         If oSavedToolBars Is Nothing Then OTToolbars2008.modMain.goToolBars = New OTToolbars2008.CToolBars
         Dim oSavedIDE As OTVBA2008.CIDE = OTVBA2008.modGlobals.goIDE
-        If oSavedIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
+        ' (an IDE of its own: the templates of an earlier test's charts, closed with its window, hear none of this test's compiles)
+        OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
         Dim sScripts As String = IO.Path.Combine(modAppUtils.AppPath(), "VBA")
         Dim bScripts As Boolean = IO.Directory.Exists(sScripts)
         IO.Directory.CreateDirectory(sScripts)
