@@ -342,7 +342,7 @@ Public Class CCriteriaRuleLibrary
             OTVBA2008.CNamedFormulaMgr.GetInstance.AddNamedFormula(sName, sFormulaText, oRule.Description, "OmniScan")
         End If
         If moConnection IsNot Nothing Then
-            Using oCommand As New JetOleDb.OleDbCommand("INSERT INTO [" & LIBRARY_TABLE & "] ([Name],[RuleText],[Description],[SQLText],[RuleType],[FieldShortName],[FieldDisplayName],[LowerValue],[UpperValue],[IsUsingPercentage]) VALUES (?,?,?,?,?,?,?,?,?,?)", moConnection.Connection)
+            Using oCommand As New JetOleDb.OleDbCommand("INSERT INTO [" & LIBRARY_TABLE & "] ([Name],[RuleText],[Description],[SQLText],[RuleType],[FieldShortName],[FieldDisplayName],[LowerValue],[UpperValue],[IsUsingPercentage]) VALUES (?,?,?,?,?,?,?,?,?,?)", modMain.goSymbolListManager.DBSystemLists.Connection)
                 oCommand.Parameters.AddWithValue("Name", oRule.Name)
                 oCommand.Parameters.AddWithValue("RuleText", oRule.RuleText)
                 oCommand.Parameters.AddWithValue("Description", oRule.Description)
@@ -365,7 +365,7 @@ Public Class CCriteriaRuleLibrary
 
         If oRule Is Nothing Then Exit Sub
         If moConnection IsNot Nothing Then
-            Using oCommand As New JetOleDb.OleDbCommand("DELETE FROM [" & LIBRARY_TABLE & "] WHERE [Name] = ?", moConnection.Connection)
+            Using oCommand As New JetOleDb.OleDbCommand("DELETE FROM [" & LIBRARY_TABLE & "] WHERE [Name] = ?", modMain.goSymbolListManager.DBSystemLists.Connection)
                 oCommand.Parameters.AddWithValue("Name", oRule.Name)
                 oCommand.ExecuteNonQuery()
             End Using

@@ -33,8 +33,9 @@ End Class
 
 ''' <summary>
 ''' The library of named formulas. Each is the file VBA\NamedFormulas\&lt;name&gt;.txt, its
-''' description kept as the script's own #Description directive on the first line; they are
-''' compiled with the Global project.
+''' description kept as the script's own #Description directive on the first line and its
+''' formula (an expression, as the formula builder gives it) as the script's Return, as the scans
+''' save theirs; they are compiled with the Global project.
 ''' </summary>
 Public Class CNamedFormulaMgr
 
@@ -71,6 +72,7 @@ Public Class CNamedFormulaMgr
                 sDescription = sLine.Substring(DESCRIPTION_DIRECTIVE.Length).Trim().Trim(""""c).Replace("""""", """")
                 sText = If(nEnd < 0, "", sText.Substring(nEnd + 1))
             End If
+            If sText.StartsWith("Return ", StringComparison.OrdinalIgnoreCase) Then sText = sText.Substring("Return ".Length)
             Dim sName As String = Path.GetFileNameWithoutExtension(sFile)
             mcolFormulas(sName) = New CNamedFormula(sName, sText, sDescription)
         Next
@@ -117,7 +119,7 @@ Public Class CNamedFormulaMgr
     End Function
 
     Private Sub Save(ByVal oFormula As CNamedFormula)
-        CFile.Save(FilePath(oFormula.FormulaName), DESCRIPTION_DIRECTIVE & """" & oFormula.Description.Replace("""", """""") & """" & vbCrLf & oFormula.FormulaText)
+        CFile.Save(FilePath(oFormula.FormulaName), DESCRIPTION_DIRECTIVE & """" & oFormula.Description.Replace("""", """""") & """" & vbCrLf & "Return " & oFormula.FormulaText.Replace(vbCrLf, " "))
     End Sub
 
     ''' <summary>False when the name is not valid or already taken.</summary>

@@ -199,7 +199,8 @@ Public Class FocusListTests
 
     ''' <summary>
     ''' A rule saved to the criteria library (Save To Library) is in the library after a restart, also where the lists
-    ''' database was made by an earlier start, whose criteria library held only Name and RuleText.
+    ''' database was made by an earlier start, whose criteria library held only Name and RuleText, and kept the column of a
+    ''' deleted scan (which this start drops, opening the lists database again).
     ''' </summary>
     <Fact>
     Public Sub LibraryRuleIsKeptAfterARestart()
@@ -209,6 +210,7 @@ Public Class FocusListTests
                              Dim oDB As dao.Database = New dao.DBEngine().OpenDatabase(sDatabase, False)
                              oDB.Execute("DROP TABLE [CriteriaLibrary]")
                              oDB.Execute("CREATE TABLE [CriteriaLibrary] ([Name] TEXT(50), [RuleText] MEMO)")
+                             oDB.Execute("ALTER TABLE [Symbols] ADD COLUMN [L99] SHORT")
                              oDB.Close()
                              CSymbolListManager.CreateSystemListsDatabase(sDatabase)
                              Assert.True(modDataGlobal.InitializeOmniScans(enuSymbolType.enuStock, True, True, False))
@@ -252,41 +254,50 @@ Public Class FocusListTests
 
     ''' <summary>
     ''' Behind the subscription (the symbols database's rows and their history as its download leaves them), the scan
-    ''' "C > 55" over My Symbols marks and counts just the symbols whose last close is above 55.
+    ''' "C > 55" over My Symbols marks and counts just the symbols whose last close is above 55; so does a scan whose rule
+    ''' calls that formula saved to the criteria library (Save To Library, which compiles it) by its name.
     ''' </summary>
-    <Fact>
-    Public Sub ScanMarksTheSymbolsItsRuleKeeps()
-        WithListsProfile(Sub(oCallback, sRoot)
-                             For Each sSymbol As String In {"AAA", "BBB"}
-                                 Assert.True(oCallback.frmFocusListSymbolExists(sSymbol, True, ""))
-                             Next
-                             For Each oRow In {Tuple.Create("AAA", 60.0F), Tuple.Create("BBB", 50.0F), Tuple.Create("CCC", 70.0F)}
-                                 goSymbolListManager.DAOSystemLists.Execute("INSERT INTO [Symbols] ([Symbol], [Country], [Exchange], [Type], [Status], [LastClose]) VALUES ('" & oRow.Item1 & "', 'US', 'NYSE', 1, 'A', " & oRow.Item2 & ")")
-                                 Dim atBars(59) As modNSDataStorage.TypeBar
-                                 For i As Integer = 0 To 59
-                                     atBars(i).dDate = Today.AddDays(i - 59)
-                                     atBars(i).tQuote.SetQuote(oRow.Item2, oRow.Item2 + 1, oRow.Item2 - 1, oRow.Item2, 1000)
+    <Theory, InlineData("C > 55", ""), InlineData("Above55()", "C > 55")>
+    Public Sub ScanMarksTheSymbolsItsRuleKeeps(ByVal sRule As String, ByVal sLibraryFormula As String)
+        Try
+            WithListsProfile(Sub(oCallback, sRoot)
+                                 For Each sSymbol As String In {"AAA", "BBB"}
+                                     Assert.True(oCallback.frmFocusListSymbolExists(sSymbol, True, ""))
                                  Next
-                                 modDataGlobal.goDBCD.SaveHistory(New modNSDataStorage.TypeSymbol(oRow.Item1, "US", "NYSE", enuSymbolType.enuStock), atBars, 60, False)
-                             Next
-                             Dim oCache As New COneHistoryFile
-                             oCache.Initialize(True)
-                             oCache.Create()
-                             ' The script IDE compiles the rule, its global project built as at the program's start (modStart).
-                             If AlbeTix.modMain.goProcess Is Nothing Then AlbeTix.modMain.goProcess = CFake.Make(Of IOTProcessStatus)(Function(s, a) Nothing)
-                             If AlbeTix.modMain.goMouse Is Nothing Then AlbeTix.modMain.goMouse = CFake.Make(Of INSMouse)(Function(s, a) Nothing)
-                             If OTVBA2008.modGlobals.goIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
-                             OTVBA2008.modGlobals.goIDE.InitCompileGlobals()
+                                 For Each oRow In {Tuple.Create("AAA", 60.0F), Tuple.Create("BBB", 50.0F), Tuple.Create("CCC", 70.0F)}
+                                     goSymbolListManager.DAOSystemLists.Execute("INSERT INTO [Symbols] ([Symbol], [Country], [Exchange], [Type], [Status], [LastClose]) VALUES ('" & oRow.Item1 & "', 'US', 'NYSE', 1, 'A', " & oRow.Item2 & ")")
+                                     Dim atBars(59) As modNSDataStorage.TypeBar
+                                     For i As Integer = 0 To 59
+                                         atBars(i).dDate = Today.AddDays(i - 59)
+                                         atBars(i).tQuote.SetQuote(oRow.Item2, oRow.Item2 + 1, oRow.Item2 - 1, oRow.Item2, 1000)
+                                     Next
+                                     modDataGlobal.goDBCD.SaveHistory(New modNSDataStorage.TypeSymbol(oRow.Item1, "US", "NYSE", enuSymbolType.enuStock), atBars, 60, False)
+                                 Next
+                                 Dim oCache As New COneHistoryFile
+                                 oCache.Initialize(True)
+                                 oCache.Create()
+                                 ' The script IDE compiles the rule, its global project built as at the program's start (modStart).
+                                 If AlbeTix.modMain.goProcess Is Nothing Then AlbeTix.modMain.goProcess = CFake.Make(Of IOTProcessStatus)(Function(s, a) Nothing)
+                                 If AlbeTix.modMain.goMouse Is Nothing Then AlbeTix.modMain.goMouse = CFake.Make(Of INSMouse)(Function(s, a) Nothing)
+                                 If OTVBA2008.modGlobals.goIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
+                                 OTVBA2008.modGlobals.goIDE.InitCompileGlobals()
 
-                             Dim oScan As CSymbolList = NewScan("C > 55")
-                             Dim sErrors As String = ""
-                             Assert.True(goSymbolListManager.AnalyzeList(oScan, True, sErrors), sErrors)
-                             Assert.Equal(1, oScan.Count)
-                             Dim atSymbols() As modNSDataStorage.TypeSymbol = Nothing
-                             Dim nNumSymbols As Integer
-                             Assert.True(oScan.GetSymbols(atSymbols, nNumSymbols))
-                             Assert.Equal("AAA", atSymbols.Take(nNumSymbols).Single().sSymbol)
-                         End Sub)
+                                 Dim sErrors As String = ""
+                                 If sLibraryFormula.Length > 0 Then
+                                     CCriteriaRuleLibrary.GetInstance().AddSavedRule("Above55", New CCriteriaRule("Above55", sRule, enuCriteriaRuleType.enuTechnicalFormula), sLibraryFormula)
+                                     Assert.True(OTVBA2008.CNamedFormulaMgr.GetInstance().CompileNamedFormula("Above55", sErrors, ""), sErrors)
+                                 End If
+                                 Dim oScan As CSymbolList = NewScan(sRule)
+                                 Assert.True(goSymbolListManager.AnalyzeList(oScan, True, sErrors), sErrors)
+                                 Assert.Equal(1, oScan.Count)
+                                 Dim atSymbols() As modNSDataStorage.TypeSymbol = Nothing
+                                 Dim nNumSymbols As Integer
+                                 Assert.True(oScan.GetSymbols(atSymbols, nNumSymbols))
+                                 Assert.Equal("AAA", atSymbols.Take(nNumSymbols).Single().sSymbol)
+                             End Sub)
+        Finally
+            IO.File.Delete(IO.Path.Combine(modAppUtils.AppPath(), "VBA", "NamedFormulas", "Above55.txt"))
+        End Try
     End Sub
 
 End Class
