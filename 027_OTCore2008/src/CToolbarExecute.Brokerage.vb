@@ -32,10 +32,12 @@ Partial Friend Class CToolbarExecute
             MsgBox(TL("Open a chart of the symbol first."), MsgBoxStyle.Exclamation)
         Else
             sSymbol = gfrmActiveChart.Symbol
-            ' A symbol of an imported data file has no country or exchange: the brokerage keys them as empty text.
-            sCountry = If(gfrmActiveChart.Country, "")
-            sExchange = If(gfrmActiveChart.Exchange, "")
-            nSymbolType = gfrmActiveChart.SymbolType
+            ' The brokerage keys the symbol as its data knows it (the paper broker's orders and positions, the plan's symbol object):
+            ' a symbol of an imported data file has no country or exchange there, though its chart has the focus list's.
+            Dim oSymbol As New OTProcess2008.CSymbol With {.Symbol = sSymbol}
+            sCountry = oSymbol.Country
+            sExchange = oSymbol.Exchange
+            nSymbolType = oSymbol.SymType
             Return True
         End If
         Return False

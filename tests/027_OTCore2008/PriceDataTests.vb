@@ -415,4 +415,89 @@ Public Class PriceDataTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The brokerage toolbar's Close ends the plan its Long started on the active chart of a symbol of an imported data file, whose
+    ''' chart has the focus list's country and type (US, Stock) while the data and the paper broker know the symbol without them.
+    ''' </summary>
+    <Fact>
+    Public Sub TheToolbarsCloseEndsThePlanItsLongStartedOnAChartOfAnImportedSymbol()
+        Dim oCore As Reflection.Assembly = GetType(COTProcessCallback).Assembly
+        Dim fiTemplates As Reflection.FieldInfo = oCore.GetType("OTCore2008.modMain").GetField("goChartTemplateMgr")
+        Dim fiActive As Reflection.FieldInfo = oCore.GetType("OTCore2008.modMain").GetField("gfrmActiveChart", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim oSavedTemplates As Object = fiTemplates.GetValue(Nothing)
+        Dim oSavedAnalyze As OTProcess2008.CAnalyzeServer = OTProcess2008.modMain.goAnalyzeServer
+        Dim oSavedIDE As OTVBA2008.CIDE = OTVBA2008.modGlobals.goIDE
+        Dim oSavedBroker As IBrokerManager = modMain.goBrokerManager
+        Dim oSavedCallback As IOTProcessCallback = modMain.goOTProcessCallback
+        Dim sScripts As String = IO.Path.Combine(modAppUtils.AppPath(), "VBA"), bScripts As Boolean = IO.Directory.Exists(sScripts)
+        Dim sCsv As String = IO.Path.Combine(IO.Path.GetTempPath(), "KLMN.csv")
+        Dim oSignalWatch As New PelriTia.CCTRLSignalWatch
+        Dim oBrokers As IBrokerManager = New OTBrokerageEngine2008.CBrokerManager
+        IO.Directory.CreateDirectory(sScripts)
+        If oSavedIDE Is Nothing Then OTVBA2008.modGlobals.goIDE = New OTVBA2008.CIDE
+        IO.File.Delete(OTBrokerageUtility2008.CDBUtils.BrokerageDBPath)
+        OpenNewProfile("TEST")
+        Try
+            ' File > Import > Data File of KLMN.csv, stored as mdiMain stores it.
+            Dim asLines As New List(Of String) From {"Date,Open,High,Low,Close,Volume"}
+            For i As Integer = 0 To 59
+                asLines.Add(Format(Today.AddDays(i - 59), "yyyy-MM-dd") & ",50,51,49,50,1000")
+            Next
+            IO.File.WriteAllLines(sCsv, asLines)
+            Dim adDate() As Date = Nothing, afO() As Single = Nothing, afH() As Single = Nothing, afL() As Single = Nothing
+            Dim afC() As Single = Nothing, afV() As Single = Nothing, afOI() As Single = Nothing
+            Dim oCSV As New OTLoadSave2008.CLSCSV
+            oCSV.Initialize(modMain.goTradePeriodMgr, New OTProcess2008.CDPMgr, True)
+            Dim nBars As Integer = oCSV.LoadData("", "", "", enuSymbolType.tySYMBOLTYPE_GENERIC, sCsv, modMain.goProfile.ProfileMode, 0, Now, enuPeriodicity.INFERRED, 0, adDate, afO, afH, afL, afC, afV, afOI, Date.MinValue)
+            Dim sKey As String = Nothing, sSymbol As String = Nothing, sDesc As String = Nothing, nType As enuSymbolType, nPeriodicity As enuPeriodicity, nCompression As Short
+            oCSV.GetSymbolInfo(sKey, sSymbol, sDesc, nType, nPeriodicity, nCompression)
+            OTProcess2008.modMain.goDataServer.goRTLoadSave.SaveData(sKey, sSymbol, sDesc, nType, sKey, "", modMain.goProfile.ProfileMode, nPeriodicity, nCompression, True, nBars, adDate, afO, afH, afL, afC, afV, afOI, nBars)
+            OTProcess2008.modMain.goDataServer.AddPCToLoad(enuPeriodicity.Dailys, 1, 0, False)
+            modMain.goGlobals.MainPeriodicity = enuPeriodicity.Dailys : modMain.goGlobals.MainCompression = 1
+
+            ' The program's start: the chart templates, the analysis, the brokerage with its paper broker; a paper account and a default template.
+            modMain.goOTProcessCallback = moCallback
+            fiTemplates.SetValue(Nothing, New CChartTemplateMgr)
+            OTProcess2008.modMain.goAnalyzeServer = New OTProcess2008.CAnalyzeServer
+            modMain.goBrokerManager = oBrokers
+            oBrokers.Initialize(oSignalWatch, New OTProcess2008.CDPMgr, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, oSignalWatch, 0)
+            Dim oPaper As IBrokerClient = oBrokers.DefaultBroker
+            Dim sError As String = ""
+            Assert.True(oPaper.AddAccount("Acct", "A1", 100000, Nothing, 0.5, True, sError), sError)
+            Dim oTemplate As ITradePlanTemplate = oPaper.TradePlanManager.EmptyTemplate
+            oTemplate.TemplateName = "Toolbar" & Guid.NewGuid().ToString("N")
+            oTemplate.LongPlan = TradePlanTemplateTests.TwoStepPlan()
+            oTemplate.ShortPlan = TradePlanTemplateTests.TwoStepPlan()
+            Assert.True(oPaper.TradePlanManager.SaveTemplate(oTemplate, sError), sError)
+            oPaper.TradePlanManager.GetType().GetField("msDefaultTemplate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(oPaper.TradePlanManager, oTemplate.TemplateName)
+
+            ' Its chart, opened from the focus list (My Symbols gives it US and Stock), is the active chart.
+            Using fChart As New frmChart
+                Dim oSymbol As New OTProcess2008.CSymbol
+                oSymbol.Initialize(sSymbol, "US", "", enuSymbolType.Stock)
+                fChart.ctlChart.PeriodicityCompression(enuPeriodicity.Dailys, 1)
+                fChart.ctlChart.SymbolObject = oSymbol
+                fiActive.SetValue(Nothing, fChart)
+                Dim oExecute As OTToolbars2008.INSToolbarExecute = CType(Activator.CreateInstance(oCore.GetType("OTCore2008.CToolbarExecute"), True), OTToolbars2008.INSToolbarExecute)
+
+                ' Long starts the plan with its entry order; Close ends the plan, whose entry order is cancelled.
+                oExecute.BrokerageEnterLong()
+                Assert.Equal(1, oPaper.OpenOrderCollection.NumOrders)
+                oExecute.BrokerageClosePosition()
+                Assert.Equal(0, oPaper.OpenOrderCollection.NumOrders)
+            End Using
+        Finally
+            fiActive.SetValue(Nothing, Nothing)
+            oBrokers.Shutdown()
+            fiTemplates.SetValue(Nothing, oSavedTemplates)
+            OTProcess2008.modMain.goAnalyzeServer = oSavedAnalyze
+            OTVBA2008.modGlobals.goIDE = oSavedIDE
+            modMain.goBrokerManager = oSavedBroker
+            modMain.goOTProcessCallback = oSavedCallback
+            If Not bScripts Then IO.Directory.Delete(sScripts, True)
+            IO.File.Delete(sCsv)
+            CloseProfile()
+        End Try
+    End Sub
+
 End Class
