@@ -54,6 +54,19 @@ Public Class PriceDataTests
         moTimer.Stop()
     End Sub
 
+    ''' <summary>File > Import > Data File of sCsv, as mdiMain stores it: CLSCSV reads the file, its bars are saved under the symbol it gives, which is returned.</summary>
+    Private Function ImportDataFile(ByVal sCsv As String) As String
+        Dim adDate() As Date = Nothing, afO() As Single = Nothing, afH() As Single = Nothing, afL() As Single = Nothing
+        Dim afC() As Single = Nothing, afV() As Single = Nothing, afOI() As Single = Nothing
+        Dim oCSV As New OTLoadSave2008.CLSCSV
+        oCSV.Initialize(modMain.goTradePeriodMgr, New OTProcess2008.CDPMgr, True)
+        Dim nBars As Integer = oCSV.LoadData("", "", "", enuSymbolType.tySYMBOLTYPE_GENERIC, sCsv, modMain.goProfile.ProfileMode, 0, Now, enuPeriodicity.INFERRED, 0, adDate, afO, afH, afL, afC, afV, afOI, Date.MinValue)
+        Dim sKey As String = Nothing, sSymbol As String = Nothing, sDesc As String = Nothing, nType As enuSymbolType, nPeriodicity As enuPeriodicity, nCompression As Short
+        oCSV.GetSymbolInfo(sKey, sSymbol, sDesc, nType, nPeriodicity, nCompression)
+        OTProcess2008.modMain.goDataServer.goRTLoadSave.SaveData(sKey, sSymbol, sDesc, nType, sKey, "", modMain.goProfile.ProfileMode, nPeriodicity, nCompression, True, nBars, adDate, afO, afH, afL, afC, afV, afOI, nBars)
+        Return sSymbol
+    End Function
+
     <Fact>
     Public Sub ImportedBarsOfATestProfileLoadBackAfterReopening()
         Dim sCsv As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".csv")
@@ -63,15 +76,12 @@ Public Class PriceDataTests
         Try
             Assert.True(modMain.goProfile.IsTestProfile)
             IO.File.WriteAllLines(sCsv, {"Date,Open,High,Low,Close,Volume", "2026-12-01,10,12,9,11,500", "2026-12-02,11,13,10,12,600", "2026-12-03,12,14,11,13,700"})
-            Dim oCSV As New OTLoadSave2008.CLSCSV
-            oCSV.Initialize(modMain.goTradePeriodMgr, Nothing, False)
-            Dim nBars As Integer = oCSV.LoadData("", "", "", enuSymbolType.tySYMBOLTYPE_GENERIC, sCsv, modMain.goProfile.ProfileMode, 0, Now, enuPeriodicity.INFERRED, 0, adDate, afO, afH, afL, afC, afV, afOI, dUpdated)
-            Dim sKey As String = Nothing, sSymbol As String = Nothing, sDesc As String = Nothing, nType As enuSymbolType, nPeriodicity As enuPeriodicity, nCompression As Short
-            oCSV.GetSymbolInfo(sKey, sSymbol, sDesc, nType, nPeriodicity, nCompression)
-            OTProcess2008.modMain.goDataServer.goRTLoadSave.SaveData(sKey, sSymbol, sDesc, nType, sKey, "", modMain.goProfile.ProfileMode, nPeriodicity, nCompression, True, nBars, adDate, afO, afH, afL, afC, afV, afOI, nBars)
+            Dim sSymbol As String = ImportDataFile(sCsv)
 
             ' A file without dates gives no bars, so nothing is saved.
             IO.File.WriteAllLines(sCsv, {"Open,High,Low,Close", "1,2,0.5,1.5"})
+            Dim oCSV As New OTLoadSave2008.CLSCSV
+            oCSV.Initialize(modMain.goTradePeriodMgr, Nothing, False)
             Assert.Equal(0, oCSV.LoadData("", "", "", enuSymbolType.tySYMBOLTYPE_GENERIC, sCsv, modMain.goProfile.ProfileMode, 0, Now, enuPeriodicity.INFERRED, 0, adDate, afO, afH, afL, afC, afV, afOI, dUpdated))
 
             RunCommand(enuCommandId.enuSelectProfile, msProfile)
@@ -444,14 +454,7 @@ Public Class PriceDataTests
                 asLines.Add(Format(Today.AddDays(i - 59), "yyyy-MM-dd") & ",50,51,49,50,1000")
             Next
             IO.File.WriteAllLines(sCsv, asLines)
-            Dim adDate() As Date = Nothing, afO() As Single = Nothing, afH() As Single = Nothing, afL() As Single = Nothing
-            Dim afC() As Single = Nothing, afV() As Single = Nothing, afOI() As Single = Nothing
-            Dim oCSV As New OTLoadSave2008.CLSCSV
-            oCSV.Initialize(modMain.goTradePeriodMgr, New OTProcess2008.CDPMgr, True)
-            Dim nBars As Integer = oCSV.LoadData("", "", "", enuSymbolType.tySYMBOLTYPE_GENERIC, sCsv, modMain.goProfile.ProfileMode, 0, Now, enuPeriodicity.INFERRED, 0, adDate, afO, afH, afL, afC, afV, afOI, Date.MinValue)
-            Dim sKey As String = Nothing, sSymbol As String = Nothing, sDesc As String = Nothing, nType As enuSymbolType, nPeriodicity As enuPeriodicity, nCompression As Short
-            oCSV.GetSymbolInfo(sKey, sSymbol, sDesc, nType, nPeriodicity, nCompression)
-            OTProcess2008.modMain.goDataServer.goRTLoadSave.SaveData(sKey, sSymbol, sDesc, nType, sKey, "", modMain.goProfile.ProfileMode, nPeriodicity, nCompression, True, nBars, adDate, afO, afH, afL, afC, afV, afOI, nBars)
+            Dim sSymbol As String = ImportDataFile(sCsv)
             OTProcess2008.modMain.goDataServer.AddPCToLoad(enuPeriodicity.Dailys, 1, 0, False)
             modMain.goGlobals.MainPeriodicity = enuPeriodicity.Dailys : modMain.goGlobals.MainCompression = 1
 
