@@ -59,6 +59,8 @@ Public Class FocusListTests
             modFocusList.goNSDataLib = Nothing
             modDataGlobal.TerminateDataGlobals()
             goSymbolListManager = Nothing
+            ' The criteria library lives as long as the program: the next test starts with a new one, not one whose events still reach this test's disposed scans controls.
+            GetType(CCriteriaRuleLibrary).GetField("moInstance", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
             If modMain.goGlobals.gdbProfile IsNot Nothing Then modMain.goGlobals.gdbProfile.Close()
             modMain.goGlobals.gdbProfile = Nothing
             If modMain.goProfile IsNot Nothing Then modMain.goProfile.Dispose()
