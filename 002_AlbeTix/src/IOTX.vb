@@ -123,10 +123,12 @@ Public Enum enuChartSpeed
     FocusListSignalOnly = enuFocusListSignalOnly
     SaveAnalysis = 16
     VoteLineOnly = enuVoteLineOnly
-    enuAllInFocus = 24
+    ' ctlChart's names for the speeds Tools > Options saves: enuNormal analyses each time, enuSimpleCharting loads the saved vote line,
+    ' enuAllInFocus keeps the signals in memory; enuFullChartCreation (no systems area) is none of the options.
+    enuAllInFocus = enuCacheSignals
     enuFullChartCreation = 32
-    enuNormal = 40
-    enuSimpleCharting = 48
+    enuNormal = enuAnalyzeEntireChart
+    enuSimpleCharting = enuVoteLineOnly
 End Enum
 
 <Guid("7293D329-0B7C-43E9-B321-09B4767190DE")>

@@ -324,6 +324,8 @@ Public Class frmOptions
 
         ' As above, no checked speed button saves zero.
         moIni.SaveData(INI_SECT_OPTIONS, "ChartSpeed", CInt(eSpeed))
+        ' The charts open at the chosen speed from now on.
+        goGlobals.ChartSpeed = eSpeed
 
         'Drawing Toolbar
         moIni.SaveData("Toolbars", "DrawingTBQuickClick", chkDrawingTBQuickClick.Checked)

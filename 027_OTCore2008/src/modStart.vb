@@ -33,6 +33,8 @@ Module modStart
 
             ' The application INI: table INI of <app>\OT.otd (frmOptions reads the same), created on first start.
             goGlobals.goIni = New CIni(AppPath() & OTMDB, "INI")
+            ' The charts' speed as Tools > Options saved it (installed: the vote line only).
+            goGlobals.ChartSpeed = CType(goGlobals.goIni.LoadData(INI_SECT_OPTIONS, "ChartSpeed", CInt(enuChartSpeed.VoteLineOnly)), enuChartSpeed)
             goGlobals.Mode = enuMode.STARTUP_MODE
 
             goOTProcessCallback = New COTProcessCallback

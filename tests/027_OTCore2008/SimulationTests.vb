@@ -462,6 +462,39 @@ Public Class SimulationTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' A chart opened from the focus list after the analysis, at the chart speed Tools > Options installs ("Show vote line
+    ''' only", OK'd), shows its symbol's signals: with no vote line saved, the chart analyses its symbol.
+    ''' </summary>
+    <Fact>
+    Public Sub AChartOpenedAfterTheAnalysisShowsItsSignalsAtTheChartSpeedOfTheOptions()
+        WithAnalyzedStrategy(
+            Sub(frmMain As mdiMain, oCallback As COTProcessCallback, asShown As List(Of String))
+                Dim nSavedSpeed As enuChartSpeed = modMain.goGlobals.ChartSpeed
+                ' (the daily period and the chart's pattern manager as the program's start makes them)
+                modMain.goGlobals.MainPeriodicity = enuPeriodicity.DAILY : modMain.goGlobals.MainCompression = 1
+                Dim oPatterns As Reflection.FieldInfo = GetType(COTProcessCallback).Assembly.GetType("OTCore2008.modMain").GetField("goPatternMgr", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+                Dim oSavedPatterns As Object = oPatterns.GetValue(Nothing)
+                oPatterns.SetValue(Nothing, OTProcess2008.modMain.goPatternMgr)
+                IO.Directory.CreateDirectory(IO.Path.Combine(modAppUtils.AppPath(), "Brokerage"))
+                frmMain.Show()
+                Try
+                    Using oOptions As New frmOptions
+                        oOptions.Show()
+                        oOptions.optChartSpeedVoteLineOnly.Checked = True
+                        oOptions.cmdOK.PerformClick()
+                    End Using
+                    oCallback.CmdRequest(enuCommandId.enuFL_SetQuickChart, "AAA", enuProcessRequire.PROCESS_APPMESSAGE)
+                    oCallback.ProcessCommands(True, False)
+                    oCallback.ProcessCommands(False, True)
+                    Assert.True(frmMain.MdiChildren.OfType(Of frmChart)().Single().ctlChart.AnalysisObject.SignalsExists())
+                Finally
+                    modMain.goGlobals.ChartSpeed = nSavedSpeed
+                    oPatterns.SetValue(Nothing, oSavedPatterns)
+                End Try
+            End Sub)
+    End Sub
+
     ''' <summary>The focus list's Signals column names the analyzed symbols' signals (modSignals' names), not their stored codes.</summary>
     <Fact>
     Public Sub TheFocusListNamesTheSignalsOfTheAnalyzedSymbols()
