@@ -521,7 +521,7 @@ Partial Public Class COTProcessCallback
             Exit Sub
         End If
         If MsgBox(TL("Delete the profile %1?", sProfile), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub
-        System.IO.File.Delete(ProfilePath(sProfile))
+        CProfile.DeleteProfile(sProfile)
         Call RemoveRecentProfile(sProfile)
     End Sub
 

@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports Xunit
 Imports AlbeTix
 Imports OTCore2008
@@ -56,6 +57,36 @@ Public Class ProfileTests
                                           IO.File.Delete(sOther)
                                           AlbeTix.modOTError.SilentReport = bSavedSilent
                                       End Try
+                                  End Sub)
+    End Sub
+    <Fact>
+    Public Sub DeletedProfileTakesItsResultsWithIt()
+        StrategyTests.WithProfile(Sub(oCallback, sProfile)
+                                      Dim sGone As String = "g" & sProfile
+                                      Dim sResults As String = IO.Path.Combine(modAppUtils.AppPath(), "RESULTS", sGone & RESULTS_EXT)
+                                      Assert.True(oCallback.CreateProfile(sGone))
+                                      IO.File.WriteAllText(sResults, "")
+                                      ' File > Delete Profile: the file dialog picks sGone, the question is answered Yes.
+                                      Dim oTimer As New Timer With {.Interval = 100}
+                                      AddHandler oTimer.Tick, Sub()
+                                                                  For Each oForm As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                                                      Dim aoControls = oForm.Controls.Cast(Of Control)()
+                                                                      For Each oName As ComboBox In aoControls.OfType(Of ComboBox)().Where(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+                                                                          oName.Text = sGone & ".otp"
+                                                                      Next oName
+                                                                      For Each oButton As Button In aoControls.OfType(Of Button)().Where(Function(b) b.Text.Replace("&", "") = "Open" OrElse b.Text.Replace("&", "") = "Yes")
+                                                                          oButton.PerformClick()
+                                                                      Next oButton
+                                                                  Next oForm
+                                                              End Sub
+                                      oTimer.Start()
+                                      Try
+                                          oCallback.ShowDeleteProfile()
+                                      Finally
+                                          oTimer.Stop()
+                                      End Try
+                                      Assert.False(IO.File.Exists(IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sGone & ".otp")))
+                                      Assert.False(IO.File.Exists(sResults))
                                   End Sub)
     End Sub
 End Class
