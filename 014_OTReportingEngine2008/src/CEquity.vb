@@ -636,7 +636,7 @@ Public Class CEquity
         Next
 
         If oDB Is Nothing AndAlso TypeOf vResults Is String Then
-            Dim sPath As String = AppPath & "\RESULTS\" & CStr(vResults) & ".otr"
+            Dim sPath As String = AppPath & "\Results\" & CStr(vResults) & ".otr"
             If Not FileExists(sPath) Then Return 0
             oDB = goDBEngine.OpenDatabase(sPath)
             bClose = True

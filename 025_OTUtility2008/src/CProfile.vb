@@ -940,9 +940,9 @@ Partial Public Class CProfile
                 ' was deleted.
                 goGlobals.gcolProfiles.Remove(sProfileName)
             End If
-            If System.IO.File.Exists(AppPath() & "\RESULTS\" & sProfileName & RESULTS_EXT) Then
+            If System.IO.File.Exists(AppPath() & "\Results\" & sProfileName & RESULTS_EXT) Then
                 'Delete the file
-                System.IO.File.Delete(AppPath() & "\RESULTS\" & sProfileName & RESULTS_EXT)
+                System.IO.File.Delete(AppPath() & "\Results\" & sProfileName & RESULTS_EXT)
             End If
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)

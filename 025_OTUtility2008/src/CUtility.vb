@@ -179,16 +179,16 @@ Public Class CUtility
         modUtility.SetDBResults(oDB)
     End Sub
 
-    ''' <summary>Deletes the results file of profile sProfileName (AppPath\RESULTS\name.otr).</summary>
+    ''' <summary>Deletes the results file of profile sProfileName (AppPath\Results\name.otr).</summary>
     Public Sub DeleteResults(ByVal sProfileName As String)
-        Dim sPath As String = AppPath() & "\RESULTS\" & sProfileName & RESULTS_EXT
+        Dim sPath As String = AppPath() & "\Results\" & sProfileName & RESULTS_EXT
         If File.Exists(sPath) Then File.Delete(sPath)
     End Sub
 
     ''' <summary>Creates the results database of profile sProfileName and attaches it as goDBResults.</summary>
-    ''' <remarks>AppPath\RESULTS\name.otr, created empty when missing; the callers create the tables they fill.</remarks>
+    ''' <remarks>AppPath\Results\name.otr, created empty when missing; the callers create the tables they fill.</remarks>
     Public Sub InitializeResults(ByVal sProfileName As String)
-        Dim sDir As String = AppPath() & "\RESULTS"
+        Dim sDir As String = AppPath() & "\Results"
         Dim sPath As String = sDir & "\" & sProfileName & RESULTS_EXT
 
         VerifyDBEngine()

@@ -33,7 +33,7 @@ Partial Public Class COTProcessCallback
                                              "[FuturesFL] INTEGER, [Funds] INTEGER, [FundsFL] INTEGER, [RequiredFL] INTEGER, [FenveLio] INTEGER)")
             End If
             goProfile.LoadPeriods()
-            ' The profile's results database (RESULTS\<profile>.otr): the strategies' back-test orders and the simulation's results.
+            ' The profile's results database (Results\<profile>.otr): the strategies' back-test orders and the simulation's results.
             Call New CUtility().InitializeResults(sProfile)
             oVote.LoadStrategies(ProfilePath(sProfile), goProfile.ProfileMode, Nothing, False)
             ' The data server loads the analyzed data periods for every symbol it serves.

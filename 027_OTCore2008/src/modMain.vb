@@ -63,7 +63,7 @@ Module modMain
 	Friend Const PROFILE_EXTENSION As String = ".otp"
 	
 	' Results file location/extension
-	Friend Const RESULTS_DIR As String = "\RESULTS"
+	Friend Const RESULTS_DIR As String = "\Results"
 	Friend Const RESULTS_EXTENSION As String = ".otr"
 	
 	Friend Const TRADEPLANS_DIR As String = "\TradePlans"

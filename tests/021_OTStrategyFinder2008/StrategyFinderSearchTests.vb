@@ -179,7 +179,7 @@ Public Class StrategyFinderSearchTests
             modMain.goGlobals.goIni = oSavedIni
             modMain.goOTProcessCallback = Nothing
             If IO.Directory.Exists(oCallback.ProfileDataFolder(sProfile)) Then IO.Directory.Delete(oCallback.ProfileDataFolder(sProfile), True)
-            For Each sFile As String In {IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"), IO.Path.Combine(modAppUtils.AppPath(), "RESULTS", sProfile & RESULTS_EXT), sStrategy}
+            For Each sFile As String In {IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"), IO.Path.Combine(modAppUtils.AppPath(), "Results", sProfile & RESULTS_EXT), sStrategy}
                 If IO.File.Exists(sFile) Then IO.File.Delete(sFile)
             Next
         End Try

@@ -103,7 +103,7 @@ Public Class HotStrategyFinderTests
             OTCore2008.modMain.goSecurity = oSavedSecurity
             modMain.goGlobals.Mode = enuMode.STARTUP_MODE
             modMain.goOTProcessCallback = Nothing
-            For Each sFile As String In {IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"), IO.Path.Combine(modAppUtils.AppPath(), "Profiles", "StrategyFinder.otp"), IO.Path.Combine(modAppUtils.AppPath(), "RESULTS", "StrategyFinder" & RESULTS_EXT), sStrategy}
+            For Each sFile As String In {IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"), IO.Path.Combine(modAppUtils.AppPath(), "Profiles", "StrategyFinder.otp"), IO.Path.Combine(modAppUtils.AppPath(), "Results", "StrategyFinder" & RESULTS_EXT), sStrategy}
                 If IO.File.Exists(sFile) Then IO.File.Delete(sFile)
             Next
         End Try

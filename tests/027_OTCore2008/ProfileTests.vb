@@ -63,9 +63,16 @@ Public Class ProfileTests
     Public Sub DeletedProfileTakesItsResultsWithIt()
         StrategyTests.WithProfile(Sub(oCallback, sProfile)
                                       Dim sGone As String = "g" & sProfile
-                                      Dim sResults As String = IO.Path.Combine(modAppUtils.AppPath(), "RESULTS", sGone & RESULTS_EXT)
+                                      Dim sResults As String = IO.Path.Combine(modAppUtils.AppPath(), "Results", sGone & RESULTS_EXT)
                                       Assert.True(oCallback.CreateProfile(sGone))
-                                      IO.File.WriteAllText(sResults, "")
+                                      ' sGone opened, as File > Open does, makes its results database; then the first profile is opened again.
+                                      For Each sOpen As String In {sGone, sProfile}
+                                          oCallback.CmdRequest(enuCommandId.enuSelectProfile, sOpen, enuProcessRequire.None)
+                                          oCallback.ProcessCommands(True, False)
+                                      Next sOpen
+                                      Dim oDB As dao.Database = New dao.DBEngine().OpenDatabase(sResults)
+                                      Assert.True(DAOTableExists(oDB, "Results")) ' the table of the strategies' back-test results
+                                      oDB.Close()
                                       ' File > Delete Profile: the file dialog picks sGone, the question is answered Yes.
                                       Dim oTimer As New Timer With {.Interval = 100}
                                       AddHandler oTimer.Tick, Sub()

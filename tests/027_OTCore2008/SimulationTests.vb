@@ -344,7 +344,7 @@ Public Class SimulationTests
             modMain.goGlobals.goIni = oSavedIni
             modMain.goGlobals.Mode = enuMode.STARTUP_MODE
             modMain.goOTProcessCallback = Nothing
-            For Each sFile As String In {IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"), IO.Path.Combine(modAppUtils.AppPath(), "RESULTS", sProfile & RESULTS_EXT), sStrategy}
+            For Each sFile As String In {IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sProfile & ".otp"), IO.Path.Combine(modAppUtils.AppPath(), "Results", sProfile & RESULTS_EXT), sStrategy}
                 If IO.File.Exists(sFile) Then IO.File.Delete(sFile)
             Next
             If IO.Directory.Exists(oCallback.ProfileDataFolder(sProfile)) Then IO.Directory.Delete(oCallback.ProfileDataFolder(sProfile), True)
