@@ -127,13 +127,18 @@ Partial Public Class CFileDatabase
         lNumSymbols = 0
     End Sub
 
-    ''' <summary>The symbol (its name), the dates and last bar of its daily bars; False when it has none.</summary>
+    ''' <summary>
+    ''' The symbol (its name, country and type), the dates and last bar of its daily bars; False when it has none. The store keeps
+    ''' no country or type: a symbol is the US stock the focus list's lists make of a symbol the symbols database lacks.
+    ''' </summary>
     Private Function INSLoadSave_GetSymbolInfo(ByVal sPath As String, ByVal sSymbol As String, ByRef tSymbolInfo As TypeSymbolInfo) As Boolean Implements INSLoadSave.GetSymbolInfo
         Dim atBars() As TypeBar = Nothing
         Dim nNumBars As Integer
 
         If Not LoadHistory(StoreSymbol(sSymbol, enuPeriodicity.enuPeriodDaily, 1), atBars, nNumBars) Then Return False
         tSymbolInfo.sName = UCase(Trim(sSymbol))
+        tSymbolInfo.sCountry = "US"
+        tSymbolInfo.nSymbolType = enuSymbolType.enuStock
         tSymbolInfo.dStartDate = atBars(0).dDate
         tSymbolInfo.dEndDate = atBars(nNumBars - 1).dDate
         With atBars(nNumBars - 1).tQuote

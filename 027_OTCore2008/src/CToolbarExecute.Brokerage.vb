@@ -32,8 +32,7 @@ Partial Friend Class CToolbarExecute
             MsgBox(TL("Open a chart of the symbol first."), MsgBoxStyle.Exclamation)
         Else
             sSymbol = gfrmActiveChart.Symbol
-            ' The brokerage keys the symbol as its data knows it (the paper broker's orders and positions, the plan's symbol object):
-            ' a symbol of an imported data file has no country or exchange there, though its chart has the focus list's.
+            ' The brokerage keys the symbol as its data knows it (the paper broker's orders and positions, the plan's symbol object).
             Dim oSymbol As New OTProcess2008.CSymbol With {.Symbol = sSymbol}
             sCountry = oSymbol.Country
             sExchange = oSymbol.Exchange

@@ -381,7 +381,7 @@ Friend Class CFulcrum
             IFulcrum_Country = msCountry
         End Get
         Set(ByVal Value As String)
-            ' A symbol of an imported data file has none (Nothing): kept as the empty text that the fulcrum's table takes.
+            ' A symbol without one (Nothing) is kept as the empty text that the fulcrum's table takes.
             msCountry = If(Value, "")
         End Set
     End Property

@@ -1032,7 +1032,7 @@ Public Class CTradePlan
 		End Set
 	End Property
 
-	''' <summary>The symbol's country; a symbol of an imported data file has none (Nothing), kept as the empty text that the plan's table and comparisons take.</summary>
+	''' <summary>The symbol's country; a symbol without one (Nothing) is kept as the empty text that the plan's table and comparisons take.</summary>
 	Private Property Country() As String Implements ITradePlan.Country
 		Get
 			Return msCountry

@@ -167,9 +167,9 @@ Public Class PatternTests
     Public Sub AnAnalysisKeepsThePatternsItFindsInThePatternTablesAndTheFocusList()
         WithTwoDoubleTops(Sub(oCallback)
                               Assert.True(oCallback.frmFocusListSymbolExists("DTT", True, ""))
-                              Dim oRT As OTProcess2008.CRTData = OTProcess2008.modMain.goDataServer.GetReference("DTT", "", "", enuSymbolType.Stock, Nothing)
+                              Dim oRT As OTProcess2008.CRTData = OTProcess2008.modMain.goDataServer.GetReference("DTT", "US", "", enuSymbolType.Stock, Nothing)
                               oRT.LoadData("", 0)
-                              oCallback.CmdRequestAddSymbolToAnalyze("", "", "DTT", "", "", enuSymbolType.Stock, enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolRunStrategies, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.None, enuNeuralNetworkPass._None)
+                              oCallback.CmdRequestAddSymbolToAnalyze("", "", "DTT", "US", "", enuSymbolType.Stock, enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolRunStrategies, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.None, enuNeuralNetworkPass._None)
                               ' The symbol's data loads, then its analysis runs (the queue as the program's timer works it).
                               For i As Integer = 1 To 10
                                   oCallback.ProcessCommands(False, True)

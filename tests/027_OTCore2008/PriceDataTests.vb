@@ -426,11 +426,10 @@ Public Class PriceDataTests
     End Sub
 
     ''' <summary>
-    ''' The brokerage toolbar's Close ends the plan its Long started on the active chart of a symbol of an imported data file, whose
-    ''' chart has the focus list's country and type (US, Stock) while the data and the paper broker know the symbol without them.
+    ''' A symbol of an imported data file, its chart opened from the focus list (which gives it US and Stock) as the active chart, and the
+    ''' program's brokerage with its paper broker, a paper account and a default template; oTest gets the paper broker, the chart and the toolbar.
     ''' </summary>
-    <Fact>
-    Public Sub TheToolbarsCloseEndsThePlanItsLongStartedOnAChartOfAnImportedSymbol()
+    Private Sub WithTheToolbarOnAChartOfAnImportedSymbol(ByVal oTest As Action(Of IBrokerClient, frmChart, OTToolbars2008.INSToolbarExecute))
         Dim oCore As Reflection.Assembly = GetType(COTProcessCallback).Assembly
         Dim fiTemplates As Reflection.FieldInfo = oCore.GetType("OTCore2008.modMain").GetField("goChartTemplateMgr")
         Dim fiActive As Reflection.FieldInfo = oCore.GetType("OTCore2008.modMain").GetField("gfrmActiveChart", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
@@ -474,20 +473,14 @@ Public Class PriceDataTests
             Assert.True(oPaper.TradePlanManager.SaveTemplate(oTemplate, sError), sError)
             oPaper.TradePlanManager.GetType().GetField("msDefaultTemplate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(oPaper.TradePlanManager, oTemplate.TemplateName)
 
-            ' Its chart, opened from the focus list (My Symbols gives it US and Stock), is the active chart.
+            ' Its chart, opened from the focus list (My Symbols gives a symbol the symbols database lacks US and Stock), is the active chart.
             Using fChart As New frmChart
                 Dim oSymbol As New OTProcess2008.CSymbol
                 oSymbol.Initialize(sSymbol, "US", "", enuSymbolType.Stock)
                 fChart.ctlChart.PeriodicityCompression(enuPeriodicity.Dailys, 1)
                 fChart.ctlChart.SymbolObject = oSymbol
                 fiActive.SetValue(Nothing, fChart)
-                Dim oExecute As OTToolbars2008.INSToolbarExecute = CType(Activator.CreateInstance(oCore.GetType("OTCore2008.CToolbarExecute"), True), OTToolbars2008.INSToolbarExecute)
-
-                ' Long starts the plan with its entry order; Close ends the plan, whose entry order is cancelled.
-                oExecute.BrokerageEnterLong()
-                Assert.Equal(1, oPaper.OpenOrderCollection.NumOrders)
-                oExecute.BrokerageClosePosition()
-                Assert.Equal(0, oPaper.OpenOrderCollection.NumOrders)
+                oTest(oPaper, fChart, CType(Activator.CreateInstance(oCore.GetType("OTCore2008.CToolbarExecute"), True), OTToolbars2008.INSToolbarExecute))
             End Using
         Finally
             fiActive.SetValue(Nothing, Nothing)
@@ -501,6 +494,29 @@ Public Class PriceDataTests
             IO.File.Delete(sCsv)
             CloseProfile()
         End Try
+    End Sub
+
+    ''' <summary>The brokerage toolbar's Close ends the plan its Long started on the active chart of a symbol of an imported data file.</summary>
+    <Fact>
+    Public Sub TheToolbarsCloseEndsThePlanItsLongStartedOnAChartOfAnImportedSymbol()
+        WithTheToolbarOnAChartOfAnImportedSymbol(
+            Sub(oPaper As IBrokerClient, fChart As frmChart, oExecute As OTToolbars2008.INSToolbarExecute)
+                ' Long starts the plan with its entry order; Close ends the plan, whose entry order is cancelled.
+                oExecute.BrokerageEnterLong()
+                Assert.Equal(1, oPaper.OpenOrderCollection.NumOrders)
+                oExecute.BrokerageClosePosition()
+                Assert.Equal(0, oPaper.OpenOrderCollection.NumOrders)
+            End Sub)
+    End Sub
+
+    ''' <summary>The plan the toolbar's Long starts on the chart of an imported symbol is the chart's: the plan manager holds it under the chart's symbol (country, exchange and type), where the chart looks for the plan it draws.</summary>
+    <Fact>
+    Public Sub TheChartOfAnImportedSymbolHasThePlanTheToolbarsLongStartedOnIt()
+        WithTheToolbarOnAChartOfAnImportedSymbol(
+            Sub(oPaper As IBrokerClient, fChart As frmChart, oExecute As OTToolbars2008.INSToolbarExecute)
+                oExecute.BrokerageEnterLong()
+                Assert.True(oPaper.TradePlanManager.HasActiveTradePlan(fChart.Symbol, fChart.Country, fChart.Exchange, fChart.SymbolType))
+            End Sub)
     End Sub
 
 End Class
