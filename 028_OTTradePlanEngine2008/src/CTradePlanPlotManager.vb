@@ -47,7 +47,7 @@ Public Class CTradePlanPlotManager
     Private WithEvents moChevronMenu As CContextMenu
     Private moTemplate As Object
     Private moDP As COTDPBase
-    Private sud As Integer = enuUserScales.UserScaleAgY
+    Private sud As Integer = enuPCDChartZone.enuChartZonePricePlot
     Private Const NoFill As Short = enuDrawingTools.NoFill
     Private moOTUtility As IOTUtility
     Private mnColorBackground As Integer

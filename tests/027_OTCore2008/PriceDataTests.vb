@@ -319,6 +319,44 @@ Public Class PriceDataTests
     ''' </summary>
     <Fact>
     Public Sub AChartShowsTheChevronsOfItsSymbolsTradePlan()
+        WithAChartOfASymbolWithATradePlan(
+            Sub(oChart, oGDI, oDP)
+                ' In the strip beside the price scale, the plan's levels (the entry limit and the stop 2 under it) are marked;
+                ' a level between them is not.
+                Dim fClose As Single = oDP.Close(oDP.NumRec - 1)
+                Dim fnStrip As Func(Of Single, Integer) = Function(fPrice)
+                                                             Dim fX, fY As Single
+                                                             oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaChevron, True, 0, fPrice, fX, fY)
+                                                             Return oGDI.Frame.GetPixel(CInt(fX) + 8, CInt(fY)).ToArgb()
+                                                         End Function
+                Assert.NotEqual(fnStrip(fClose - 1.5F), fnStrip(fClose - 0.5F))
+                Assert.NotEqual(fnStrip(fClose - 1.5F), fnStrip(fClose - 2.5F))
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The plan's step is marked at its start bar among the bars (a line from the price pane's edge to the bar), not in the
+    ''' strip beside the price scale, where the chevrons are.
+    ''' </summary>
+    <Fact>
+    Public Sub AChartMarksItsTradePlansStepAtTheStepsBar()
+        WithAChartOfASymbolWithATradePlan(
+            Sub(oChart, oGDI, oDP)
+                Dim fnAboveBar As Func(Of Integer, Integer) = Function(nRec)
+                                                                  Dim fX, fY, fTop As Single
+                                                                  oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaPrice, True, oDP.TBO(nRec), oDP.High(nRec), fX, fY)
+                                                                  fTop = oChart.IOTPicture_UserScales(CChart.enuChartArea.enuChartAreaPrice).tDevScale.fOriginY + oChart.IOTPicture_UserScales(CChart.enuChartArea.enuChartAreaPrice).tDevScale.fHeight
+                                                                  Return oGDI.Frame.GetPixel(CInt(fX), CInt((fY + fTop) / 2)).ToArgb()
+                                                              End Function
+                Assert.NotEqual(fnAboveBar(oDP.NumRec - 2), fnAboveBar(oDP.NumRec - 1))
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The chart of a symbol with a plan from a two-step template made on its last bar, drawn once: the chart template's trade-plan
+    ''' plot hands the chart to the brokerage, whose paper broker's plan manager draws the plan.
+    ''' </summary>
+    Private Sub WithAChartOfASymbolWithATradePlan(ByVal oTest As Action(Of CChart, CGDIPlus, CNSDPBase))
         Dim oSavedAnalyze As OTProcess2008.CAnalyzeServer = OTProcess2008.modMain.goAnalyzeServer
         Dim oSavedBroker As IBrokerManager = modMain.goBrokerManager
         Dim oSavedCallback As IOTProcessCallback = modMain.goOTProcessCallback
@@ -366,17 +404,7 @@ Public Class PriceDataTests
                 oChart.NumRec = 60
                 CType(oGDI, IOTGraphManager).AddGraph(oChart, enuPCDChartZone.enuChartZone_Unknown)
                 oGDI.Render()
-
-                ' In the strip beside the price scale, the plan's levels (the entry limit and the stop 2 under it) are marked;
-                ' a level between them is not.
-                Dim fClose As Single = oDP.Close(oDP.NumRec - 1)
-                Dim fnStrip As Func(Of Single, Integer) = Function(fPrice)
-                                                             Dim fX, fY As Single
-                                                             oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaChevron, True, 0, fPrice, fX, fY)
-                                                             Return oGDI.Frame.GetPixel(CInt(fX) + 8, CInt(fY)).ToArgb()
-                                                         End Function
-                Assert.NotEqual(fnStrip(fClose - 1.5F), fnStrip(fClose - 0.5F))
-                Assert.NotEqual(fnStrip(fClose - 1.5F), fnStrip(fClose - 2.5F))
+                oTest(oChart, oGDI, oDP)
             End Using
             oDPMgr.FreeDataReference(oRTData)
         Finally
