@@ -74,19 +74,13 @@ Public Class ProfileTests
                                       Assert.True(DAOTableExists(oDB, "Results")) ' the table of the strategies' back-test results
                                       oDB.Close()
                                       ' File > Delete Profile: the file dialog picks sGone, the question is answered Yes.
-                                      Dim oTimer As New Timer With {.Interval = 100}
-                                      AddHandler oTimer.Tick, Sub()
-                                                                  For Each oForm As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                                                      Dim aoControls = oForm.Controls.Cast(Of Control)()
-                                                                      For Each oName As ComboBox In aoControls.OfType(Of ComboBox)().Where(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
-                                                                          oName.Text = sGone & ".otp"
-                                                                      Next oName
-                                                                      For Each oButton As Button In aoControls.OfType(Of Button)().Where(Function(b) b.Text.Replace("&", "") = "Open" OrElse b.Text.Replace("&", "") = "Yes")
-                                                                          oButton.PerformClick()
-                                                                      Next oButton
-                                                                  Next oForm
-                                                              End Sub
-                                      oTimer.Start()
+                                      Dim fnClick As Action(Of Form, String) = Sub(f, sButton) f.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = sButton).PerformClick()
+                                      Dim oTimer As Timer = PriceDataTests.AnswerDialogs(New Dictionary(Of Type, Action(Of Form)) From {
+                                          {GetType(CommonDialog).GetNestedType("DialogForm", Reflection.BindingFlags.NonPublic), Sub(f)
+                                                                                                                                  f.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = sGone & ".otp"
+                                                                                                                                  fnClick(f, "Open")
+                                                                                                                              End Sub},
+                                          {GetType(Form), Sub(f) fnClick(f, "Yes")}})
                                       Try
                                           oCallback.ShowDeleteProfile()
                                       Finally
