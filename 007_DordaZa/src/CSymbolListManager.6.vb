@@ -400,7 +400,8 @@ Partial Public Class CSymbolListManager
 
     ''' <summary>
     ''' Puts the profile's static lists (its Lists table, made on first use) into the My Symbols
-    ''' folder; the row of list "0" gives My Symbols' own script.
+    ''' folder; the row of list "0" gives My Symbols' own script, and a profile without that row
+    ''' has no symbols in My Symbols.
     ''' </summary>
     Private Sub LoadProfileStaticLists()
         Dim oDB As Database = OTUtility2008.modMain.goGlobals.gdbProfile
@@ -414,6 +415,7 @@ Partial Public Class CSymbolListManager
         oFolder = GetMySymbolsFolder()
         If FindFolderByID(MYSYMBOLS_FOLDER_ID) Is Nothing Then Folders.AddFolder(oFolder)
         ClearMySymbolsFolder()
+        If FindListByID(MYSYMBOLS_LIST_ID) IsNot Nothing Then LoadOmniScript("", FindListByID(MYSYMBOLS_LIST_ID), False)
 
         oRS = oDB.OpenRecordset("SELECT * FROM [" & msSQLSymbolListTable & "] ORDER BY [ListID]", RecordsetTypeEnum.dbOpenForwardOnly)
         Do While Not oRS.EOF

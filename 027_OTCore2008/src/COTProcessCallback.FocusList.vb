@@ -109,19 +109,20 @@ Partial Public Class COTProcessCallback
         Return True
     End Function
 
-    ''' <summary>The static list sListID; "" is the list shown in the focus list when static, else My Symbols (stored in the profile on first use).</summary>
+    ''' <summary>The static list sListID; "" is the list shown in the focus list when static, else My Symbols. My Symbols is stored in the profile on first use.</summary>
     Private Function StaticList(ByVal sListID As String) As CSymbolList
         Dim oManager As CSymbolListManager = DordaZa.modMain.goSymbolListManager
         Dim oList As CSymbolList
         If oManager Is Nothing OrElse Not oManager.IsInitialized OrElse goGlobals.gdbProfile Is Nothing Then Return Nothing
         If Len(sListID) > 0 Then
             oList = oManager.FindListByID(sListID)
-            If Not oList Is Nothing AndAlso oList.IsStatic Then Return oList
-            Return Nothing
+            If oList Is Nothing OrElse Not oList.IsStatic Then Return Nothing
+        ElseIf FocusListMade() AndAlso Not mfrmFocusList.SelectedList Is Nothing AndAlso mfrmFocusList.SelectedList.IsStatic Then
+            oList = mfrmFocusList.SelectedList
+        Else
+            oList = oManager.GetMySymbolsFolder().Lists(0)
         End If
-        If FocusListMade() AndAlso Not mfrmFocusList.SelectedList Is Nothing AndAlso mfrmFocusList.SelectedList.IsStatic Then Return mfrmFocusList.SelectedList
-        oList = oManager.GetMySymbolsFolder().Lists(0)
-        If Not DAOTableExists(goGlobals.gdbProfile, "Lists") OrElse goGlobals.gdbProfile.OpenRecordset("SELECT [ListID] FROM [Lists] WHERE [ListID] = " & CSymbolListManager.MYSYMBOLS_LIST_ID).EOF Then
+        If oList.ListID = CSymbolListManager.MYSYMBOLS_LIST_ID AndAlso (Not DAOTableExists(goGlobals.gdbProfile, "Lists") OrElse goGlobals.gdbProfile.OpenRecordset("SELECT [ListID] FROM [Lists] WHERE [ListID] = " & CSymbolListManager.MYSYMBOLS_LIST_ID).EOF) Then
             If Not oManager.AddListToDB(oList) Then Return Nothing
         End If
         Return oList

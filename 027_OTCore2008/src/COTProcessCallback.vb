@@ -245,6 +245,7 @@ Partial Public Class COTProcessCallback
         End Try
         If Not gmdiMain Is Nothing AndAlso Not gmdiMain.IsDisposed Then gmdiMain.Text = PRODUCT & " - " & sProfile
         Call FLRefresh()
+        If FocusListMade() Then mfrmFocusList.SetDateOfSignals(Nothing)
     End Sub
 
     ''' <summary>Closes the open profile's database and settings.</summary>

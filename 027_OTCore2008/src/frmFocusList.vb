@@ -234,8 +234,9 @@ Friend Class frmFocusList
         End Select
     End Function
 
+    ''' <summary>The time of the signals shown; none (Nothing) when a profile opens.</summary>
     Public Sub SetDateOfSignals(ByVal dDate As Date)
-        lblSignals.Text = TL("Signals of %1", CStr(dDate))
+        lblSignals.Text = If(dDate = Nothing, "", TL("Signals of %1", CStr(dDate)))
     End Sub
 
     ''' <summary>The selected symbol, or "".</summary>

@@ -200,6 +200,42 @@ Public Class FocusListTests
     End Sub
 
     ''' <summary>
+    ''' A new profile opened after one with symbols shows, with the focus list open, an empty My Symbols and no signal time;
+    ''' the symbol added there is stored in that profile alone, and each profile opened again shows its own symbols.
+    ''' </summary>
+    <Fact>
+    Public Sub ANewProfileHasItsOwnMySymbols()
+        WithListsProfile(Sub(oCallback, sRoot)
+                             Dim sFirst As String = modMain.goProfile.Name
+                             Dim asMySymbols As Func(Of String()) = Function() goSymbolListManager.FindListByID(CSymbolListManager.MYSYMBOLS_LIST_ID).StaticSymbols.Cast(Of String)().ToArray()
+                             Dim oOpen As Action(Of String) = Sub(sProfile)
+                                                                  oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
+                                                                  oCallback.ProcessCommands(True, False)
+                                                              End Sub
+                             For Each sSymbol As String In {"AAA", "BBB"}
+                                 Assert.True(oCallback.frmFocusListSymbolExists(sSymbol, True, ""))
+                             Next
+                             oCallback.FLVisible = True
+                             Dim oForm As frmFocusList = DirectCast(GetType(COTProcessCallback).GetField("mfrmFocusList", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oCallback), frmFocusList)
+                             Try
+                                 oCallback.frmFocusListDateOfSignals(Now)
+                                 Assert.True(oCallback.CreateProfile(sFirst & "b"))
+                                 oOpen(sFirst & "b")
+                                 Assert.Empty(asMySymbols())
+                                 Assert.Equal("", DirectCast(GetType(frmFocusList).GetField("lblSignals", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oForm), Label).Text)
+                                 Assert.True(oCallback.frmFocusListSymbolExists("CCC", True, ""))
+                                 oOpen(sFirst & "b")
+                                 Assert.Equal(New String() {"CCC"}, asMySymbols())
+                                 oOpen(sFirst)
+                                 Assert.Equal(New String() {"AAA", "BBB"}, asMySymbols())
+                             Finally
+                                 CloseFocusList(oForm)
+                                 IO.File.Delete(IO.Path.Combine(modAppUtils.AppPath(), "Profiles", sFirst & "b.otp"))
+                             End Try
+                         End Sub)
+    End Sub
+
+    ''' <summary>
     ''' A rule saved to the criteria library (Save To Library) is in the library after a restart, also where the lists
     ''' database was made by an earlier start, whose criteria library held only Name and RuleText, and kept the column of a
     ''' deleted scan (which this start drops, opening the lists database again).
