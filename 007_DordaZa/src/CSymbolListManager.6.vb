@@ -415,7 +415,8 @@ Partial Public Class CSymbolListManager
         oFolder = GetMySymbolsFolder()
         If FindFolderByID(MYSYMBOLS_FOLDER_ID) Is Nothing Then Folders.AddFolder(oFolder)
         ClearMySymbolsFolder()
-        If FindListByID(MYSYMBOLS_LIST_ID) IsNot Nothing Then LoadOmniScript("", FindListByID(MYSYMBOLS_LIST_ID), False)
+        oList = FindListByID(MYSYMBOLS_LIST_ID)
+        If oList IsNot Nothing Then LoadOmniScript("", oList, False)
 
         oRS = oDB.OpenRecordset("SELECT * FROM [" & msSQLSymbolListTable & "] ORDER BY [ListID]", RecordsetTypeEnum.dbOpenForwardOnly)
         Do While Not oRS.EOF

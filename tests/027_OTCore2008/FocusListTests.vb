@@ -50,8 +50,7 @@ Public Class FocusListTests
         Dim oCallback As New COTProcessCallback
         Try
             Assert.True(oCallback.CreateProfile(sProfile))
-            oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
-            oCallback.ProcessCommands(True, False)
+            OpenProfile(oCallback, sProfile)
             oTest(oCallback, sRoot)
         Finally
             modDataGlobal.TerminateOmniScans()
@@ -83,8 +82,7 @@ Public Class FocusListTests
                              Assert.True(oCallback.frmFocusListSymbolExists("NVDA", True, sTech))
 
                              ' Closed and opened again: both lists and their symbols come back from the profile.
-                             oCallback.CmdRequest(enuCommandId.enuSelectProfile, modMain.goProfile.Name, enuProcessRequire.None)
-                             oCallback.ProcessCommands(True, False)
+                             OpenProfile(oCallback, modMain.goProfile.Name)
                              Dim oTech As CSymbolList = goSymbolListManager.FindListByName("Tech")
                              Assert.True(oTech.IsStatic)
                              Assert.Equal(New String() {"AAPL", "MSFT", "NVDA"}, oTech.StaticSymbols.Cast(Of String)().OrderBy(Function(s) s).ToArray())
@@ -98,6 +96,18 @@ Public Class FocusListTests
         oForm.Show()
         Return oForm
     End Function
+
+    ''' <summary>The callback's own focus list, shown as View > Focus List shows it.</summary>
+    Private Shared Function ShownFocusList(ByVal oCallback As COTProcessCallback) As frmFocusList
+        oCallback.FLVisible = True
+        Return DirectCast(GetType(COTProcessCallback).GetField("mfrmFocusList", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oCallback), frmFocusList)
+    End Function
+
+    ''' <summary>Makes sProfile the open profile, as File > Open Profile does.</summary>
+    Private Shared Sub OpenProfile(ByVal oCallback As COTProcessCallback, ByVal sProfile As String)
+        oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
+        oCallback.ProcessCommands(True, False)
+    End Sub
 
     Private Shared Sub CloseFocusList(ByVal oForm As frmFocusList)
         modFocusList.goNSDataLib.OmniScansControl = Nothing
@@ -186,8 +196,7 @@ Public Class FocusListTests
                              For Each sSymbol As String In {"AAA", "BBB", "CCC"}
                                  Assert.True(oCallback.frmFocusListSymbolExists(sSymbol, True, ""))
                              Next
-                             oCallback.FLVisible = True
-                             Dim oForm As frmFocusList = DirectCast(GetType(COTProcessCallback).GetField("mfrmFocusList", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oCallback), frmFocusList)
+                             Dim oForm As frmFocusList = ShownFocusList(oCallback)
                              Try
                                  modMain.goGlobals.gdbProfile.Execute("INSERT INTO [FocusList] ([Symbol], [Country], [ExchangeName], [Type], [StaticLists], [Tag]) VALUES ('AAA', 'US', '', 1, '', 0)")
                                  oForm.BeginInvoke(Sub() oCallback.AddNewSymbol(enuSymbolType.enuStock, "DDD", "US", ""))
@@ -208,25 +217,20 @@ Public Class FocusListTests
         WithListsProfile(Sub(oCallback, sRoot)
                              Dim sFirst As String = modMain.goProfile.Name
                              Dim asMySymbols As Func(Of String()) = Function() goSymbolListManager.FindListByID(CSymbolListManager.MYSYMBOLS_LIST_ID).StaticSymbols.Cast(Of String)().ToArray()
-                             Dim oOpen As Action(Of String) = Sub(sProfile)
-                                                                  oCallback.CmdRequest(enuCommandId.enuSelectProfile, sProfile, enuProcessRequire.None)
-                                                                  oCallback.ProcessCommands(True, False)
-                                                              End Sub
                              For Each sSymbol As String In {"AAA", "BBB"}
                                  Assert.True(oCallback.frmFocusListSymbolExists(sSymbol, True, ""))
                              Next
-                             oCallback.FLVisible = True
-                             Dim oForm As frmFocusList = DirectCast(GetType(COTProcessCallback).GetField("mfrmFocusList", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oCallback), frmFocusList)
+                             Dim oForm As frmFocusList = ShownFocusList(oCallback)
                              Try
                                  oCallback.frmFocusListDateOfSignals(Now)
                                  Assert.True(oCallback.CreateProfile(sFirst & "b"))
-                                 oOpen(sFirst & "b")
+                                 OpenProfile(oCallback, sFirst & "b")
                                  Assert.Empty(asMySymbols())
                                  Assert.Equal("", DirectCast(GetType(frmFocusList).GetField("lblSignals", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oForm), Label).Text)
                                  Assert.True(oCallback.frmFocusListSymbolExists("CCC", True, ""))
-                                 oOpen(sFirst & "b")
+                                 OpenProfile(oCallback, sFirst & "b")
                                  Assert.Equal(New String() {"CCC"}, asMySymbols())
-                                 oOpen(sFirst)
+                                 OpenProfile(oCallback, sFirst)
                                  Assert.Equal(New String() {"AAA", "BBB"}, asMySymbols())
                              Finally
                                  CloseFocusList(oForm)
@@ -282,8 +286,7 @@ Public Class FocusListTests
                              ' The program starts again (its lists first) and opens the profile.
                              modDataGlobal.TerminateOmniScans()
                              Assert.True(modDataGlobal.InitializeOmniScans(enuSymbolType.enuStock, True, True, False))
-                             oCallback.CmdRequest(enuCommandId.enuSelectProfile, modMain.goProfile.Name, enuProcessRequire.None)
-                             oCallback.ProcessCommands(True, False)
+                             OpenProfile(oCallback, modMain.goProfile.Name)
                              Dim oBack As CSymbolList = goSymbolListManager.FindListByID(oScan.ListID)
                              Assert.Equal(CSymbolListManager.MYSYMBOLS_LIST_ID, oBack.StartLists.Cast(Of CSymbolList)().Single().ListID)
                              Assert.Equal("C > 55", oBack.CriteriaRules(0).RuleText)
