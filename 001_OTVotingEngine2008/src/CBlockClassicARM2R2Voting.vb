@@ -26,6 +26,8 @@ Option Explicit On
         ' GetObjectData.
         moVote = DirectCast(oData.GetValue("moVote", GetType(CBlockVoting)), CBlockVoting)
         moARM2R2 = DirectCast(oData.GetValue("moARM2R2", GetType(CBlockARM2R2)), CBlockARM2R2)
+        ' The children carry the same ID as this block, so it is taken from the voting block.
+        msUniqueID = moVote.UniqueID
         SynchronizeVoteProperties()
 
     End Sub
@@ -629,6 +631,7 @@ Option Explicit On
         arm2r2.SetupVoteProbe(oARM2Probe, oDP, oSignals, oSymbol, nRec, eVoteSignal)
 
         oProbeForm.ShowDialog()
+        oProbeForm.Dispose()
 
     End Sub
 
