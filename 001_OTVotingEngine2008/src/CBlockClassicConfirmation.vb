@@ -405,14 +405,20 @@ Public Class CBlockClassicConfirmation
         tSettings2.bOptimized = False
 
         oDP2 = oDP.GetDPEx(oSymbol2.Symbol, oSymbol2.Country, oSymbol2.Exchange, oSymbol2.SymbolType, nPeriodicity, nCompression)
-        If oDP2 Is Nothing Then Exit Sub
+        If oDP2 Is Nothing Then
+          oSymbol2.Dispose()
+          Exit Sub
+        End If
         ' The forced series is analysed from its first record over its whole length, not over the
         ' caller's range.
         nStartRec2 = 0
         nNumRec2 = oDP2.NumRec
         'Get the subresult.
         oSubResult = oResult.GetResult(moSystems.UniqueID, oDP2.Symbol, oDP2.Country, oDP2.Exchange, oDP2.SymbolType)
-        If oSubResult Is Nothing Then Exit Sub
+        If oSubResult Is Nothing Then
+          oSymbol2.Dispose()
+          Exit Sub
+        End If
         bSymbolChange = True
       End If
 
@@ -421,7 +427,10 @@ Public Class CBlockClassicConfirmation
         Dim oPeriod As New CPeriod(nPeriodicity, nCompression)
 
         'If there is no time frame it does nothing.
-        If Not OTUtility2008.CStrategyBlockUtils.AdjustTimeFrame(CType(oDP2, CNSDPBase), mcolTimeframes, moSystems.Timeframe, oPeriod, oDP2) Then Exit Sub
+        If Not OTUtility2008.CStrategyBlockUtils.AdjustTimeFrame(CType(oDP2, CNSDPBase), mcolTimeframes, moSystems.Timeframe, oPeriod, oDP2) Then
+          If bSymbolChange Then oSymbol2.Dispose()
+          Exit Sub
+        End If
         ' oDP2 has been replaced, so the record range is reset to cover the whole adjusted series.
         nStartRec2 = 0
         nNumRec2 = oDP2.NumRec
@@ -544,6 +553,7 @@ Public Class CBlockClassicConfirmation
     If nRec - nprevRec >= 0 Then
       oFormProbe.ShowDialog()
     End If
+    oFormProbe.Dispose()
   End Sub
 #End Region
 
