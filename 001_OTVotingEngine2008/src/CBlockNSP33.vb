@@ -197,16 +197,16 @@ Imports System.Security.Permissions
             End If
 
             ' The old value is kept so that dirtiness reflects a real change. If the user chooses
-            ' OK without changing the setting, mbDirty ends False.
+            ' OK without changing the setting, mbDirty keeps its earlier value.
             Dim bTempNSPFilter As Boolean = mbNSPFilter
 
             Dim frmSettings As New frmNSPFilter
             frmSettings.Initialize(mbNSPFilter)
             If frmSettings.ShowDialog = Windows.Forms.DialogResult.OK Then
                 frmSettings.GetValues(mbNSPFilter)
-                ' This assignment replaces any earlier dirty state. Cancel leaves mbDirty and
+                ' A change sets mbDirty and any earlier dirty state is kept. Cancel leaves mbDirty and
                 ' mbNSPFilter unchanged.
-                mbDirty = (bTempNSPFilter <> mbNSPFilter)
+                mbDirty = mbDirty Or (bTempNSPFilter <> mbNSPFilter)
             End If
 
             ' The method returns False even when the filter changed. Callers must read mbDirty to
