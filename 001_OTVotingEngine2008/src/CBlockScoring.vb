@@ -813,9 +813,8 @@ Imports System.Runtime.InteropServices
             'As we change parameters, the network has to be re-trained. So go ahead, and set the retrain flag.
             mbRetrain = True
 
-            ' CInt rounds the cutoff to a whole number, half to even, so 62.5 becomes 62 and 63.5
-            ' becomes 64.
-            If colList.Contains("Cutoff") Then mfCutOff = CInt(colList.Item("Cutoff"))
+            ' The cutoff is kept as a Single, so fractional values such as 62.5 stay as they are.
+            If colList.Contains("Cutoff") Then mfCutOff = CSng(colList.Item("Cutoff"))
 
             ' The key must match GetParameterList letter for letter, or the value is ignored.
             If colList.Contains("Ingore Samples") Then mnIgnoreSamples = colList.Item("Ingore Samples")
@@ -1265,6 +1264,7 @@ Imports System.Runtime.InteropServices
         oADOConnection.Open()
         oADOConnection.ExecuteNonQuery(sSQL)
         oADOConnection.Close()
+        oADOConnection.Dispose()
         oADOConnection = Nothing
 
     End Sub
@@ -1675,6 +1675,7 @@ Imports System.Runtime.InteropServices
                 oConn.Close()
             End If
         End If
+        oConn.Dispose()
 
     End Sub
 
@@ -1881,7 +1882,11 @@ Imports System.Runtime.InteropServices
             Call moLongNN.CheckNetworkExistance(oConn, msUniqueID, bExistLong, bExistShort, bPrevExistLong, bPrevExistShort)
 
             ' When neither side is trained, matNN keeps whatever it held before.
-            If Not (bExistLong Or bExistShort) Then Exit Sub
+            If Not (bExistLong Or bExistShort) Then
+                oConn.Close()
+                oConn.Dispose()
+                Exit Sub
+            End If
 
             'Check for dynamic/cluster networks. Long and short networks share the same structure.
             If moLongNN.Dynamic Then
@@ -1906,11 +1911,19 @@ Imports System.Runtime.InteropServices
             If bExistLong Then
                 ' Both sides are loaded through moLongNN, and the boolean picks the long or short
                 ' table set. If either load fails, matNN keeps its previous content.
-                If Not moLongNN.LoadDataTables(oConn, True, Me.msUniqueID, dtWihL, dtWhoL, dtGridL, dtCertaintyL) Then Exit Sub
+                If Not moLongNN.LoadDataTables(oConn, True, Me.msUniqueID, dtWihL, dtWhoL, dtGridL, dtCertaintyL) Then
+                    oConn.Close()
+                    oConn.Dispose()
+                    Exit Sub
+                End If
             End If
 
             If bExistShort Then
-                If Not moLongNN.LoadDataTables(oConn, False, Me.msUniqueID, dtWihS, dtWhoS, dtGridS, dtCertaintyS) Then Exit Sub
+                If Not moLongNN.LoadDataTables(oConn, False, Me.msUniqueID, dtWihS, dtWhoS, dtGridS, dtCertaintyS) Then
+                    oConn.Close()
+                    oConn.Dispose()
+                    Exit Sub
+                End If
             End If
 
             'It is important to resize the matNN array to the proper size.
@@ -2021,7 +2034,7 @@ Imports System.Runtime.InteropServices
         Else
             If oDP.Date(nStartRec) < mdTrainDateStart Then mdTrainDateStart = oDP.Date(nStartRec)
             If nNumRec > 0 Then
-                If oDP.Date(nStartRec + nNumRec) > mdTrainDateEnd Then mdTrainDateEnd = oDP.Date(nStartRec + nNumRec)
+                If oDP.Date(nStartRec + nNumRec - 1) > mdTrainDateEnd Then mdTrainDateEnd = oDP.Date(nStartRec + nNumRec - 1)
             End If
         End If
 
@@ -2231,6 +2244,10 @@ Imports System.Runtime.InteropServices
 
         ' Actual scores are computed only for non-cluster networks.
         If mbLogScore And Not moLongNN.Cluster Then CalculateActualScore(oDP, nStartRec + nNumRec - 1, oSymbol, tSettings, Nothing, bLong, anScore, afActualTarget, afActualScore)
+        If mbLogScore And moLongNN.Cluster Then
+            ReDim afActualTarget(nStartRec + nNumRec - 1)
+            ReDim afActualScore(nStartRec + nNumRec - 1)
+        End If
 
         For nRec = nStartRec To nStartRec + nNumRec - 1
             fCluster = 0 'Summation of score for each cluster network at current rec.
