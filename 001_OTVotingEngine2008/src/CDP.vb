@@ -65,6 +65,8 @@ Public Class CDP
 
     ' ** If True then some tick data has not been processed.
     Private mbDirty As Boolean
+    ' ** Open interest array compacted by AdjustData while AddBarsToDP runs.
+    Private mafAdjustOpenInt() As Single
     ''' <summary>
     ''' Set by UpdateCOTData. The next GetDPCalculation rebuilds its calculation instead of
     ''' returning a cached one, then clears the flag.
@@ -103,9 +105,13 @@ Public Class CDP
         Try
 
             ' A missing TBO array, for example after SetPriceArr, is recreated zero-filled at the
-            ' current count. With no records it is created empty.
+            ' capacity of the date array. Without a date array it is created at the current count.
             If malTBO Is Nothing Then
-                ReDim malTBO(mlNumRec - 1)
+                If madDate Is Nothing Then
+                    ReDim malTBO(mlNumRec - 1)
+                Else
+                    ReDim malTBO(UBound(madDate))
+                End If
             End If
 
             If bLastBar Then
@@ -540,7 +546,7 @@ Public Class CDP
     End Property
 
     ''' <summary>
-    ''' Set by every mutator and by ProcessDP; nothing in this class resets it.
+    ''' Set by every mutator and cleared by ProcessDP.
     ''' </summary>
     Public Overrides ReadOnly Property Dirty() As Boolean
         Get
@@ -893,8 +899,8 @@ Public Class CDP
         Dim j As Integer
 
         Try
-            ' Nothing in this class clears this flag. Every path through ProcessDP leaves it True.
-            mbDirty = True
+            ' ProcessDP processes the pending data, so the flag is cleared here.
+            mbDirty = False
 
             If lStartRec < 0 Then lStartRec = 0
 
@@ -1809,7 +1815,12 @@ Public Class CDP
 
             ' ** Adjust dates and TBOs and remove sessionless bars
             ' ** Before calling this subroutine, make sure the array sizing is correct
-            Call AdjustData(nNumBars, afOpen, afHigh, afLow, afClose, afVolume, adDate, alTBO)
+            mafAdjustOpenInt = afOpenInt
+            Try
+                Call AdjustData(nNumBars, afOpen, afHigh, afLow, afClose, afVolume, adDate, alTBO)
+            Finally
+                mafAdjustOpenInt = Nothing
+            End Try
 
             ' AdjustData may have removed every bar. The function then returns its default of 0
             ' without touching the stored data.
@@ -1989,6 +2000,7 @@ Public Class CDP
                             afLow(lOutputIndex) = afLow(lIndex)
                             afClose(lOutputIndex) = afClose(lIndex)
                             afVolume(lOutputIndex) = afVolume(lIndex)
+                            If mafAdjustOpenInt IsNot Nothing Then mafAdjustOpenInt(lOutputIndex) = mafAdjustOpenInt(lIndex)
                             lOutputIndex = lOutputIndex + 1
                         End If
                     End If

@@ -111,6 +111,38 @@ Public Class VotingEngineTests
         Assert.Equal(oDP.Date(7), oDP.ConvertTBOToDate(oDP.TBO(7), P, 1))
     End Sub
 
+    <Fact>
+    Public Sub BarsAddedToTheSeriesKeepTheirOwnOpenInterest()
+        Dim oTP As INSTradePeriodPC = New OTExchangeMgr2008.CTradePeriodMgr().DefaultTP(P, 1)
+        Dim oDP As New CDP
+        oDP.Initialize("TEST", "US", "NYSE", enuSymbolType.Stock, 0.01, P, 1, oTP, Nothing, Nothing, Nothing)
+        Dim d0 As Date = #12/1/2026#, d1 As Date = oTP.NextTradeDate(d0), d2 As Date = oTP.NextTradeDate(d1)
+        ' The second bar falls on the first one's day and is merged into it.
+        Dim adDate() As Date = {d0, d0, d1, d2}
+        Dim afO() As Single = {10, 10, 11, 12}, afH() As Single = {11, 11, 12, 13}, afL() As Single = {9, 9, 10, 11}
+        Dim afC() As Single = {10, 10, 11, 12}, afV() As Single = {100, 100, 100, 100}, afOI() As Single = {1, 2, 3, 4}
+        oDP.AddBarsToDP(4, afO, afH, afL, afC, afV, adDate, afOI)
+        Assert.Equal(3, oDP.NumRec)
+        Assert.Equal({1.0!, 3.0!, 4.0!}, {oDP.OpenInt(0), oDP.OpenInt(1), oDP.OpenInt(2)})
+    End Sub
+
+    <Fact>
+    Public Sub ABarAddedAfterTheArraysWereSetIsStored()
+        Dim oTP As INSTradePeriodPC = New OTExchangeMgr2008.CTradePeriodMgr().DefaultTP(P, 1)
+        Dim oDP As New CDP
+        oDP.Initialize("TEST", "US", "NYSE", enuSymbolType.Stock, 0.01, P, 1, oTP, Nothing, Nothing, Nothing)
+        Dim d0 As Date = #12/1/2026#, d1 As Date = oTP.NextTradeDate(d0), d2 As Date = oTP.NextTradeDate(d1)
+        ' Arrays with room for four bars, two of them in use.
+        Dim adDate() As Date = {d0, d1, Nothing, Nothing}
+        Dim afO() As Single = {10, 11, 0, 0}, afH() As Single = {11, 12, 0, 0}, afL() As Single = {9, 10, 0, 0}
+        Dim afC() As Single = {10, 11, 0, 0}, afV() As Single = {100, 100, 0, 0}, afOI() As Single = {0, 0, 0, 0}
+        oDP.SetPriceArr(2, afO, afH, afL, afC, afV, adDate, afOI)
+        oDP.AddBar(d2, oTP.ConvertDateToTBO(d2), 12, 13, 11, 12.5, 100, 0, False)
+        Assert.Equal(3, oDP.NumRec)
+        Assert.Equal(d2, oDP.Date(2))
+        Assert.Equal(12.5!, oDP.Close(2))
+    End Sub
+
     ''' <summary>The flowchart's Vote block shows its ranking and voting without the strategy manager's reinforcing choice (shown there unticked, whatever the manager kept).</summary>
     <Fact>
     Public Sub TheVoteBlocksSettingsLeaveTheReinforcingChoiceToTheStrategyManager()
