@@ -261,6 +261,18 @@ Implements OTUtility2008.IStrategyManager
                ' may be only partly filled.
                Log("GetStrategiesInfo failure - Strategy: " & Path.GetFileNameWithoutExtension(sStrategyPath) & ", Error: " & oEx.Message)
                SetErrorOccurred(True)
+               If oADOConn IsNot Nothing Then
+                  oADOConn.Dispose()
+                  oADOConn = Nothing
+               End If
+               If oDatabase IsNot Nothing Then
+                  oDatabase.Close()
+                  oDatabase = Nothing
+               End If
+               If oIni IsNot Nothing Then
+                  oIni.Dispose()
+                  oIni = Nothing
+               End If
             End Try
          Next i
 
@@ -434,6 +446,7 @@ Implements OTUtility2008.IStrategyManager
          Dim tOptSettings As TypeAnalyzeSettings
 
          oOrders = New COrders
+         Try
          oOrders.Initialize("", tOptSettings)
          ' Orders are deleted from the default table first, then from each strategy's table.
          oOrders.DeleteSymbolOrders(sSymbol, sCountry, nSymbolType)
@@ -441,7 +454,9 @@ Implements OTUtility2008.IStrategyManager
             oOrders.ChangeOrdersTable(oStrategy.UniqueID)
             oOrders.DeleteSymbolOrders(sSymbol, sCountry, nSymbolType)
          Next
-         oOrders.Dispose()
+         Finally
+            oOrders.Dispose()
+         End Try
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
@@ -462,12 +477,15 @@ Implements OTUtility2008.IStrategyManager
          Dim tOptSettings As TypeAnalyzeSettings
 
          oOrders = New COrders
+         Try
          ' The strategy name is passed to Initialize instead of switching tables afterward. Only
          ' that strategy's orders are deleted.
          oOrders.Initialize(sStrategyName, tOptSettings)
          oOrders.DeleteAllOrders()
-         oOrders.Dispose()
-         oOrders = Nothing
+         Finally
+            oOrders.Dispose()
+            oOrders = Nothing
+         End Try
 
       Catch oEx As Exception
          If modOTError.FilterNativeException(IntPtr.Zero, sBackTrace) Then
@@ -641,6 +659,7 @@ Implements OTUtility2008.IStrategyManager
             oADOConnLocal = New CADOConnection(oADOConn)
          End If
 
+         Try
          ' A connection supplied by the caller may already be open, so it is only opened when
          ' closed.
          If oADOConnLocal.State = ConnectionState.Closed Then
@@ -672,9 +691,11 @@ Implements OTUtility2008.IStrategyManager
          ' becomes Nothing.
          msBadSystemNames = sBadSystemNames 'for Settings.IsSystemEnabled validator
 
-         oADOConnLocal.Close()
-         oADOConnLocal.Dispose()
-         oADOConnLocal = Nothing
+         Finally
+            oADOConnLocal.Close()
+            oADOConnLocal.Dispose()
+            oADOConnLocal = Nothing
+         End Try
          oCStrategies.Clear()
          oCStrategies = Nothing
          oVotingTree = Nothing
