@@ -90,6 +90,7 @@ Partial Public Class CStrategyManager
             Exit Function
         Catch ex As Exception
             Log("ValidateStrategy failure: sUniqueID = " & sUniqueID & "  Message: " & ex.Message)
+            If oReader IsNot Nothing Then oReader.Close()
             Throw ex
         End Try
     End Function
@@ -280,6 +281,11 @@ Partial Public Class CStrategyManager
             Log("LoadVerifyCompileStrategies failure. Step=" & CStr(nStep) & vbCrLf & vbTab & "Strategy=" & sName & _
                 ", BestStrategy Saved=" & sBestStrategy & ", BestStrategy Current=" & BestStrategy & vbCrLf & _
                 vbTab & "oDB-" & If(oDB Is Nothing, "", oDB.Name) & vbTab & "ADO-" & If(oADO Is Nothing, "", oADO.ConnectionString))
+            If oADO IsNot Nothing Then
+                oADO.Close()
+                oADO.Dispose()
+            End If
+            If oDB IsNot Nothing Then oDB.Close()
             Throw ex
 
         End Try
@@ -344,10 +350,10 @@ Partial Public Class CStrategyManager
 
 
                 nStep = 4
-                For nIndex = 0 To colValidStrategieNames.Count - 1
+                For nIndex = colValidStrategieNames.Count - 1 To 0 Step -1
                     Dim sTestName As String = Dir(CStr(colValidStrategieNames.Item(nIndex)), FileAttribute.Normal)
                     If sTestName.Length = 0 Then
-                        colValidStrategieNames.Remove(sTestName)
+                        colValidStrategieNames.RemoveAt(nIndex)
                     End If
                 Next
 
@@ -355,6 +361,11 @@ Partial Public Class CStrategyManager
                 Call GetStrategiesInfo(trRecords)
 
                 Call LoadVerifyCompileStrategies(sBestStrategyName, colValidStrategieNames, colValidStrategies)
+                For nIndex = 0 To colValidStrategies.Count - 1
+                    If StrComp(CStr(colValidStrategies.GetKey(nIndex)), sBestStrategyName, vbTextCompare) = 0 Then
+                        sSaveBestStrategy = sBestStrategyName
+                    End If
+                Next nIndex
                 Call colValidStrategieNames.Clear()
 
                 nStep = 6
