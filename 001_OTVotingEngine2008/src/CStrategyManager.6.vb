@@ -117,6 +117,7 @@ Partial Public Class CStrategyManager
 						End If
 					End With
 				Next
+				tSettings = tSettingsBackup
 				' When any run has no signals, the method stops here. This always happens on
 				' analysing passes (when at least one strategy ran), because moSignals is never
 				' filled then.
@@ -308,6 +309,9 @@ Partial Public Class CStrategyManager
 		nNumSrc = oSignals.VotedSignalsSource(nPeriodicity, nCompression, asSrcStrat)
 
 		nVoteThreshold = Me.moVote.Tolerance
+
+		ReDim anBackupRecVotedSig(anRecVotedSig.Length - 1)
+		anRecVotedSig.CopyTo(anBackupRecVotedSig, 0)
 
 		bForceExit = MechanicalExits()
 
