@@ -569,13 +569,15 @@ Public Class CTesting
 			Dim oData As OTDataStoreAPI2008.CResultsMgr
 			oData = New OTDataStoreAPI2008.CResultsMgr(sPath & "\Results\TestDataStore.otr", "TestDataStore")
 			oData.Initialize(sPath & "\Results\TestDataStore.otr", "TestDataStore")
-			TestDataStoreBoolean(oData, bErrorOnFailure, lNumTests, lNumFailed)
-			TestDataStoreSingle(oData, bErrorOnFailure, lNumTests, lNumFailed)
-			TestDataStoreSingleArray(oData, bErrorOnFailure, lNumTests, lNumFailed)
-			' Runs once for each of 50,000 distinct symbols.
-			TestDataStoreSpeed(oData, bErrorOnFailure, 50000, 1, lNumTests, lNumFailed)
-
-			oData.Dispose()
+			Try
+				TestDataStoreBoolean(oData, bErrorOnFailure, lNumTests, lNumFailed)
+				TestDataStoreSingle(oData, bErrorOnFailure, lNumTests, lNumFailed)
+				TestDataStoreSingleArray(oData, bErrorOnFailure, lNumTests, lNumFailed)
+				' Runs once for each of 50,000 distinct symbols.
+				TestDataStoreSpeed(oData, bErrorOnFailure, 50000, 1, lNumTests, lNumFailed)
+			Finally
+				oData.Dispose()
+			End Try
 
 		Catch excep As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeCallStack)
 			LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbNewLine & vbNewLine & _
@@ -1953,10 +1955,13 @@ Public Class CTesting
 			  "Mode=Share Deny None;Persist Security Info=False;" & _
 			  "Data Source=" & sNNPath)
 
-			cn.Open()
-			nn.CheckNetworkExistance(cn, "NN Score", bLongGATrainingSuccess, bShortGATrainingSuccess, bLongDataGathered, bShortDataGathered)
-			cn.Close()
-			cn.Dispose()
+			Try
+				cn.Open()
+				nn.CheckNetworkExistance(cn, "NN Score", bLongGATrainingSuccess, bShortGATrainingSuccess, bLongDataGathered, bShortDataGathered)
+				cn.Close()
+			Finally
+				cn.Dispose()
+			End Try
 
 			' One failure per network, whichever side failed. The log says whether data was
 			' gathered, to tell an empty data set from a failed training run.
@@ -2325,7 +2330,7 @@ Public Class CTesting
 										If oGraph.NumParameters >= 1 And nIncPercent <> -20 Then
 											oGraph.ParameterValue(0) = nIncPercent
 										End If
-										If oGraph.NumParameters > 2 And nPriceOutputSets <> -20 Then
+										If oGraph.NumParameters >= 2 And nPriceOutputSets <> -20 Then
 											oGraph.ParameterValue(1) = nPriceOutputSets
 										End If
 
