@@ -1561,8 +1561,7 @@ Partial Friend Class CVotingSignals
 
 
         ''' <summary>
-        ''' The statistics are read with the period TrackSignals returns for the track, not with
-        ''' oPeriod.
+        ''' The statistics are read with oPeriod and the same flat index passed to TrackSignals.
         ''' </summary>
         Public Sub New(ByVal oSignals As CVotingSignalsBase, ByVal nIndex As Integer, ByVal oPeriod As CPeriod)
             Dim anRec() As Integer, anSig() As Integer, bPassed As Boolean, bForced As Boolean, nNumSignals As Integer, nColor As Integer
@@ -1570,7 +1569,7 @@ Partial Friend Class CVotingSignals
             Dim nPeriodicity As enuPeriodicity
             Dim nCompression As Short
             nNumSignals = oSignals.TrackSignals(oPeriod.Periodicity, oPeriod.Compression, nIndex, sSystem, bPassed, bForced, nPeriodicity, nCompression, anSig, anRec, nColor)
-            oSignals.TrackStatistics(nPeriodicity, nCompression, nIndex, Me.tStats)
+            oSignals.TrackStatistics(oPeriod.Periodicity, oPeriod.Compression, nIndex, Me.tStats)
             Me.sSystem = sSystem
             Me.nPeriodicity = nPeriodicity
             Me.nCompression = nCompression
@@ -1803,11 +1802,10 @@ Partial Friend Class CVotingSignals
                 End If
             End If
 
-            ' When the count is unchanged, the arrays keep their target-length size. nNumSignals,
-            ' not Length, then bounds the valid entries.
+            ' The arrays are always trimmed to the converted count, which becomes nNumSignals.
+            ReDim Preserve anSigConvert(nNumRecConvert - 1)
+            ReDim Preserve anRecConvert(nNumRecConvert - 1)
             If nNumRecConvert <> Me.nNumSignals Then
-                ReDim Preserve anSigConvert(nNumRecConvert - 1)
-                ReDim Preserve anRecConvert(nNumRecConvert - 1)
                 Me.nNumSignals = nNumRecConvert
             End If
 
