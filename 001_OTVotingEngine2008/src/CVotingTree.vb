@@ -27,6 +27,7 @@ Friend Class CVotingTree
 	Public Overloads Sub Load(ByVal sPath As String, ByVal sIniTable As String, ByVal sPassWord As String, ByVal oDB As dao.Database)
 
 		Dim oIni As New OTUtility2008.CIni(sPath, sIniTable, sPassWord, oDB)
+		Try
 		Dim sStartSection As String = Trim(oIni.LoadData("Start", "Section", ""))
 
 		If Len(sStartSection) > 0 Then
@@ -37,20 +38,24 @@ Friend Class CVotingTree
 		' the current time.
 		Me.mdSettingsDate = oIni.LoadData("General", "SettingsDate", Now)
 
-		oIni.Dispose()
+		Finally
+			oIni.Dispose()
+		End Try
 
 	End Sub
 
 	Public Sub Save(ByVal sPath As String, ByVal sIniTable As String)
 
 		Dim oIni As New OTUtility2008.CIni(sPath, sIniTable)
-
+		Try
 		' An empty root stores an empty Start section, so a later Load builds no tree.
 		If Me.moBlock Is Nothing Then oIni.SaveData("Start", "Section", "") Else oIni.SaveData("Start", "Section", Me.moBlock.UniqueID) : Me.SaveTree(oIni, Me)
 
 		oIni.SaveData("General", "SettingsDate", Now)
 
-		oIni.Dispose()
+		Finally
+			oIni.Dispose()
+		End Try
 	End Sub
 
 	Public Function Exists(ByVal sUniqueID As String) As Boolean
@@ -127,7 +132,7 @@ Friend Class CVotingTree
 
 		' Two nodes match only if their link counts and UniqueIDs are equal. Any mismatch further
 		' down returns False at once.
-		If oTree.maoTree.Length = oCurrentTree.maoTree.Length And oTree.moBlock.UniqueID = oCurrentTree.moBlock.UniqueID Then
+		If oTree.maoTree.Length = oCurrentTree.maoTree.Length AndAlso oTree.moBlock IsNot Nothing AndAlso oCurrentTree.moBlock IsNot Nothing AndAlso oTree.moBlock.UniqueID = oCurrentTree.moBlock.UniqueID Then
 			If oCurrentTree.maoTree.Length = 0 Then
 				bTreeBottom = True
 				Return True
@@ -208,8 +213,12 @@ Friend Class CVotingTree
 		For nIndex = 0 To oTree.maoTree.Length - 1
 			' Link_n follows array order, matching the Link_0 to Link_(n-1) keys that LoadTree
 			' reads.
-			oIni.SaveData(sSection, "Link_" & nIndex.ToString, oTree.maoTree(nIndex).moBlock.UniqueID)
-			Me.SaveTree(oIni, oTree.maoTree(nIndex))
+			If oTree.maoTree(nIndex) Is Nothing OrElse oTree.maoTree(nIndex).moBlock Is Nothing Then
+				oIni.SaveData(sSection, "Link_" & nIndex.ToString, "")
+			Else
+				oIni.SaveData(sSection, "Link_" & nIndex.ToString, oTree.maoTree(nIndex).moBlock.UniqueID)
+				Me.SaveTree(oIni, oTree.maoTree(nIndex))
+			End If
 		Next
 
 	End Sub

@@ -143,6 +143,23 @@ Public Class VotingEngineTests
         Assert.Equal(12.5!, oDP.Close(2))
     End Sub
 
+    ''' <summary>A link whose section names no block (Load leaves such a node empty) is saved as an empty link.</summary>
+    <Fact>
+    Public Sub TreeWithAnEmptyLinkIsSavedAndLoadedBack()
+        Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "tree_" & Guid.NewGuid().ToString("N") & ".ots")
+        OTUtility2008.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+        Dim oTree As New CVotingTree(New CBlockClassicOTVoting, "Vote", 2)
+        oTree.maoTree(0) = New CVotingTree(New CBlockSystemTesting, "Systems", 0)
+        oTree.maoTree(1) = New CVotingTree()
+        oTree.Save(sPath, "Ini")
+        Dim oLoaded As New CVotingTree
+        oLoaded.Load(sPath, "Ini", "")
+        Assert.Equal("Vote", oLoaded.moBlock.UniqueID)
+        Assert.Equal(2, oLoaded.maoTree.Length)
+        Assert.Equal("Systems", oLoaded.maoTree(0).moBlock.UniqueID)
+        Assert.Null(oLoaded.maoTree(1).moBlock)
+    End Sub
+
     ''' <summary>The flowchart's Vote block shows its ranking and voting without the strategy manager's reinforcing choice (shown there unticked, whatever the manager kept).</summary>
     <Fact>
     Public Sub TheVoteBlocksSettingsLeaveTheReinforcingChoiceToTheStrategyManager()
