@@ -126,9 +126,9 @@ Friend Class ctlAITarget
         cmbFitness.SelectedIndex = nTargetType
 
         txtParameter.Text = CStr(fParameter)
-        txtParameter.Visible = mbExtraTargets AndAlso ((nTargetType = 6) _
-                Or (nTargetType = 7) _
-                Or (nTargetType = 10))
+        txtParameter.Visible = mbExtraTargets AndAlso ((nTargetType = 7) _
+                Or (nTargetType = 8) _
+                Or (nTargetType = 11))
 
         txtVBATargetLong.Text = sVBATargetLong
         txtVBATargetShort.Text = sVBATargetShort
