@@ -48,7 +48,10 @@ Partial Class ctlBlockAdvisorFilteringProbe
 			Me.lblAdvisorCutoff.Text &= " (" & recActualShift & " Actual)"
 		End If
 
-		' With no signal, the picture box keeps whatever image it already had.
+		' With no signal, the picture box is left empty.
+		Dim oldImage As Image = Me.picAdvisorCutoff.Image
+		Me.picAdvisorCutoff.Image = Nothing
+		If oldImage IsNot Nothing Then oldImage.Dispose()
 		If recSignalSign = enuSigSign.Long Then
 			Dim resVE As New OTVotingEngineResource2008.VotingEngineResource()
 			Dim irstream As System.IO.Stream = resVE.GetType().Assembly.GetManifestResourceStream("OTVotingEngineResource2008.Long.ico")
