@@ -301,6 +301,8 @@ Friend Class frmBlockScore
 
             oLongNNNew.Path = msPath
             Call oCalc.LoadINISettings(oLongNNNew, oINI, True)
+            ' The flag names are swapped throughout, as CheckNetworkExistance above fills them:
+            ' bShortExists holds the long side and bLongExists the short side.
             bShortExists = oLongNNNew.LoadNetwork(True, msUniqueID, msSymbol, mdDate, mnIndividual)
 
             oShortNNNew.Path = msPath
@@ -890,13 +892,13 @@ Friend Class frmBlockScore
         oStopNPP = moStopNPP
         nTargetType = mnTargetType
         bRetrain = mbRetrain
-        ' Converted from text under Option Strict Off. The text must be numeric.
-        fCutOff = txtCutoff.Text
+        ' Converted from text under Option Strict Off. An empty box leaves the passed value.
+        If Len(Trim(txtCutoff.Text)) > 0 Then fCutOff = txtCutoff.Text
         bShowLong = mbShowLong
         oLongNN = moLongNN
         oShortNN = moShortNN
         sSelectedSymbol = msSymbol
-        nIgnoreSamples = txtIgnore.Text
+        If Len(Trim(txtIgnore.Text)) > 0 Then nIgnoreSamples = txtIgnore.Text
         sVBATargetLong = msVBATargetLong
         sVBATargetShort = msVBATargetShort
         bCollect = mbCollect
