@@ -174,7 +174,8 @@ Friend Class frmBlockScoreAnalysis
             .Dispose()
         End With
 
-        optLongs.Checked = mbLong
+        optLongs.Checked = mbShowLong
+        optShorts.Checked = Not mbShowLong
         ' When only one network exists, the missing one is marked reset and its radio button is
         ' not chosen.
         If mbShort = False Then
@@ -193,16 +194,19 @@ Friend Class frmBlockScoreAnalysis
         InitPlotList()
         InitScrolls()
 
-        ' The title suffixes are taken from the long network's flags.
-        If moLongNN.Global = False Then
+        ' The title suffixes are taken from the long network's flags, or the short one's when
+        ' there is no long network. The arguments are read, as the fields stay Nothing for a
+        ' side that is not available.
+        Dim oTitleNN As OTNeuralNetworkSolver2008.CNeuralNetwork = If(mbLong, oLongNN, oShortNN)
+        If oTitleNN.Global = False Then
             Me.Text = Me.Text & " - Symbol: " & sSymbol
         End If
 
-        If moLongNN.Cluster = True Then
+        If oTitleNN.Cluster = True Then
             Me.Text = Me.Text & " - Individual: " & CStr(nIndividual + 1)
         End If
 
-        If moLongNN.Dynamic = True Then
+        If oTitleNN.Dynamic = True Then
             Me.Text = Me.Text & " - End Date: " & dEndDate
         End If
 
@@ -532,7 +536,7 @@ Friend Class frmBlockScoreAnalysis
 
             mbShowLong = optLongs.Checked
 
-            ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName, False, False, True, mbShowLong, IIf(mbShowLong, mbLongReset, mbShortReset), Nothing)
+            ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", False, False, True, mbShowLong, IIf(mbShowLong, mbLongReset, mbShortReset), Nothing)
             ' Copy and paste in the editor is allowed only once both networks are reset.
             ctlAIEditor1.EnableCopyPaste = mbLongReset And mbShortReset
 
