@@ -270,6 +270,7 @@ Friend Class frmBlockScoring
 
             Dim oConn As New OTUtility2008.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & Me.msPath)
 
+            Try
             oConn.Open()
             ' Each long table "<ID>_<name>-L" is copied to "<ID>_<name>-S", e.g. ID "B1" copies
             ' "B1_Grid-L" to "B1_Grid-S"; all five tables make up one network.
@@ -278,7 +279,10 @@ Friend Class frmBlockScoring
             CopyTable(oConn, msUniqueID & "_Whiddenoutput-L", msUniqueID & "_Whiddenoutput-S")
             CopyTable(oConn, msUniqueID & "_Grid-L", msUniqueID & "_Grid-S")
             CopyTable(oConn, msUniqueID & "_Certainty-L", msUniqueID & "_Certainty-S")
-            oConn.Close()
+            Finally
+                oConn.Close()
+                oConn.Dispose()
+            End Try
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
