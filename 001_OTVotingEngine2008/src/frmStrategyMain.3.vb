@@ -533,6 +533,7 @@ Partial Friend Class frmStrategyMain
             lofrmReportSetup.Initialize(msProfilePath, msProfileName, alsUniqueAssets, astrType, asngTimeFrames, oSettings)
 
             lofrmReportSetup.ShowDialog()
+            lofrmReportSetup.Dispose()
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
