@@ -44,7 +44,10 @@ Partial Friend Class frmStrategyMain
             'If flowchart is NOT ready to be painted at this time (because paint event occurs before
             'any blocks on flowchart are ready (block not instanced yet for first paint event) then
             'exit sub
-            If mbPaintFlowChart = False Then Exit Sub
+            If mbPaintFlowChart = False Then
+                ctlpen.Dispose()
+                Exit Sub
+            End If
 
             'Instantiate graphics object
             oGraphics = pnlFlowChart.CreateGraphics
@@ -64,6 +67,7 @@ Partial Friend Class frmStrategyMain
                     End With
 
                     'Reinitialize pen to same color as rest of the block connecting lines (if just reset to red)
+                    ctlpen.Dispose()
                     ctlpen = New Pen(Color.Black)
 
                     'This routine draws only the connecting lines to the current block
@@ -240,6 +244,8 @@ Partial Friend Class frmStrategyMain
 
         goMouse.Busy()
 
+        Try
+
         bytes = oData.GetData("System.Byte[]")
         oStream = New MemoryStream(bytes)
         oBlock = formatter.Deserialize(oStream)
@@ -274,8 +280,10 @@ Partial Friend Class frmStrategyMain
             UpdateBlockDescription(oBlock.UniqueID, oBlock.Description)
         End If
 
+        Finally
         goMouse.Done()
         goProcess.ProcessMajor = ""
+        End Try
 
     End Sub
 
