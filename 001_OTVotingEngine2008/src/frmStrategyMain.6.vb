@@ -37,6 +37,7 @@ Partial Friend Class frmStrategyMain
 							nMinLeftPos = oParentControl.Left + oParentControl.Width - (mnX - mnOffsetX + nHalfWidth)
 						End If
 						If oParentControl.Left + oParentControl.Width - (mnX - mnOffsetX + nHalfWidth) <= nMinLeftPos Then
+							nMinLeftPos = oParentControl.Left + oParentControl.Width - (mnX - mnOffsetX + nHalfWidth)
 							GetRightVerticalParent = oParentControl.Name
 							' nRightPos is returned by reference: the parent's right edge plus
 							' half the horizontal spacing. It is left unchanged and "" is returned
@@ -232,6 +233,8 @@ Partial Friend Class frmStrategyMain
 				CleanUpTopParent(oTreeToMove, oOldParent)
 			ElseIf Not oOldChild Is Nothing Then
 				oOldParent.maoTree(0) = oOldChild
+			Else
+				ReDim oOldParent.maoTree(-1)
 			End If
 			RestructureTree = True
 		End If
@@ -391,11 +394,13 @@ Partial Friend Class frmStrategyMain
 		End If
 	End Sub
 	Private Sub DeleteTree(ByRef oTreeList As SortedList, ByRef oTreeToDelete As CVotingTree, ByRef oChild As CVotingTree, ByRef oParent As CVotingTree)
-		' With a child but no parent, nothing is changed.
+		' With a child but no parent, only a deleted root is replaced by that child.
 		If Not oChild Is Nothing Then
 			'Restructure the current Tree
 			If Not oParent Is Nothing Then
 				oParent.maoTree(0) = oChild
+			ElseIf moTree.moBlock.UniqueID = oTreeToDelete.moBlock.UniqueID Then
+				moTree = oChild
 			End If
 		ElseIf Not oParent Is Nothing Then
 			'Restructure the current Tree
