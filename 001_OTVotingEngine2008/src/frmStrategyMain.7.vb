@@ -295,8 +295,8 @@ Partial Friend Class frmStrategyMain
 						Exit For
 					End If
 				Next nSignals
-				i = i + 1
 			End If
+			i = i + 1
 		Loop
 		pnlFlowChart.Refresh()
 		Me.pnlFlowChart.SuspendLayout()
@@ -495,7 +495,7 @@ Partial Friend Class frmStrategyMain
 				'check for a voting block in all branches
 				If moTree.maoTree.GetLength(0) > 1 Then
 					For nIndex = 0 To moTree.maoTree.GetLength(0) - 1
-						If Not TypeOf moTree.maoTree(nIndex).moBlock Is CBlockStops And Not TypeOf moTree.moBlock Is CBlockTradePlans Then
+						If Not TypeOf moTree.maoTree(nIndex).moBlock Is CBlockStops And Not TypeOf moTree.maoTree(nIndex).moBlock Is CBlockTradePlans Then
 							Return TL("The last block needs to be an Orders block or Trade Plans block. " & _
 										"Without an Orders or Trade Plans block, no exits are generated. " & _
 										"As an alternative a voting block immediately preceded by orders blocks " & _
