@@ -239,12 +239,12 @@ Friend Class frmVotingAdvisor
             Me.Controls.Add(oLabel)
         Next
 
-        ' oLabel is still Nothing only for an empty array. The fixed 100 is returned and the
-        ' headers stay visible.
+        ' oLabel is still Nothing only for an empty array. The bottom of the headers is
+        ' returned and the headers stay visible.
         If oLabel Is Nothing Then
-            Return 100
+            Return nHeight + nRowHeight
         Else
-            Return oLabel.Top + oLabel.Height
+            Return nHeight + nRowHeight
         End If
 
     End Function
@@ -415,6 +415,7 @@ Friend Class frmVotingAdvisor
                 'Check if the word is longer then the display area
                 If g.MeasureString(RTrim(sChar), oLabel.Font).Width > fAreaWidth Then
                     sTemp = "" ' Reset the temp mod
+                    If sWord <> "" Then nWords = nWords + 1
                     For nChar As Integer = 0 To sChar.Length - 1
                         sTemp = sTemp & sChar.Chars(nChar)
 
