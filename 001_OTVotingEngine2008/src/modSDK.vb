@@ -335,14 +335,17 @@ Public Module modSDK
                         Log(TL("Indicator name cannot contain white space. Indicator '%1', defined in %2, is not valid!", oIndicator.Name, sPluginName(iPlugIn)))
                         MsgBox(TL("Indicator name cannot contain white space. Indicator '%1', defined in %2, is not valid!", oIndicator.Name, sPluginName(iPlugIn)), vbExclamation, "Invalid Indicator Name")
                         'Skip this!!
+                        oIndicator.Dispose()
                     ElseIf StrComp(oIndicator.Name, "Indicator", CompareMethod.Text) = 0 Or StrComp(oIndicator.Name, "Float", CompareMethod.Text) = 0 Then
                         Log(TL("Indicator '%1', defined in %2, is not valid! 'Indicator', and 'Float' are reserved indicator names.", oIndicator.Name, sPluginName(iPlugIn)))
                         MsgBox(TL("Indicator '%1', defined in %2, is not valid! 'Indicator', and 'Float' are reserved indicator names.", oIndicator.Name, sPluginName(iPlugIn)), vbExclamation, "Invalid Indicator Name")
+                        oIndicator.Dispose()
                     ElseIf gcolAllIndicators.Contains(oIndicator.Name) Then
                         Log(TL("Indicator name is not unique! Indicator '%1' is defined in: %2 and in %3", oIndicator.Name, gcolAllIndicators(oIndicator.Name), sPluginName(iPlugIn)))
                         ' %2 is the program ID already registered under this name, and %3 is the
                         ' new one. The first registration is kept.
                         MsgBox(TL("Indicator name is not unique! Indicator '%1' is defined in:\n- %2 \n\tand in \n- %3", oIndicator.Name, gcolAllIndicators(oIndicator.Name), sPluginName(iPlugIn)), vbExclamation, "Duplicate Indicator")
+                        oIndicator.Dispose()
                     Else
                         gcolAllIndicators.Add(oIndicator.Name, sPluginName(iPlugIn))
                         ' This entry is keyed by program ID, not indicator name. The value is the
@@ -473,6 +476,7 @@ Public Module modSDK
                     gcolAllStopsPath.Add(sPluginName(iPlugIn), sPath)
                     If oStop.Proprietary = False Then iOTXpress += 1
                 End If
+                oStop.Dispose()
             Next
         Else
             Return -1
@@ -616,6 +620,7 @@ Public Module modSDK
                     If gcolAllSystems.Contains(oSys.ShortName) Then
                         Log(TL("System name is not unique! System '%1' is defined in: %2 and in %3", oSys.ShortName, gcolAllSystems(oSys.ShortName), sPluginName(iPlugIn)))
                         MsgBox(TL("System name is not unique! System '%1' is defined in: %2 and in %3", oSys.ShortName, gcolAllSystems(oSys.ShortName), sPluginName(iPlugIn)), vbExclamation, TL("Duplicate System"))
+                        oSys.Dispose()
                     Else
                         gcolAllSystems.Add(oSys.ShortName, sPluginName(iPlugIn))
                         gcolAllSystemsPath.Add(sPluginName(iPlugIn), sPath)
