@@ -72,7 +72,7 @@
                 Case (sRankBy Is Nothing) And (tSettings.sRankBy IsNot Nothing)
                     nResult = -1
                 Case (sRankBy IsNot Nothing) And (tSettings.sRankBy Is Nothing)
-                    nResult = -1
+                    nResult = 1
             End Select
             If (nResult <> 0) Then
                 Return nResult
