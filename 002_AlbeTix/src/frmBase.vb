@@ -151,7 +151,7 @@ Public Class frmBase
                 Case Cursors.AppStarting : Return enuMousePointers.enuArrowHourGlass
                 Case Cursors.Help : Return enuMousePointers.enuArrowQuestion
                 Case Cursors.Cross : Return enuMousePointers.enuCrossHair
-                Case Cursors.Default : Return enuMousePointers.enuCustom
+                Case Cursors.Default : Return enuMousePointers.enuDefault
                 Case Cursors.Default : Return enuMousePointers.enuDefault
                 Case Cursors.WaitCursor : Return enuMousePointers.enuHourGlass
                 Case Cursors.UpArrow : Return enuMousePointers.enuUpArrow
