@@ -2043,9 +2043,9 @@ Partial Public Class CAnalyze
             If oRS.EOF Then
                 ' Add the missing record.
                 oRS.AddNew()
-                oRS.Fields("Symbol").Value = SQLFixup(oDP.Symbol)
-                oRS.Fields("Country").Value = SQLFixup(oDP.Country)
-                oRS.Fields("Exchange").Value = SQLFixup(oDP.Exchange)
+                oRS.Fields("Symbol").Value = oDP.Symbol
+                oRS.Fields("Country").Value = oDP.Country
+                oRS.Fields("Exchange").Value = oDP.Exchange
                 oRS.Fields("SymbolType").Value = oDP.SymbolType
                 oRS.Fields("Periodicity").Value = oDP.Periodicity
                 oRS.Fields("Compression").Value = oDP.Compression
