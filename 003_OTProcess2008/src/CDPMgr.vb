@@ -173,6 +173,8 @@ ExitProc:
                         Case Else
                             ' On an unlisted exchange the ByRef outputs keep whatever values the
                             ' caller passed in.
+                            oDPSymbol.Dispose()
+                            oIndexSymbol.Dispose()
                             Exit Sub 'should never happen....
                     End Select
                     sCountry = sDPCountry
@@ -225,11 +227,8 @@ ExitProc:
 
         If bUselDP Then
             oData = goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
-            ' The DP is taken before the reference may be freed just below.
+            ' A reference that is not kept is released by the caller through FreeDataReference.
             GetDP = oData.DPObject(nPeriodicity, nCompression)
-            If Not bKeepReference Then
-                goDataServer.FreeReference(oData, Nothing)
-            End If
         Else
 
             If Not goOTProcessCallback.ResolveSymbolEx(sSymbol, sCountry, sExchange, nSymbolType, tDPSymbol, tSymbol) Then GoTo ExitProc
