@@ -149,8 +149,8 @@ Public Class CDataServer
 
 	Private Sub IRTManagerEvents_OnSymbolError(ByVal nHandle As Integer, ByVal nErrCode As AlbeTix.enuErrorCode) Implements AlbeTix.IRTManagerEvents.OnSymbolError
 		mbInEvent = True
+		mnEvents += 1
 		If mcolHandles.ContainsKey(nHandle) Then
-			mnEvents += 1
 			mnEventsProcessed += 1
 
 			Dim oRT As CRTData = mcolHandles.Item(nHandle)
@@ -950,7 +950,7 @@ Public Class CDataServer
 			' RTS_CONNECTION_FAILED, which the failure handler treats as a silently retryable
 			' error.
 			If mbConnected = False And Timer - nStart > nTimeout Then
-				moUI.Log("RTDatafeed: Connect timeout: LoginStatus=" & CStr(mnLoginStatus))
+				If Not moUI Is Nothing Then moUI.Log("RTDatafeed: Connect timeout: LoginStatus=" & CStr(mnLoginStatus))
 				mnLoginStatus = enuErrorCode.RTS_CONNECTION_FAILED
 
 				Exit Do
