@@ -179,7 +179,8 @@ Public Class CProcessGlobals
     Set(ByVal goDataSymbolObjectLocal As CSymbol)
       ' The previous symbol is disposed before it is replaced, so any caller still holding it
       ' must stop using it. This setter owns the stored symbol's lifetime.
-      If Not IsNothing(modMain.goDataSymbolObject) Then
+      If Not IsNothing(modMain.goDataSymbolObject) AndAlso _
+         Not modMain.goDataSymbolObject Is goDataSymbolObjectLocal Then
         modMain.goDataSymbolObject.Dispose()
       End If
       modMain.goDataSymbolObject = goDataSymbolObjectLocal
