@@ -389,6 +389,7 @@ Partial Public Class CRTData
         Dim errorString As String = String.Empty
         Try
             Dim idx As Integer = GetPCIndex(nPeriodicity, nCompression)
+            If idx < 0 Then Exit Sub
             RequestIntradayDataByIndex(idx)
         Catch ex As System.Exception When AlbeTix.modOTError.FilterNativeException(IntPtr.Zero, errorString)
             'Log the CLR error.
