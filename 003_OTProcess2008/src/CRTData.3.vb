@@ -374,11 +374,11 @@ Partial Public Class CRTData
             'Notify our notification object of the new data
             For Each oDataNotify In mcolNotify
                 If Not oDataNotify Is Nothing Then
-                    Dim fTimer As Single
+                    Dim fTimer As Double
                     If goGlobals.DebugStats Then
                         ' Timer is in seconds since midnight, so ×1000 logs milliseconds. For
                         ' example, 0.0042 s logs "4.2".
-                        fTimer = CSng(Timer)
+                        fTimer = Timer
                     End If
                     oDataNotify.NotifyTick(Me, bValidLast, bLastTick)
 
