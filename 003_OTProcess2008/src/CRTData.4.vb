@@ -811,13 +811,13 @@ FoundDate:
     End If
     With maryPCS(nIndex)
       ' For non-daily bars, an unchanged high and low means nothing to extend. Daily bars stop
-      ' only if open and volume also match, because close is not compared.
+      ' only if open, volume and close also match.
       If fHigh = CSng(mfFieldHigh) And fLow = CSng(mfFieldLow) Then
         If .Periodicity <> enuPeriodicity.Day Then
           Exit Function
         End If
         If fOpen = CSng(mfFieldOpen) Then
-          If fVolume = mfFieldVolume Then
+          If fVolume = mfFieldVolume And fClose = CSng(mfFieldLast) Then
             Exit Function
           End If
         End If
