@@ -33,7 +33,7 @@ Partial Public Class CRTData
 
                 Dim dtLastDT, dtCurrent As Date
 
-                If nFieldID = (enuField.PrevClose Or enuField.High) Or nFieldID = (enuField.Low Or enuField.Open) Then _
+                If nFieldID = enuField.PrevClose Or nFieldID = enuField.Net Or nFieldID = enuField.NetPct Then _
                    GetDPData(nPeriodDP, nNumRec - 2, nDate, nOpen, nHigh, nLow, nPrevClose, nVol, nOI)
                 ' This read must come after the optional one above. Both calls write into the same
                 ' locals, so the last bar's date and OHLC win, and only nPrevClose keeps its value
@@ -53,7 +53,7 @@ Partial Public Class CRTData
                     dTimeStamp = oTP.MakeCloseDate(goGlobals.OT_Now())
                     If dtCurrent = dtLastDT Then
                         'If the last recorded data bar is the trading date
-                        If dTimeStamp > dtCurrent Then
+                        If dTimeStamp > goGlobals.OT_Now() Then
                             'The trade period is not over yet: use the close time of the current trade date
                             dTimeStamp = dTimeStamp
                         Else
@@ -486,7 +486,7 @@ Partial Public Class CRTData
                             ByVal dStartDate As Date, ByVal dEndDate As Date, _
                             ByVal nMaxNumRec As Integer) As Integer
 
-        Dim lIdxStart As Integer        'Index of the newest record used in the returned array
+        Dim lIdxStart As Integer = -1   'Index of the newest record used in the returned array
         Dim lIdxMinSize As Integer      'Starting index for the copy loop below (prevents overrun)
         Dim Idx As Integer
 
