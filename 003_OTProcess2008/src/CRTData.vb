@@ -94,6 +94,8 @@ Imports OTUtility2008
 
         Me.DestroyData()
 
+        GC.SuppressFinalize(Me)
+
     End Sub
 
     Public Sub ClosePages()
