@@ -422,7 +422,7 @@ Public Class CParser
                             ' sub-expression. It is emitted verbatim into InitLineNames.
                             sLine = oStatCall.TopExpressions(0).TopExpressions(0).GenerateCode
                         Else
-                            sLine = "Line " & asLines.Length
+                            sLine = """Line " & asLines.Length & """"
                         End If
 
                         ' A plot call whose name matches one already collected adds nothing, so

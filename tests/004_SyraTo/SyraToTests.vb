@@ -49,6 +49,14 @@ Public Class SyraToTests
     End Sub
 
     <Fact>
+    Public Sub PlotWithoutArgumentsGetsAQuotedLineName()
+        Dim oStatus As New SyraTo.CParseStatus
+        Dim sCode As String = Squeeze(Translate("Indicator = Close" & vbCrLf & "Plot()", oStatus))
+        Assert.True(oStatus.bOK, oStatus.sErrorMsg)
+        Assert.Contains("oPlottable.InitLineNames(1, ""Line 0"")", sCode)
+    End Sub
+
+    <Fact>
     Public Sub ForbiddenStatementReportsItsLine()
         Dim oStatus As New SyraTo.CParseStatus
         Translate("Indicator = Close" & vbCrLf & "GoTo Done", oStatus)
