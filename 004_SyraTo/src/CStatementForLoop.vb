@@ -117,7 +117,9 @@ Friend Class CStatementForLoop : Inherits CStatementBase
 
         Dim oClone As CStatementBase
 
-        If moStep Is Nothing Then
+        If Not moGroupExpr Is Nothing Then
+            oClone = New CStatementForLoop(moVariable.Clone, moType, moGroupExpr.Clone, moStatements.Clone)
+        ElseIf moStep Is Nothing Then
             oClone = New CStatementForLoop(moVariable.Clone, moType, moStart.Clone, moEnd.Clone, Nothing, moStatements.Clone, mbBarLoop)
         Else
             oClone = New CStatementForLoop(moVariable.Clone, moType, moStart.Clone, moEnd.Clone, moStep.Clone, moStatements.Clone, mbBarLoop)
