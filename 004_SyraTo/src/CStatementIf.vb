@@ -32,7 +32,7 @@ Class CStatementIf
                     sThen = sThen.Substring(0, sThen.Length - vbNewLine.Length)
                 End While
 
-                Return GetIndentation(nIndent) & "If " & maoIfExpr(0).GenerateCode() & " Then " & sThen & vbNewLine
+                Return GetIndentation(nIndent) & "If " & maoIfExpr(0).GenerateCode() & " Then " & sThen
             End If
         End If
 
