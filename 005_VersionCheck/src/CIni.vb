@@ -920,7 +920,7 @@ Partial Public Class CIni
       ' Grid_FontBold and Grid_FontItalic, the same names SaveData writes.
       oFont.Size = LoadData(sSection, sItem & "_FontHeight", oDefaultFont.Size)
       oFont.Name = LoadData(sSection, sItem & "_FontName", oDefaultFont.Name)
-      oFont.Size = LoadData(sSection, sItem & "_FontHeight", 8D)
+      oFont.Size = LoadData(sSection, sItem & "_FontHeight", oDefaultFont.Size)
       oFont.Bold = LoadData(sSection, sItem & "_FontBold", oDefaultFont.Bold)
       oFont.Italic = LoadData(sSection, sItem & "_FontItalic", oDefaultFont.Italic)
       LoadData = oFont
@@ -1318,8 +1318,8 @@ Partial Public Class CIni
         ' added as the stored list itself. For one already there, only missing items are merged
         ' in, so existing values win.
         sTemp = sCurrentSection.TrimStart.ToUpper
-        bFound = sTemp.StartsWith(sSearch.ToUpper)
-        If bFound Then
+        If sTemp.StartsWith(sSearch.ToUpper) Then
+          bFound = True
           hListDestination = mcolData(sCurrentSection)
           If Not oList.Contains(sCurrentSection) Then
             oList.Add(sCurrentSection, hListDestination)
@@ -2169,10 +2169,11 @@ Partial Public Class CIni
 
       If dbDest.RecordsAffected = 0 Then
         CopyTableDataFromExternalDB = False ' nothing to copy
+      Else
+        CopyTableDataFromExternalDB = True
       End If
       ' Delete the linked table.
       dbDest.Execute("DROP TABLE LinkedTable")
-      CopyTableDataFromExternalDB = True
 
     Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
       '-> 01/04/07
