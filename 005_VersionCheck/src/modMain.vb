@@ -139,6 +139,7 @@ Public Module modMain
                 ReadRegistry = "not found"
             Else
                 ReadRegistry = oRegKey.GetValue(sKey)
+                oRegKey.Close()
             End If
             Exit Function
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeInfoStack)
@@ -173,7 +174,7 @@ Public Module modMain
                 s = sKey
                 ' Each entry must hold a hive name, a backslash and a path; e.g.
                 ' HKEY_LOCAL_MACHINE\SOFTWARE\A\B gives hive HKEY_LOCAL_MACHINE and subkey
-                ' SOFTWARE\A\, and the text after the last backslash is not used.
+                ' SOFTWARE\A\, and the text after the last backslash is read as the value name for entries.
                 sMainKey = Mid(s, 1, InStr(s, "\") - 1)
                 s = Mid(s, InStr(s, "\") + 1)
                 While InStr(s, "\") <> 0
@@ -192,6 +193,7 @@ Public Module modMain
                     eLog("Registry key " & sKey)
                     eLog(vbTab & vbTab & sValue & " = " & sFileVersion)
                 Else
+                    sValue = ReadRegistry(sMainKey, sSubKey, s)
                     eLog(sKey)
                     eLog(vbTab & vbTab & sValue)
                 End If
@@ -216,8 +218,8 @@ Public Module modMain
         Try
             Dim oKey As IList, oList As SortedList, sFileKey As String, sThisVer As String
             Dim sTestVer As String, sFileVer() As String
-            Dim sKey As String, bTestVer As Boolean, bFileVer As Boolean, lFileVerNum As Short
-            Dim sTestVerNum As Short, bInGac As Boolean, nCount As Integer, lFound As Integer
+            Dim sKey As String, bTestVer As Boolean, bFileVer As Boolean, lFileVerNum As Integer
+            Dim sTestVerNum As Integer, bInGac As Boolean, nCount As Integer, lFound As Integer
             Dim sProductDir As String, i As Integer, sLen25 As String, sNumber As String
             Dim sLen30 As String, sLen10 As String, sDac As String, sResult As String
             Dim asTempArr() As String
@@ -318,6 +320,7 @@ Public Module modMain
                     End If
                 Else
                     sThisVer = "N/A"
+                    sDac = ""
                 End If
                 If sThisVer <> "N/A" Then
                     sFileVer = Split(sThisVer, ".")
@@ -325,12 +328,12 @@ Public Module modMain
 
                     sResult = "current:"
                     lFound = 0
-                    For lFound = 0 To UBound(sFileVer) - 1
+                    For lFound = 0 To UBound(sFileVer)
                         If IsNumeric(sFileVer(lFound)) = True Then
-                            ' Each part is converted with CShort, so it must lie in the Short
-                            ' range, up to 32767.
-                            lFileVerNum = CShort(sFileVer(lFound))
-                            sTestVerNum = CShort(asTempArr(lFound))
+                            ' Each part is converted with CInt, so it must lie in the Integer
+                            ' range.
+                            lFileVerNum = CInt(sFileVer(lFound))
+                            sTestVerNum = CInt(asTempArr(lFound))
                             If lFileVerNum < sTestVerNum Then
                                 sResult = "*error*"
                                 Exit For
