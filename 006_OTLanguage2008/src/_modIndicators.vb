@@ -506,6 +506,7 @@ Partial Public Module _modIndicators
             Dim oDP As IOTDP = SymbolData
 
             Dim oSymbol As INSSymbol = oDP.GetSymbolObject()
+            Try
             ' The library runs only for futures symbols. Any other symbol type raises the failure
             ' flag and returns zeros without calling the library.
             If SymbolData.SymbolType = enuSymbolType.Futures Then
@@ -525,7 +526,9 @@ Partial Public Module _modIndicators
             End If
             ' Reached after either branch, so the symbol object is released whether or not the
             ' library ran.
-            oSymbol.Dispose()
+            Finally
+                oSymbol.Dispose()
+            End Try
 
             Return afDataOut
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrPosition)
