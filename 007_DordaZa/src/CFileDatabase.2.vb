@@ -119,7 +119,7 @@ Partial Public Class CFileDatabase
         ' Set the last close and last volume.
         tInfo.tLastBar = atBars(nNumBars - 1).tQuote
 
-        SetHistoryInfo(tSymbol.sCountry, tSymbol.nType, tSymbol.sSymbol, tInfo, False)
+        SetHistoryInfo(tSymbol.sCountry, tSymbol.nType, tSymbol.sSymbol, tInfo, bRefresh)
     End Sub
 
     Public Sub SetHistoryInfo(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal asSymbols() As String, ByVal nNumSymbols As Integer, ByVal atInfo() As modNSDataStorage.TypeHistoryInfo)
@@ -722,7 +722,7 @@ Partial Public Class CFileDatabase
 
         If File.Exists(sFile) Then File.Copy(sFile, sTempFile)
 
-        swFile = New StreamWriter(sTempFile, False)
+        swFile = New StreamWriter(sTempFile, True)
         Try
 
             SaveCorporateActionsRecord(swFile, oRow, sExceptColumns)
@@ -784,7 +784,7 @@ Partial Public Class CFileDatabase
             ' The bar count comes from the file length: a 64-byte header followed by 320 bytes of
             ' 32-byte bars gives 10 bars. The bar size depends on the header's price type, so each
             ' price type must keep one fixed record size.
-            tInfo.nNumBars = (oStream.Length - tHeader.nSize) / modNSDataStorage.TypeBar.Size(tHeader.nPriceType)
+            tInfo.nNumBars = (oStream.Length - tHeader.nSize) \ modNSDataStorage.TypeBar.Size(tHeader.nPriceType)
 
             If tInfo.nNumBars = 0 Then
                 tInfo.dStartDate = #1/1/1900#

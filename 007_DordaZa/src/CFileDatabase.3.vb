@@ -619,7 +619,7 @@ Partial Public Class CFileDatabase
             If tHeader.nVersion > 2 Then Throw New ApplicationException(sHistFile & ": Invalid history file version (" & tHeader.nVersion & "). Possible corrupted file.")
             ' e.g. a 32-byte header, 40-byte bars and a 112-byte file give (112 - 32) / 40 = 2
             ' rows.
-            nNumRows = CInt((xFile.Length - tHeader.nSize) / modNSDataStorage.TypeBar.Size(tHeader.nPriceType))
+            nNumRows = CInt((xFile.Length - tHeader.nSize) \ modNSDataStorage.TypeBar.Size(tHeader.nPriceType))
             If nNumRows <= 0 Then
                 Exit Try
             End If

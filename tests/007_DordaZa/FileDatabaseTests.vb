@@ -90,4 +90,100 @@ Public Class FileDatabaseTests
         Assert.Equal(2000.0F, atBars(0).tQuote.fVolume)
     End Sub
 
+    ''' <summary>
+    ''' A date range between two bars ends at the last bar on or before its end date.
+    ''' </summary>
+    <Fact>
+    Public Sub HistoryRangeEndsAtTheLastBarNotAfterTheEndDate()
+        Dim oDB As New CFileDatabase
+        oDB.Initialize(NewRoot(), False, True, False)
+        Dim tSymbol As New TypeSymbol("IBM", "US", "NYSE", enuSymbolType.enuStock)
+        oDB.SaveHistory(tSymbol, New TypeBar() {Bar(#1/5/2026#, 100, 1000), Bar(#1/6/2026#, 102, 1000), Bar(#1/8/2026#, 104, 1000)}, 3, False)
+        Dim atBack() As TypeBar = Nothing
+        Dim nNumBars As Integer
+
+        Assert.True(oDB.LoadHistory(tSymbol, #1/5/2026#, #1/7/2026#, atBack, nNumBars))
+        Assert.Equal(2, nNumBars)
+        Assert.Equal(#1/6/2026#, atBack(nNumBars - 1).dDate)
+    End Sub
+
+    <Fact>
+    Public Sub DeletedRangeRemovesEveryBarInIt()
+        Dim oDB As New CFileDatabase
+        oDB.Initialize(NewRoot(), False, True, False)
+        Dim tSymbol As New TypeSymbol("IBM", "US", "NYSE", enuSymbolType.enuStock)
+        oDB.SaveHistory(tSymbol, New TypeBar() {Bar(#1/5/2026#, 100, 1000), Bar(#1/6/2026#, 101, 1000), Bar(#1/7/2026#, 102, 1000), Bar(#1/8/2026#, 103, 1000)}, 4, False)
+        Dim atBack() As TypeBar = Nothing
+        Dim nNumBars As Integer
+
+        oDB.DeleteHistory(tSymbol, #1/5/2026#, #1/7/2026#)
+
+        Assert.True(oDB.LoadHistory(tSymbol, atBack, nNumBars))
+        Assert.Equal(1, nNumBars)
+        Assert.Equal(#1/8/2026#, atBack(0).dDate)
+    End Sub
+
+    <Fact>
+    Public Sub CorporateActionsRecordIsAddedToTheDaysFile()
+        Dim oDB As New CFileDatabase
+        oDB.Initialize(NewRoot(), False, True, False)
+        Dim oTable As New DataTable
+        oTable.Columns.Add("Symbol", GetType(String))
+        oTable.Columns.Add("Action", GetType(String))
+        oTable.Rows.Add("IBM", "Split")
+        oTable.Rows.Add("MSFT", "Dividend")
+
+        oDB.SaveCorporateActionsRecord("US", enuSymbolType.enuStock, #1/5/2026#, oTable.Rows(0), Nothing)
+        oDB.SaveCorporateActionsRecord("US", enuSymbolType.enuStock, #1/5/2026#, oTable.Rows(1), Nothing)
+
+        Dim asLines() As String = IO.File.ReadAllLines(oDB.GetCorporateActionsFileName("US", enuSymbolType.enuStock, #1/5/2026#))
+        Assert.Contains("IBM" & vbTab & "Split", asLines)
+        Assert.Contains("MSFT" & vbTab & "Dividend", asLines)
+    End Sub
+
+    ''' <summary>
+    ''' A correction from before a split is adjusted for it once, however often the cache is refreshed.
+    ''' </summary>
+    <Fact>
+    Public Sub CorrectionIsSplitAdjustedOnceAcrossCacheRefreshes()
+        modDataGlobal.TerminateDataGlobals()
+        gsRootPath = NewRoot()
+        gsPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
+        modDataGlobal.InitializeDataGlobals(True)
+        Dim tSymbol As New TypeSymbol("IBM", "US", "NYSE", enuSymbolType.enuStock)
+        goDBCD.SaveHistory(tSymbol, New TypeBar() {Bar(#1/5/2026#, 100, 1000), Bar(#1/6/2026#, 104, 1000)}, 2, False)
+        For Each dDate As Date In New Date() {#1/5/2026#, #1/6/2026#}
+            Dim oCorrection As New CSymbolCorrection
+            oCorrection.tSymbol = tSymbol
+            Dim tCorrection As TypeCorrection
+            tCorrection.tBar = Bar(dDate, 110, 1000)
+            tCorrection.dDatePosted = dDate
+            oCorrection.Add(tCorrection)
+            Dim colCorrections As New SortedList
+            colCorrections.Add("IBM", oCorrection)
+            goDBUpdates.SaveCorrections("US", enuSymbolType.enuStock, False, dDate, True, colCorrections)
+        Next
+        Dim oSplit As New CSymbolSplit
+        oSplit.tSymbol = tSymbol
+        oSplit.nNumSplits = 1
+        ReDim oSplit.atSplits(0)
+        oSplit.atSplits(0).SetSplit(#1/7/2026#, 0.5F)
+        Dim colSplits As New SortedList
+        colSplits.Add("IBM", oSplit)
+        goDBUpdates.SaveSplits("US", enuSymbolType.enuStock, #1/7/2026#, True, colSplits)
+        Dim atBars() As TypeBar = Nothing
+        Dim nNumBars As Integer
+
+        modDataGlobal.RefreshCache(enuSymbolType.enuStock, False)
+        Assert.True(modDataGlobal.LoadHistory(tSymbol, #1/7/2026#, 100, atBars, nNumBars))
+        Dim fFirstClose As Single = atBars(0).tQuote.fClose
+        modDataGlobal.RefreshCache(enuSymbolType.enuStock, False)
+        Assert.True(modDataGlobal.LoadHistory(tSymbol, #1/7/2026#, 100, atBars, nNumBars))
+
+        modDataGlobal.TerminateDataGlobals()
+
+        Assert.Equal(55.0F, fFirstClose)
+        Assert.Equal(55.0F, atBars(0).tQuote.fClose)
+    End Sub
+
 End Class
