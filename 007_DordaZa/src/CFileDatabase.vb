@@ -430,7 +430,7 @@ Partial Public Class CFileDatabase
 		If nStartPos < 0 Then nStartPos = Not nStartPos
 		nEndPos = Array.BinarySearch(atAllBars, dEndDate)
 		If nEndPos < 0 Then
-			nEndPos = Not nEndPos
+			nEndPos = (Not nEndPos) - 1
 			' If dEndDate is after every bar, the end is clamped to the last bar. For example,
 			' with 10 bars the insertion index 10 becomes 9.
 			If nEndPos >= nNumAllBars Then nEndPos = nNumAllBars - 1
@@ -802,6 +802,7 @@ Partial Public Class CFileDatabase
 		End If
 
 		For i As Integer = nTargetPos To nNumBars - 1
+			If i >= nNumBars Then Exit For
 			' The range is inclusive at both ends. Scanning stops at the first bar after
 			' dEndDate.
 			If atBars(i).dDate > dEndDate Then
@@ -814,6 +815,7 @@ Partial Public Class CFileDatabase
 					Array.Copy(atBars, i + 1, atBars, i, nNumBars - i - 1)
 				End If
 				nNumBars -= 1
+				i -= 1
 				bModify = True
 			End If
 		Next i
