@@ -60,7 +60,7 @@ Friend Class CGatewayConn
     End Function
 
     Public Sub EndConnect(ByVal oResult As IAsyncResult, ByRef oLoginRes As CLoginResult)
-        If moConnectThread.Thread IsNot System.Threading.Thread.CurrentThread() Then
+        If moConnectThread IsNot Nothing AndAlso moConnectThread.Thread IsNot System.Threading.Thread.CurrentThread() Then
             If Not oResult.IsCompleted Then
                 oResult.AsyncWaitHandle.WaitOne()
             End If
@@ -107,7 +107,7 @@ Friend Class CGatewayConn
         oCmdData.SetDate(1, Now)
         Try
             moConnection.QueueOutput(oCmdData)
-            moConnection.ReadInput(TimeSpan.FromSeconds(10), oOutput)
+            moConnection.ReadInput(nTime, oOutput)
             If oOutput.Type <> enuNSCommand.enuPong Then
                 Throw New ApplicationException(String.Format("Unexpected notification ({0}).", oOutput.Type))
             End If
@@ -139,6 +139,12 @@ Friend Class CGatewayConn
         Dim oException As System.Exception
         Dim nDistrPort As Integer
 
+        ' A connection left from an earlier login is logged out and closed first; one that was
+        ' already lost is only closed.
+        Try
+            Logout()
+        Catch ex As Exception
+        End Try
         Do
             If ReadServerInfoFromINI(nEODMode, asDistrServers, msHost, nDistrPort) = False Then
                 If oException Is Nothing Then
@@ -266,10 +272,13 @@ Friend Class CGatewayConn
             moConnection.QueueOutput(oLogoutData)
             moConnection.FlushOutput()
             Sleep(250)
-            moConnection.Disconnect()
         Finally
-            moConnection = Nothing
-            mbConnected = False
+            Try
+                moConnection.Disconnect()
+            Finally
+                moConnection = Nothing
+                mbConnected = False
+            End Try
         End Try
 
     End Sub
