@@ -11,7 +11,7 @@ Friend Class CNSAsyncResult
     Private moState As Object
     Private moCallback As AsyncCallback
     Private mbCompleted As Boolean
-    Private moWaitHandle As System.Threading.AutoResetEvent
+    Private moWaitHandle As System.Threading.ManualResetEvent
     Private moException As Exception
     Private moSyncLock As CNSLock
 
@@ -23,7 +23,7 @@ Friend Class CNSAsyncResult
         moSyncLock = New CNSLock("", "NSAsyncResult", 10000)
         moSyncLock.AcquireWriterLock()
         Try
-            moWaitHandle = New System.Threading.AutoResetEvent(False)
+            moWaitHandle = New System.Threading.ManualResetEvent(False)
             mbCompleted = False
         Finally
             moSyncLock.ReleaseWriterLock()
