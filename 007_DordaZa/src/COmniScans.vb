@@ -90,6 +90,7 @@ Public Class COmniScans
             If Not mbInitialized Then Exit Sub
 
             TerminateOmniScans()
+            mbInitialized = False
 
         Catch exception As System.Exception When FilterNativeException(IntPtr.Zero, sEnvironmentInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEnvironmentInfo, False)
