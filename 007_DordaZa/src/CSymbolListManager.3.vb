@@ -79,10 +79,14 @@ Partial Public Class CSymbolListManager
                 ' them are removed here. Each one goes through DeleteList without bSilent, so the
                 ' user is asked once per list.
                 If CInt(oFolder.FolderID) < 0 Then
+                    Dim oCustomLists As New System.Collections.Generic.List(Of CSymbolList)
                     For Each oSymbolList In oFolder.Lists
                         If oSymbolList.ListType = enuListType.enuCustomList Then
-                            DeleteList(oSymbolList)
+                            oCustomLists.Add(oSymbolList)
                         End If
+                    Next
+                    For Each oSymbolList In oCustomLists
+                        DeleteList(oSymbolList)
                     Next
                 End If
             Next
@@ -194,6 +198,7 @@ Partial Public Class CSymbolListManager
             oSymbolList.IsAnalyzed = bIsAnalyzed
 
             UpdateAllAnalyzedList()
+            Return True
 
         Catch exc As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
