@@ -67,13 +67,13 @@ Imports OTUtility2008
         Dim sPct As String = CStr(IIf(mbIsUsingPercentage, "%", ""))
         Select Case mnCriteriaRuleType
             Case enuCriteriaRuleType.enuFundamentalRangeBoth
-                msSQLText = String.Format("[{0}] >= {1} AND [{0}] <= {2} AND [{0}] IS NOT NULL", msFieldShortName, mdecLowerValue.ToString, mdecUpperValue.ToString)
+                msSQLText = String.Format("[{0}] >= {1} AND [{0}] <= {2} AND [{0}] IS NOT NULL", msFieldShortName, mdecLowerValue.ToString(System.Globalization.CultureInfo.InvariantCulture), mdecUpperValue.ToString(System.Globalization.CultureInfo.InvariantCulture))
                 msRuleText = String.Format("{0} {1}{3} To {2}{3}", msFieldDisplayName, mdecLowerValue.ToString, mdecUpperValue.ToString, sPct)
             Case enuCriteriaRuleType.enuFundamentalRangeLowerOnly
-                msSQLText = String.Format("[{0}] >= {1} AND [{0}] IS NOT NULL", msFieldShortName, mdecLowerValue.ToString)
+                msSQLText = String.Format("[{0}] >= {1} AND [{0}] IS NOT NULL", msFieldShortName, mdecLowerValue.ToString(System.Globalization.CultureInfo.InvariantCulture))
                 msRuleText = String.Format("{0} >= {1}{2}", msFieldDisplayName, mdecLowerValue.ToString, sPct)
             Case enuCriteriaRuleType.enuFundamentalRangeUpperOnly
-                msSQLText = String.Format("[{0}] <= {1} AND [{0}] IS NOT NULL", msFieldShortName, mdecUpperValue.ToString)
+                msSQLText = String.Format("[{0}] <= {1} AND [{0}] IS NOT NULL", msFieldShortName, mdecUpperValue.ToString(System.Globalization.CultureInfo.InvariantCulture))
                 msRuleText = String.Format("{0} <= {1}{2}", msFieldDisplayName, mdecUpperValue.ToString, sPct)
         End Select
     End Sub

@@ -32,7 +32,7 @@ Partial Public Class CSymbolListManager
    Public Function DeleteRule(ByVal oSymbolList As CSymbolList, ByVal nIndex As Integer) As Boolean
       Dim sNative_Error As String = String.Empty
       Try
-         If (oSymbolList.CriteriaRules.Count >= nIndex) Then
+         If (oSymbolList.CriteriaRules.Count > nIndex) Then
             Dim oRule As CCriteriaRule = oSymbolList.CriteriaRules(nIndex)
             ' The rule is held in oRule before removal so it can be put back if the update fails.
             oSymbolList.CriteriaRules.RemoveAt(nIndex)
@@ -58,7 +58,7 @@ Partial Public Class CSymbolListManager
    Public Function MoveRuleUp(ByVal oSymbolList As CSymbolList, ByVal nIndex As Integer) As Boolean
       Dim sNative_Error As String = String.Empty
       Try
-         If (nIndex <> 0) AndAlso (oSymbolList.CriteriaRules.Count >= nIndex) Then
+         If (nIndex <> 0) AndAlso (oSymbolList.CriteriaRules.Count > nIndex) Then
             Dim oRule As CCriteriaRule = oSymbolList.CriteriaRules(nIndex)
             ' Removing and then inserting one slot earlier moves the rule up. For example, with
             ' A,B,C and nIndex 2, removing C leaves A,B, and inserting at 1 gives A,C,B.
@@ -78,7 +78,7 @@ Partial Public Class CSymbolListManager
    Public Function MoveRuleDown(ByVal oSymbolList As CSymbolList, ByVal nIndex As Integer) As Boolean
       Dim sNative_Error As String = String.Empty
       Try
-         If (nIndex <> oSymbolList.CriteriaRules.Count - 1) AndAlso (oSymbolList.CriteriaRules.Count >= nIndex) Then
+         If (nIndex <> oSymbolList.CriteriaRules.Count - 1) AndAlso (oSymbolList.CriteriaRules.Count > nIndex) Then
             Dim oRule As CCriteriaRule = oSymbolList.CriteriaRules(nIndex)
             ' Removing and then inserting one slot later moves the rule down. For example, with
             ' A,B,C and nIndex 0, removing A leaves B,C, and inserting at 1 gives B,A,C.
@@ -180,7 +180,7 @@ Partial Public Class CSymbolListManager
                   ' For field "PE" with bounds 5 and 20, this gives "[PE] >= 5 AND [PE] <= 20 AND
                   ' [PE] IS NOT NULL". The IS NOT NULL clause keeps rows with no value out of the
                   ' match.
-                  .SQLText = String.Format("[{0}] >= {1} AND [{0}] <= {2} AND [{0}] IS NOT NULL", sFieldShortName, decLowerValue.ToString, decUpperValue.ToString)
+                  .SQLText = String.Format("[{0}] >= {1} AND [{0}] <= {2} AND [{0}] IS NOT NULL", sFieldShortName, decLowerValue.ToString(System.Globalization.CultureInfo.InvariantCulture), decUpperValue.ToString(System.Globalization.CultureInfo.InvariantCulture))
                   ' The percentage flag only changes the display text. The SQL always uses the raw
                   ' number. For example, "Yield 2% To 5%" versus "Yield 2 To 5".
                   If .IsUsingPercentage Then
@@ -190,7 +190,7 @@ Partial Public Class CSymbolListManager
                   End If
                Case enuCriteriaRuleType.enuFundamentalRangeLowerOnly
                   .LowerValue = decLowerValue
-                  .SQLText = String.Format("[{0}] >= {1} AND [{0}] IS NOT NULL", sFieldShortName, decLowerValue.ToString)
+                  .SQLText = String.Format("[{0}] >= {1} AND [{0}] IS NOT NULL", sFieldShortName, decLowerValue.ToString(System.Globalization.CultureInfo.InvariantCulture))
                   If .IsUsingPercentage Then
                      .RuleText = String.Format("{0} >= {1}%", sFieldDisplayName, decLowerValue.ToString)
                   Else
@@ -198,7 +198,7 @@ Partial Public Class CSymbolListManager
                   End If
                Case enuCriteriaRuleType.enuFundamentalRangeUpperOnly
                   .UpperValue = decUpperValue
-                  .SQLText = String.Format("[{0}] <= {1} AND [{0}] IS NOT NULL", sFieldShortName, decUpperValue.ToString)
+                  .SQLText = String.Format("[{0}] <= {1} AND [{0}] IS NOT NULL", sFieldShortName, decUpperValue.ToString(System.Globalization.CultureInfo.InvariantCulture))
                   If .IsUsingPercentage Then
                      .RuleText = String.Format("{0} <= {1}%", sFieldDisplayName, decUpperValue.ToString)
                   Else
