@@ -471,7 +471,7 @@ Partial Public Class CSymbolListManager
             ' rows not yet tagged with this list ID. If the UPDATE ran first, this query would
             ' find nothing to add to the group.
             If oGroup IsNot Nothing Then
-                sSQL = oSourceList.SQLText & " AND NOT ([FocusList].[StaticLists] LIKE '*|" & Replace(oDestList.ListID, "'", "''") & "|*')"
+                sSQL = "(" & oSourceList.SQLText & ") AND NOT ([FocusList].[StaticLists] LIKE '*|" & Replace(oDestList.ListID, "'", "''") & "|*')"
                 GetSymbolsDAO(OTUtility2008.modMain.goGlobals.gdbProfile, enuSymbolType.enuStock, sSQL, atSymbols, nNumSymbols)
 
                 For Each tSymbol As modNSDataStorage.TypeSymbol In atSymbols
