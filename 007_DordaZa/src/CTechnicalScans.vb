@@ -97,6 +97,7 @@ Public Class CTechnicalScans
             End If
 
             modDataGlobal.goOneHistoryFile.Terminate()
+            mbInitialized = False
 
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMSG)
             modOTError.LogError(ex, Err.Number, Err.Description, _
@@ -123,6 +124,10 @@ Public Class CTechnicalScans
         Try
 
             If Not mbInitialized Then Initialize()
+            If moDP Is Nothing Then
+                Evaluate = False
+                Exit Function
+            End If
 
             ' need to now use the as of date because historical data may lag .1 second behind todays date
             '  causing the data considering the most current day as one of the previous days
