@@ -337,7 +337,7 @@ ExitProc:
 
     oGroupFolderNode = Nothing
 
-    If IsSelectedNodeStatic(bIsList) = True Then
+    If IsSelectedNodeGroup(bIsList) = True Then
       If bIsList = True Then
         FindGroupsFolderNode = CType(moTreeView.SelectedNode.Parent, CNSTreeNodeFolder)
 
@@ -371,6 +371,26 @@ ExitProc:
     Exit Function
 
   End Function
+
+    Private Function IsSelectedNodeGroup(ByRef bIsList As Boolean) As Boolean
+
+        Dim oFolder As CSymbolListFolder = SelectedFolder
+
+        If oFolder IsNot Nothing Then
+            If oFolder.IsCustomGroupFolder = True Then
+                bIsList = False
+                Return True
+            End If
+
+        ElseIf SelectedList IsNot Nothing Then
+            bIsList = True
+            Return SelectedList.IsCustomGroup
+
+        End If
+
+        Return False
+
+    End Function
 
     Private Function FindFirstEditableFolderNode(ByVal bUseSelectedFolderFirst As Boolean) As CNSTreeNodeFolder
 
@@ -784,11 +804,15 @@ ExitProc:
 
     oListNode = CType(moTreeView.SelectedNode, CNSTreeNodeSymbolList)
 
-    ' The manager moves the list before the tree is touched, so a failed move leaves the tree
-    ' unchanged.
+    ' The manager moves the list before the tree is touched, so a failed move leaves the list
+    ' where it was and only adds the empty folder.
     oTargetFolder = goSymbolListManager.AddFolder
     If oTargetFolder Is Nothing Then GoTo ExitProc
-    If goSymbolListManager.MoveList(SelectedList, oTargetFolder.FolderID) = False Then GoTo ExitProc
+    If goSymbolListManager.MoveList(SelectedList, oTargetFolder.FolderID) = False Then
+      AddTreeNode_Folder(moTreeView.Nodes, oTargetFolder, 0, 0)
+      RaiseEvent FolderAdded(oTargetFolder.FolderID)
+      GoTo ExitProc
+    End If
 
     'block further events
     IsProcessing = True
