@@ -362,7 +362,7 @@ Partial Public Class ctlOmniScans
                 Dim oCriteriaRule As CCriteriaRule = SelectedList.CriteriaRules(lvCriteriaRules.SelectedIndices(0))
 
                 If e.FormulaText.Trim().Length = 0 Then
-                    NSMsgBox(TL("The Technical Formula is empty.  The Criteria Rule could not be updated."), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, AlbeTix.modLocalize.TL("OmniScan Criteria Rule Update"))
+                    NSMsgBox(TL("The Technical Formula is empty.  The Criteria Rule could not be updated."), MsgBoxStyle.Exclamation, AlbeTix.modLocalize.TL("OmniScan Criteria Rule Update"))
                     Exit Sub
                 End If
 
@@ -499,6 +499,7 @@ Partial Public Class ctlOmniScans
                         If NSMsgBox("The Criteria Rule had the following compile errors:" & vbCrLf & vbCrLf & sErrors1 & vbCrLf & vbCrLf & sErrors2 & "Do you want to save the Criteria Rule anyways?", _
                                     MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2 Or MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "Compile Error") = MsgBoxResult.No Then
                             mfrmSaveAsDlg.Close()
+                            mfrmSaveAsDlg.Dispose()
                             mfrmTechFormulaEditor.Text = "Formula Builder - " & oCriteriaRule.Name
                             mfrmTechFormulaEditor.ChangeToSaveUI("Save", "Select to save changes.")
                             mfrmTechFormulaEditor.ShowSymbolButton = False
@@ -517,6 +518,7 @@ Partial Public Class ctlOmniScans
                 mfrmTechFormulaEditor.Close()
             End If
             mfrmSaveAsDlg.Close()
+            mfrmSaveAsDlg.Dispose()
             mfrmSaveAsDlg = Nothing
         Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)
