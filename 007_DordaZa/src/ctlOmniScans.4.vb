@@ -68,6 +68,7 @@ Partial Public Class ctlOmniScans
                     oNamedFormula = oNamedFormulaMgr.GetNamedFormula(oCurrentRule.Name)
                 Else
                     NSMsgBox("Unable to save changes to the current Criteria Rule.", MsgBoxStyle.Information, "Criteria Library")
+                    Exit Sub
                 End If
             Else
                 oNamedFormulaMgr.EditNamedFormula(oCurrentRule.Name, e.FormulaText, e.Description)
