@@ -129,7 +129,7 @@ Partial Public Class ctlOmniScans
         Dim eState As enuCheckBoxState
 
         Try
-            oFolder = oFolderTreeNode.Folder
+            If Not oFolderTreeNode Is Nothing Then oFolder = oFolderTreeNode.Folder
             oCustomGroup = Nothing
 
             IsProcessing = True
@@ -258,7 +258,7 @@ Partial Public Class ctlOmniScans
                 oFolderNode = FindFirstEditableFolderNode(True)
         End Select
 
-        oFolder = oFolderNode.Folder
+        If Not (oFolderNode Is Nothing) Then oFolder = oFolderNode.Folder
 
         If Not (oFolderNode Is Nothing) Then
             RaiseEvent BeforeAddList()
@@ -286,7 +286,7 @@ Partial Public Class ctlOmniScans
             ' of the list object.
             If SelectedList.IsCustomGroup Then
                 oList = goSymbolListManager.AddSymbolList(oFolder, enuListType.enuCustomGroup, oGroup.Symbol)
-                oList.ListName = oGroup.DisplayName
+                If Not oList Is Nothing Then oList.ListName = oGroup.DisplayName
             Else
                 oList = goSymbolListManager.CloneList(SelectedList, oFolder)
             End If
@@ -476,6 +476,7 @@ Partial Public Class ctlOmniScans
             ctlNSTreeview.RefreshSymbolCount(True)
             ctlNSTreeview.EnsureSelectedNodeVisible(1)
 
+            IsProcessing = False
             Call OnRenameFolder(Nothing, Nothing)
         End If
 
@@ -570,7 +571,7 @@ Partial Public Class ctlOmniScans
 
         Try
             oFolderNode = FindFirstEditableFolderNode(True)
-            oFolder = oFolderNode.Folder
+            If Not oFolderNode Is Nothing Then oFolder = oFolderNode.Folder
 
             If Not oFolderNode Is Nothing Then
 
