@@ -31,7 +31,7 @@ Partial Public Class ctlOmniScans
     Public Event ReOpenDatabaseObjects As ReOpenDatabaseObjectsEventHandler
 
     'API Calls
-    Private Declare Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal Int32 As Long) As Long
+    Private Declare Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal Int32 As Integer) As Integer
     ''' <summary>
     ''' WM_APP (&amp;H8000) starts the range Windows leaves for application-defined messages, so
     ''' codes built on it do not clash with system messages.
