@@ -248,11 +248,11 @@ Partial Public Class ctlOmniScans
 
             goMouse.Busy()
             Cursor.Current = Cursors.WaitCursor
-            lvCriteriaRules.BeginUpdate()
 
             If Me.SelectedList IsNot Nothing Then
 
                 If lvCriteriaRules.SelectedItems.Count > 0 Then
+                    lvCriteriaRules.BeginUpdate()
 
                     ' Start at 1, because row 0 cannot move up. Walking downwards means a row just
                     ' moved to nCount - 1 has already been visited, so it is not moved twice.
@@ -260,7 +260,7 @@ Partial Public Class ctlOmniScans
                         ' A blank rule is never moved up. A beep is given only when it is the
                         ' single selected row, so multi-row moves stay silent.
                         If Me.SelectedList.CriteriaRules.Item(nCount).CriteriaRuleType = enuCriteriaRuleType.enuBlank Then
-                            If Me.lvCriteriaRules.SelectedItems.Count = 1 Then
+                            If Me.lvCriteriaRules.SelectedItems.Count = 1 AndAlso lvCriteriaRules.Items(nCount).Selected Then
                                 Beep()
                             End If
                         ElseIf lvCriteriaRules.Items(nCount).Selected Then
@@ -343,11 +343,11 @@ Partial Public Class ctlOmniScans
 
             goMouse.Busy()
             Cursor.Current = Cursors.WaitCursor
-            lvCriteriaRules.BeginUpdate()
 
             If Me.SelectedList IsNot Nothing Then
 
                 If lvCriteriaRules.SelectedItems.Count > 0 Then
+                    lvCriteriaRules.BeginUpdate()
 
                     ' Start one above the last row, because the last row cannot move down. Walking
                     ' upwards means a row just moved to nCount + 1 is never visited again, so each
@@ -480,6 +480,8 @@ Partial Public Class ctlOmniScans
 
         Try
             If Me.SelectedRule Is Nothing Then
+                goMouse.Done()
+                Cursor.Current = Cursors.Default
                 CriteriaRuleUpdated = False
                 Exit Function
             End If
