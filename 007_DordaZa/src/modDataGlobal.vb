@@ -982,7 +982,8 @@ Public Module modDataGlobal
 
   ''' <summary>
   ''' Brings the cache for one file type in step with the updates database. It is incremental, so
-  ''' calling it again reloads only new or changed files plus the newest one.
+  ''' calling it again reloads only new or changed files plus the newest one; correction files
+  ''' are read again in full.
   ''' </summary>
   Public Sub LoadAllDataFiles(ByVal sCountry As String, ByVal nType As enuSymbolType)
 
@@ -993,6 +994,8 @@ Public Module modDataGlobal
       Dim oCache As CCachedData = GetCacheDataObject(nType)
 
       LoadDataFiles(sCountry, nType, enuFileType.enuQuote, oCache.QuoteFiles)
+      ' Correction files are always read again, so split ratios are applied to unadjusted prices only.
+      oCache.CorrectionFiles.Clear()
       LoadDataFiles(sCountry, nType, enuFileType.enuCorrections, oCache.CorrectionFiles)
       LoadDataFiles(sCountry, nType, enuFileType.enuSplits, oCache.SplitFiles)
 
@@ -1004,6 +1007,7 @@ Public Module modDataGlobal
       If gbOmniScanEntitled Then
         ' Cache-correction files are present only for entitled users, and the other methods check
         ' gbOmniScanEntitled before touching them.
+        oCache.CacheCorrectionFiles.Clear()
         LoadDataFiles(sCountry, nType, enuFileType.enuCacheCorrections, oCache.CacheCorrectionFiles)
         ApplySplitsFilesToCorrectionsFiles(oCache.SplitFiles, oCache.CacheCorrectionFiles)
       End If
