@@ -493,8 +493,10 @@ Module modGeneral
 
                 oObjos = New System.Management.ManagementObjectSearcher( _
                                       "SELECT * FROM Win32_NetworkAdapterConfiguration")
+                Using oObjos
 
                 oObjs = oObjos.Get()
+                Using oObjs
 
                 ' The first IP-enabled adapter in WMI enumeration order supplies the MAC.
                 ' "AA:BB:CC:DD:EE:FF" with "-" becomes "AA-BB-CC-DD-EE-FF".
@@ -504,6 +506,8 @@ Module modGeneral
                         Return sMAC.Replace(":", cDelimiter)
                     End If
                 Next
+                End Using
+                End Using
             Catch ex As Exception
                 If System.Environment.OSVersion.Platform = PlatformID.Win32Windows Then
                     modOTError.Log("GetMACAddress error: WIN95/98 OS, so the actual error is not logged.")
@@ -531,8 +535,7 @@ Module modGeneral
 
         Try
             ' The shared counter is incremented atomically, so concurrent callers each advance it.
-            Threading.Interlocked.Increment(mnConnectionHandle)
-            Return mnConnectionHandle
+            Return Threading.Interlocked.Increment(mnConnectionHandle)
 
             Exit Function
         Catch excep As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
