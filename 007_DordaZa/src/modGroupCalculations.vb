@@ -180,6 +180,7 @@ Public Module modGroupCalculations
         ' Each calendar day gets one slot, both ends included: a difference of 9 days gives 10
         ' slots. The arrays are trimmed after the loop.
         Dim nNumDates As Integer = DateDiff(DateInterval.Day, dMinDate, dMaxDate)
+        If nNumDates < 0 Then nNumDates = 0
 
         ReDim Preserve atGroupBars(nNumDates)
         ReDim Preserve adDivisors(nNumDates)
@@ -210,7 +211,7 @@ Public Module modGroupCalculations
                 'Calculate all the market caps and changes sufficient to calculate composite quote.
                 CalculateMarketCaps(nSymbolsActive, Nothing, adActiveShares, atActiveQuotes, atActiveMarketCap)
                 If nBarNumber > 0 Then
-                    CalculateCapChange(colActiveSymbols, Nothing, adActiveShares, adActivePrior, atActiveMarketCap, atActiveMarketCapPrior, atActiveMarketCapChangePrior)
+                    CalculateCapChange(colActiveSymbols, astrActivePrior, adActiveShares, adActivePrior, atActiveMarketCap, atActiveMarketCapPrior, atActiveMarketCapChangePrior)
                 Else
                     'Intentionally sum closing market cap so composite will be exact base price (~100).
                     atActiveMarketCapChangePrior.Reset()
@@ -910,10 +911,10 @@ Public Module modGroupCalculations
         Dim nBarIdx As Integer
         For i As Integer = 0 To nNumSymbols - 1
 
-            nBarIdx = Array.BinarySearch(aatCapData(i), dBarDate)
+            If aatCapData(i) Is Nothing Then nBarIdx = -1 Else nBarIdx = Array.BinarySearch(aatCapData(i), dBarDate)
             If nBarIdx >= 0 Then
                 tCapTotal.Add(aatCapData(i)(nBarIdx))
-                nBarIdx = Array.BinarySearch(aatCapChange(i), dBarDate)
+                If aatCapChange(i) Is Nothing Then nBarIdx = -1 Else nBarIdx = Array.BinarySearch(aatCapChange(i), dBarDate)
                 If nBarIdx >= 0 Then tCapChangeTotal.Add(aatCapChange(i)(nBarIdx))
                 nActiveIdx += 1
             End If
