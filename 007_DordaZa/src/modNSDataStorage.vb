@@ -546,7 +546,7 @@ Public Module modNSDataStorage
                 tCorrectedQuote.SetQuote(fOpen, fHigh, fLow, fClose, fVolume)
 
                 If Me.CheckForZeroPrices(False, tCorrectedQuote, nPrice, bCorrected) = True Then
-                    If (nPrice And enuPriceMask.enuClose) <> 0 OrElse nPrice <> enuPriceMask.enuClose Then Return enuPriceError.enuZero
+                    If (nPrice And enuPriceMask.enuClose) <> 0 OrElse Not bCorrected Then Return enuPriceError.enuZero
                     Return enuPriceError.enuNone
                 End If
 
@@ -1177,6 +1177,8 @@ Public Module modNSDataStorage
                     Else
                         Return False
                     End If
+                Else
+                    Return False
                 End If
                 nNumCorrections -= 1
                 If nNumCorrections > 0 Then
@@ -2332,9 +2334,9 @@ Public Module modNSDataStorage
                 If oAllCorrection.nNumCorrections <> oSymbolCorrection.nNumCorrections Then Return False
 
                 For nIdx = 0 To oAllCorrection.nNumCorrections - 1
-                    ' The one-argument CompareTo resolves to the IComparable overload, which
-                    ' matches bars on date to the second.
-                    If oAllCorrection.atCorrections(nIdx).tBar.CompareTo(oSymbolCorrection.atCorrections(nIdx).tBar) <> 0 Then
+                    ' The two-argument CompareTo matches bars on date to the second, then on
+                    ' exact prices.
+                    If oAllCorrection.atCorrections(nIdx).tBar.CompareTo(oSymbolCorrection.atCorrections(nIdx).tBar, True) <> 0 Then
                         Return False
                     End If
                 Next
