@@ -170,7 +170,7 @@ Friend Module modSplitUtils
         ' close are skipped.
         For i As Integer = atBarData.Length - 1 To 1 Step -1
 
-            If atBarData(i).tQuote.fClose <> 0 Then
+            If atBarData(i).tQuote.fClose <> 0 AndAlso atBarData(i - 1).tQuote.fClose <> 0 Then
 
                 ' Arguments are passed as (earlier, later), so each test measures earlier/later
                 ' against 1. A jump counts only if open, high, low and close all move by more than
@@ -267,7 +267,10 @@ Friend Module modSplitUtils
     Public Function RatioToString(ByVal fRatio As Single) As String
 
         ' Windows are tested in order and overlap, so the first match wins. Reordering these lines
-        ' changes the results.
+        ' changes the results. Exact ratios returned by ParseRatio are matched first.
+        If fRatio = .25! Then Return "4:1"
+        If fRatio = .6! Then Return "5:3"
+        If fRatio = .375! Then Return "8:3"
         If Math.Abs(fRatio - .5) < .1 Then Return "2:1"
         If Math.Abs(fRatio - .333) < .1 Then Return "3:1"
         If Math.Abs(fRatio - .666) < .1 Then Return "3:2"
