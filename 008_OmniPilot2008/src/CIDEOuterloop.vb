@@ -283,6 +283,7 @@ Partial Friend Class CIDEOuterloop
 			SaveBuildSettings()
 			goIDE.CompileAll()
 		End If
+		fBuild.Dispose()
 	End Sub
 
 	Friend Sub StartScript()
