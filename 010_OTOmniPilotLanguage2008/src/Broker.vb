@@ -213,6 +213,7 @@ Public Class Broker
             mdelOrders = Nothing
             mdelTheoreticalBuyingPower = Nothing
             mdelBuyingPower = Nothing
+            mdelMargin = Nothing
             mdelEquity = Nothing
             mdelCash = Nothing
             mdelCloseTradeplan = Nothing
@@ -249,8 +250,11 @@ Public Class Broker
             oBrokerSettings = New OTBrokerageEngine2008.CBrokerSettings(sErr)
             ' GetNames returns the count and supplies the names through sNames. Dispose runs
             ' straight after, before the result is examined.
-            nNumItems = oBrokerSettings.GetNames(sNames)
-            Call oBrokerSettings.Dispose()
+            Try
+                nNumItems = oBrokerSettings.GetNames(sNames)
+            Finally
+                Call oBrokerSettings.Dispose()
+            End Try
 
             ' Either a non-positive count or a missing array gives an empty array, so scripts can
             ' loop without a null check. An array that arrives with a zero count is discarded as
