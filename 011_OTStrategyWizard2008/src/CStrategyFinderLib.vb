@@ -114,10 +114,11 @@ Public Class CStrategyFinderLib
            '--- End of Error Handling Code ---
 
            Try
-               Dim fsfForm As New frmStrategyFinder
-               fsfForm.Initialize()
+               Using fsfForm As New frmStrategyFinder
+                   fsfForm.Initialize()
 
-               fsfForm.ShowDialog()
+                   fsfForm.ShowDialog()
+               End Using
 
 
            Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sCurrentError)
