@@ -288,7 +288,7 @@ Friend Class CResult
                 qd.Parameters("parData").Value = fData(nIndex)
             Else
                 qd = moResultsMgr.Item(msTableName + QUERYDEF_INSERT_NAME)
-                qd.Parameters("parUniqueID").Value = msUniqueID
+                qd.Parameters("parUniqueID").Value = SQLFixup(msUniqueID)
                 qd.Parameters("parSymbol").Value = SQLFixup(msSymbol)
                 qd.Parameters("parCountry").Value = SQLFixup(msCountry)
                 qd.Parameters("parExchange").Value = SQLFixup(msExchange)
@@ -303,6 +303,14 @@ Friend Class CResult
             ' the cache is not updated.
             qd.Execute(DAO.RecordsetOptionEnum.dbFailOnError)
         Next
+        ' Rows beyond the new length are removed so a shorter list does not keep old values.
+        nIndex = fData.Length
+        mrsData.Seek("=", msUniqueID, msSymbol, msCountry, msExchange, mnSymbolType, nPeriodicity, nCompression, sItem, nIndex)
+        Do While Not mrsData.NoMatch
+            mrsData.Delete()
+            nIndex += 1
+            mrsData.Seek("=", msUniqueID, msSymbol, msCountry, msExchange, mnSymbolType, nPeriodicity, nCompression, sItem, nIndex)
+        Loop
         moResultsMgr.Cache.UpdateItem(MakeKey(sItem, nPeriodicity, nCompression), afValue)
     End Sub
 

@@ -36,4 +36,23 @@ Public Class CResultsMgrTests
         oMgr.Dispose()
     End Sub
 
+    <Fact>
+    Public Sub AShorterArrayReplacesALongerOne()
+        Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "ResultsTest_" & Guid.NewGuid.ToString("N") & ".otr")
+        Dim oMgr As New CResultsMgr(sPath, "S1")
+        Dim oResult As CVotingResultBase = oMgr.GetResult("S1", "IBM", "US", "NYSE", CType(0, enuSymbolType))
+        oResult.SaveFloatArray(enuPeriodicity.enuPeriodDaily, 1, "Votes", New Single() {1, 2, 3, 4, 5})
+        oResult.SaveFloatArray(enuPeriodicity.enuPeriodDaily, 1, "Votes", New Single() {7, 8, 9})
+        oResult.Dispose()
+        oMgr.Dispose()
+
+        oMgr = New CResultsMgr(sPath, "S1")
+        oResult = oMgr.GetResult("S1", "IBM", "US", "NYSE", CType(0, enuSymbolType))
+        Dim afValues() As Single = Nothing
+        Assert.Equal(3, oResult.LoadFloatArray(enuPeriodicity.enuPeriodDaily, 1, "Votes", afValues))
+        Assert.Equal({7.0F, 8.0F, 9.0F}, afValues)
+        oResult.Dispose()
+        oMgr.Dispose()
+    End Sub
+
 End Class
