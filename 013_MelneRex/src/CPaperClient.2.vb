@@ -558,14 +558,14 @@ Partial Public Class CPaperClient
         Dim sToken As String
 
         If nDelimiter = 0 Then
-            sToken = sLine.Substring(1)
+            sToken = ""
         ElseIf nDelimiter = -1 Then
             sToken = sLine
         Else
             sToken = sLine.Substring(0, nDelimiter)
         End If
 
-        If sToken.Length = 0 Then Return sToken
+        If sToken.Length = 0 AndAlso nDelimiter = -1 Then Return sToken
 
         If sDelimiter <> vbTab Then
             sToken = sToken.TrimStart(" ".ToCharArray)
@@ -602,7 +602,7 @@ Partial Public Class CPaperClient
         nEnd = sLine.IndexOf("""", nStart + 1)
         nDelimiter = sLine.IndexOf(sSeparator)
 
-        If Not nStart = -1 And Not nEnd = -1 And nEnd < nDelimiter Then
+        If Not nStart = -1 And Not nEnd = -1 And nStart < nDelimiter And nDelimiter < nEnd Then
             Return sLine.IndexOf(sSeparator, nEnd + 1)
         Else
             Return nDelimiter

@@ -264,6 +264,24 @@ Public Class PaperClientTests
     End Sub
 
     <Fact>
+    Public Sub AnImportLineSplitsIntoItsFieldsWithEmptyAndQuotedOnes()
+        Dim oClient As IBrokerClient = MakeClient(Nothing)
+        Dim tFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim miPosition As Reflection.MethodInfo = GetType(MelneRex.CPaperClient).GetMethod("GetSeparatorPosition", tFlags)
+        Dim miField As Reflection.MethodInfo = GetType(MelneRex.CPaperClient).GetMethod("GetNextField", tFlags)
+        Dim sLine As String = "A,,""B, Inc"",5"
+        Dim colFields As New List(Of String)
+        Dim nDelimiter As Integer
+        Do
+            nDelimiter = CInt(miPosition.Invoke(oClient, New Object() {sLine, ","}))
+            Dim aoArgs() As Object = {sLine, nDelimiter, ","}
+            colFields.Add(CStr(miField.Invoke(oClient, aoArgs)))
+            sLine = CStr(aoArgs(0))
+        Loop Until nDelimiter = -1 OrElse colFields.Count > 10
+        Assert.Equal({"A", "", "B, Inc", "5"}, colFields.ToArray())
+    End Sub
+
+    <Fact>
     Public Sub AnAccountAddedInTheBrokerManagerKeepsTheBuyingPowerOfItsSetup()
         Dim oClient As IBrokerClient = MakeClient(Nothing)
         Dim colAnswers As New Dictionary(Of Type, Action(Of Windows.Forms.Form))
