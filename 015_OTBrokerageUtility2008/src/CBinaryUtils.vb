@@ -79,8 +79,12 @@ Partial Public Class CBinaryUtils
                 Dim oStream As New MemoryStream(anOrderData)
                 Dim oBin As New BinaryReader(oStream)
 
+                Dim oOrder As IOrder
+
                 Do While oStream.Position < oStream.Length - 1
-                    colHistOrders.AddOrder(OrderFromBinary(oBin))
+                    oOrder = OrderFromBinary(oBin)
+                    If oOrder Is Nothing Then Exit Do
+                    colHistOrders.AddOrder(oOrder)
                 Loop
 
                 oBin.Close()
@@ -220,7 +224,9 @@ Partial Public Class CBinaryUtils
                 Dim oBin As New BinaryReader(oStream)
 
                 Do While oStream.Position < oStream.Length - 1
-                    colOpenPositions.AddPosition(PositionFromBinary(oBin))
+                    Dim oPosition As IPosition = PositionFromBinary(oBin)
+                    If oPosition Is Nothing Then Exit Do
+                    colOpenPositions.AddPosition(oPosition)
                 Loop
 
                 oBin.Close()
@@ -241,7 +247,9 @@ Partial Public Class CBinaryUtils
                 Dim oBin As New BinaryReader(oStream)
 
                 Do While oStream.Position < oStream.Length - 1
-                    colHistPositions.AddPosition(PositionFromBinary(oBin))
+                    Dim oPosition As IPosition = PositionFromBinary(oBin)
+                    If oPosition Is Nothing Then Exit Do
+                    colHistPositions.AddPosition(oPosition)
                 Loop
 
                 oBin.Close()
@@ -539,14 +547,15 @@ Partial Public Class CBinaryUtils
 
     ''' <summary>
     ''' Writes a one-byte character count followed by the characters, and Nothing is written as an
-    ''' empty string. Strings longer than 255 characters make CByte throw, so longer strings cannot
-    ''' be stored in this format.
+    ''' empty string. Strings longer than 255 characters are cut to 255, because the count is a
+    ''' single byte in this format.
     ''' </summary>
     Public Shared Sub StringToBinary(ByVal sString As String, ByVal oBin As BinaryWriter)
         Dim sNativeInfo As String = String.Empty
 
         Try
             If sString Is Nothing Then sString = ""
+            If sString.Length > Byte.MaxValue Then sString = sString.Substring(0, Byte.MaxValue)
 
             ' The prefix counts characters, not encoded bytes. The reader therefore has to use
             ' ReadChars with the same encoding as the writer.

@@ -76,4 +76,20 @@ Public Class BrokerageBlobTests
         Assert.Equal("top up", oBack.Transaction(0).sMemo)
     End Sub
 
+    <Fact>
+    Public Sub PositionBlobWithAMemoOverTheCharacterLimitKeepsTheFieldsAfterIt()
+        Dim oPosition As IPosition = New CPosition()
+        oPosition.AccountName = "Acct1" : oPosition.Symbol = "MSFT" : oPosition.Country = "US" : oPosition.Exchange = "NASDAQ"
+        oPosition.Memo = New String("m"c, 300)
+        oPosition.AddTransaction(#1/5/2026#, IOrder.enuOrderAction.enuBuy, IOrder.enuOrderType.enuLimit, 60, 20, 1, 1201)
+
+        Dim abData() As Byte = Nothing
+        CBinaryUtils.PositionToBinary(oPosition, abData)
+        Dim oBack As IPosition = CBinaryUtils.PositionFromBinary(abData)
+
+        Assert.Equal(New String("m"c, 255), oBack.Memo)
+        Assert.Equal(1, oBack.NumTransactions)
+        Assert.Equal(20.0, oBack.Transaction(0).dPrice)
+    End Sub
+
 End Class
