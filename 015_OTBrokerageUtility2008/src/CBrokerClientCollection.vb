@@ -18,7 +18,10 @@ Public Class CBrokerClientCollection
     End Sub
 
     Private Sub ClearClients() Implements IBrokerClientCollection.ClearClients
-        ' Clear goes through OnClear, not OnRemove, so stored clients are not disposed here.
+        ' Clear goes through OnClear, not OnRemove, so stored clients are disposed here first.
+        For Each oBrokerClient As IBrokerClient In Dictionary.Values
+            If Not oBrokerClient Is Nothing Then oBrokerClient.Dispose()
+        Next
         Me.Clear()
     End Sub
 
@@ -35,6 +38,7 @@ Public Class CBrokerClientCollection
     Protected Overrides Sub OnSet(ByVal oKey As Object, ByVal oOldValue As Object, ByVal oNewValue As Object)
         ' The Client setter assigns only to existing names, so oOldValue is the client being
         ' replaced.
+        If oOldValue Is oNewValue Then Exit Sub
         Dim oBrokerClient As IBrokerClient = oOldValue
 
         ' remove unmanaged items
