@@ -92,7 +92,7 @@ Public Class CCustomSort
 
       Try
          If sSort Is Nothing OrElse sSort.Length = 0 Then Exit Sub
-         If InStr(sSort.ToUpper, "DESC") > 0 Then
+         If sSort.TrimEnd.EndsWith(" DESC", StringComparison.OrdinalIgnoreCase) Then
             nDir = SortDirEnum.Descending
             sCurSort = Replace(sSort, " Desc", "", 1, -1, CompareMethod.Text)
          Else

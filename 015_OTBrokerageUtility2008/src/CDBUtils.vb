@@ -211,9 +211,9 @@ Public Class CDBUtils
          ' leaves other columns and header images alone. A null or empty clause changes nothing.
          If sSort Is Nothing OrElse sSort.Length = 0 Then Exit Sub
 
-         ' Any "DESC" in the clause, in any case, selects descending. Otherwise " Asc" is stripped
+         ' A clause ending in " DESC", in any case, selects descending. Otherwise " Asc" is stripped
          ' and ascending is used.
-         If InStr(sSort.ToUpper, "DESC") > 0 Then
+         If sSort.TrimEnd.EndsWith(" DESC", StringComparison.OrdinalIgnoreCase) Then
             nDir = SortDirEnum.Descending
             sSortColumnName = Replace(sSort, " Desc", "", 1, -1, CompareMethod.Text)
          Else
