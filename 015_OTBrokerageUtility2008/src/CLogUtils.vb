@@ -92,7 +92,7 @@ Public Class CLogUtils
          Catch ex As Exception
             Throw ex
          Finally
-            moLogFile.Close()
+            If moLogFile IsNot Nothing Then moLogFile.Close()
             moThreadLock.ReleaseWriterLock()
             ' The check avoids an exception when InitLogWriter failed before this lock was taken.
             If moLogLock.IsWriterLockHeld Then moLogLock.ReleaseWriterLock()
@@ -104,19 +104,20 @@ Public Class CLogUtils
    End Sub
 
     Private Shared Sub InitLogWriter()
-        If moLogFile IsNot Nothing Then
-            moLogFile.Close()
-            moLogFile = Nothing
-        End If
+        moThreadLock.AcquireWriterLock()
+        moLogLock.AcquireWriterLock(-1)
 
         Dim oFile = New IO.FileInfo(OTUtility2008.modAppUtils.AppPath & "\" & BROKERAGELOG)
-        ' The size check and archive run before the locks are taken.
+        ' The size check and archive run under the locks; the locks are reentrant, so the
+        ' LogIt in ArchiveLog takes them again on this thread.
         If oFile.Exists AndAlso oFile.Length >= MAX_LOG_SIZE Then
             ArchiveLog()
         End If
 
-        moThreadLock.AcquireWriterLock()
-        moLogLock.AcquireWriterLock(-1)
+        If moLogFile IsNot Nothing Then
+            moLogFile.Close()
+            moLogFile = Nothing
+        End If
 
         ' Append creates the file if it is missing. ReadWrite sharing lets others open the file
         ' while it is written.
