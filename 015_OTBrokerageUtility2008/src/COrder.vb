@@ -119,9 +119,9 @@ Public Class COrder
 
 
             ' String.CompareTo uses the current culture, so text fields order by culture rules,
-            ' not by character codes. AccountName is called on the other order, so that order's
-            ' AccountName must not be Nothing.
-            nResult = oBaseOrder.AccountName.CompareTo(msAccountName)
+            ' not by character codes. String.Compare accepts Nothing for AccountName, and Nothing
+            ' orders before any text.
+            nResult = String.Compare(oBaseOrder.AccountName, msAccountName)
             If nResult <> 0 Then Return nResult
 
             ' Boolean comparison puts False before True.
@@ -315,6 +315,7 @@ Public Class COrder
         oOrder.Replaceable = mbReplaceable
         oOrder.LimitPrice = mdLimitPrice
         oOrder.StopPrice = mdStopPrice
+        oOrder.StopLossType = mbStopLossType
         oOrder.TimeInForce = mnTimeInForce
         oOrder.TraderID = msTraderID
         oOrder.Submitted = mbSubmitted
@@ -349,9 +350,11 @@ Public Class COrder
         mdBarSubmittedDate = oOrderSource.BarSubmittedDate
 
         mdLastPrice = oOrderSource.LastPrice
+        mdCommission = oOrderSource.Commission
         mdDiscPrice = oOrderSource.DiscPrice
         mdLimitPrice = oOrderSource.LimitPrice
         mdStopPrice = oOrderSource.StopPrice
+        mbStopLossType = oOrderSource.StopLossType
         mdTrailOffset = oOrderSource.TrailOffset
 
         mdExecutionDate = oOrderSource.ExecutionDate

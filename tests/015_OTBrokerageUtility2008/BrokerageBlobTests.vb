@@ -92,4 +92,17 @@ Public Class BrokerageBlobTests
         Assert.Equal(20.0, oBack.Transaction(0).dPrice)
     End Sub
 
+    <Fact>
+    Public Sub CopiedOrderKeepsCommissionAndStopLossType()
+        Dim oOrder As IOrder = New COrder()
+        oOrder.AccountName = "Acct1" : oOrder.Symbol = "IBM" : oOrder.OrderNumber = "1-732026-R"
+        oOrder.Commission = 9.95 : oOrder.StopLossType = True
+
+        Dim oCopy As IOrder = New COrder()
+        oCopy.CopyProperties(oOrder)
+        Assert.Equal(9.95, oCopy.Commission)
+        Assert.True(oCopy.StopLossType)
+        Assert.True(oOrder.Clone().StopLossType)
+    End Sub
+
 End Class
