@@ -14,7 +14,7 @@ Public Class COrderHistoryList
 	End Sub
 
 	Private Function OrderHistList_AddOrder(ByVal oHistOrder As AlbeTix.IOrder) As Integer Implements AlbeTix.IOrderHistoryList.AddOrder
-		Me.Add(oHistOrder)
+		Return Me.Add(oHistOrder)
 	End Function
 
 	Private Sub OrderHistList_RemoveOrderAt(ByVal nIndex As Integer) Implements AlbeTix.IOrderHistoryList.RemoveOrderAt
@@ -31,6 +31,7 @@ Public Class COrderHistoryList
 		If Me.Count > 0 Then
 			Return Me.IndexOf(oOrderHist)
 		End If
+		Return -1
 	End Function
 
 	Private Function OrderHistList_GetOrderByNumber(ByVal sOrderNumber As String) As AlbeTix.IOrder Implements AlbeTix.IOrderHistoryList.GetOrderByNumber
