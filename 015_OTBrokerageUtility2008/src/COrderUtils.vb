@@ -420,7 +420,7 @@ Public Class COrderUtils
         Case enuOrderType.otReserveTTO
           OrderAbbreviation = TL("RT")
         Case enuOrderType.otStopLimit
-          OrderAbbreviation = TL("LI")
+          OrderAbbreviation = TL("SL")
         Case enuOrderType.otStopMarket
           OrderAbbreviation = TL("SM")
         Case enuOrderType.otStopTrailing
