@@ -416,13 +416,13 @@ Public Class COrderData
 
                oQD = moBrokerageDB.QueryDefs.Item(HIST_ORDERS_TABLE & QUERYDEF_DELETE_BY_DATE)
                oQD.Parameters("parBrokerage").Value = msBroker
-               ' Passed as DateFormatToUS text, the same form written to [Date] on insert, so
-               ' both sides of the comparison are built alike.
-               oQD.Parameters("parDatePrior").Value = DateFormatToUS(dDatePrior)
+               ' Passed as a Date value, the same form written to [Date] on insert, so both
+               ' sides of the comparison are built alike.
+               oQD.Parameters("parDatePrior").Value = dDatePrior
                oQD.Execute()
                oQD = moBrokerageDB.QueryDefs.Item(HIST_CONFIRMATIONS_TABLE & QUERYDEF_DELETE_BY_DATE)
                oQD.Parameters("parBrokerage").Value = msBroker
-               oQD.Parameters("parDatePrior").Value = DateFormatToUS(dDatePrior)
+               oQD.Parameters("parDatePrior").Value = dDatePrior
                oQD.Execute()
 
            Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sProc)
@@ -580,9 +580,9 @@ Public Class COrderData
                oRS.Fields("SymbolType").Value = oOrder.SymbolType
                oRS.Fields("Periodicity").Value = oOrder.Periodicity
                oRS.Fields("Compression").Value = oOrder.Compression
-               ' Stored as DateFormatToUS text; the delete queries and date purge pass the date
-               ' the same way.
-               oRS.Fields("Date").Value = DateFormatToUS(oOrder.OrderDate)
+               ' Stored as a Date value; the delete queries and date purge pass the date the
+               ' same way, and the # literals use DateFormatToUS, which Jet reads month first.
+               oRS.Fields("Date").Value = oOrder.OrderDate
                CDBUtils.AppendBinaryData(oStream, oRS.Fields("OrderData"))
                oRS.Update()
                ' Closing the writer also closes its MemoryStream, so it must follow
@@ -633,7 +633,7 @@ Public Class COrderData
            oRS.Fields("SymbolType").Value = oOrder.SymbolType
            oRS.Fields("Periodicity").Value = oOrder.Periodicity
            oRS.Fields("Compression").Value = oOrder.Compression
-           oRS.Fields("Date").Value = DateFormatToUS(oOrder.OrderDate)
+           oRS.Fields("Date").Value = oOrder.OrderDate
            oRS.Fields("Event").Value = oOrder.OrderEvent
            CDBUtils.AppendBinaryData(oStream, oRS.Fields("OrderData"))
            oRS.Update()
@@ -679,7 +679,7 @@ Public Class COrderData
            oRS.Fields("SymbolType").Value = oOrder.SymbolType
            oRS.Fields("Periodicity").Value = oOrder.Periodicity
            oRS.Fields("Compression").Value = oOrder.Compression
-           oRS.Fields("Date").Value = DateFormatToUS(oOrder.OrderDate)
+           oRS.Fields("Date").Value = oOrder.OrderDate
            CDBUtils.AppendBinaryData(oStream, oRS.Fields("OrderData"))
            oRS.Update()
            oWriter.Close()
@@ -714,7 +714,7 @@ Public Class COrderData
                oRS.Fields("SymbolType").Value = oOrder.SymbolType
                oRS.Fields("Periodicity").Value = oOrder.Periodicity
                oRS.Fields("Compression").Value = oOrder.Compression
-               oRS.Fields("Date").Value = DateFormatToUS(oOrder.OrderDate)
+               oRS.Fields("Date").Value = oOrder.OrderDate
                CDBUtils.AppendBinaryData(oStream, oRS.Fields("OrderData"))
                oRS.Update()
                oWriter.Close()
@@ -776,7 +776,7 @@ Public Class COrderData
            oQD.Parameters("parCountry").Value = oOrder.Country
            oQD.Parameters("parExchange").Value = oOrder.Exchange
            oQD.Parameters("parSymbolType").Value = oOrder.SymbolType
-           oQD.Parameters("parDate").Value = DateFormatToUS(oOrder.OrderDate)
+           oQD.Parameters("parDate").Value = oOrder.OrderDate
            oQD.Parameters("parEvent").Value = oOrder.OrderEvent
            oQD.Execute()
        End Sub
@@ -799,7 +799,7 @@ Public Class COrderData
            oQD.Parameters("parCountry").Value = oOrder.Country
            oQD.Parameters("parExchange").Value = oOrder.Exchange
            oQD.Parameters("parSymbolType").Value = oOrder.SymbolType
-           oQD.Parameters("parDate").Value = DateFormatToUS(oOrder.OrderDate)
+           oQD.Parameters("parDate").Value = oOrder.OrderDate
            oQD.Execute()
        End Sub
 
@@ -821,7 +821,7 @@ Public Class COrderData
            oQD.Parameters("parCountry").Value = oOrder.Country
            oQD.Parameters("parExchange").Value = oOrder.Exchange
            oQD.Parameters("parSymbolType").Value = oOrder.SymbolType
-           oQD.Parameters("parDate").Value = DateFormatToUS(oOrder.OrderDate)
+           oQD.Parameters("parDate").Value = oOrder.OrderDate
            oQD.Execute()
        End Sub
 

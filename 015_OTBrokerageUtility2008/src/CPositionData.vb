@@ -480,10 +480,10 @@ Public Class CPositionData
         rsPositions.Fields("SymbolType").Value = oPosition.SymbolType
         rsPositions.Fields("Periodicity").Value = oPosition.Periodicity
         rsPositions.Fields("Compression").Value = oPosition.Compression
-        ' EntryDate goes through DateFormatToUS here, in the # literal and in the delete
-        ' parameter, so all three match. Jet reads #...# literals in month/day order, so a
-        ' day/month string would find a different row.
-        rsPositions.Fields("EntryDate").Value = modDBUtils.DateFormatToUS(oPosition.EntryDate)
+        ' EntryDate is stored and passed to the delete parameter as a Date value, and the #
+        ' literal uses DateFormatToUS, so all three match. Jet reads #...# literals in month/day
+        ' order, so a day/month string would find a different row.
+        rsPositions.Fields("EntryDate").Value = oPosition.EntryDate
 
         CDBUtils.AppendBinaryData(oMemStream, rsPositions.Fields("PositionData"))
 
@@ -610,9 +610,9 @@ Public Class CPositionData
         qdDelete.Parameters("parCountry").Value = oPosition.Country
         qdDelete.Parameters("parExchange").Value = oPosition.Exchange
         qdDelete.Parameters("parSymbolType").Value = oPosition.SymbolType
-        ' This uses the same date formatting as the insert, so only the row with this exact entry
+        ' This uses the same Date value as the insert, so only the row with this exact entry
         ' date is deleted.
-        qdDelete.Parameters("parEntryDate").Value = modDBUtils.DateFormatToUS(oPosition.EntryDate)
+        qdDelete.Parameters("parEntryDate").Value = oPosition.EntryDate
         qdDelete.Execute()
 
     End Sub
@@ -641,7 +641,7 @@ Public Class CPositionHistoryList
     Private Function AddPosition(ByVal oHistPosition As IPosition) As Integer Implements IPositionHistoryList.AddPosition
 
         'Add the position
-        MyBase.Add(oHistPosition)
+        Return MyBase.Add(oHistPosition)
 
     End Function
 

@@ -105,4 +105,38 @@ Public Class BrokerageBlobTests
         Assert.True(oOrder.Clone().StopLossType)
     End Sub
 
+    ''' <summary>
+    ''' Under a day-first culture a historical row is stored under its entry date and found again
+    ''' by it.
+    ''' </summary>
+    <Fact>
+    Public Sub HistoricalPositionIsUpdatedUnderADayFirstCulture()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "brk" & Guid.NewGuid().ToString("N") & ".otd")
+        Dim oDB As dao.Database = New dao.DBEngine().CreateDatabase(sFile, ";LANGID=0x0409;CP=1252;COUNTRY=0")
+        Dim sKeys As String = "[Brokerage] TEXT(255) NOT NULL, [AccountName] TEXT(255) NOT NULL, [Symbol] TEXT(50) NOT NULL, [Country] TEXT(50) NOT NULL, [Exchange] TEXT(50) NOT NULL, [SymbolType] Int NOT NULL, [Periodicity] Int NOT NULL, [Compression] Int NOT NULL, "
+        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            oDB.Execute("CREATE TABLE [OpenPositions] (" & sKeys & "[PositionData] LONGBINARY)")
+            oDB.Execute("CREATE TABLE [HistoricalPositions] (" & sKeys & "[EntryDate] Date, [PositionData] LONGBINARY)")
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+            Dim oData As New CPositionData("Paper", oDB)
+            Dim oPosition As IPosition = New CPosition()
+            oPosition.AccountName = "Acct1" : oPosition.Symbol = "MSFT" : oPosition.Country = "US" : oPosition.Exchange = "NASDAQ"
+            oPosition.EntryDate = #3/5/2026 10:00:00 AM#
+            oPosition.Memo = "first"
+            oData.Insert(oPosition, True)
+            oPosition.Memo = "second"
+            oData.Update(oPosition, True)
+
+            Dim colBack As IPositionHistoryList = New CPositionHistoryList()
+            oData.LoadHistPositions(colBack)
+            Assert.Equal(1, colBack.NumPositions)
+            Assert.Equal("second", colBack.Positions(0).Memo)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oCulture
+            oDB.Close()
+            IO.File.Delete(sFile)
+        End Try
+    End Sub
+
 End Class
