@@ -29,7 +29,7 @@ Friend Class frmMsgBox
         Dim nCounter As Integer
         Dim nLineCount As Integer, nLastLinePos As Integer
         Dim nCharHeight As Single, nCaptionHeight As Single
-        Dim ctlGraphics As System.Drawing.Graphics
+        Dim ctlGraphics As System.Drawing.Graphics = Nothing
         Dim sizeMesg As System.Drawing.SizeF
 
         Try
@@ -48,7 +48,7 @@ Friend Class frmMsgBox
                 If Asc(Mid(sCaption, nCounter, 1)) = 13 Then
                     nLineCount = nLineCount + 1
                     nLastLinePos = nCounter
-                ElseIf ctlGraphics.MeasureString(Mid(sCaption, nCounter, nCounter - nLastLinePos), Me.Font).Height > lblMessage.Width Then
+                ElseIf ctlGraphics.MeasureString(Mid(sCaption, nLastLinePos + 1, nCounter - nLastLinePos), Me.Font).Width > lblMessage.Width Then
                     nLineCount = nLineCount + 1
                     nLastLinePos = nCounter
                 End If
@@ -89,6 +89,8 @@ Friend Class frmMsgBox
             Me.ShowDialog()
         Catch ex As Exception
             LogError(ex, Err.Number, Err.Description, True)
+        Finally
+            If ctlGraphics IsNot Nothing Then ctlGraphics.Dispose()
         End Try
     End Sub
 
