@@ -393,6 +393,10 @@ Public Class COrderCollection
         ' The key is taken from the order's fields at the moment it is added. RemoveOrder rebuilds
         ' the key from the same fields, so they must not change while the order is stored.
         sKey = Key(oOrder.AccountName, oOrder.Symbol, oOrder.Country, oOrder.Exchange, oOrder.SymbolType)
+
+        ' A duplicate order number makes Dictionary.Add throw an ArgumentException.
+        Dictionary.Add(sOrderNumber, oOrder)
+
         If mcolKeys.Contains(sKey) Then
             arrOrders = mcolKeys.Item(sKey)
             arrOrders.Add(sOrderNumber)
@@ -401,9 +405,6 @@ Public Class COrderCollection
             arrOrders.Add(sOrderNumber)
             mcolKeys.Add(sKey, arrOrders)
         End If
-
-        ' A duplicate order number makes Dictionary.Add throw an ArgumentException.
-        Dictionary.Add(sOrderNumber, oOrder)
 
     End Sub
 
