@@ -62,7 +62,7 @@ Friend Class ctlAccounts
         Try
             ' Edit, delete and import act on the name stored by ChangeAccount, and do nothing
             ' while it is empty. Adding an account needs no current account.
-            If msAccountName.Length > 0 Then RaiseEvent OnAccountEdit(msAccountName)
+            If Not String.IsNullOrEmpty(msAccountName) Then RaiseEvent OnAccountEdit(msAccountName)
         Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, True)
         End Try
@@ -74,7 +74,7 @@ Friend Class ctlAccounts
         Dim sNativeStack As String = String.Empty
 
         Try
-            If msAccountName.Length > 0 Then RaiseEvent OnAccountRemove(msAccountName)
+            If Not String.IsNullOrEmpty(msAccountName) Then RaiseEvent OnAccountRemove(msAccountName)
         Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, True)
         End Try
@@ -86,7 +86,7 @@ Friend Class ctlAccounts
         Dim sNativeStack As String = String.Empty
 
         Try
-            If msAccountName.Length > 0 Then RaiseEvent OnAccountImport(msAccountName)
+            If Not String.IsNullOrEmpty(msAccountName) Then RaiseEvent OnAccountImport(msAccountName)
         Catch ex As Exception When AlbeTix.FilterNativeException(IntPtr.Zero, sNativeStack)
             AlbeTix.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, True)
         End Try
