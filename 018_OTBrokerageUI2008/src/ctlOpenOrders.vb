@@ -141,7 +141,7 @@ Friend Class ctlOpenOrders
             ' Color.FromArgb.
             Select Case CType(mdvOpenOrders.Item(e.Row).Item("Order Action"), enuOrderAction)
                 Case enuOrderAction.Buy : e.CellStyle.BackColor = System.Drawing.ColorTranslator.FromOle(BUY_COLOR)
-                Case enuOrderAction.Short : e.CellStyle.BackColor = System.Drawing.ColorTranslator.FromOle(STOP_COLOR)
+                Case enuOrderAction.Sell, enuOrderAction.Short : e.CellStyle.BackColor = System.Drawing.ColorTranslator.FromOle(STOP_COLOR)
                 Case enuOrderAction.SellShort : e.CellStyle.BackColor = System.Drawing.ColorTranslator.FromOle(STOP_COLOR)
                 Case enuOrderAction.Unknown : e.CellStyle.BackColor = System.Drawing.Color.Tomato
             End Select
@@ -381,6 +381,7 @@ Friend Class ctlOpenOrders
             ' stored Int16 codes are turned into text.
             .Splits(0).DisplayColumns("Order Action").DataColumn.NumberFormat = "FormatText Event"
             .Splits(0).DisplayColumns("Order Type").DataColumn.NumberFormat = "FormatText Event"
+            .Splits(0).DisplayColumns("Date").DataColumn.NumberFormat = "FormatText Event"
             .Splits(0).DisplayColumns("Last Price").DataColumn.NumberFormat = "Currency"
             .Splits(0).DisplayColumns("Limit Price").DataColumn.NumberFormat = "Currency"
             .Splits(0).DisplayColumns("Stop Price").DataColumn.NumberFormat = "Currency"
