@@ -202,7 +202,7 @@ Friend Class ctlOpenOrders
 
         Try
 
-            If tdbOpenOrders.SelectedRows.Count > 0 Then
+            If tdbOpenOrders.SelectedRows.Count > 0 AndAlso tdbOpenOrders.SelectedRows.Item(0) >= 0 AndAlso tdbOpenOrders.SelectedRows.Item(0) < mdvOpenOrders.Count Then
                 Dim sOrderNumber As String
                 Dim nRow As Integer
 
@@ -247,7 +247,7 @@ Friend Class ctlOpenOrders
 
         Try
 
-            If tdbOpenOrders.SelectedRows.Count > 0 Then
+            If tdbOpenOrders.SelectedRows.Count > 0 AndAlso tdbOpenOrders.SelectedRows.Item(0) >= 0 AndAlso tdbOpenOrders.SelectedRows.Item(0) < mdvOpenOrders.Count Then
                 Dim sOrderNumber As String
                 Dim nRow As Integer
 

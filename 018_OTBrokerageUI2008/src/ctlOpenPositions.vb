@@ -274,7 +274,7 @@ Friend Class ctlOpenPositions
             Dim frmNewPos As New frmNewPosition
             Dim nIndex As Integer
 
-            If tdbOpenPositions.SelectedRows.Count > 0 Then
+            If tdbOpenPositions.SelectedRows.Count > 0 AndAlso tdbOpenPositions.SelectedRows(0) >= 0 AndAlso tdbOpenPositions.SelectedRows(0) < mdvPositions.Count Then
                 nIndex = tdbOpenPositions.SelectedRows(0)
 
                 ' The host receives a new CPosition holding only the key columns plus entry date
@@ -310,7 +310,7 @@ Friend Class ctlOpenPositions
 
             ' Both the button and the context menu entry end here. The host gets only the five key
             ' values and decides what closing means.
-            If tdbOpenPositions.SelectedRows.Count > 0 Then
+            If tdbOpenPositions.SelectedRows.Count > 0 AndAlso tdbOpenPositions.SelectedRows(0) >= 0 AndAlso tdbOpenPositions.SelectedRows(0) < mdvPositions.Count Then
                 nIndex = tdbOpenPositions.SelectedRows(0)
 
                 sSymbol = CStr(mdvPositions(nIndex).Item("Symbol"))
