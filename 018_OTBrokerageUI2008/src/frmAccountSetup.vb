@@ -443,7 +443,8 @@ Public Class frmAccountSetup
         ' value above.
         If (Not chkIncremental.Checked) And (txtIncrementalLimit.Text.Trim(sBLANK).Length = 0) Then _
            txtIncrementalLimit.Text = "500"
-        If Not (IsNumeric(txtIncrementalLimit.Text)) OrElse (CSng(txtIncrementalLimit.Text) < 0) Then
+        If Not (IsNumeric(txtIncrementalLimit.Text)) OrElse (CSng(txtIncrementalLimit.Text) < 0) OrElse _
+           (CDbl(txtIncrementalLimit.Text) > Integer.MaxValue) Then
             MsgBox(TL("The number of shares limit for the incremental commission must be a non-negative numeric value."), _
                                           MsgBoxStyle.Information, TL("Invalid Incremental Commission Limit"))
             Exit Function
