@@ -343,7 +343,7 @@ Public Class COrderUtils
                 Case IOrder.enuOrderType.ctReserveTTO
                     Return TL("RT")
                 Case IOrder.enuOrderType.ctStopLimit
-                    Return TL("LI")
+                    Return TL("SL")
                 Case IOrder.enuOrderType.ctStopMarket
                     Return TL("SM")
                 Case IOrder.enuOrderType.ctStopTrailing
