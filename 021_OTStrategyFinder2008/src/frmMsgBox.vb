@@ -46,7 +46,7 @@ Friend Class frmMsgBox
                 If Asc(Mid(sCaption, nIndex, 1)) = 13 Then
                     nNumLine = nNumLine + 1
                     nLastCrLfPos = nIndex
-                ElseIf grDC.MeasureString(Mid(sCaption, nIndex, nIndex - nLastCrLfPos), Me.Font).Height > lblMessage.Width Then
+                ElseIf grDC.MeasureString(Mid(sCaption, nLastCrLfPos + 1, nIndex - nLastCrLfPos), Me.Font).Width > lblMessage.Width Then
                     nNumLine = nNumLine + 1
                     nLastCrLfPos = nIndex
                 End If
@@ -84,6 +84,7 @@ Friend Class frmMsgBox
 
             lblElapsed.Left = Me.ClientRectangle.Width - lStringWidth
             lblElapsed.Top = Me.ClientRectangle.Height - lStringHeight
+            grDC.Dispose()
 
             mnTimeoutNumSec = nTimeout
             mfTimer = DateAndTime.Timer
