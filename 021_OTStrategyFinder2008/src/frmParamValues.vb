@@ -84,8 +84,9 @@ Friend Class frmParamValues
 		optFixedValue.Checked = bBool
 		optOptimize.Checked = Not bBool
 		
-		' This runs last and replaces the caption set above with the translated title.
+		' This sets the translated texts; the caller's caption is put back right after it.
 		Call TranslateForm()
+		Me.Text = sCaption
 		
 	End Sub
 	
