@@ -166,7 +166,7 @@ Friend Module modOTError
     ''' </summary>
     Public Sub LogException(ByVal e As Exception, ByVal bReport As Boolean)
         If bReport Then
-            Log(e.ToString)
+            Log("{0}", e.ToString)
         Else
             WLog(e.ToString)
         End If
@@ -184,7 +184,7 @@ Friend Module modOTError
         Catch ex As Exception
             LogError(ex, Err.Number, Err.Description, True)
         Finally
-            moLogFile.Close()
+            If moLogFile IsNot Nothing Then moLogFile.Close()
             ' IsWriterLockHeld checks the current thread, so no release is attempted when the lock
             ' was never taken.
             If moLogLock.IsWriterLockHeld Then moLogLock.ReleaseWriterLock()
@@ -243,9 +243,9 @@ Friend Module modOTError
                 Exit Sub
             End If
         Catch ex As Exception
-            ' A matching Source is taken as the logged exception being passed on; anything else is
+            ' The logged exception itself is being passed on; anything else is
             ' a failure inside logging and gets its own entry.
-            If ex.Source = oException.Source Then
+            If ex Is oException Then
                 If Not mbStandalone Then
                     Throw oException
                 End If
@@ -255,7 +255,7 @@ Friend Module modOTError
         Finally
             ' Also runs after a rethrow, so the file is closed and the lock freed before the
             ' exception leaves.
-            moLogFile.Close()
+            If moLogFile IsNot Nothing Then moLogFile.Close()
             If moLogLock.IsWriterLockHeld Then moLogLock.ReleaseWriterLock()
         End Try
     End Sub
@@ -300,7 +300,7 @@ Friend Module modOTError
             LogError(ex, Err.Number, Err.Description, True)
             Exit Sub
         Finally
-            moLogFile.Close()
+            If moLogFile IsNot Nothing Then moLogFile.Close()
             If moLogLock.IsWriterLockHeld Then moLogLock.ReleaseWriterLock()
         End Try
     End Sub
