@@ -198,11 +198,14 @@ Friend Class frmTBBrokerage
         ' The listed image is copied into a new Bitmap so that MakeTransparent acts on the copy.
         ' Both keys must match the names set on imgListDollar in the designer.
         obmp = New System.Drawing.Bitmap(oSrc)
+        oSrc.Dispose()
         ' 192 + 256*192 + 65536*192 = 12632256, a Win32 COLORREF for RGB(192,192,192). It is the
         ' same colour made transparent on the portfolio and notifications buttons in
         ' InitTBControls.
         obmp.MakeTransparent(System.Drawing.ColorTranslator.FromWin32(192 + 256 * 192 + 65536 * 192))
+        Dim oOld As Drawing.Image = cmdNotifications.Image
         cmdNotifications.Image = obmp
+        If oOld IsNot Nothing Then oOld.Dispose()
     End Sub
 
     Private Sub cmdLong_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLong.Click
