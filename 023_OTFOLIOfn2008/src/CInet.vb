@@ -104,6 +104,8 @@ Friend Class CInet
     Private moResetEvent As ManualResetEvent = New ManualResetEvent(False)
     Private mbErrorsOccurred As Boolean
     Private mnTimeout As Integer
+    Private moActiveState As CRequestState
+    Private moCallbackError As Exception
 
     ''' <summary>
     ''' nTimeOut is in seconds. The cookie container lives as long as the instance, so session
@@ -120,6 +122,7 @@ Friend Class CInet
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         moCookies = Nothing
+        If Not moResetEvent Is Nothing Then moResetEvent.Close()
         moResetEvent = Nothing
         mcolParamValues = Nothing
         GC.SuppressFinalize(Me)
@@ -135,6 +138,8 @@ Friend Class CInet
 
             oUri = New Uri(sURL)
             oState = New CRequestState
+            moActiveState = oState
+            moCallbackError = Nothing
             ' Nothing means still waiting. Any callback that assigns a value, even "", ends the
             ' wait loop below.
             msResponse = Nothing 'Reset msResponse
@@ -182,6 +187,7 @@ Friend Class CInet
                 System.Windows.Forms.Application.DoEvents()
                 Thread.Sleep(1)
             End While
+            If Not moCallbackError Is Nothing Then Throw moCallbackError
 
             RaiseEvent StatusUpdate("Response Received.") 'Update
             'while waiting send keyboard and windows messages
@@ -240,12 +246,12 @@ Friend Class CInet
                 oRequestStream.Write(abRequestData, 0, sData.Length)
                 oRequestStream.Close()
             Catch ex As Exception
-                msResponse = ""
                 mbErrorsOccurred = True
                 If TypeOf ex Is WebException Then
                 Else
-                    Throw ex
+                    If oResult.AsyncState Is moActiveState Then moCallbackError = ex
                 End If
+                If oResult.AsyncState Is moActiveState Then msResponse = ""
             End Try
         Finally
             ' Set in Finally so that PostData is released whether or not the body was written.
@@ -266,12 +272,12 @@ Friend Class CInet
             'Begin the Asynchronous read.
             Dim oReadResult As IAsyncResult = oResponseStream.BeginRead(oState.ReadBuffer, 0, 1024, AddressOf ReadResponseCallback, oState)
         Catch ex As Exception
-            msResponse = ""
             mbErrorsOccurred = True
             If TypeOf ex Is WebException Then
             Else
-                Throw ex
+                If oResult.AsyncState Is moActiveState Then moCallbackError = ex
             End If
+            If oResult.AsyncState Is moActiveState Then msResponse = ""
         Finally
             moResetEvent.Set()
         End Try
@@ -295,24 +301,28 @@ Friend Class CInet
                 Dim oReadResult As IAsyncResult = oResponseStream.BeginRead(oState.ReadBuffer, oState.Offset, oState.BufferSize, AddressOf ReadResponseCallback, oState)
             Else
                 'We got nothing, so we are done.
-                If oState.RequestData.Length > 1 Then
+                If oState.RequestData.Length > 0 Then
                     'We got something, assign it to our response string
                     'NOTE- A little funcky here on this if condition
                     'It is possible some data is being lost, because when
                     'the pag is Huge( around 150KB) this will sometimes return
                     'blank.
-                    msResponse = oState.RequestData.ToString()
+                    If oState Is moActiveState Then msResponse = oState.RequestData.ToString()
+                ElseIf oState Is moActiveState Then
+                    msResponse = ""
                 End If
                 oResponseStream.Close()
 
             End If
         Catch ex As Exception
-            msResponse = ""
+            Dim oFailedState As CRequestState = DirectCast(oResult.AsyncState, CRequestState)
             mbErrorsOccurred = True
             If TypeOf ex Is WebException Then
             Else
-                Throw ex
+                If oFailedState Is moActiveState Then moCallbackError = ex
             End If
+            If oFailedState Is moActiveState Then msResponse = ""
+            If Not oFailedState.WebResponse Is Nothing Then oFailedState.WebResponse.Close()
 
         Finally
             ' Signalled after every chunk as well as at the end. The caller's loop still waits for
@@ -334,7 +344,7 @@ Friend Class CInet
             oRequest = DirectCast(oState, HttpWebRequest)
 
             If Not (oRequest Is Nothing) Then
-                msResponse = ""
+                If oRequest Is moActiveState.WebRequest Then msResponse = ""
                 oRequest.Abort()
             End If
         End If
