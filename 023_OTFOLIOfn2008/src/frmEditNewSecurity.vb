@@ -53,9 +53,9 @@ Friend Class frmEditNewSecurity
         Dim sSymbol As String
 
         Try
-            sSymbol = txtSymbol.Text.ToUpper
+            sSymbol = Trim(txtSymbol.Text.ToUpper)
             ' Pressing Enter saves and keeps the dialog open for the next symbol. Only cmdSave
-            ' closes it. The text is upper-cased here but not trimmed.
+            ' closes it. The text is upper-cased and trimmed here.
             If eventArgs.KeyCode = System.Windows.Forms.Keys.Enter And Len(sSymbol) > 0 Then
                 goSymbol.Initialize(sSymbol, "", "", enuSymbolType.SingleSecurity)
                 If ValidateInput(goSymbol) Then
@@ -74,7 +74,7 @@ Friend Class frmEditNewSecurity
         Dim sSymbol As String
 
         Try
-            sSymbol = txtSymbol.Text.ToUpper
+            sSymbol = Trim(txtSymbol.Text.ToUpper)
             If eventArgs.KeyCode = System.Windows.Forms.Keys.Enter And Len(sSymbol) > 0 Then
                 goSymbol.Initialize(sSymbol, "", "", enuSymbolType.SingleSecurity)
                 If ValidateInput(goSymbol) Then
