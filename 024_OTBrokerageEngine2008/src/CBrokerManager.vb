@@ -491,6 +491,8 @@ Public Class CBrokerManager
 
         If sName Is Nothing Then
 
+            oSettings.Dispose()
+
             sError = TL("A broker connection name must be given to switch brokers.")
 			IBrokerManager_SetDefaultBroker = False
 			Exit Function
@@ -1471,11 +1473,11 @@ Public Class CBrokerManager
         Static ConnectToBrokerReentrant As Boolean
         Dim sMsg As String
 
+        If ConnectToBrokerReentrant Then
+            Return False
+        End If
         Try
             If oClient Is Nothing Then
-                Return False
-            End If
-            If ConnectToBrokerReentrant Then
                 Return False
             End If
             ConnectToBrokerReentrant = True
