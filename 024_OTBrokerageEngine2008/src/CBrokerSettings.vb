@@ -65,6 +65,7 @@ Public Class CBrokerSettings
 		Dim bIgnorePaperWarnings As Boolean = ini.LoadData(INI_SECTION_OPTIONS, INI_ITEM_IGNORE_PAPER_WARNINGS, False)
 		Dim iResult As DialogResult
 
+		Try
 		oForm.Initialize(colBrokers, colForexSpotCodes, colForexContributors, dt, bStopMarketConvert, bAutoEnter, bAutoConnect, bIgnorePaperWarnings)
 		iResult = oForm.ShowDialog()
 		' Brokers and options are written only when the dialog closes with OK; otherwise nothing
@@ -80,7 +81,10 @@ Public Class CBrokerSettings
 			ini.SaveData(INI_SECTION_OPTIONS, INI_ITEM_IGNORE_PAPER_WARNINGS, bIgnorePaperWarnings)
 
 		End If
+		Finally
+		oForm.Dispose()
 		ini.Dispose()
+		End Try
 	End Sub
 
 	' SetDefaultBroker
