@@ -316,7 +316,7 @@ Friend Class CGameControl
             If moPaperClient.Connected = False Then Exit Sub
 
             moOTUtility.GetSymbolInfo(sSymbol, "", oSymbol)
-            moPaperClient.ClosePosition(CAccountData.GameModeAccountName, oSymbol.Symbol, oSymbol.Country, oSymbol.Exchange, oSymbol.SymbolType, False, "")
+            moPaperClient.ClosePosition(CAccountData.GameModeAccountName, sSymbol, sCountry, sExchange, nSymbolType, False, "")
 
             For Each oPosition In moPaperClient.HistPositionCollection.Positions
                 nTotalTrades += 1
