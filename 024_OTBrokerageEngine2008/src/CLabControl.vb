@@ -92,7 +92,7 @@ Friend Class CLabControl
         tAccountComm.dCommissionFunds = 0.0
         tAccountComm.nCommissionTypeFunds = enuCalculationMethod.PerShare
         tAccountComm.dCommissionFutures = 2.0
-        tAccountComm.nCommissionTypeFunds = enuCalculationMethod.PerShare
+        tAccountComm.nCommissionTypeFutures = enuCalculationMethod.PerShare
         tAccountComm.nCommissionReferenceFutures = IAccount.enuCommissionReference.Quantity
         tAccountComm.dCommissionOptions = 0.05
         tAccountComm.nCommissionTypeOptions = enuCalculationMethod.PerShare
