@@ -334,7 +334,6 @@ Public Class COTUtility
         Else
             oSymbol = moSignalWatch.GetSymbol(sSymbol, sCountry)
             If Not oSymbol Is Nothing Then
-                oSymbol.Dispose()
                 mcolSymbolObjects.Add(sKey, oSymbol)
             End If
 
