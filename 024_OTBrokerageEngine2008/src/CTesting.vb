@@ -139,6 +139,8 @@ Public Class CTesting
 				lNumFailed += 1
 
 				If bErrorOnFailure = True Then
+					oClient.Disconnect()
+					Call oIni.Dispose()
 					Throw New Exception("Failed to connect to broker: " & oClient.Name)
 				End If
 			End If
@@ -174,6 +176,8 @@ Public Class CTesting
 				lNumFailed += 1
 
 				If bErrorOnFailure = True Then
+					oClient.Disconnect()
+					Call oIni.Dispose()
 					Throw New Exception("Failed to connect to broker: " & oClient.Name)
 				End If
 
@@ -196,6 +200,8 @@ Public Class CTesting
 					lNumFailed += 1
 
 					If bErrorOnFailure = True Then
+						oClient.Disconnect()
+						Call oIni.Dispose()
 						Throw New Exception("Failed to place Market order for broker: " & oClient.Name)
 					End If
 				End If
@@ -290,11 +296,19 @@ Public Class CTesting
 	End Sub
 
 	Private Sub IBrokerEventsNotify_OnLogon(ByVal sBroker As String, ByVal bSucceeded As Boolean) Implements IBrokerEventsNotify.OnLogon
-		goProcess.ProcessMajor = TL("Successful login made to the '%1' Order Server.", sBroker)
+		If bSucceeded Then
+			goProcess.ProcessMajor = TL("Successful login made to the '%1' Order Server.", sBroker)
+		Else
+			goProcess.ProcessMajor = TL("Failed login to the '%1' Order Server.", sBroker)
+		End If
 	End Sub
 
 	Private Sub IBrokerEventsNotify_QuotesOnLogon(ByVal sBroker As String, ByVal bSucceeded As Boolean) Implements IBrokerEventsNotify.QuotesOnLogon
-		goProcess.ProcessMajor = TL("Successful login made to the '%1' Quote Server.", sBroker)
+		If bSucceeded Then
+			goProcess.ProcessMajor = TL("Successful login made to the '%1' Quote Server.", sBroker)
+		Else
+			goProcess.ProcessMajor = TL("Failed login to the '%1' Quote Server.", sBroker)
+		End If
 	End Sub
 
 	Private Sub IBrokerEventsNotify_QuotesOnConnect(ByVal sBroker As String) Implements IBrokerEventsNotify.QuotesOnConnect
