@@ -87,9 +87,9 @@ Dim sSQL As String
     oDatabase.Execute(sSQL)
 
     'delete all historical non-filled orders
-    sSQL = "Delete From [HistoricalOrders] Where [Event] <> " & IOrder.enuOrderEvent.OrderEventRejected & _
-            " AND       [Event] <> " & IOrder.enuOrderEvent.OrderEventCancelled & _
-            " AND       [Event] <> " & IOrder.enuOrderEvent.OrderEventReplaced
+    sSQL = "Delete From [HistoricalOrders] Where [Event] = " & IOrder.enuOrderEvent.OrderEventRejected & _
+            " OR        [Event] = " & IOrder.enuOrderEvent.OrderEventCancelled & _
+            " OR        [Event] = " & IOrder.enuOrderEvent.OrderEventReplaced
 
     oDatabase.Execute(sSQL)
 
