@@ -287,6 +287,7 @@ End Sub
 Private Sub TradeStepToBinary3G(ByVal oWriter As IO.BinaryWriter, ByVal oTradeStep As ITradeStep)
 
 Dim oTradeCondition As ITradeCondition
+Dim nNumConds As Integer
 
     ' This write order must mirror the reads in TradeStepFromBinary3G, with both dates stored as
     ' OA doubles.
@@ -297,7 +298,10 @@ Dim oTradeCondition As ITradeCondition
     oWriter.Write(oTradeStep.StartDate.ToOADate())
     oWriter.Write(oTradeStep.CompletedDate.ToOADate())
 
-    oWriter.Write(oTradeStep.NumConditions)
+    For Each oTradeCondition In oTradeStep.Conditions()
+        If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.CONDITION_NONE Then nNumConds += 1
+    Next
+    oWriter.Write(nNumConds)
     For Each oTradeCondition In oTradeStep.Conditions()
 
         If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.CONDITION_NONE Then TradeConditionToBinary3G(oWriter, oTradeCondition)

@@ -481,6 +481,9 @@ Partial Module modDBUpdates
             oRS.MoveNext()
         Loop
 
+        oRS.Close()
+        oRS = Nothing
+
     End Sub
 
     Private Sub TradePlanFromBinary5D(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, _
@@ -568,6 +571,7 @@ Partial Module modDBUpdates
 
     Friend Sub TradeStepToBinary5D(ByVal oTradeStep As ITradeStep, ByVal oWriter As BinaryWriter)
         Dim oTradeCondition As ITradeCondition
+        Dim nCount As Integer
 
         oWriter.Write(oTradeStep.QuantityPercent)
         oWriter.Write(oTradeStep.IsLong)
@@ -578,7 +582,11 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
         'Write each of the trade conditions
-        oWriter.Write(oTradeStep.NumConditions)
+        nCount = 0
+        For Each oTradeCondition In oTradeStep.Conditions
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.NotSet Then nCount += 1
+        Next
+        oWriter.Write(nCount)
         For Each oTradeCondition In oTradeStep.Conditions
             ' Conditions whose type is NotSet are not written. On read, a virtual stop whose stop
             ' could not be loaded is set to NotSet.
