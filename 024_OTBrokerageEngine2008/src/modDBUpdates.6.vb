@@ -121,6 +121,7 @@ Partial Module modDBUpdates
 
     Friend Sub TradeStepToBinary2007PR2C(ByVal oTradeStep As ITradeStep, ByVal oWriter As BinaryWriter)
         Dim oCondition As ITradeCondition
+        Dim nNumConditions As Integer
 
         oWriter.Write(oTradeStep.QuantityPercent)
         oWriter.Write(oTradeStep.IsLong)
@@ -131,7 +132,11 @@ Partial Module modDBUpdates
 
         ' Conditions of type ctNone are not written. The reader gives that type to stop conditions
         ' whose stop could not be rebuilt.
-        oWriter.Write(oTradeStep.NumConditions)
+        nNumConditions = 0
+        For Each oCondition In oTradeStep.Conditions
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.ctNone Then nNumConditions += 1
+        Next
+        oWriter.Write(nNumConditions)
         For Each oCondition In oTradeStep.Conditions
             If oCondition.ConditionType <> ITradeCondition.enuConditionType.ctNone Then
                 TradeConditionToBinary2007PR2C(oCondition, oWriter)
@@ -442,6 +447,7 @@ Partial Module modDBUpdates
 
     Friend Sub TradeStepToBinary2007PR3A(ByVal oTradeStep As ITradeStep, ByVal oWriter As BinaryWriter)
         Dim oCondition As ITradeCondition
+        Dim nNumConditions As Integer
 
         oWriter.Write(oTradeStep.QuantityPercent)
         oWriter.Write(oTradeStep.IsLong)
@@ -452,7 +458,11 @@ Partial Module modDBUpdates
 
         ' Conditions of type ctNone are not written. The reader gives that type to stop conditions
         ' whose stop could not be rebuilt.
-        oWriter.Write(oTradeStep.NumConditions)
+        nNumConditions = 0
+        For Each oCondition In oTradeStep.Conditions
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.ctNone Then nNumConditions += 1
+        Next
+        oWriter.Write(nNumConditions)
         For Each oCondition In oTradeStep.Conditions
             If oCondition.ConditionType <> ITradeCondition.enuConditionType.ctNone Then
                 TradeConditionToBinary2007PR3A(oCondition, oWriter)
