@@ -204,11 +204,12 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Conditions of type ConditionNone are not written, even though NumConditions is written
-    ''' before them.
+    ''' Conditions of type ConditionNone are not written, and are left out of the condition count
+    ''' written before them.
     ''' </summary>
     Friend Sub TradeStepToBinary2007PR3E(ByVal oTradeStep As ITradeStep, ByVal oWriter As BinaryWriter)
         Dim oTradeCondition As ITradeCondition
+        Dim nNumConditions As Int32
 
         oWriter.Write(oTradeStep.QuantityPercent)
         oWriter.Write(oTradeStep.IsLong)
@@ -216,7 +217,13 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions) ' Redundant, but keep to support reverse compatibility
+        nNumConditions = 0
+        For Each oTradeCondition In oTradeStep.Conditions
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ConditionNone Then
+                nNumConditions += 1
+            End If
+        Next oTradeCondition
+        oWriter.Write(nNumConditions) ' Redundant, but keep to support reverse compatibility
         For Each oTradeCondition In oTradeStep.Conditions
             If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ConditionNone Then
                 TradeConditionToBinary2007PR3E(oTradeCondition, oWriter)
@@ -630,10 +637,11 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Conditions of type ConditionNone are skipped here too, after NumConditions has been written.
+    ''' Conditions of type ConditionNone are skipped here too, and are left out of the written count.
     ''' </summary>
     Friend Sub TradeStepToBinary2007PR3I(ByVal oTradeStep As ITradeStep, ByVal oWriter As BinaryWriter)
         Dim oTradeCondition As ITradeCondition
+        Dim nNumConditions As Int32
 
         oWriter.Write(oTradeStep.QuantityPercent)
         oWriter.Write(oTradeStep.IsLong)
@@ -641,7 +649,13 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions) ' Redundant, but keep to support reverse compatibility
+        nNumConditions = 0
+        For Each oTradeCondition In oTradeStep.Conditions
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ConditionNone Then
+                nNumConditions += 1
+            End If
+        Next oTradeCondition
+        oWriter.Write(nNumConditions) ' Redundant, but keep to support reverse compatibility
         For Each oTradeCondition In oTradeStep.Conditions
             If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ConditionNone Then
                 TradeConditionToBinary2007PR3I(oTradeCondition, oWriter)
