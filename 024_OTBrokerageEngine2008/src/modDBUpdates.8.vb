@@ -267,7 +267,13 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions)
+        Dim nWrittenConditions As Integer = 0
+        For Each c As ITradeCondition In oTradeStep.Conditions
+            If c.ConditionType <> ITradeCondition.enuConditionType.None Then
+                nWrittenConditions += 1
+            End If
+        Next
+        oWriter.Write(nWrittenConditions)
 
         For Each c As ITradeCondition In oTradeStep.Conditions
             If c.ConditionType <> ITradeCondition.enuConditionType.None Then
@@ -488,15 +494,18 @@ Partial Friend Module modDBUpdates
 
             If Not oListCheck.Contains(sNewKey) Then
                 'delete all other trade plans with same key
-                sSQL = "Delete From [TradePlans] Where [Brokerage] = '" & SQLFixup(sAcctName) & "' AND " &
+                sSQL = "PARAMETERS pAccountName TEXT; Delete From [TradePlans] Where [Brokerage] = '" & SQLFixup(sAcctName) & "' AND " &
                        "      [Symbol] = '" & SQLFixup(sSymbol) & "' AND " &
                        "      [Country] = '" & SQLFixup(sCountry) & "' AND " &
                        "      [Exchange] = '" & SQLFixup(sExchange) & "' AND " &
                        "      [SymbolType] = " & CInt(nSymbolType) & " AND " &
                        "      [Periodicity] = " & CInt(nPeriodicity) & " AND " &
                        "      [Compression] = " & CInt(nCompression) & " AND " &
+                       "      [AccountName] = pAccountName AND " &
                        "      [StartDate] <> #" & DateFormatToUS(dStartDate) & "#"
-                oDatabase.Execute(sSQL)
+                Dim qd As QueryDef = oDatabase.CreateQueryDef("", sSQL)
+                qd.Parameters("pAccountName").Value = sTmp
+                qd.Execute()
                 oListCheck.Add(sNewKey)
             End If
 
@@ -513,8 +522,13 @@ Partial Friend Module modDBUpdates
         'get rid of the indexes, including the primary key
         oTableDef.Indexes.Refresh()
 
+        Dim oIndexNames As New StringCollection
         For Each oIndex In oTableDef.Indexes
-            sSQL = "Drop Index [" & oIndex.Name & "] On [TradePlans]"
+            oIndexNames.Add(oIndex.Name)
+        Next
+
+        For Each sIndexName As String In oIndexNames
+            sSQL = "Drop Index [" & sIndexName & "] On [TradePlans]"
             oDatabase.Execute(sSQL)
             ' DAO's collection does not show indexes dropped by SQL until it is refreshed.
             oTableDef.Indexes.Refresh()
@@ -589,6 +603,8 @@ Partial Friend Module modDBUpdates
         Do Until oRS.EOF
 
             oBin = ReadBinaryData(oRS.Fields("PositionData"))
+            ' Rows whose data gives no reader are left as they are.
+            If Not oBin Is Nothing Then
             ' The data is read in the 4M layout and written back with the current
             ' PositionToBinary.
             oPosition = PositionFromBinary4M(oBin)
@@ -608,6 +624,7 @@ Partial Friend Module modDBUpdates
 
             oMemStream = Nothing
             oBinWriter = Nothing
+            End If
             oRS.MoveNext()
 
         Loop

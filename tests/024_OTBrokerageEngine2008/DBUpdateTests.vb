@@ -52,13 +52,16 @@ Public Class DBUpdateTests
             oDB.Execute("CREATE TABLE [HistoricalPositions] (" & sKeys & "[EntryDate] DATETIME, [PositionData] LONGBINARY)")
             oDB.Execute("CREATE TABLE [TradePlans] (" & sKeys & "[StartDate] DATETIME, [Active] BIT, [TradePlanData] LONGBINARY)")
             Dim oRS As dao.Recordset = oDB.OpenRecordset("TradePlans")
-            oRS.AddNew()
-            For Each oValue As KeyValuePair(Of String, Object) In New Dictionary(Of String, Object) From {{"Brokerage", "Paper"}, {"AccountName", "Acct"}, {"Symbol", "MSFT"}, {"Country", "US"}, {"Exchange", ""},
-                    {"SymbolType", CShort(enuSymbolType.Stock)}, {"Periodicity", CShort(enuPeriodicity.Daily)}, {"Compression", 1S}, {"StartDate", #11/2/2007#}, {"Active", True}}
-                oRS.Fields(oValue.Key).Value = oValue.Value
+            ' A plan of another account on the same symbol is no double of the first and stays.
+            For Each oAccount In {("Acct", #11/2/2007#), ("Other", #11/1/2007#)}
+                oRS.AddNew()
+                For Each oValue As KeyValuePair(Of String, Object) In New Dictionary(Of String, Object) From {{"Brokerage", "Paper"}, {"AccountName", oAccount.Item1}, {"Symbol", "MSFT"}, {"Country", "US"}, {"Exchange", ""},
+                        {"SymbolType", CShort(enuSymbolType.Stock)}, {"Periodicity", CShort(enuPeriodicity.Daily)}, {"Compression", 1S}, {"StartDate", oAccount.Item2}, {"Active", True}}
+                    oRS.Fields(oValue.Key).Value = oValue.Value
+                Next
+                OTBrokerageUtility2008.CDBUtils.AppendBinaryData(New IO.MemoryStream(PlanBlob2007PR3J()), oRS.Fields("TradePlanData"))
+                oRS.Update()
             Next
-            OTBrokerageUtility2008.CDBUtils.AppendBinaryData(New IO.MemoryStream(PlanBlob2007PR3J()), oRS.Fields("TradePlanData"))
-            oRS.Update()
             oRS.Close()
 
             Dim oUtility As IOTUtility = CFake.Make(Of IOTUtility)(Function(sName, aoArgs) If(sName = "GetSDKCollection", New SortedList, Nothing))
@@ -67,7 +70,10 @@ Public Class DBUpdateTests
             oRS = oDB.OpenRecordset("SELECT [Number] FROM [Version]")
             Assert.Equal(OTBrokerageEngine2008.modDBUpdates.LATEST_DB_VERSION, CStr(oRS.Fields("Number").Value))
             oRS.Close()
-            oRS = oDB.OpenRecordset("SELECT [TradePlanData] FROM [TradePlans]")
+            oRS = oDB.OpenRecordset("SELECT Count(*) FROM [TradePlans]")
+            Assert.Equal(2, CInt(oRS.Fields(0).Value))
+            oRS.Close()
+            oRS = oDB.OpenRecordset("SELECT [TradePlanData] FROM [TradePlans] WHERE [AccountName] = 'Acct'")
             Dim oReader As IO.BinaryReader = OTBrokerageUtility2008.CDBUtils.ReadBinaryData(oRS.Fields("TradePlanData"))
             oRS.Close()
             Dim oPlan As ITradePlan = New OTTradePlanEngine2008.CTradePlan
@@ -85,6 +91,24 @@ Public Class DBUpdateTests
             oDB.Close()
             IO.File.Delete(sPath)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub AConditionLeftOutOfAStepIsLeftOutOfItsCount()
+        Dim oStep As ITradeStep = New OTTradePlanEngine2008.CTradeStep
+        Dim oNone As ITradeCondition = New OTTradePlanEngine2008.CTradeCondition
+        oNone.ConditionType = ITradeCondition.enuConditionType.None
+        Dim oBuy As ITradeCondition = New OTTradePlanEngine2008.CTradeCondition
+        oBuy.ConditionType = ITradeCondition.enuConditionType.Enter
+        oStep.AddCondition(oNone)
+        oStep.AddCondition(oBuy)
+        Dim oStream As New IO.MemoryStream
+        OTBrokerageEngine2008.modDBUpdates.TradeStepToBinary2007PR3K(oStep, New IO.BinaryWriter(oStream))
+        oStream.Position = 0
+        Dim oRead As ITradeStep = New OTTradePlanEngine2008.CTradeStep
+        oRead.FromBinary(New IO.BinaryReader(oStream), New SortedList, CFake.Make(Of IOTUtility)(Function(sName, aoArgs) If(sName = "GetSDKCollection", New SortedList, Nothing)))
+        Assert.Equal(1, oRead.NumConditions)
+        Assert.Equal(oStream.Length, oStream.Position)
     End Sub
 
 End Class
