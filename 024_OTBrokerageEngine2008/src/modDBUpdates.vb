@@ -150,10 +150,10 @@ Partial Module modDBUpdates
         Dim oRecordset As Recordset = oDatabase.OpenRecordset(sSQL, RecordsetTypeEnum.dbOpenDynaset)
         While (Not oRecordset.EOF)
 
-            Dim sAccountNumber As String = CType(oRecordset.Fields("AccountNumber").Value, String)
-            Dim sSymbol As String = CType(oRecordset.Fields("Symbol").Value, String)
-            Dim sCountry As String = CType(oRecordset.Fields("Country").Value, String)
-            Dim sExchange As String = CType(oRecordset.Fields("Exchange").Value, String)
+            Dim sAccountNumber As String = CStr(ScreenForNull(oRecordset.Fields("AccountNumber").Value, ""))
+            Dim sSymbol As String = CStr(ScreenForNull(oRecordset.Fields("Symbol").Value, ""))
+            Dim sCountry As String = CStr(ScreenForNull(oRecordset.Fields("Country").Value, ""))
+            Dim sExchange As String = CStr(ScreenForNull(oRecordset.Fields("Exchange").Value, ""))
             Dim nSymbolType As enuSymbolType = CType(oRecordset.Fields("SymbolType").Value, enuSymbolType)
             Dim nPeriodicity As enuPeriodicity = CType(oRecordset.Fields("Periodicity").Value, enuPeriodicity)
             Dim nCompression As Short = CType(oRecordset.Fields("Compression").Value, Short)
@@ -314,7 +314,6 @@ Partial Module modDBUpdates
                 ' SortedList returns Nothing for a missing key, so an unknown stop name
                 ' reaches CreateStop as an empty string.
                 .Stop = oOTUtility.CreateStop(CStr(oSDKCol(sName)))
-                If (.Stop IsNot Nothing) Then
 
                     Dim fParamVal As Single
                     For nIndex As Integer = 0 To nNumParams - 1
@@ -325,15 +324,17 @@ Partial Module modDBUpdates
                         ' stop's parameter at the same index. A mismatched entry is still read
                         ' and dropped, so the stream stays aligned for the entries that
                         ' follow.
-                        If (StrComp(sParamName, CType(.Stop, CPlottableBase).ParameterName(nIndex)) = 0) Then
+                        If (.Stop IsNot Nothing AndAlso StrComp(sParamName, CType(.Stop, CPlottableBase).ParameterName(nIndex)) = 0) Then
                             CType(.Stop, CPlottableBase).ParameterValue(nIndex) = fParamVal
                         End If
                     Next
 
-                    .Stop.UseClosePrice = oReader.ReadBoolean
-                    .Stop.Unit = CType(oReader.ReadInt16, enuPriceUnit)
-
-                End If
+                    Dim bUseClosePrice As Boolean = oReader.ReadBoolean
+                    Dim nUnit As enuPriceUnit = CType(oReader.ReadInt16, enuPriceUnit)
+                    If (.Stop IsNot Nothing) Then
+                        .Stop.UseClosePrice = bUseClosePrice
+                        .Stop.Unit = nUnit
+                    End If
             End With
 
         End If
