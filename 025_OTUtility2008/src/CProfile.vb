@@ -371,6 +371,7 @@ Partial Public Class CProfile
             End Try
         End Get
         Set(ByVal sDescription As String)
+            Initialize(True)
             msDescription = sDescription
             moIni.SaveData(PROFILE_SECT_DESC, PROFILE_ITEM_DESC, sDescription)
         End Set
@@ -493,7 +494,7 @@ Partial Public Class CProfile
             End Try
         End Get
         Set(ByVal bValue As Boolean)
-            goProfileIni.SaveData(INI_SECT_TASK_LIST, "RunPortfolioSimulation", bValue)
+            moIni.SaveData(INI_SECT_TASK_LIST, "RunPortfolioSimulation", bValue)
         End Set
     End Property
 
@@ -894,6 +895,7 @@ Partial Public Class CProfile
                 .Update(UpdateTypeEnum.dbUpdateRegular, False)
             End With
         Next
+        rs.Close()
     End Sub
 
     Public Sub DetermineMinimumPC(ByRef nMinPeriodicity As enuPeriodicity, ByRef nMinCompression As Short)
@@ -1164,6 +1166,8 @@ Partial Public Class CProfile
                         oDb = goDBEngine().OpenDatabase(goProfile.ConfigurationDatabase(), True)
                         rs = oDb.OpenRecordset("SELECT * FROM columns WHERE " & SymbolType & "FL > 0 and Class = 'S' ", RecordsetTypeEnum.dbOpenDynaset)
                         sSetStr = sSetStr & GetMasterSignalCount_SQL(nPeriodicity, nCompression, sPrefixTable, rs, bQueryParameter) & ", "
+                        rs.Close()
+                        oDb.Close()
                     End If
                 End If
             Next i
@@ -1801,9 +1805,9 @@ Partial Public Class CProfile
                 rs = goGlobals.gdbProfile.OpenRecordset(sSql)
                 If rs.EOF Then
                     rs.AddNew()
-                    rs.Fields("Symbol").Value = SQLFixup(oDP.Symbol)
-                    rs.Fields("Country").Value = SQLFixup(oDP.Country)
-                    rs.Fields("Exchange").Value = SQLFixup(oDP.Exchange)
+                    rs.Fields("Symbol").Value = oDP.Symbol
+                    rs.Fields("Country").Value = oDP.Country
+                    rs.Fields("Exchange").Value = oDP.Exchange
                     rs.Fields("SymbolType").Value = oDP.SymbolType
                     rs.Fields("Periodicity").Value = oDP.Periodicity
                     rs.Fields("Compression").Value = oDP.Compression
@@ -1962,6 +1966,7 @@ Partial Public Class CProfile
                 Else
                     goGlobals.gdbProfile.Execute(sUSQL)
                 End If
+                rsProfile.Close()
             End If
             If bGlobal Then
                 rsConfig.FindFirst("[Field]='" & SQLFixup(sDatabaseField) & "'")
@@ -1970,6 +1975,7 @@ Partial Public Class CProfile
                 Else
                     goGlobals.gdbConfig.Execute(sUSQL)
                 End If
+                rsConfig.Close()
             End If
 
             AddIndicatorColumnToConfigDatabase = True
@@ -2029,6 +2035,7 @@ Partial Public Class CProfile
 
                 rs.MoveNext()
             Loop
+            rs.Close()
 
             ' Trim down to exact size at the end
             If (asFields.Length <> nCount) Then
