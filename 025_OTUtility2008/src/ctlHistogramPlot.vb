@@ -34,8 +34,8 @@ Public Class ctlHistogramPlot
     End Sub
 
     ''' <summary>
-    ''' The integer maximum is widened to Single. This overload leaves the second-axis fields and
-    ''' mbRange as an earlier call set them.
+    ''' The integer maximum is widened to Single. This overload leaves the second-axis fields as
+    ''' an earlier call set them and turns range mode off.
     ''' </summary>
     Public Sub Initialize(ByVal sYCaption As String, ByVal sXCaption As String, ByVal afValues() As Single, ByVal bLong As Boolean, ByVal bBin As Boolean, ByVal nType As Integer, ByVal bPerCent As Boolean, ByVal fMaxScale As Integer)
         Dim sSource As String = String.Empty
@@ -43,6 +43,7 @@ Public Class ctlHistogramPlot
 
             mbInitializing = True
             mbTwoYAxes = False
+            mbRange = False
             msYAxisCaption = sYCaption
             msXAxisCaption = sXCaption
             mbShowlong = bLong
@@ -141,6 +142,10 @@ Public Class ctlHistogramPlot
         fYScale = DetermineScale(mafValues, False)
 
         If fYScale = 0 Then
+            oPen.Dispose()
+            oBrush.Dispose()
+            oFont.Dispose()
+            oStringFormat.Dispose()
             Exit Sub
         End If
 
@@ -177,10 +182,12 @@ Public Class ctlHistogramPlot
                 ' A 12 point dash beside each y caption works as a legend. The right one is black
                 ' like the second series outline; the left one is green or red like the first
                 ' series.
+                oFont.Dispose()
                 oFont = New Font("Arial", 12)
-                oSize = oGraphics.MeasureString(sDashes + msYAxisCaption, oFont)
+                oSize = oGraphics.MeasureString(sDashes + msYAxisCaption2, oFont)
                 oGraphics.DrawString(sDashes, oFont, oBrush, nX0 + 34, 100 - oSize.Width / 2, oStringFormat)
 
+                oBrush.Dispose()
                 oBrush = New SolidBrush(CType(IIf(mbShowlong, Color.Green, Color.Red), Color))
                 oSize = oGraphics.MeasureString(sDashes + msYAxisCaption, oFont)
                 oGraphics.DrawString(sDashes, oFont, oBrush, 3, 100 - oSize.Width / 2, oStringFormat)
@@ -193,8 +200,10 @@ Public Class ctlHistogramPlot
                 DrawHistogram(oGraphics, mafValues, fYScale, False)
             End If
 
-            If mbTwoYAxes And Not mbRange Then
+            If mbTwoYAxes And Not mbRange And fYScale2 <> 0 Then
+                Dim nNumX As Integer = mnNumX
                 DrawHistogram(oGraphics, mafValues2, fYScale2, True)
+                mnNumX = nNumX
             End If
 
         End If
@@ -211,8 +220,8 @@ Public Class ctlHistogramPlot
             Exit Sub
         End If
 
-        ' This writes the field, not a local, so a shorter series also shortens the second series
-        ' and every later paint until Initialize runs again.
+        ' This writes the field, not a local; CurvePlot restores it after drawing the second
+        ' series.
         If afData.Length <= mnNumX Then
             mnNumX = afData.Length - 1
         End If
