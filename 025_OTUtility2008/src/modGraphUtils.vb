@@ -103,10 +103,10 @@ Public Module modGraphUtils
                 Dim dDistance As Double
                 Dim dLX1 As Double, dLY1 As Double, dLX2 As Double, dLY2 As Double
 
-                dLX1 = System.Math.Min(CSng(tyP1.dX), CSng(tyP2.dX))
-                dLX2 = System.Math.Max(CSng(tyP1.dX), CSng(tyP2.dX))
-                dLY1 = System.Math.Min(CSng(tyP1.dY), CSng(tyP2.dY))
-                dLY2 = System.Math.Max(CSng(tyP1.dY), CSng(tyP2.dY))
+                dLX1 = System.Math.Min(tyP1.dX, tyP2.dX)
+                dLX2 = System.Math.Max(tyP1.dX, tyP2.dX)
+                dLY1 = System.Math.Min(tyP1.dY, tyP2.dY)
+                dLY2 = System.Math.Max(tyP1.dY, tyP2.dY)
 
                 If (tyP.dX >= dLX1 - dTolerance And tyP.dX <= dLX2 + dTolerance And tyP.dY >= dLY1 - dTolerance And tyP.dY <= dLY2 + dTolerance) Then
 
@@ -463,7 +463,7 @@ Public Module modGraphUtils
                 dClosest = System.Single.MaxValue
                 For iSeg = 0 To 3
                     If bIntersect(iSeg) Then
-                        dDistance = DisTypePoints(tyP1, tyRect(iSeg))
+                        dDistance = DisTypePoints(tyP1, tyPI(iSeg))
                         If dDistance < dClosest Then
                             dClosest = dDistance
                             tyPI1.dX = tyPI(iSeg).dX
@@ -483,7 +483,7 @@ Public Module modGraphUtils
                     ' With a single crossing both ends may use the same edge. Otherwise the edge
                     ' used for tyPI1 is skipped.
                     If bIntersect(iSeg) And (sNumIntersect = 1 Or iSeg <> iClose) Then
-                        dDistance = DisTypePoints(tyP2, tyRect(iSeg))
+                        dDistance = DisTypePoints(tyP2, tyPI(iSeg))
                         If dDistance < dClosest Then
                             dClosest = dDistance
                             tyPI2.dX = tyPI(iSeg).dX
