@@ -212,12 +212,13 @@ Public Module modSignals
             nRec = -1
             nSig = 0
             For nSigSrc = 0 To nNumSig - 1
-                If anRec(nSigSrc) > nRec Then
+                If anRecSrc(nSigSrc) > nRec Then
+                    nRec = anRecSrc(nSigSrc)
                     anSig(nSig) = CInt(anSigSrc(nSigSrc))
                     anRec(nSig) = CShort(anRecSrc(nSigSrc))
                     nSig += 1
                 Else
-                    anSig(nSig - 1) = (anSig(nSig - 1) Or anSig(nSigSrc))
+                    anSig(nSig - 1) = (anSig(nSig - 1) Or CInt(anSigSrc(nSigSrc)))
                 End If
             Next
             nNumSig = nSig
@@ -525,6 +526,7 @@ Public Module modSignals
         Try
             ' The mask spans both enter and exit bits, so a value with more than one of them set
             ' is reported as Unknown.
+            If CBool(lSig And SIG_ORDER_CANCELED) Then Return TL("Cancelled")
             Select Case (lSig And SIG_ORDER_MASK)
                 Case 0:                     Return "N/A"
                 Case SIG_ORDER_ENTER_LONG:  Return TL("Enter Long")
@@ -753,16 +755,16 @@ Public Module modSignals
             If CBool(lSig And &H400) Then
                 sName = sName & "XS "
             End If
-            ' &HA0 is a subset of the bits of &HB0, so the short test must come first or a cloaked
-            ' short would also read as long.
-            If (lSig And SIG_CLOAKED_SHORT) = SIG_CLOAKED_SHORT Then
+            ' Cloaked codes count only when they are the whole exit field.
+            If (lSig And SIG_EXIT_MASK) = SIG_CLOAKED_SHORT Then
                 sName = sName & "CLOAKED-SHORT "
-            ElseIf (lSig And SIG_CLOAKED_LONG) = SIG_CLOAKED_LONG Then
+            ElseIf (lSig And SIG_EXIT_MASK) = SIG_CLOAKED_LONG Then
                 sName = sName & "CLOAKED-LONG "
             End If
             ' lSig is reused as the exit field only; the flag bits above have already been read.
             lSig = lSig And &H1F0
             Select Case lSig
+            Case 0
             Case SIG_EXIT_REVERSING
                 sName = sName & "EXIT-REVERSING "
             Case SIG_EXIT_SYSTEMDEFINED

@@ -137,6 +137,15 @@ Public Class SignalBitTests
         Assert.Equal(2, modSignals.ConvertArrayToSignals(anFull, 5, anSig, anRec))
         Assert.Equal(New Short() {1, 3}, anRec)
     End Sub
+
+    <Fact>
+    Public Sub SignalsOfOneRecordAreMergedInTheLeanList()
+        Dim anSig() As Integer = Nothing, anRec() As Short = Nothing, nNumSig As Integer = 3
+        modSignals.ConvertSignalsToArray({modSignals.SIG_XLONG, modSignals.SIG_SHORT, modSignals.SIG_XSHORT}, {1, 1, 3}, nNumSig, anSig, anRec)
+        Assert.Equal(2, nNumSig)
+        Assert.Equal(modSignals.SIG_XLONG Or modSignals.SIG_SHORT, anSig(0))
+        Assert.Equal(New Short() {1, 3}, anRec.Take(2).ToArray())
+    End Sub
 End Class
 
 Public Class CGridTests
