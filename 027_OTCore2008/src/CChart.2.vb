@@ -60,6 +60,7 @@ Partial Public Class CChart
                         ' path.
                         If OTUtility2008.modMain.goAlertManager.AddRegularAlert(oSymbol, CSng(moActiveGraph.GetProperties(OTProcess2008.enuGraphAlertProperties.enuChartAlertMouseHorizon)), _
                                             nReturnAlertID) = False Then
+                            moActiveGraph.SetProperties(OTProcess2008.enuGraphAlertProperties.enuChartAlertSet, False)
                             mbDirtyGraphs = True
                             DrawGraphs()
                             moPicture.DrawBuffer(mlGraphBuffer)
