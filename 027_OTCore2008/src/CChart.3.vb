@@ -561,7 +561,7 @@ Partial Public Class CChart
                     ElseIf goGlobals.LabModeBegin Then
                         If goGlobals.LabShowPatterns Then
                             oDP = moDP.Copy(moDP.FindRecordByDate(goGlobals.OT_Now) + 1)
-                            If Not oDP Is Nothing And oDP.NumRec > 0 Then
+                            If Not oDP Is Nothing AndAlso oDP.NumRec > 0 Then
                                 goPatternMgr.PlotPatterns(goProfile.Name, oDP, New OTIndi2008.CIndicatorLib, oSystemPlot, moTemplate.PatternPowerToolbar, oDP.Date(0), oDP.Date(oDP.NumRec - 1), "", "")
                             End If
                         End If
