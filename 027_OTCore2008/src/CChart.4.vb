@@ -526,8 +526,8 @@ Partial Public Class CChart
     ''' Turns signal record numbers into TBOs on this chart's axis. With the same periodicity and
     ''' compression the record numbers index moDP directly. Otherwise each signal's date is read
     ''' from the data provider of the signals' time frame and looked up in moDP by date. Signals
-    ''' that find no record are dropped, and anSig and alTBO are compacted in step. lNumSig is ByRef
-    ''' and returns the new count.
+    ''' that find no record are dropped, and anSig, anRec and alTBO are compacted in step, anRec
+    ''' taking the matched chart record. lNumSig is ByRef and returns the new count.
     ''' </summary>
     Private Function GetTBOArraySignals(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, _
                                         ByRef anSig() As Integer, ByRef anRec() As Integer, _
@@ -586,6 +586,7 @@ Partial Public Class CChart
                     ' Compaction in place is sound because lNumNewSig never passes i, so no entry
                     ' is overwritten before it is read.
                     anSig(lNumNewSig) = anSig(i)
+                    anRec(lNumNewSig) = lRecNo
                     lNumNewSig = lNumNewSig + 1
                 End If
             Next i
@@ -597,6 +598,7 @@ Partial Public Class CChart
             If lNumNewSig > 0 And lNumSig <> lNumNewSig Then
                 ReDim Preserve alTBO(lNumNewSig - 1)
                 ReDim Preserve anSig(lNumNewSig - 1)
+                ReDim Preserve anRec(lNumNewSig - 1)
             End If
             lNumSig = lNumNewSig
 
@@ -1074,8 +1076,8 @@ Partial Public Class CChart
         Dim k As Integer
 
         ' When the loop runs out, i ends at -1, one step past its end value, so i >= 0 below means
-        ' an entry was found. The search includes n itself.
-        For i = n To 0 Step -1
+        ' an entry was found. The search starts at the signal before n.
+        For i = n - 1 To 0 Step -1
             If mbShowEntryDelays Then
                 If Not ((anSig(i) And 196608) = 0) And ((anSig(i) And 14336) = 0) Then Exit For
             Else
@@ -1119,6 +1121,7 @@ Partial Public Class CChart
             Else
                 'Do not draw the equal time signals
                 GetTradingLine = False
+                Exit Function
 
             End If
 
