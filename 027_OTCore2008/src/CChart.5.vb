@@ -42,7 +42,7 @@ Partial Public Class CChart
         ' pending signals
         lPendingSignal = modSignals.GetThePendingSignalType(lSig)
         If bPendingSignals And (lPendingSignal <> enuPendingSigs.enuNoPendingSignal) Then
-            Me.DrawPendingSignal(lSig, fX, 0, lShortLines, lShortVertices)
+            Me.DrawPendingSignal(lSig, fX, fY, lShortLines, lShortVertices)
             ' Removes the pending bit for the side just drawn so the steps below do not see it.
             ' The sign of the pending type picks the side, with positive meaning long.
             lSig = lSig And Not TIIf(lPendingSignal > enuPendingSigs.enuNoPendingSignal, enuPendingSignals.enuPendingLong, enuPendingSignals.enuPendingShort)
@@ -70,9 +70,9 @@ Partial Public Class CChart
             ' And binds tighter than Or here. A planned exit is drawn only when the bar has no
             ' actual exit, and a planned entry only when it has no actual entry.
             DrawSigOrder(lSig, fX, fY, lShortLines, lShortVertices)
+            lNumLines = lNumLines + lShortLines
+            lNumVertices = lNumVertices + lShortVertices
         End If
-        lNumLines = lNumLines + lShortLines
-        lNumVertices = lNumVertices + lShortVertices
 
 
         ' main signal
