@@ -194,9 +194,8 @@ Partial Public Class CChart
             mcolGraphs.Remove(oEmpty)
             Call GraphDeleted(oEmpty)
         Next
-        ' This is an assignment, not an OR, so when nothing is removed it also clears a dirty flag
-        ' set earlier.
-        mbDirtyGraphs = (colEmpty.Count > 0)
+        ' Sets the flag when something is removed and keeps a dirty flag set earlier.
+        mbDirtyGraphs = mbDirtyGraphs Or (colEmpty.Count > 0)
     End Sub
 
     'Converts Adjusted Offset to TBO
