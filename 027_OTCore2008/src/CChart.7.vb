@@ -349,9 +349,7 @@ Partial Public Class CChart
             ' Set only after every stored object has been read without error.
             mbGraphsLoaded = True
         Catch ex
-            With moRTData
-                OTProcess2008.modMain.goGraphicalObjects.SaveGO(.Symbol, .Country, .Exchange, .SymbolType, Nothing)
-            End With
+            AlbeTix.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace, False)
         End Try
     End Sub
 
@@ -472,9 +470,11 @@ Partial Public Class CChart
             ' again.
             If Not CBool(oGraph.GetProperties(109)) Then
                 If oGraph.Type = AlbeTix.enuGraphType.enuHorizontalLine Then
-                    If Not OTUtility2008.modMain.goAlertManager.AddRegularAlert(moDP.GetSymbolObject(), CSng(oGraph.GetProperties(IDC_CHART_MOVECURSOR)), nAlertID) Then
+                    oSymbol = CType(moDP.GetSymbolObject(), OTProcess2008.CSymbol)
+                    If Not OTUtility2008.modMain.goAlertManager.AddRegularAlert(oSymbol, CSng(oGraph.GetProperties(IDC_CHART_MOVECURSOR)), nAlertID) Then
                         nAlertID = -1
                     End If
+                    oSymbol.Dispose()
                 ElseIf oGraph.Type = AlbeTix.enuGraphType.enuExtendedLine Or oGraph.Type = AlbeTix.enuGraphType.enuAlert Or oGraph.Type = AlbeTix.enuGraphType.enuRay Or oGraph.Type = AlbeTix.enuGraphType.enuTrendline Then
                     oSymbol = CType(moDP.GetSymbolObject(), OTProcess2008.CSymbol)
                     OTUtility2008.modMain.goAlertManager.AddTrendlineAlert(oSymbol, CType(moDP, AlbeTix.CNSDPBase).Periodicity, CType(moDP, AlbeTix.CNSDPBase).Compression, OTUtility2008.modMain.goGlobals.OT_Now(), dtStart, fStartPrice, dtEnd, fEndPrice, nAlertID, nAlertType)
