@@ -316,6 +316,10 @@ Partial Public Class CChart
                 If sBlock <> "" Then Exit For
             Next lIndex1
 
+            If oSymbol IsNot Nothing Then
+                oSymbol.Dispose()
+            End If
+
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
