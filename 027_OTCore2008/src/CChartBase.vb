@@ -287,7 +287,7 @@ Partial Public Class CChart
         SetChartScale(enuChartArea.enuChartAreaSignals, True, False, lStartTBO - 0.5, 0, lEndTBO - lStartTBO + 1, 1)
         ' Full plots share a fixed user range from -1 to 1.
         SetChartScale(enuChartArea.enuChartAreaFullPlot, True, False, lStartTBO - 0.5, -1, lEndTBO - lStartTBO + 1, 2)
-        SetChartScale(enuChartArea.enuChartAreaFullPlotScale, False, True, 0, -1, 1, 2)
+        SetChartScale(enuChartArea.enuChartAreaFullPlotScale, True, False, 0, -1, 1, 2)
 
         SetChartScale(enuChartArea.enuChartAreaControlsMinimize, True, False, 0, 0, 1, 1)
         SetChartScale(enuChartArea.enuChartAreaControlsRestore, True, False, 0, 0, 1, 1)

@@ -93,6 +93,25 @@ Public Class ChartDrawingTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub FullPlotScaleStripMarksTheFullPlotsRangeAtItsHeights()
+        Using oForm As New Windows.Forms.Form, oBox As New Windows.Forms.PictureBox
+            oBox.Size = New Drawing.Size(600, 400)
+            oForm.Controls.Add(oBox)
+            Dim oDP As OTVotingEngine2008.CDP = RisingBars()
+            Dim oChart As CChart = Nothing
+            DrawChart(oBox, oDP, oChart)
+            Dim fX As Single, fY As Single, fStripX As Single, fScaleY As Single
+
+            ' The full plots' scale strip (beside the indicator panes) shares their -1..1 range: 0.5 stands at
+            ' the height the full plot area puts 0.5, within the panes below the prices.
+            oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaFullPlot, True, oDP.TBO(10), 0.5, fX, fY)
+            oChart.ConvertCoordinates(CChart.enuChartArea.enuChartAreaFullPlotScale, True, 0.5, 0.5, fStripX, fScaleY)
+            Assert.True(fY > 0)
+            Assert.Equal(fY, fScaleY, 1)
+        End Using
+    End Sub
+
     ''' <summary>A graph (test stand-in) that draws through the picture it is put on.</summary>
     Private Shared Function Graph(ByVal fnDraw As Action(Of IOTPicture)) As IOTGraph
         Dim oPicture As IOTPicture = Nothing
