@@ -104,6 +104,7 @@ Partial Public Class CChartTemplate
          Case enuPlotType.TradePlan
             sSection = "TradePlan_" & oPlottable.Name & "_0"
          Case Else
+            moIni.SwitchToMemory()
             Exit Sub
       End Select
 
@@ -132,14 +133,14 @@ Partial Public Class CChartTemplate
       ' first hit rewrites sProgID and returns True.
       For i = 0 To masProjectDLLs.Length - 1
          If sProgID.ToUpper.StartsWith(masProjectDLLs(i).ToUpper) Then
-            sProgID = sProgID.Replace(masProjectDLLs(i), "OTIndi2008.")
+            sProgID = "OTIndi2008." & sProgID.Substring(masProjectDLLs(i).Length)
             Return True
          End If
       Next
 
       For i = 0 To masSystemDLLs.Length - 1
          If sProgID.ToUpper.StartsWith(masSystemDLLs(i).ToUpper) Then
-            sProgID = sProgID.Replace(masSystemDLLs(i), "OTSystems2008.")
+            sProgID = "OTSystems2008." & sProgID.Substring(masSystemDLLs(i).Length)
             Return True
          End If
       Next
@@ -622,14 +623,14 @@ Partial Public Class CChartTemplate
          Return True
       End If
 
+      i = 0
       For Each oTempPlot In mcolPlots.Values
-         For i = 0 To colPlots.Count - 1
-            If oTempPlot.PlotArea <> colPlots(i).PlotArea Or _
-                  oTempPlot.Type <> colPlots(i).Type Or _
-                  oTempPlot.ProgID <> colPlots(i).ProgID Then
-               Return True
-            End If
-         Next
+         If oTempPlot.PlotArea <> colPlots(i).PlotArea Or _
+               oTempPlot.Type <> colPlots(i).Type Or _
+               oTempPlot.ProgID <> colPlots(i).ProgID Then
+            Return True
+         End If
+         i += 1
       Next
 
       Return False
@@ -676,17 +677,17 @@ Partial Public Class CChartTemplate
          Return mbDirty
       End If
 
+      i = 0
       For Each oTempPlot In mcolPlots.Values
-         For i = 0 To colPlots.Count - 1
-            ' mbDirty is ORed with its value on entry, so if it was already True and the counts
-            ' are equal and non-zero, the first comparison returns True.
-            mbDirty = mbDirty Or (oTempPlot.PlotArea <> colPlots(i).PlotArea Or _
-                    oTempPlot.Type <> colPlots(i).Type Or _
-                    oTempPlot.ProgID <> colPlots(i).ProgID)
-            If mbDirty = True Then
-               Return mbDirty
-            End If
-         Next
+         ' mbDirty is ORed with its value on entry, so if it was already True and the counts
+         ' are equal and non-zero, the first comparison returns True.
+         mbDirty = mbDirty Or (oTempPlot.PlotArea <> colPlots(i).PlotArea Or _
+                 oTempPlot.Type <> colPlots(i).Type Or _
+                 oTempPlot.ProgID <> colPlots(i).ProgID)
+         If mbDirty = True Then
+            Return mbDirty
+         End If
+         i += 1
       Next
 
       ' Reaching here clears mbDirty even if it was set earlier, for example by SetRTStats.
