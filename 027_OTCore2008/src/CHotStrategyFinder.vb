@@ -382,6 +382,7 @@ Public Class CHotStrategyFinder
             mnLoadProgress = 0
             mnAnalysisProgress = 0
             mnCalculationProgress = 0
+            mnRankProgress = 0
 
             ' Any leftover progress form is closed first; its FormClosed handler clears moProgress
             ' before a new one is made.
@@ -845,7 +846,8 @@ Public Class CHotStrategyFinder
                 If nCount2 = 0 Then
                     ' This is really kludgey but oh well.
                     tRunResults.afBinMaxValues(nCount) = dv(nCount2).Item("BinValue")
-                ElseIf nCount2 = dv.Count - 1 Then
+                End If
+                If nCount2 = dv.Count - 1 Then
                     ' This is really kludgey too
                     tRunResults.afBinMinValues(nCount) = dv(nCount2).Item("BinValue")
                 End If
