@@ -197,11 +197,13 @@ Public Class CPage
                     matCharts(mnNumCharts).fLeft = CSng(rdo.Fields("left").Value)
                     matCharts(mnNumCharts).fWidth = CSng(rdo.Fields("width").Value)
                     matCharts(mnNumCharts).fHeight = CSng(rdo.Fields("height").Value)
+                    matCharts(mnNumCharts).nWindowState = CType(rdo.Fields("windowstate").Value, System.Windows.Forms.FormWindowState)
                     matCharts(mnNumCharts).nChartDays = CInt(rdo.Fields("chartdays").Value)
 
                     rdo.MoveNext()
                 Loop  'end do while loop
             End If    'end of if
+            rdo.Close()
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
         End Try
@@ -284,6 +286,7 @@ Public Class CPage
                         End If
                     End If
                 Next nChart
+                rdo.Close()
 
                 ' With Option Strict Off, nIndexMax acts as a Boolean here. Zero means no
                 ' maximized chart was found.
@@ -398,6 +401,7 @@ Public Class CPage
                     matCharts(nChart2) = matCharts(nChart2 + 1)
                 Next nChart2
                 mnNumCharts = mnNumCharts - 1
+                nChart = nChart - 1
             Else
                 nChart = nChart - 1
             End If
@@ -458,6 +462,7 @@ Public Class CPage
             rdo = goGlobals.gdbProfile.OpenRecordset("Charts", dao.RecordsetTypeEnum.dbOpenDynaset)
 
             nErrSrc = 6
+            Try
             For nChart = 1 To mnNumCharts
                 ' Entries with an empty or Nothing symbol, country or exchange are not saved.
                 If Not matCharts(nChart).sSymbol = "" And Not matCharts(nChart).sCountry = "" And Not matCharts(nChart).sExchange = "" Then
@@ -503,9 +508,11 @@ Public Class CPage
                 End If
             Next nChart
 
-            nErrSrc = 7
-            rdo.Close()
-            rdo = Nothing
+            Finally
+                nErrSrc = 7
+                rdo.Close()
+                rdo = Nothing
+            End Try
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
