@@ -30,7 +30,7 @@ Public Class CPlotTemplateCollectionCore
 
             ' The counter is padded to seven digits. For example, counter 12 and name "RSI" give
             ' "0000012_RSI". String order then follows insertion order up to 9,999,999 entries.
-            sKey = mnPlotIDCounter.ToString("0000000") & "_" & oPlottable.Name
+            sKey = mnPlotIDCounter.ToString("0000000") & "_" & If(oPlottable Is Nothing, String.Empty, oPlottable.Name)
         End If
 
         Return sKey
@@ -97,8 +97,8 @@ Public Class CPlotTemplateCollectionCore
 
             Dim oPlotTemplate As New CPlotTemplate(nPlotType)
 
-            ' No plottable is passed here. GenerateKey skips the name only for DrawStops,
-            ' DrawPatterns and DrawTradePlan, because those have fixed keys.
+            ' No plottable is passed here. DrawStops, DrawPatterns and DrawTradePlan get fixed
+            ' keys; any other type gets a counter key with no name after the underscore.
             MyBase.Add(GenerateKey(nPlotType, Nothing), oPlotTemplate)
 
             Exit Sub
