@@ -301,6 +301,8 @@ Friend Class ComboBoxTree
     Protected Overrides Sub OnParentChanged(ByVal e As EventArgs)
         Dim sNativeStack As String = String.Empty
 
+        MyBase.OnParentChanged(e)
+
         Try
             ' The tree is moved onto the parent because this control is only as tall as the combo,
             ' and a child tree would be clipped to that height.
@@ -356,6 +358,7 @@ Friend Class ComboBoxTree
     Protected Overrides Sub OnCreateControl()
         MyBase.BackColor = System.Drawing.SystemColors.Window
         ComboBox.BackColor = MyBase.BackColor
+        MyBase.OnCreateControl()
     End Sub
 
     Private Sub ComboBoxTree_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
