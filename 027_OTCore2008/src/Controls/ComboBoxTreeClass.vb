@@ -432,10 +432,10 @@ Friend Class ComboBoxTreeClass
 
                 ' Get the Tree Node
                 tnex = CType(Items(e.Index), TreeNodeEx)
-                ' Show the drawing area has keyboard focus
-                e.DrawFocusRectangle()
                 ' Draw the background of the treenodes
                 e.DrawBackground()
+                ' Show the drawing area has keyboard focus
+                e.DrawFocusRectangle()
                 ' First object will be drawn at the tip of the Bounds.Left
                 X = e.Bounds.Left
                 ' If the tree has a image list associated with it
@@ -469,11 +469,13 @@ Friend Class ComboBoxTreeClass
                 End If
 
                 ' Draw the text
-                e.Graphics.DrawString(tnex.TreeNode.Text, Font, New SolidBrush(e.ForeColor), X, e.Bounds.Top + 2)
+                Using br As New SolidBrush(e.ForeColor)
+                    e.Graphics.DrawString(tnex.TreeNode.Text, Font, br, X, e.Bounds.Top + 2)
+                End Using
             Catch ex As Exception
                 ' Sends the failure on to the outer filter and logger once the Finally block has
                 ' run.
-                Throw ex
+                Throw
             Finally
                 tnex = Nothing
                 ' Calls OnDrawItem event
@@ -538,6 +540,7 @@ Friend Class ComboBoxTreeClass
                     DroppedDown = True
                 End If
             End If
+            MyBase.OnKeyDown(e)
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
         End Try
@@ -560,6 +563,7 @@ Friend Class ComboBoxTreeClass
                 FindForm.Focus()
                 Focus()
             End If
+            MyBase.OnClick(e)
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sWork)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sWork, True)
         End Try

@@ -209,7 +209,7 @@ Namespace Controls
 					e.Graphics.DrawString(TreeNodeEx.TreeNode.Text, Font, New SolidBrush(e.ForeColor), Left, e.Bounds.Top + 2)
 					
 				Catch ex As System.Exception
-					Throw ex
+					Throw
 				Finally
 					TreeNodeEx = Nothing
 					' The base DrawItem event still runs after custom drawing, even if drawing
