@@ -180,8 +180,8 @@ Namespace Controls
 				Try
 					TreeNodeEx = CType(Items(e.Index), TreeNodeEx)
 					
-					e.DrawFocusRectangle()
 					e.DrawBackground()
+					e.DrawFocusRectangle()
 					
 					Dim Left As Integer = e.Bounds.Left
 					If TreeView.ImageList IsNot Nothing Then
@@ -206,7 +206,9 @@ Namespace Controls
 						End If
 					End If
 					
-					e.Graphics.DrawString(TreeNodeEx.TreeNode.Text, Font, New SolidBrush(e.ForeColor), Left, e.Bounds.Top + 2)
+					Using TextBrush As New SolidBrush(e.ForeColor)
+						e.Graphics.DrawString(TreeNodeEx.TreeNode.Text, Font, TextBrush, Left, e.Bounds.Top + 2)
+					End Using
 					
 				Catch ex As System.Exception
 					Throw
