@@ -577,9 +577,8 @@ Partial Public Class CChart
 
                 lRecNo = CType(moDP, AlbeTix.CNSDPBase).FindRecordByDate(oDPORM.Date(anRec(i)))
 
-                ' Only a match at record 1 or later is kept, so a date that lands on record 0 is
-                ' dropped along with a miss.
-                If lRecNo > 0 Then
+                ' A miss gives -1 and is dropped; a match at any record, record 0 included, is kept.
+                If lRecNo >= 0 Then
                     lLabel = 13
                     alTBO(lNumNewSig) = moDP.TBO(lRecNo)
 

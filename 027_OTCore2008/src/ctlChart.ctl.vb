@@ -1049,7 +1049,7 @@ Partial Public Class ctlChart
             'VERIFY THAT THE CLICK DOESN'T INVOLVE A BLOCK HEADER
             sStrategy = goVote.BestStrategy
             If sStrategy = "" Then sStrategy = ExtractKey(sParentKey, 0)
-            sBlock = ExtractKey(sParentKey, 0)
+            sBlock = ExtractKey(sParentKey, -1)
 
             If nButton = System.Windows.Forms.MouseButtons.Right Then
                 Call moChart.PlotSystem(sStrategy, sBlock, sName, sUniqueID, nPeriodicity, nCompression)
@@ -1173,7 +1173,7 @@ Partial Public Class ctlChart
 
             sPath = oSymbol.PathIndex & "/" & oSymbol.PathName
             nLabel = 2
-            If oSymbol.InDatabase = False Then Throw New System.ArgumentException("Chart:Symbol", "'" & msSymbol & "' is not in the database.")
+            If oSymbol.InDatabase = False Then Throw New System.ArgumentException("'" & msSymbol & "' is not in the database.", "Chart:Symbol")
 
             nLabel = 3
             bBusy = goProfile.ProfileMode = enuProfileMode.enuEOD
@@ -1387,6 +1387,7 @@ Partial Public Class ctlChart
 
             moChart.AdjustDateOffset = dOffset
             moChart.AdjustDateScale = dScale
+            moChart.AdjustPriceOffset = dAdjustPriceOffset
             moChart.AdjustPriceScale = dAdjustPriceScale
 
             moChart_ScaleWidthChanged()
@@ -1994,7 +1995,7 @@ Partial Public Class ctlChart
         Call GetTBOArraySignals(mnPeriodicity, mnCompression, alSig, alFVG, lNumSignals, alTBO)
 
         Call SetupOrderRecords(mnPeriodicity, mnCompression, alSig, alTBO, aoOrders, atOrderRecs, lNumSignals, lNumOrders)
-        dColor = System.Drawing.Color.FromArgb(modUtility.TIIf(oSignals.VotedPassed = True, RGB(192, 255, 192), RGB(232, 232, 232)))
+        dColor = System.Drawing.ColorTranslator.FromOle(CInt(modUtility.TIIf(oSignals.VotedPassed = True, RGB(192, 255, 192), RGB(232, 232, 232))))
         SID.AddStrategy(oSignals.UniqueId, oSignals.UniqueId, "", oSignals.UniqueId, lNumSignals, alSig, alTBO, mnPeriodicity, mnCompression, dColor, lNumOrders, atOrderRecs)
 
         'Only add strategies that have vote results.  do not add secondary sets before the vote has occured
@@ -2161,7 +2162,7 @@ Partial Public Class ctlChart
 
             For N = 0 To lNumSig - 1
                 lRec = moDP.FindRecordByDate(oDP.Date(anRec(N)))
-                If lRec > 0 Then
+                If lRec >= 0 Then
                     alTBO(lCount) = moDP.TBO(lRec)
                     anSig(lCount) = anSig(N)
                     lCount = lCount + 1
@@ -2271,7 +2272,7 @@ Partial Public Class ctlChart
         For N = 0 To lNumSig - 1
             lRec = moDP.FindRecordByDate(oDP.Date(N))
 
-            If lRec > 0 Then
+            If lRec >= 0 Then
                 alTBO(lCount) = moDP.TBO(lRec)
                 abLong(lCount) = abLong(N)
                 abShort(lCount) = abShort(N)
