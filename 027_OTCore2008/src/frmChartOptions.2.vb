@@ -99,8 +99,8 @@ Partial Friend Class frmChartOptions
 			' must stay in step with the pixel table in cmbDateScaleOffset_SelectedIndexChanged.
 			Case moTemplate.DateScalePixelOffset <= 0
 				' Setting SelectedIndex raises SelectedIndexChanged when the index changes, and
-				' that handler has no mbInit guard. It writes the bucket value back, so an offset
-				' of 120 becomes 150 in the template.
+				' that handler ignores it while mbInit is True, so an offset of 120 stays 120
+				' in the template.
 				cmbDateScaleOffset.SelectedIndex = 0
 			Case moTemplate.DateScalePixelOffset <= 25
 				cmbDateScaleOffset.SelectedIndex = 1
@@ -258,6 +258,7 @@ Partial Friend Class frmChartOptions
 				End If
 
 			End If
+			templateFont.Dispose()
 
 		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
@@ -309,6 +310,7 @@ Partial Friend Class frmChartOptions
 				End If
 
 			End If
+			templateFont.Dispose()
 
 		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
@@ -402,6 +404,8 @@ Partial Friend Class frmChartOptions
 		Dim sProcName As String = String.Empty
 
 		Try
+
+			If mbInit Then Exit Sub
 
 			lblDatePixelOffset.Refresh()
 

@@ -180,6 +180,23 @@ Public Class ChartWindowTests
     End Sub
 
     <Fact>
+    Public Sub ChartOptionsShowsATemplatesDateSpacingWithoutChangingIt()
+        ' Chart Options opens on a template whose date spacing (120 pixels) is none of its list's values; what
+        ' the template holds while it shows is noted, and it closes.
+        Dim nShownOffset As Integer = -1
+        WithChartOptions(New Dictionary(Of Type, Action(Of Windows.Forms.Form)) From {
+            {ChartOptionsForm, Sub(f)
+                                   nShownOffset = DirectCast(f.GetType().GetProperty("moTemplate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), CChartTemplate).DateScalePixelOffset
+                                   f.Close()
+                               End Sub}},
+            Sub(oTemplate)
+                oTemplate.DateScalePixelOffset = 120
+                OTCore2008.modMain.goChartTemplateMgr.EditTemplate(oTemplate, modAppUtils.AppPath() & "\OT.otd", CChartTemplateMgr.enuTemplateCategory.enuDefault, modMain.goGlobals.Mode)
+            End Sub)
+        Assert.Equal(120, nShownOffset)
+    End Sub
+
+    <Fact>
     Public Sub TheTemplateListOfChartOptionsShowsTheTemplatesWithoutABlankFirstRow()
         ' The list is opened as a click on its arrow opens it; what shows is noted, and both close.
         Dim bListShown As Boolean = True, bTreeShown As Boolean, sFirst As String = ""
