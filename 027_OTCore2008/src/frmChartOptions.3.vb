@@ -91,7 +91,7 @@ Partial Friend Class frmChartOptions
             If nRow > 0 And bMoveUp Then
                 moGridPanes.SelectRow(nRow - 1)
             End If
-            If nRow < tdbPanes.Splits(0).Rows.Count And Not bMoveUp Then
+            If nRow < tdbPanes.Splits(0).Rows.Count - 1 And Not bMoveUp Then
                 moGridPanes.SelectRow(nRow + 1)
             End If
 
