@@ -110,6 +110,7 @@ Partial Friend Class frmChartOptions
         ' A stop that draws no lines has no line styles to edit.
         If oPlottable.NumLines = 0 Then
             MsgBox(TL("%1 stop doesn't plot, so no line's styles can be edited.", oPlottable.Name), MsgBoxStyle.Information, TL("Edit Stop"))
+            oPlottable.Dispose()
             Return
         End If
 
@@ -319,6 +320,7 @@ Partial Friend Class frmChartOptions
                 End If
                 If Not colPlots.Item(nPlotIndex).Plottable Is Nothing Then
                     colPlots.Item(nPlotIndex).Plottable.Dispose()
+                    dtData.Rows(nIndex).Item("PlottableObject") = DBNull.Value
                 End If
                 nLabel = 11
                 colPlots.Remove(nPlotIndex)
