@@ -224,7 +224,7 @@ Partial Public Class mdiMain
                 If goProfile.IsRTProfile Then
                     ' Throttles the analyze check to at most once per second, measured with the
                     ' seconds-based Timer.
-                    If Microsoft.VisualBasic.Timer - mdLastAnalyzeCheck > 1 Then
+                    If Microsoft.VisualBasic.Timer - mdLastAnalyzeCheck > 1 Or Microsoft.VisualBasic.Timer < mdLastAnalyzeCheck Then
                         goAnalyzeServer.CheckAnalyzeStatus(-1, -1)
                         mdLastAnalyzeCheck = Microsoft.VisualBasic.Timer
                     End If
@@ -232,7 +232,7 @@ Partial Public Class mdiMain
             End If
 
             ' The voting engine is asked to force a collection at most once every 10 seconds.
-            If Microsoft.VisualBasic.Timer - mdLastForceGC >= 10 Then
+            If Microsoft.VisualBasic.Timer - mdLastForceGC >= 10 Or Microsoft.VisualBasic.Timer < mdLastForceGC Then
                 goVotingEngineLib.ForceGC()
                 mdLastForceGC = Microsoft.VisualBasic.Timer
             End If
