@@ -237,7 +237,7 @@ Partial Public Class mdiMain
             End If
 
             ' Keep reference to Major Process panel if it's pushed down.
-            If (nPanel < mnProcessMajorID) Then
+            If (nPanel <= mnProcessMajorID) Then
                 ' Major Process panel is pushed down.
                 mnProcessMajorID = mnProcessMajorID + 1
             End If
@@ -245,7 +245,7 @@ Partial Public Class mdiMain
             ' ID of 5 becomes 6 and a percent ID of 2 stays 2. Any found panel gives nPanel of at
             ' least 1 here, so an ID of -1, set when its panel was removed, is never shifted back
             ' into range.
-            If (nPanel < mnProcessMajorPercentID) Then
+            If (nPanel <= mnProcessMajorPercentID) Then
                 ' Major Process Percent%.
                 mnProcessMajorPercentID = mnProcessMajorPercentID + 1
             End If
@@ -284,13 +284,13 @@ Partial Public Class mdiMain
             nPanel = FindPanel(moPanel)
 
             ' Keep reference to Major Process panel if its removed.
-            If (nPanel = mnProcessMajorID) Then
+            If (nPanel = mnProcessMajorID) And (nPanel > 0) Then
                 ' Removing this panel is the Processing Panel.
                 mnProcessMajorID = -1
             End If
             ' Both resets run before the check on panel 0. An ID that points at the first panel is
-            ' therefore set to -1 even though that panel is kept.
-            If (nPanel = mnProcessMajorPercentID) Then
+            ' left as it is, since that panel is kept.
+            If (nPanel = mnProcessMajorPercentID) And (nPanel > 0) Then
                 '' Removing this panel is the Processing Percent Panel.
                 mnProcessMajorPercentID = -1
             End If
@@ -300,7 +300,7 @@ Partial Public Class mdiMain
                 ' Remove the panel from the collection.
                 sbStatus.Items.Remove(DirectCast(moPanel, ToolStripItem))
                 ' Check that we have panels to manipulate.
-                If sbStatus.Items.Count() > 0 Then
+                If sbStatus.Items.Count() > 1 Then
                     ' Spring all the panels so text is evenly distributed.
                     CType(sbStatus.Items(1), ToolStripStatusLabel).Spring = True
                 End If
