@@ -41,6 +41,7 @@ Partial Public Class mdiMain
         Dim eSymbolType As enuSymbolType
         Dim eDataPeriodicity As enuPeriodicity
         Dim lDataPeriodMult As Short
+        Dim bBusy As Boolean = False
 
         Try
 
@@ -52,6 +53,7 @@ Partial Public Class mdiMain
             oGDBMgr = New OTProcess2008.CDPMgr
             oLSMgr.Initialize(goTradePeriodMgr, oGDBMgr, True)
             goMouse.Busy()
+            bBusy = True
 
             '******** Start of ImportData code **************
 
@@ -86,6 +88,7 @@ Partial Public Class mdiMain
             ' This follows ReloadAllData, so the chart book is rebuilt against the reloaded data.
             goOTProcessCallback.ChartBookReload(True, String.Empty)
             goMouse.Done()
+            bBusy = False
 
             ProcessMajor = ""
 
@@ -98,6 +101,10 @@ Partial Public Class mdiMain
             ' When the filter returns False, the exception is not caught here and passes to the
             ' caller. Every handler below uses the same pattern.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfoStack, True)
+            If bBusy Then
+                goMouse.Done()
+                ProcessMajor = ""
+            End If
         End Try
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
     End Sub
