@@ -98,21 +98,20 @@ Friend Class CFulcrum
         nCompare = oFulcrum.ATRPeriods.CompareTo(mnATRPeriods)
         If nCompare <> 0 Then Return nCompare
 
-        ' The argument's string properties receive the call here and in the Symbol, Country,
-        ' Exchange, AccountName and TradePlan steps. An argument with any of these set to Nothing
-        ' raises NullReferenceException. A Nothing string on this instance does not raise, because
-        ' String.CompareTo(Nothing) returns 1. String comparisons use the current culture, not
-        ' ordinal order.
-        nCompare = oFulcrum.Broker.CompareTo(msBroker)
+        ' The argument's string properties are passed first to String.Compare here and in the
+        ' Symbol, Country, Exchange, AccountName and TradePlan steps. String.Compare orders
+        ' Nothing before any other string, so a Nothing string on either side does not raise.
+        ' String comparisons use the current culture, not ordinal order.
+        nCompare = String.Compare(oFulcrum.Broker, msBroker)
         If nCompare <> 0 Then Return nCompare
 
-        nCompare = oFulcrum.Symbol.CompareTo(msSymbol)
+        nCompare = String.Compare(oFulcrum.Symbol, msSymbol)
         If nCompare <> 0 Then Return nCompare
 
-        nCompare = oFulcrum.Country.CompareTo(msCountry)
+        nCompare = String.Compare(oFulcrum.Country, msCountry)
         If nCompare <> 0 Then Return nCompare
 
-        nCompare = oFulcrum.Exchange.CompareTo(msExchange)
+        nCompare = String.Compare(oFulcrum.Exchange, msExchange)
         If nCompare <> 0 Then Return nCompare
 
         nCompare = oFulcrum.SymbolType.CompareTo(mnSymbolType)
@@ -124,7 +123,7 @@ Friend Class CFulcrum
         nCompare = oFulcrum.Compression.CompareTo(mnCompression)
         If nCompare <> 0 Then Return nCompare
 
-        nCompare = oFulcrum.AccountName.CompareTo(msAccountName)
+        nCompare = String.Compare(oFulcrum.AccountName, msAccountName)
         If nCompare <> 0 Then Return nCompare
 
         ' Boolean.CompareTo orders False before True.
@@ -191,7 +190,7 @@ Friend Class CFulcrum
         nCompare = oFulcrum.TradeCondition.CompareTo(mnTradeCondition)
         If nCompare <> 0 Then Return nCompare
 
-        nCompare = oFulcrum.TradePlan.CompareTo(msTradePlan)
+        nCompare = String.Compare(oFulcrum.TradePlan, msTradePlan)
         If nCompare <> 0 Then Return nCompare
 
         nCompare = oFulcrum.ArmedRule.CompareTo(mnArmedRule)
@@ -226,7 +225,7 @@ Friend Class CFulcrum
         ' The clone is filled through the interface setters, so it holds exactly the fields
         ' CopyProperties writes. Strings are shared references, which is harmless because String
         ' is immutable. A clone of a fulcrum whose string fields are Nothing also has Nothing
-        ' strings, so it cannot be the argument of CompareTo without raising.
+        ' strings.
         Dim oFulcrum As AlbeTix.IFulcrum = New CFulcrum()
         IFulcrum_CopyProperties(oFulcrum)
         IFulcrum_Clone = oFulcrum
@@ -239,7 +238,7 @@ Friend Class CFulcrum
     Private Sub IFulcrum_CopyProperties(ByVal oFulcrum As AlbeTix.IFulcrum) Implements AlbeTix.IFulcrum.CopyProperties
         ' A Nothing target is ignored and nothing is written. Every field is written, including
         ' the computed cushion levels, counters and dates, so a CFulcrum target ends up comparing
-        ' equal to this one unless its strings are Nothing. For a CFulcrum target the order of
+        ' equal to this one. For a CFulcrum target the order of
         ' assignments does not matter, because each setter only stores its value.
         If oFulcrum Is Nothing = False Then
             oFulcrum.FulcrumID = mnFulcrumID

@@ -385,4 +385,14 @@ Public Class TradePlanEngineTests
         oClient.Dispose()
     End Sub
 
+    ''' <summary>A fulcrum of a symbol whose broker, account and trade plan are not set yet compares equal to its clone instead of raising.</summary>
+    <Fact>
+    Public Sub FulcrumWithoutBrokerComparesEqualToItsClone()
+        Dim oFulcrum As IFulcrum = CType(Activator.CreateInstance(GetType(CTradePlan).Assembly.GetType("OTTradePlanEngine2008.CFulcrum"), True), IFulcrum)
+        oFulcrum.Symbol = "ABC"
+        oFulcrum.Country = ""
+        oFulcrum.Exchange = ""
+        Assert.Equal(0, CType(oFulcrum, IComparable).CompareTo(oFulcrum.Clone))
+    End Sub
+
 End Class
