@@ -632,11 +632,17 @@ Friend Class CFulcrumManager
                 End If
             End If
 
+            Dim oSavedFulcrum As IFulcrum
+
             If bPendingEdit = False Then
                 Dim nFulcrumID As Integer = CInt(oGraph.GetTag)
-                If mcolFulcrums.Contains(nFulcrumID) = False Then Return False
+                If mcolFulcrums.Contains(nFulcrumID) = False Then
+                    goMouse.Done()
+                    Return False
+                End If
 
                 oFulcrum = mcolFulcrums(nFulcrumID)
+                oSavedFulcrum = oFulcrum.Clone
             End If
 
             Dim dLastDate As Date
@@ -662,6 +668,7 @@ Friend Class CFulcrumManager
             Else
                 nActivatedRec = oDP.FindRecordByDate(oFulcrum.DateActivated)
             End If
+            If nActivatedRec < 0 Then nActivatedRec = nLastRecord
 
             ' Dragging the end of an active, limited fulcrum changes its length. PeriodsActive is
             ' the graph's end record minus the activation bar's TBO, the inverse of what
@@ -700,6 +707,10 @@ Friend Class CFulcrumManager
                     If moOTUtility.GetSymbolInfo(oFulcrum.Symbol, oFulcrum.Country, oSymbol) Then
                         EditFulcrum(oFulcrum.FulcrumID, oSymbol, oDP, moOTUtility.ProfileName)
                     End If
+
+                    ' The editor works on its own clone of the dragged values; the cached
+                    ' fulcrum goes back to its stored values.
+                    oSavedFulcrum.CopyProperties(oFulcrum)
                 Else
                     moFulcrumData.UpdateFulcrum(oFulcrum)
                     moFulcrumList.UpdateFulcrum(oFulcrum)
