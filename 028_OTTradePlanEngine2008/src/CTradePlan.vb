@@ -930,6 +930,7 @@ Public Class CTradePlan
 			' current step can lead to, since those become active next.
 			oStep = Steps(CurrentStep)
 			For Each oCondition In oStep.Conditions
+				If oCondition.NextStep <= 0 Then Continue For
 				oNextStep = Steps(oCondition.NextStep)
 				For Each oNextCondition In oNextStep.Conditions
 					If oNextCondition.NeedsCurrentData() Then
