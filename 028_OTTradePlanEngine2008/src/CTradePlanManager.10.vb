@@ -268,29 +268,34 @@ Partial Public Class CTradePlanManager
                 ' A text compare, so "tradeplans" in any case matches.
                 If InStr(sStartSection, "TradePlans", CompareMethod.Text) > 0 Then
                     oDB2 = goDBEngine.OpenDatabase(AppPath() & "\Strategies\" & sStrategy & ".ots")
-                    sSQL = "Select * From [" & sStartSection & "_Data]"
-                    oTPRS = oDB2.OpenRecordset(sSQL, DAO.RecordsetTypeEnum.dbOpenDynaset)
-                    ' Only the first row's TradePlanData is read. No row leaves oBReader Nothing
-                    ' and the result Nothing.
-                    If oTPRS.EOF = False Then
-                        oBReader = CDBUtils.ReadBinaryData(oTPRS.Fields("TradePlanData"))
-                    End If
+                    oTPRS = Nothing
+                    Try
+                        sSQL = "Select * From [" & sStartSection & "_Data]"
+                        oTPRS = oDB2.OpenRecordset(sSQL, DAO.RecordsetTypeEnum.dbOpenDynaset)
+                        ' Only the first row's TradePlanData is read. No row leaves oBReader Nothing
+                        ' and the result Nothing.
+                        If oTPRS.EOF = False Then
+                            oBReader = CDBUtils.ReadBinaryData(oTPRS.Fields("TradePlanData"))
+                        End If
 
-                    If Not oBReader Is Nothing Then
-                        oTradePlanTemplate = New CTradePlanTemplate
-                        ' NOTE: currently we don't initialize any stops within a signal...this was
-                        ' done with an expectation that this could happen later (but has not happened
-                        ' yet). Instead, we're just adding redudant parms into the binary data...i.e.,
-                        ' symbol, periodicity, etc. because the loading code is expecting it..
-                        oTradePlanTemplate.FromBinary("", "", "", "", -1, 255, 0, mcolAllStops, moOTUtility, oBReader)
-                        oBReader.Close()
-                        ' Just give the strategy name as a way to uniquely identify the explicit source of the
-                        ' signal.
-                        oTradePlanTemplate.LongPlan.TradePlanBase = "Signal:" & sStrategy
-                        oTradePlanTemplate.ShortPlan.TradePlanBase = "Signal:" & sStrategy
-                    End If
-                    oTPRS.Close()
-                    oDB2.Close()
+                        If Not oBReader Is Nothing Then
+                            oTradePlanTemplate = New CTradePlanTemplate
+                            ' NOTE: currently we don't initialize any stops within a signal...this was
+                            ' done with an expectation that this could happen later (but has not happened
+                            ' yet). Instead, we're just adding redudant parms into the binary data...i.e.,
+                            ' symbol, periodicity, etc. because the loading code is expecting it..
+                            oTradePlanTemplate.FromBinary("", "", "", "", -1, 255, 0, mcolAllStops, moOTUtility, oBReader)
+                            oBReader.Close()
+                            ' Just give the strategy name as a way to uniquely identify the explicit source of the
+                            ' signal.
+                            oTradePlanTemplate.LongPlan.TradePlanBase = "Signal:" & sStrategy
+                            oTradePlanTemplate.ShortPlan.TradePlanBase = "Signal:" & sStrategy
+                        End If
+                    Finally
+                        If Not oBReader Is Nothing Then oBReader.Close()
+                        If Not oTPRS Is Nothing Then oTPRS.Close()
+                        oDB2.Close()
+                    End Try
                 End If
             End If
         End If
