@@ -875,10 +875,10 @@ SetState:
 				' Save off the original offset into the
 				' Adjusting Offset:
 				' -------------------------------------------------
-				If OTBrokerageUtility2008.COrderUtils.IsStopOrder(oCondition.OrderType) = True Then
+				If OTBrokerageUtility2008.COrderUtils.IsStopOrder(oCondition.OrderType) = True And Not (OTBrokerageUtility2008.COrderUtils.IsLimitOrder(oCondition.OrderType) And bStopPrice = False) Then
 					' These checks are not exclusive. For a type that counts as both limit and
-					' stop, the stop offset (and then the trailing offset) overwrites what was
-					' saved before.
+					' stop, the stop offset is saved only when the stop price is dragged. The
+					' trailing offset still overwrites what was saved before.
 					oCondition.AdjustedOffset = oCondition.StopOffset
 				End If
 
@@ -987,9 +987,8 @@ SetState:
 		moDataManager.GetLastBarInfo(oDP, nLastBarIndex, dtLastBarDate, dLastBarClose)
 
 		nStartRecord = OTBrokerageUtility2008.COrderUtils.FindRecordByDate(oDP, oTradePlan.Steps(nStep).StartDate)
-		' A start record of 0 is also replaced by the last bar index, unlike AdjustOrder, which
-		' replaces only negative values.
-		If nStartRecord <= 0 Then nStartRecord = nLastBarIndex
+		' As in AdjustOrder, only a negative start record is replaced by the last bar index.
+		If nStartRecord < 0 Then nStartRecord = nLastBarIndex
 
 		If (nStartRecord < 0 And bTradePlanEdit = False) Or oCondition.OrderFilled Then
 

@@ -246,15 +246,17 @@ Partial Public Class CTradePlanManager
     End Sub
 
     ''' <summary>
-    ''' Limit offsets are restored only when bStopPrice is False. Stop and trailing offsets are
-    ''' always restored. A type that is both stop and limit gets both unless bStopPrice is set.
+    ''' Limit offsets are restored only when bStopPrice is False. Trailing offsets are always
+    ''' restored. A type that is both stop and limit gets only the offset of the price that was
+    ''' dragged (the one AdjustOrder saved): its limit offset when bStopPrice is False, else its
+    ''' stop offset.
     ''' </summary>
     Private Sub RevertAdjustedLevels(ByVal oOrder As AlbeTix.ITradePlanOrder, ByVal bStopPrice As Boolean)
         If COrderUtils.IsLimitOrder(oOrder.OrderType) And Not bStopPrice Then
             oOrder.LimitOffset = oOrder.AdjustedOffset
         End If
 
-        If COrderUtils.IsStopOrder(oOrder.OrderType) Then
+        If COrderUtils.IsStopOrder(oOrder.OrderType) And Not (COrderUtils.IsLimitOrder(oOrder.OrderType) And Not bStopPrice) Then
             oOrder.StopOffset = oOrder.AdjustedOffset
         End If
 
