@@ -165,6 +165,8 @@ Partial Public Class CTradePlanManager
 				End If
 			End If
 
+			If oCondition Is Nothing Then Return False
+
 			If bResult Then
 				If Not bThreshold Then oCondition.DateModified = oDP.Date(nCurrentBar)
 
@@ -181,12 +183,12 @@ Partial Public Class CTradePlanManager
 			Else
 				' This is the failure path, also reached when the new level would fire. It
 				' restores the date saved by AdjustStop, copies the stored StopInfo parameter
-				' values back over the live stop parameters, and restores the saved offset.
+				' values back over the live stop parameters, and restores the offset if one was saved.
 				If Not bThreshold Then oCondition.DateModified = oCondition.PriorDateModified
 				Array.Copy(oCondition.StopInfo.afParamValues, oCondition.Stop.ArrParameterValue, oCondition.Stop.NumParameters)
 
-				If COrderUtils.IsStopOrder(oCondition.OrderType) Then oCondition.StopOffset = oCondition.AdjustedOffset
-				If COrderUtils.IsLimitOrder(oCondition.OrderType) Then oCondition.LimitOffset = oCondition.AdjustedOffset
+				If bSafe AndAlso COrderUtils.IsStopOrder(oCondition.OrderType) Then oCondition.StopOffset = oCondition.AdjustedOffset
+				If bSafe AndAlso COrderUtils.IsLimitOrder(oCondition.OrderType) Then oCondition.LimitOffset = oCondition.AdjustedOffset
 			End If
 			' Both paths clear the adjusting state. This lets the next AdjustStop call save a
 			' fresh prior date.
@@ -462,7 +464,15 @@ Partial Public Class CTradePlanManager
 
 		moTemplateManager.UpdateTemplateList(colNames, msDefaultTemplate)
 
-		If bModal Then moTemplateManager.ShowDialog() Else moTemplateManager.Show()
+		If bModal Then
+			' Closing the dialog ends the session: OnSessionClosed shuts the editor down and clears
+			' both fields. The dialog itself is released here.
+			Dim oManager As frmTemplateManager = moTemplateManager
+			oManager.ShowDialog()
+			oManager.Dispose()
+		Else
+			moTemplateManager.Show()
+		End If
 
 		Return True
 
