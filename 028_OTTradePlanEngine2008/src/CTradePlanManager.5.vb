@@ -91,7 +91,7 @@ Partial Public Class CTradePlanManager
                                nQuantity = Math.Abs(oPos.CloseableQuantity)
                            End If
                            'If OTs Trade Plan quantity does not equal brokers position quantity, we want to cancel the Trade Plan (user must reapply Trade Plan)
-                           If nQuantity <> oTradePlan.InitialQuantity * (oStep.QuantityPercent / 100) Then
+                           If nQuantity <> oTradePlan.InitialQuantity * oStep.QuantityPercent / 100 Then
                                LogIt(String.Format("{0}, {1}: Trade Plan removed because its current quantity does not match broker's position quantity (Position Quantity: {2}, Trade Plan Quantity: {3}).", oTradePlan.Symbol, oTradePlan.Exchange, nQuantity, oTradePlan.InitialQuantity * (oStep.QuantityPercent / 100)), CLogUtils.enuLogFrequency.cnEnd)
                                sMessage = TL("Trade Plan for symbol '%1' does not match the quantity with broker's position.", oTradePlan.Symbol) & vbCrLf
                                sMessage &= TL("Please re-apply a Trade Plan.")
@@ -409,6 +409,7 @@ Partial Public Class CTradePlanManager
                    End If
                    moTemplateEditor.AddTemplate(oTemplate.TemplateName)
                End If
+               oDialog.Dispose()
 
 
            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
