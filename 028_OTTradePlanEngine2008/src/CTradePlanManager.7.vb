@@ -119,6 +119,7 @@ Partial Public Class CTradePlanManager
 			If Not oTradePlan.Active Then Exit Function
 
 			oCondition = oCurrentStep.ConditionByIndex(i)
+			nCondTestRec = nCurrentRec
 
 			If oCondition.ConditionType = AlbeTix.ITradeCondition.enuConditionType.otStopLevelBreached Or oCondition.ConditionType = AlbeTix.ITradeCondition.enuConditionType.otIndicatorBreak Then
 				' Dependent conditions are left to FindClosestDependent, so the two passes never
@@ -345,7 +346,7 @@ Partial Public Class CTradePlanManager
 		' Check the time on a generic order that has a time limit on it. If the order is too old then we cancel it because it is stale and has taken too long to fill
 
 		Dim nTimeLimit, nTimeAge As Integer
-		Dim oCondition As AlbeTix.ITradeCondition
+		Dim oCondition, oTimedCondition As AlbeTix.ITradeCondition
 		Dim oTradePlanDP As AlbeTix.IOTDP
 		Dim oAlert As OTBrokerageUI2008.frmAlert
 		Dim sError As String
@@ -367,6 +368,7 @@ Partial Public Class CTradePlanManager
 				' list sets it. Market orders never age out.
 				If CType(oCondition, AlbeTix.ITradePlanOrder).OrderSubmitted And Not IsMarketOrder(CType(oCondition, AlbeTix.ITradePlanOrder).OrderType) Then
 					nTimeLimit = CType(oCondition, AlbeTix.ITradePlanOrder).TimeLimit
+					oTimedCondition = oCondition
 				End If
 			Next oCondition
 			If nTimeLimit > 0 Then
@@ -376,7 +378,7 @@ Partial Public Class CTradePlanManager
 				nTimeAge = oTradePlanDP.TBO(nCurrentRec) - oTradePlanDP.TBO(nStepStartRec) + 1
 				If nTimeAge > nTimeLimit Then
 					' Order Has Been In Too Long - Toss It
-					If Not moClient.CancelOrder(CType(oCondition, AlbeTix.ITradePlanOrder).OrderNumber, sError) Then
+					If Not moClient.CancelOrder(CType(oTimedCondition, AlbeTix.ITradePlanOrder).OrderNumber, sError) Then
 						' A failed cancel is reported only through this alert and is not written
 						' to the log.
 						oAlert = New OTBrokerageUI2008.frmAlert
