@@ -193,7 +193,7 @@ Partial Public Class CTradePlanManager
                     oOrder.Exchange = oDP.Exchange
                     oOrder.SymbolType = oDP.SymbolType
                     oOrder.Periodicity = tPlaceOrderDetails.nPeriodicity
-                    oOrder.Commission = CDbl(tPlaceOrderDetails.nCompression)
+                    oOrder.Compression = tPlaceOrderDetails.nCompression
                     oOrder.OrderAction = tPlaceOrderDetails.nOrderAction
                     oOrder.OrderType = tPlaceOrderDetails.nOrderType
                     oOrder.TimeInForce = tPlaceOrderDetails.nOrderTIF
