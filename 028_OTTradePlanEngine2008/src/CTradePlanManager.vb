@@ -112,6 +112,10 @@ Partial Public Class CTradePlanManager
                moTradePlanSetup.Close()
                moTradePlanSetup = Nothing
            End If
+           If Not moTradePlanRemote Is Nothing Then
+               moTradePlanRemote.Close()
+               moTradePlanRemote = Nothing
+           End If
            If Not moTradePlanEditor Is Nothing Then
                moTradePlanEditor.Shutdown()
                moTradePlanEditor = Nothing
@@ -369,7 +373,10 @@ Partial Public Class CTradePlanManager
 
                'Get default quantity...
                If bAutoEnterTrade = True Then
-                   If moOTUtility.GetSymbolInfo(oDP.Symbol, oDP.Country, oSymbolInfo) = False Then Exit Function
+                   If moOTUtility.GetSymbolInfo(oDP.Symbol, oDP.Country, oSymbolInfo) = False Then
+                       oICalc.Dispose()
+                       Exit Function
+                   End If
 
                    Dim nQuantityType As Integer
 
@@ -433,6 +440,7 @@ Partial Public Class CTradePlanManager
                        oTP.InitialQuantity = rQuantity
 
                        Call StartTradePlan(oTP)
+                       Return True
                    End If
                Else
                    sError = TL("The quantity is invalid for trading automatically.  Please setup your trade plan calculator.")
