@@ -728,6 +728,13 @@ Public Class CTradePlanPlotManager
         mnHeight = CInt(TextHeight("AB") + 2 * mfOnePixelSizeY)
 
         tStateInfo = moTradePlanManager.TradePlanState(DirectCast(moDP, CNSDPBase), mtState.fOrderLevel)
+        ' InitializeChevrons cuts the array back to two slots, so the buffers of the other slots
+        ' are released first.
+        If matTradingChevron Is Nothing = False Then
+            For nIndex As Integer = 2 To matTradingChevron.Length - 1
+                If matTradingChevron(nIndex).nBuffer <> 0 Then moPicture.DestroyBuffer(matTradingChevron(nIndex).nBuffer)
+            Next
+        End If
         InitializeChevrons(tStateInfo)
         ' The matTradingChevron() array is now filled out, so the overlaps of each
         ' chevron tell how far the chevron area extends.
@@ -745,9 +752,11 @@ Public Class CTradePlanPlotManager
             End If
         Next
 
-        ' Zeroed so the margins from this measuring pass don't carry into the next Draw.
+        ' Zeroed so the margins and non-price count from this measuring pass don't carry into the
+        ' next Draw.
         mnMaxHeightTop = 0
         mnMaxHeightBottom = 0
+        mnNonPriceConditions = 0
 
         Return nMaxOverlaps
 
@@ -2348,7 +2357,7 @@ Public Class CTradePlanPlotManager
         If tRec.nBottom - tRec.nTop < (2 * mfOnePixelSizeY) Then
             Exit Sub
         End If
-        moPicture.Line(enuDrawingTools.FilledBoxWithLine, tRec.nRight, tRec.nTop * mfOnePixelSizeY, tRec.nRight + TextWidth(sSign) + (3 * mfOnePixelSizeX), tRec.nBottom + (1 * mfOnePixelSizeY), nLine)
+        moPicture.Line(enuDrawingTools.FilledBoxWithLine, tRec.nRight, tRec.nTop - (1 * mfOnePixelSizeY), tRec.nRight + TextWidth(sSign) + (3 * mfOnePixelSizeX), tRec.nBottom + (1 * mfOnePixelSizeY), nLine)
         moPicture.Line(enuDrawingTools.FilledBox, tRec.nRight, tRec.nTop - (1 * mfOnePixelSizeY), tRec.nRight + TextWidth(sSign) + (3 * mfOnePixelSizeX), tRec.nBottom + (1 * mfOnePixelSizeY), nFill)
         moPicture.ClipText(matTradingChevron(nType).afX(3) + (2 * mfOnePixelSizeX), matTradingChevron(nType).afY(3) + (1 * mfOnePixelSizeY), enuTextFormat.DT_PATH_ELLIPSIS, tRec.nLeft + TextWidth(sSign), tRec.nRight + TextWidth(sSign) + (3 * mfOnePixelSizeX), tRec.nTop, tRec.nBottom, sSign, &HFF000000, moFont)
 
