@@ -151,11 +151,11 @@ Public Class CTradePlanTemplate
         ' the call.
         oOrderSupport.PaperBased = True
         If moLongPlan Is Nothing Then
-            sError = TL("The Long TradePlan is not setup!") & ControlChars.CrLf
+            sError = TL("The Long TradePlan is not setup!") & ControlChars.CrLf & _
             TL("Please setup the Long TradePlan before saving template.")
             Return False
         ElseIf moShortPlan Is Nothing Then
-            sError = TL("The Short TradePlan is not setup!") & ControlChars.CrLf
+            sError = TL("The Short TradePlan is not setup!") & ControlChars.CrLf & _
             TL("Please setup the Short TradePlan before saving template.")
             Return False
         End If
