@@ -268,7 +268,7 @@ Friend Class CTradeSize
 
                         If OTBrokerageUtility2008.CSymbolUtils.LeveragedInstrument(oDP.SymbolType) Then
                             dQuantity = dTradeSize / moEquityOrder.dMargin
-                        Else
+                        ElseIf moEquityOrder.fCurrentPrice > 0 Then
                             dQuantity = dTradeSize / moEquityOrder.fCurrentPrice
                         End If
                         dQuantity = Fix(dQuantity)
