@@ -195,8 +195,12 @@ Public Class CTradeStep
         oWriter.Write(mdStartDate.ToOADate)
         oWriter.Write(mdCompletedDate.ToOADate)
 
-        oWriter.Write(mcolConditions.Count)
         Dim i As AlbeTix.ITradeCondition
+        Dim nCount As Integer
+        For Each i In mcolConditions
+            If i.ConditionType <> AlbeTix.ITradeCondition.enuConditionType.noCondition Then nCount += 1
+        Next
+        oWriter.Write(nCount)
         For Each i In mcolConditions
             If i.ConditionType <> AlbeTix.ITradeCondition.enuConditionType.noCondition Then i.ToBinary(oWriter)
         Next

@@ -67,6 +67,27 @@ Public Class TradePlanTemplateTests
         Assert.Equal(1, oLoaded.LongPlan.Steps(0).Conditions(0).NextStep)
     End Sub
 
+    ''' <summary>A step that holds a condition row whose type was never chosen is saved without it, and the template loads back whole.</summary>
+    <Fact>
+    Public Sub StepWithAnUnsetConditionSavesAndLoadsBack()
+        Dim oTemplate As ITradePlanTemplate = New CTradePlanTemplate
+        oTemplate.TemplateName = "Unset"
+        oTemplate.LongPlan = TwoStepPlan()
+        oTemplate.LongPlan.Steps(0).AddCondition(New CTradeCondition)
+        oTemplate.ShortPlan = TwoStepPlan()
+        Dim oStream As New IO.MemoryStream
+        oTemplate.ToBinary(New IO.BinaryWriter(oStream))
+        oStream.Position = 0
+
+        Dim oLoaded As ITradePlanTemplate = New CTradePlanTemplate
+        oLoaded.FromBinary("", "", "", "", enuSymbolType.Undefined, enuPeriodicity.Undefined, 0, New SortedList, Nothing, New IO.BinaryReader(oStream))
+
+        Assert.Equal(oStream.Length, oStream.Position)
+        Assert.Equal(1, oLoaded.LongPlan.Steps(0).NumConditions)
+        Assert.Equal(2.0, oLoaded.LongPlan.Steps(1).Conditions(0).StopOffset)
+        Assert.Equal(2.0, oLoaded.ShortPlan.Steps(1).Conditions(0).StopOffset)
+    End Sub
+
 End Class
 
 ''' <summary>The engine with the paper broker, on bars and ticks of one symbol.</summary>
