@@ -96,8 +96,8 @@ Partial Public Class ctlTradePlanEditor
         Dim sNativeInfo As String = String.Empty
 
         Try
-            ' The row at bookmark 0 or below is not validated.
-            If (tdbStopParams.Bookmark <= 0) Then Exit Sub
+            ' A negative bookmark means no row, and is not validated.
+            If (tdbStopParams.Bookmark < 0) Then Exit Sub
 
             'key off the datatype to validate
             If (Not CGrid.ValidateGridData(e, Type.GetType("System.Single"), CStr(tdbStopParams.Columns(e.ColIndex).Text))) Then
@@ -268,6 +268,10 @@ Partial Public Class ctlTradePlanEditor
 
         Try
             GetCurrentSelections(lparent, lptr, lenabled)
+            If (lparent < 0) Or (lptr < 0) Then
+                'this will be resolved when the next row is updated
+                Exit Sub
+            End If
             ' select the active condition from the trade plan object
             Dim oUpdate As ITradeCondition = moTradePlan.Steps(lparent).Conditions(lptr)
             'store the current document text
