@@ -287,7 +287,6 @@ End Sub
 Private Sub TradeStepToBinary3G(ByVal oWriter As IO.BinaryWriter, ByVal oTradeStep As ITradeStep)
 
 Dim oTradeCondition As ITradeCondition
-Dim nNumConds As Integer
 
     ' This write order must mirror the reads in TradeStepFromBinary3G, with both dates stored as
     ' OA doubles.
@@ -298,10 +297,7 @@ Dim nNumConds As Integer
     oWriter.Write(oTradeStep.StartDate.ToOADate())
     oWriter.Write(oTradeStep.CompletedDate.ToOADate())
 
-    For Each oTradeCondition In oTradeStep.Conditions()
-        If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.CONDITION_NONE Then nNumConds += 1
-    Next
-    oWriter.Write(nNumConds)
+    oWriter.Write(WrittenConditionCount(oTradeStep))
     For Each oTradeCondition In oTradeStep.Conditions()
 
         If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.CONDITION_NONE Then TradeConditionToBinary3G(oWriter, oTradeCondition)

@@ -571,7 +571,6 @@ Partial Module modDBUpdates
 
     Friend Sub TradeStepToBinary5D(ByVal oTradeStep As ITradeStep, ByVal oWriter As BinaryWriter)
         Dim oTradeCondition As ITradeCondition
-        Dim nCount As Integer
 
         oWriter.Write(oTradeStep.QuantityPercent)
         oWriter.Write(oTradeStep.IsLong)
@@ -582,11 +581,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
         'Write each of the trade conditions
-        nCount = 0
-        For Each oTradeCondition In oTradeStep.Conditions
-            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.NotSet Then nCount += 1
-        Next
-        oWriter.Write(nCount)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         For Each oTradeCondition In oTradeStep.Conditions
             ' Conditions whose type is NotSet are not written. On read, a virtual stop whose stop
             ' could not be loaded is set to NotSet.

@@ -518,14 +518,8 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
         ' TradeStepFromBinary5K reads this count as an Int32, so it must be written as four bytes.
-        Dim nWritten As Integer = 0
         Dim oCondition As AlbeTix.ITradeCondition
-        For Each oCondition In oTradeStep.Conditions
-            If oCondition.ConditionType <> AlbeTix.ITradeCondition.enuConditionType.cUnknown Then
-                nWritten += 1
-            End If
-        Next
-        oWriter.Write(nWritten)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         For Each oCondition In oTradeStep.Conditions
             If oCondition.ConditionType <> AlbeTix.ITradeCondition.enuConditionType.cUnknown Then
                 TradeConditionToBinary5K(oCondition, oWriter)

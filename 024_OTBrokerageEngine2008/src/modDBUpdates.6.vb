@@ -121,7 +121,6 @@ Partial Module modDBUpdates
 
     Friend Sub TradeStepToBinary2007PR2C(ByVal oTradeStep As ITradeStep, ByVal oWriter As BinaryWriter)
         Dim oCondition As ITradeCondition
-        Dim nNumConditions As Integer
 
         oWriter.Write(oTradeStep.QuantityPercent)
         oWriter.Write(oTradeStep.IsLong)
@@ -132,11 +131,7 @@ Partial Module modDBUpdates
 
         ' Conditions of type ctNone are not written. The reader gives that type to stop conditions
         ' whose stop could not be rebuilt.
-        nNumConditions = 0
-        For Each oCondition In oTradeStep.Conditions
-            If oCondition.ConditionType <> ITradeCondition.enuConditionType.ctNone Then nNumConditions += 1
-        Next
-        oWriter.Write(nNumConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         For Each oCondition In oTradeStep.Conditions
             If oCondition.ConditionType <> ITradeCondition.enuConditionType.ctNone Then
                 TradeConditionToBinary2007PR2C(oCondition, oWriter)
@@ -447,7 +442,6 @@ Partial Module modDBUpdates
 
     Friend Sub TradeStepToBinary2007PR3A(ByVal oTradeStep As ITradeStep, ByVal oWriter As BinaryWriter)
         Dim oCondition As ITradeCondition
-        Dim nNumConditions As Integer
 
         oWriter.Write(oTradeStep.QuantityPercent)
         oWriter.Write(oTradeStep.IsLong)
@@ -458,11 +452,7 @@ Partial Module modDBUpdates
 
         ' Conditions of type ctNone are not written. The reader gives that type to stop conditions
         ' whose stop could not be rebuilt.
-        nNumConditions = 0
-        For Each oCondition In oTradeStep.Conditions
-            If oCondition.ConditionType <> ITradeCondition.enuConditionType.ctNone Then nNumConditions += 1
-        Next
-        oWriter.Write(nNumConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         For Each oCondition In oTradeStep.Conditions
             If oCondition.ConditionType <> ITradeCondition.enuConditionType.ctNone Then
                 TradeConditionToBinary2007PR3A(oCondition, oWriter)

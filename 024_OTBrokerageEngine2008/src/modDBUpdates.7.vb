@@ -209,7 +209,6 @@ Partial Module modDBUpdates
     ''' </summary>
     Friend Sub TradeStepToBinary2007PR3E(ByVal oTradeStep As ITradeStep, ByVal oWriter As BinaryWriter)
         Dim oTradeCondition As ITradeCondition
-        Dim nNumConditions As Int32
 
         oWriter.Write(oTradeStep.QuantityPercent)
         oWriter.Write(oTradeStep.IsLong)
@@ -217,13 +216,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        nNumConditions = 0
-        For Each oTradeCondition In oTradeStep.Conditions
-            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ConditionNone Then
-                nNumConditions += 1
-            End If
-        Next oTradeCondition
-        oWriter.Write(nNumConditions) ' Redundant, but keep to support reverse compatibility
+        oWriter.Write(WrittenConditionCount(oTradeStep)) ' Redundant, but keep to support reverse compatibility
         For Each oTradeCondition In oTradeStep.Conditions
             If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ConditionNone Then
                 TradeConditionToBinary2007PR3E(oTradeCondition, oWriter)
@@ -641,7 +634,6 @@ Partial Module modDBUpdates
     ''' </summary>
     Friend Sub TradeStepToBinary2007PR3I(ByVal oTradeStep As ITradeStep, ByVal oWriter As BinaryWriter)
         Dim oTradeCondition As ITradeCondition
-        Dim nNumConditions As Int32
 
         oWriter.Write(oTradeStep.QuantityPercent)
         oWriter.Write(oTradeStep.IsLong)
@@ -649,13 +641,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        nNumConditions = 0
-        For Each oTradeCondition In oTradeStep.Conditions
-            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ConditionNone Then
-                nNumConditions += 1
-            End If
-        Next oTradeCondition
-        oWriter.Write(nNumConditions) ' Redundant, but keep to support reverse compatibility
+        oWriter.Write(WrittenConditionCount(oTradeStep)) ' Redundant, but keep to support reverse compatibility
         For Each oTradeCondition In oTradeStep.Conditions
             If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ConditionNone Then
                 TradeConditionToBinary2007PR3I(oTradeCondition, oWriter)

@@ -267,13 +267,7 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        Dim nWrittenConditions As Integer = 0
-        For Each c As ITradeCondition In oTradeStep.Conditions
-            If c.ConditionType <> ITradeCondition.enuConditionType.None Then
-                nWrittenConditions += 1
-            End If
-        Next
-        oWriter.Write(nWrittenConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
 
         For Each c As ITradeCondition In oTradeStep.Conditions
             If c.ConditionType <> ITradeCondition.enuConditionType.None Then

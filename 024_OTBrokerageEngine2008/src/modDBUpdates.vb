@@ -556,6 +556,19 @@ Partial Module modDBUpdates
 
     End Sub
 
+    ''' <summary>
+    ''' The number of a step's conditions that the binary writers write: those whose type is not
+    ''' None (an unset condition, or a stop the reader could not rebuild). The readers read exactly
+    ''' this many.
+    ''' </summary>
+    Private Function WrittenConditionCount(ByVal oTradeStep As ITradeStep) As Integer
+        Dim nCount As Integer = 0
+        For Each oTradeCondition As ITradeCondition In oTradeStep.Conditions
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.None Then nCount += 1
+        Next
+        Return nCount
+    End Function
+
 #End Region
 
 #End Region
