@@ -358,10 +358,6 @@ Partial Public Class CStrategyManager
 
 					If Not bValidSignal Then
 						'Copy signals
-						If anBackupRecVotedSig Is Nothing Then
-							ReDim anBackupRecVotedSig(anRecVotedSig.Length - 1)
-							anRecVotedSig.CopyTo(anBackupRecVotedSig, 0)
-						End If
 
 						If nNumSig > 0 Then anDstSig(nNumSig - 1) = (anDstSig(nNumSig - 1) And 252643312)
 

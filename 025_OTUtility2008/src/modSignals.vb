@@ -533,7 +533,6 @@ Public Module modSignals
                 Case SIG_ORDER_ENTER_SHORT: Return TL("Enter Short")
                 Case SIG_ORDER_EXIT_LONG:   Return TL("Exit Long")
                 Case SIG_ORDER_EXIT_SHORT:  Return TL("Exit Short")
-                Case SIG_ORDER_CANCELED:    Return TL("Cancelled")
                 Case Else:                  Return TL("Unknown:" & lSig)
             End Select
         Catch Er As Exception When FilterNativeException(IntPtr.Zero, sNATFilter)

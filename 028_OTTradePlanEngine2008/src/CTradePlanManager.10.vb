@@ -285,7 +285,6 @@ Partial Public Class CTradePlanManager
                             ' yet). Instead, we're just adding redudant parms into the binary data...i.e.,
                             ' symbol, periodicity, etc. because the loading code is expecting it..
                             oTradePlanTemplate.FromBinary("", "", "", "", -1, 255, 0, mcolAllStops, moOTUtility, oBReader)
-                            oBReader.Close()
                             ' Just give the strategy name as a way to uniquely identify the explicit source of the
                             ' signal.
                             oTradePlanTemplate.LongPlan.TradePlanBase = "Signal:" & sStrategy
