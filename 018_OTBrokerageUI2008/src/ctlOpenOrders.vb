@@ -196,13 +196,21 @@ Friend Class ctlOpenOrders
 
     End Sub
 
+    ''' <summary>
+    ''' True when a row is selected that the view still holds; the view shrinks when its timer
+    ''' clears rows, so a selected row number can be stale.
+    ''' </summary>
+    Private Function HasSelectedOrder() As Boolean
+        Return tdbOpenOrders.SelectedRows.Count > 0 AndAlso tdbOpenOrders.SelectedRows.Item(0) >= 0 AndAlso tdbOpenOrders.SelectedRows.Item(0) < mdvOpenOrders.Count
+    End Function
+
     Private Sub cmdCancelOrder_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCancelOrder.Click, mnuOrdersCancel.Click
 
         Dim sNativeStack As String = String.Empty
 
         Try
 
-            If tdbOpenOrders.SelectedRows.Count > 0 AndAlso tdbOpenOrders.SelectedRows.Item(0) >= 0 AndAlso tdbOpenOrders.SelectedRows.Item(0) < mdvOpenOrders.Count Then
+            If HasSelectedOrder() Then
                 Dim sOrderNumber As String
                 Dim nRow As Integer
 
@@ -247,7 +255,7 @@ Friend Class ctlOpenOrders
 
         Try
 
-            If tdbOpenOrders.SelectedRows.Count > 0 AndAlso tdbOpenOrders.SelectedRows.Item(0) >= 0 AndAlso tdbOpenOrders.SelectedRows.Item(0) < mdvOpenOrders.Count Then
+            If HasSelectedOrder() Then
                 Dim sOrderNumber As String
                 Dim nRow As Integer
 

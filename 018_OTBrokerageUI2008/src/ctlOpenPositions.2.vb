@@ -29,7 +29,7 @@ Partial Friend Class ctlOpenPositions
         Dim nIndex As Integer
         Dim oPosition As IPosition
 
-        If tdbOpenPositions.SelectedRows.Count = 0 OrElse tdbOpenPositions.SelectedRows(0) < 0 OrElse tdbOpenPositions.SelectedRows(0) >= mdvPositions.Count Then
+        If Not HasSelectedPosition() Then
             MsgBox(TL("Select a position to remove."), MsgBoxStyle.Information, TL("Remove Position"))
             Exit Sub
         End If

@@ -274,7 +274,7 @@ Friend Class ctlOpenPositions
             Dim frmNewPos As New frmNewPosition
             Dim nIndex As Integer
 
-            If tdbOpenPositions.SelectedRows.Count > 0 AndAlso tdbOpenPositions.SelectedRows(0) >= 0 AndAlso tdbOpenPositions.SelectedRows(0) < mdvPositions.Count Then
+            If HasSelectedPosition() Then
                 nIndex = tdbOpenPositions.SelectedRows(0)
 
                 ' The host receives a new CPosition holding only the key columns plus entry date
@@ -310,7 +310,7 @@ Friend Class ctlOpenPositions
 
             ' Both the button and the context menu entry end here. The host gets only the five key
             ' values and decides what closing means.
-            If tdbOpenPositions.SelectedRows.Count > 0 AndAlso tdbOpenPositions.SelectedRows(0) >= 0 AndAlso tdbOpenPositions.SelectedRows(0) < mdvPositions.Count Then
+            If HasSelectedPosition() Then
                 nIndex = tdbOpenPositions.SelectedRows(0)
 
                 sSymbol = CStr(mdvPositions(nIndex).Item("Symbol"))
@@ -364,6 +364,14 @@ Friend Class ctlOpenPositions
         cmdEditPosition.Enabled = Not (tdbOpenPositions.SelectedRows.Count = 0) And Not mbVirtualBroker
         cmdClosePosition.Enabled = Not (tdbOpenPositions.SelectedRows.Count = 0)
     End Sub
+
+    ''' <summary>
+    ''' True when a row is selected that the view still holds; the view shrinks when its rows are
+    ''' cleared, so a selected row number can be stale.
+    ''' </summary>
+    Private Function HasSelectedPosition() As Boolean
+        Return tdbOpenPositions.SelectedRows.Count > 0 AndAlso tdbOpenPositions.SelectedRows(0) >= 0 AndAlso tdbOpenPositions.SelectedRows(0) < mdvPositions.Count
+    End Function
 
     Private Sub InitializeDataTables()
         ' VB array bounds are inclusive, so (4) gives the five key slots 0 to 4.
