@@ -870,15 +870,10 @@ SetState:
 				' -------------------------------------------------
 				If OTBrokerageUtility2008.COrderUtils.IsLimitOrder(oCondition.OrderType) And bStopPrice = False Then
 					oCondition.AdjustedOffset = oCondition.LimitOffset
-				End If
-
-				' Save off the original offset into the
-				' Adjusting Offset:
-				' -------------------------------------------------
-				If OTBrokerageUtility2008.COrderUtils.IsStopOrder(oCondition.OrderType) = True And Not (OTBrokerageUtility2008.COrderUtils.IsLimitOrder(oCondition.OrderType) And bStopPrice = False) Then
-					' These checks are not exclusive. For a type that counts as both limit and
-					' stop, the stop offset is saved only when the stop price is dragged. The
-					' trailing offset still overwrites what was saved before.
+				ElseIf OTBrokerageUtility2008.COrderUtils.IsStopOrder(oCondition.OrderType) = True Then
+					' For a type that counts as both limit and stop, the stop offset is saved only
+					' when the stop price is dragged. The trailing offset still overwrites what
+					' was saved before.
 					oCondition.AdjustedOffset = oCondition.StopOffset
 				End If
 

@@ -254,9 +254,7 @@ Partial Public Class CTradePlanManager
     Private Sub RevertAdjustedLevels(ByVal oOrder As AlbeTix.ITradePlanOrder, ByVal bStopPrice As Boolean)
         If COrderUtils.IsLimitOrder(oOrder.OrderType) And Not bStopPrice Then
             oOrder.LimitOffset = oOrder.AdjustedOffset
-        End If
-
-        If COrderUtils.IsStopOrder(oOrder.OrderType) And Not (COrderUtils.IsLimitOrder(oOrder.OrderType) And Not bStopPrice) Then
+        ElseIf COrderUtils.IsStopOrder(oOrder.OrderType) Then
             oOrder.StopOffset = oOrder.AdjustedOffset
         End If
 
