@@ -532,6 +532,7 @@ Partial Public Class ctlTradePlanEditor
         'Get the next step of the step
         If dvTradePlan.Count > 0 Then
             NextStep = CInt(dvTradePlan(0)("Next"))
+            dvTradePlan.Dispose()
         Else
             dvTradePlan.Dispose()
             Return 0
@@ -905,6 +906,7 @@ Partial Public Class ctlTradePlanEditor
         oStep.QuantityPercent = 0
         If nSelectedStep < 0 Then
             moTradePlan.AddTradeStep(oStep)
+            nSelectedStep = moTradePlan.NumSteps - 2
         Else
             moTradePlan.InsertTradeStep(nSelectedStep + 1, oStep)
         End If

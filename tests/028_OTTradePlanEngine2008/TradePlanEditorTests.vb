@@ -85,6 +85,30 @@ Public Class TradePlanEditorTests
         End Try
     End Sub
 
+    ''' <summary>Insert Step with no row selected appends the step, selects it and leaves the earlier steps' next-step targets as they were.</summary>
+    <Fact>
+    Public Sub InsertingAStepWithNoRowSelectedAppendsItAndKeepsTheTargets()
+        Dim oForm As New Form
+        Dim oPlan As ITradePlan = Nothing
+        Try
+            Dim oEditor As ctlTradePlanEditor = ShowNewPlan(oForm, oPlan)
+            Dim nFlags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+            Dim oBack As ITradeCondition = New CTradeCondition
+            oBack.NextStep = 1
+            oPlan.Steps(1).AddCondition(oBack)
+            CType(oEditor.Controls.Find("tdbTPView", True)(0), C1.Win.C1TrueDBGrid.C1TrueDBGrid).SelectedRows.Clear()
+            GetType(ctlTradePlanEditor).GetMethod("InsertTradeStep", nFlags).Invoke(oEditor, New Object() {Nothing, EventArgs.Empty})
+
+            Assert.Equal(3, oPlan.NumSteps)
+            Assert.Equal(1, oPlan.Steps(1).Conditions(0).NextStep)
+            Dim aoSelection() As Object = {0, 0, False}
+            GetType(ctlTradePlanEditor).GetMethod("GetCurrentSelections", nFlags).Invoke(oEditor, aoSelection)
+            Assert.Equal(2, CInt(aoSelection(0)))
+        Finally
+            oForm.Close()
+        End Try
+    End Sub
+
     Private Shared Function FindGrid(ByVal oParent As Control) As DataGridView
         For Each oChild As Control In oParent.Controls
             If TypeOf oChild Is DataGridView Then Return CType(oChild, DataGridView)
