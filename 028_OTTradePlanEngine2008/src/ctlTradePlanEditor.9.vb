@@ -381,6 +381,7 @@ Partial Public Class ctlTradePlanEditor
 
             '--- Show dialog
             oBuilder.ShowDialog()
+            oBuilder.Dispose()
             oBuilder = Nothing
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeException)
