@@ -21,6 +21,7 @@ Friend Class CExpParser
     ''' </summary>
     Private moVarLink As New SortedList(New CaseInsensitiveComparer)
     Private mbInitVal As Boolean
+    Private msInitVar As String
     Private msFuncHeader As String
     Private msLargeFunctCode As String
     Private moArrVarList As SortedList
@@ -1017,9 +1018,10 @@ Friend Class CExpParser
             If nEndPos = -1 Then
                 moUtils.AddToErrors(sInput, "Missing closing ""]""", nLineNum)
             End If
+            ' An operator inside "[...]", as in "x[n-1]", must not split. The search moves past
+            ' "]", so the whole text through "]" stays in one operand.
+            If nPos < nIndex AndAlso nIndex < nEndPos Then nIndex = sInput.IndexOfAny(chDelimeters, nEndPos + 1)
             If nIndex > 0 Then
-                ' An operator inside "[...]", as in "x[n-1]", must not split. The whole text
-                ' through "]" becomes one operand and no operator is recorded.
                 If nPos < nIndex AndAlso nIndex < nEndPos Then 'added 19 May 2003
                     'bug fixes here to avoid endless loop
                     sParam += sInput.Substring(0, nEndPos + 1).Trim() + "|"
@@ -1108,7 +1110,9 @@ Friend Class CExpParser
                 nIndex = nIndex + vbTab + moUtils.CodeHelper(sTempVar + " = " + CType(mnNBars, String))
                 nIndex = nIndex + moUtils.CodeHelper("End If") + vbCrLf
                 mbInitVal = True
+                msInitVar = sTempVar
             End If
+            sTempVar = msInitVar
             nIndex = nIndex & vbTab & "For " + msLoopVar & " = " & sTempVar & " to " & msNumRec & " - 1 " & vbCrLf
         Else
             nIndex = nIndex & vbTab & "For " + msLoopVar & " = " & initValue & " to " & msNumRec & " - 1 " & vbCrLf
