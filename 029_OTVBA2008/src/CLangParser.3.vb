@@ -486,7 +486,7 @@ Partial Friend Class CLangParser
 				sNewLine = sNewLine & sCompet & ", "
 			Else
 				If (isDeclaredNnumVar(sCompet)) Then
-					sNewLine = sLine
+					sNewLine = sLine & ", "
 				ElseIf (sCompet.IndexOf(" "c) <> -1) Then
 					moUtils.AddToErrors(sLine, "there should be spaces between keywords", mnOriLineNum)
 				Else
@@ -622,7 +622,7 @@ Partial Friend Class CLangParser
 			If (sFootCode Is Nothing) OrElse (sFootCode.Length = 0) Then
 				sReportExp = HandleRelaExpVars(sLoopVar, sNewCond, sBitWiseExp, sKey, sThenExp, Nothing)
 			Else
-				If (sLoopBar Is Nothing) OrElse (sLoopBar.Length = 0) Then
+				If (sLoopBar Is Nothing) OrElse (sLoopBar.Trim.Length = 0) Then
 					sReportExp = sFootCode & vbTab & HandleRelaExpVars(sLoopVar, sNewCond, sBitWiseExp, sKey, sThenExp, sBarCode)
 				Else
 					' Footage code runs inside its own copy of the bar guard, closed here, ahead
@@ -909,7 +909,7 @@ Partial Friend Class CLangParser
 			' " 10".
 			sOriStr = sOldCode.Substring(nPosTo + 1)
 		Else
-			sTestvarExp = (sOldCode.Substring(nPosTo + 1, (nPosStep - nPosTo - 2)))
+			sOriStr = (sOldCode.Substring(nPosTo + 1, (nPosStep - nPosTo - 2)))
 		End If
 		
 		sTestvarExp = ParseOriLine(sOriStr, sVarName, False, bHasError)
@@ -927,12 +927,12 @@ Partial Friend Class CLangParser
 			
 		End If
 		
-		sNewCode = CParserUtils.ReplaceStringWith(sNewCode, "to" & sOriStr, " To " & sTestvarExp)
+		sNewCode = CParserUtils.ReplaceStringWith(sNewCode, "to" & sOriStr, " To " & sTestvarExp & " ")
 		
 		If (nPosStep > 0) Then
 			' nPosStep is 1-based, so +3 skips the four letters of "Step".
 			sTestvarExp = sOldCode.Substring(nPosStep + 3)
-			sNewCode = TestVariable(sTestvarExp, sVarName, sOldCode, "Step")
+			sNewCode = TestVariable(sTestvarExp, sVarName, sNewCode, "Step")
 		End If
 		
 		sNewCode = sCode & IIf(sCode.Length > 0, vbCrLf & vbTab & vbTab, "") & sNewCode
