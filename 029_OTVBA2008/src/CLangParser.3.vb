@@ -771,11 +771,13 @@ Partial Friend Class CLangParser
 			sCaseEx = sCaseEx & " Case "
 			For nIndex = 0 To asPhrases.Length - 2
 				sExp = ParseOriLine(asPhrases(nIndex), sVarname, True, bHasError)
+				If (bHasError) Then Return Nothing
 				sCaseEx = sCaseEx & sExp.Trim & ", "
 			Next 
 			
 			' The last phrase is handled separately so it ends with a line break instead of ", ".
 			sExp = ParseOriLine(asPhrases(asPhrases.Length - 1), sVarname, True, bHasError)
+			If (bHasError) Then Return Nothing
 			If (sExp.Length > 0) Then
 				sCaseEx = sCaseEx & sExp & vbCrLf
 			End If
@@ -828,11 +830,13 @@ Partial Friend Class CLangParser
 				End If
 				sRetVal = sRetVal & sExp & ", "
 				sExp = ParseOriLine(sCondForIif(1), sVarname, True, bHasError)
+				If (bHasError) Then Return Nothing
 				If (sExp.Length > 0) Then
 					sRetVal = sRetVal & sExp.Trim & ", "
 				End If
 				
 				sExp = ParseOriLine(sCondForIif(2), sVarname, True, bHasError)
+				If (bHasError) Then Return Nothing
 				If (sExp.Length > 0) Then
 					sRetVal = sRetVal & sExp.Trim & ")"
 				End If
@@ -891,11 +895,11 @@ Partial Friend Class CLangParser
 			' nPosTo 11, giving " i = 1 ".
 			sOriStr = sOldCode.Substring(3, nPosTo - 4)
 			asPhrases = Split(sOriStr, "=")
-			sNewStr = " " & ParseOriLine(sOriStr, sVarName, True, bHasError).Trim & " "
+			sNewStr = ParseOriLine(sOriStr, sVarName, True, bHasError)
 			If (bHasError) Then
 				Return False
 			Else
-				sNewCode = sOldCode.Replace(sOriStr, sNewStr)
+				sNewCode = sOldCode.Replace(sOriStr, " " & sNewStr.Trim & " ")
 			End If
 		Else
 			moUtils.AddToErrors(sLine, "Invalid syntax for ""For"" Loop. Missing ""To"" ", mnOriLineNum)

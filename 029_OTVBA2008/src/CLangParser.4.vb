@@ -338,6 +338,10 @@ Partial Friend Class CLangParser
 
         If nPos = -1 Then
             sRHS = HandleOriExpressions(sLine, sVarName, sBarString, bBarHandled)
+            If sRHS Is Nothing Then
+                bError = True
+                Return Nothing
+            End If
 
             ' An expression statement with a bar offset emits its code into the loop body when
             ' inside a structured loop, otherwise into the loop header.
@@ -378,12 +382,20 @@ Partial Friend Class CLangParser
             ' last four parameters added for parsing a part of a big math expression
             If bRela Then  ' relationship expression
                 sLHS = HandleOriExpressions(sLHS, sVarName, sBarString, False)
+                If sLHS Is Nothing Then
+                    bError = True
+                    Return Nothing
+                End If
                 If sLHS.StartsWith("_NAArrVar") AndAlso sLHS.IndexOf("(_NALoopVar") = -1 Then
                     sLHS = FormatVariable(sLHS, sVarName)
                     bArrayCopy = False
                 End If
 
                 sRHS = HandleOriExpressions(sRHS, sVarName, sBarString, bBarHandled)
+                If sRHS Is Nothing Then
+                    bError = True
+                    Return Nothing
+                End If
 
                 If sRHS.StartsWith("_NAArrVar") AndAlso sRHS.IndexOf("(_NALoopVar") = -1 Then
                     sRHS = FormatVariable(sRHS, sVarName)
@@ -431,7 +443,12 @@ Partial Friend Class CLangParser
                 Return sResult.Trim
             End If
 
-            sRHS = ParseOriExp(sRHS, sVarName, Nothing).Trim()
+            sRHS = ParseOriExp(sRHS, sVarName, Nothing)
+            If sRHS Is Nothing Then
+                bError = True
+                Return Nothing
+            End If
+            sRHS = sRHS.Trim()
             sResult = CleanExpression(sRHS, True).Trim
             astrVar = ParseOperands(sResult, sOriStr, True, sVarName)
         End If
@@ -464,13 +481,16 @@ Partial Friend Class CLangParser
         End If
 
         Dim sResult As String
-        sExp = ParseOriExp(sExp, sLoopVar, Nothing).Trim()
+        sExp = ParseOriExp(sExp, sLoopVar, Nothing)
+        If sExp Is Nothing Then Return Nothing
+        sExp = sExp.Trim()
 
         sResult = sExp.Trim()
 
         sExp = CleanExpression(sExp, True).Trim()
 
-        sExp = ParseExpression(sExp, sLoopVar, svarInit, bWrappable).Trim
+        sExp = ParseExpression(sExp, sLoopVar, svarInit, bWrappable)
+        If sExp IsNot Nothing Then sExp = sExp.Trim
         If sExp Is Nothing OrElse sExp.Length = 0 Then Return sExp
 
         sResult = sExp
