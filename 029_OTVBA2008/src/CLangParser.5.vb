@@ -347,7 +347,7 @@ Partial Class CLangParser
                     If nThen = -1 Then
                         sLine = sLine.Substring(sCurExp.Length, nCom - sCurExp.Length - 1)
                     Else
-                        sLine = sLine.Substring(sCurExp.Length, nThen - sCurExp.Length - 1)
+                        sLine = sLine.Substring(sCurExp.Length, nThen - sCurExp.Length)
                         If Not Char.IsWhiteSpace(sLine.Chars(sLine.Length - 1)) Then
                             moUtils.AddToErrors(sLine, "need space before ""THEN""", mnOriLineNum)
                             Return False
@@ -726,9 +726,9 @@ Partial Class CLangParser
             ' Items up to the one holding "as" share its type. For "Dim a, b As Single", nIndex2 =
             ' 0 and nIndex1 = 1, so "a" and "b" both get Single.
             While nIndex1 < sorTemp.Length
-                ' Under Option Compare Text, this InStr ignores case and finds "as" anywhere in
-                ' the item.
-                If InStr(sorTemp(nIndex1), "as") > 0 Then
+                ' Under Option Compare Text, this InStr ignores case and finds " as " as a
+                ' separate word in the item.
+                If InStr(sorTemp(nIndex1), " as ") > 0 Then
                     ' An upper bound of nIndex1 - nIndex2 gives room for exactly the nIndex1 + 1 -
                     ' nIndex2 items copied.
                     ReDim sorvartemp(nIndex1 - nIndex2)

@@ -663,7 +663,7 @@ Public Class CParserUtils
                     nDepth += 1
                 ElseIf chChar = ")"c OrElse chChar = "]"c Then
                     nDepth -= 1
-                ElseIf nDepth = 0 AndAlso String.Compare(sExp, nIndex, sSeparator, 0, sSeparator.Length) = 0 Then
+                ElseIf nDepth = 0 AndAlso String.Compare(sExp, nIndex, sSeparator, 0, sSeparator.Length, True) = 0 Then
                     colParts.Add(sExp.Substring(nStart, nIndex - nStart).Trim())
                     nStart = nIndex + sSeparator.Length
                 End If
