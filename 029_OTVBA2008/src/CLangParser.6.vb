@@ -75,7 +75,7 @@ Partial Friend Class CLangParser
                         ' with its parentheses removed; an array clashes with a scalar of the same
                         ' bare name.
                         sName = sName + "()"
-                        If Not moArrVarList.ContainsKey(sName) And Not moVarList.ContainsKey(moUtils.GetNameOnly(sName)) Then
+                        If Not moArrVarList.ContainsKey(sName) And Not moVarList.ContainsKey(moUtils.GetNameOnly(sName)) And Not IsInArrayVariable(sName) Then
                             moArrVarList.Add(sName, sType)
                             Dim sTempVarForm As String
                             sTempVarForm = moUtils.RemoveParentheses(CType(oVars(I), String), False).Trim
@@ -222,7 +222,7 @@ Partial Friend Class CLangParser
                 If nCloseSquare = -1 Then Return False
                 If nCloseSquare < nOpenParen Then
                     If nOpenParen <> sExpression.Length - 1 Then Return False
-                ElseIf nOpen > nOpenParen AndAlso nCloseSquare <> nOpen - 1 Then
+                ElseIf nOpen > nOpenParen AndAlso (nOpenParen <> nOpen - 1 OrElse nCloseSquare <> sExpression.Length - 1) Then
                     Return False
                 End If
             End If
@@ -405,7 +405,7 @@ Partial Friend Class CLangParser
             sLeftOperand = sLine.Substring(0, nEqual)
             sRightOperand = sLine.Substring(nEqual + 1)
             nPos = 1 'a variable in the line can't be the first oeprand (before equal)
-            Do While nPos < sRightOperand.Length - 1 AndAlso nPos > 0
+            Do While nPos <= sRightOperand.Length AndAlso nPos > 0
                 If InStr(nPos, sRightOperand.Replace(" ", ""), sVar + "[", CompareMethod.Text) = 0 AndAlso InStr(nPos, sRightOperand, sVar, CompareMethod.Text) > 0 Then
                     Return True
                 End If
