@@ -229,7 +229,7 @@ Partial Class CLangParser
                                 bSelf, False, bCalc)
                         End If
 
-                        If Not bCalc AndAlso sResult.Length = 0 Then
+                        If Not bCalc AndAlso (sResult Is Nothing OrElse sResult.Length = 0) Then
                             Return Nothing
                         End If
                     End If
@@ -251,6 +251,7 @@ Partial Class CLangParser
         ' Prepends the bar guard once, unless sVarInit already contains it.
         If sBarInit IsNot Nothing AndAlso InStr(sVarInit, sBarInit) = 0 Then
             sVarInit = vbTab & sBarInit & vbTab & vbTab & sVarInit
+            bNeedEndIf = True
         End If
 
         Return sResult
@@ -609,8 +610,8 @@ Partial Class CLangParser
             End If
 
             ' Make sure the line does not end with ;
-            If sLine IsNot Nothing AndAlso _
-                sLine.Length > 0 Then
+            If sExp IsNot Nothing AndAlso _
+                sExp.Length > 0 Then
                 If Not Regex.IsMatch(sExp, ".*[^;]$", _
                                     RegexOptions.IgnoreCase) Then
                     moUtils.AddToErrors(sExp, " ; is an invalid line terminator", _
