@@ -93,6 +93,8 @@ Partial Friend Class CLangParser
 
                         If sVal.IndexOf("[") <> -1 Then
                             sBarExp = HandleBarValues(sVal, sLoopVar)
+                        Else
+                            sBarExp = Nothing
                         End If
 
                         sVal = ParseExpression(sVal, sLoopVar, sVarInit, bNeeded).Trim
@@ -361,12 +363,21 @@ Partial Friend Class CLangParser
             sParams = asResult(1)
             sParams = moUtils.RemoveParentheses(sParams, False).Trim
             ' Each name is added only once, compared without regard to case.
-            If moPassedinVars.BinarySearch(sParams, New CaseInsensitiveComparer) < 0 Then
+            If Not ContainsNoCase(moPassedinVars, sParams) Then
                 moPassedinVars.Add(sParams)
             End If
         Next nCount
 
     End Sub
+
+    Private Function ContainsNoCase(ByVal oList As IList, ByVal sName As String) As Boolean
+        For Each oItem As Object In oList
+            If String.Compare(CStr(oItem), sName, True) = 0 Then
+                Return True
+            End If
+        Next
+        Return False
+    End Function
 
     Private Function GetTheVarOnly(ByVal sVar As String) As String
         Dim nindex As Integer
@@ -767,6 +778,8 @@ Partial Friend Class CLangParser
         For nCount = 0 To asArgs.Length - 1
             If asArgs(nCount).IndexOf("[") <> -1 Then
                 sBarNum = moUtils.GetBarNum(asArgs(nCount), sLoopVar, mnOriLineNum)
+            Else
+                sBarNum = Nothing
             End If
             sVar = moUtils.GetNameOnly(asArgs(nCount))
             ' An argument without a bar offset disqualifies the function only if it must be
