@@ -1066,10 +1066,10 @@ Partial Friend Class CLangParser
         sTempValue = Nothing
         If bIsArray Then
             sOutput = moUtils.ReplaceArrayVariable(sVarLeft, sNumRec, "1") ' to keep the structure of the code
-            sTempValue = "If " & sNumRec & " = 0 " & vbCrLf & vbTab & vbTab _
+            sTempValue = "If " & sNumRec & " = 0 Then" & vbCrLf & vbTab & vbTab _
                 & sVarRightExp & " = " & sExpRight & vbCrLf & vbTab _
                 & "Else" & vbCrLf & vbTab & vbTab _
-                & sVarRightExp & " = " & CParserUtils.ReplaceStringWith(sExpRight, sArr, sOutput) & "))" & vbCrLf & vbTab & "End If"
+                & sVarRightExp & " = " & CParserUtils.ReplaceStringWith(sExpRight, sArr, sOutput) & vbCrLf & vbTab & "End If"
         Else
 
             ' Bar 0 has no previous element, so the full expression is assigned. On later bars the
