@@ -319,9 +319,9 @@ Partial Friend Class CLangParser
         If sLine = "" Then Return ""
         If CheckSubRoutines(sLine) Then Return "" ' Handles cases that can be called in subroutines
 
-        ' Any line containing "Dim", compared without case, is treated as a declaration and
-        ' produces no code here.
-        If InStr(sLine, "Dim", CompareMethod.Text) > 0 Then
+        ' A line starting with the word "Dim" or "ReDim", compared without case, is treated as a
+        ' declaration and produces no code here.
+        If moUtils.IsBeginKeyword(sLine, "Dim", mnOriLineNum) OrElse moUtils.IsBeginKeyword(sLine, "ReDim", mnOriLineNum) Then
             ParseVarDecl(sLine, sVarName)
             Return ""
         End If

@@ -188,8 +188,8 @@ Partial Class CLangParser
             nIndex = sLine.IndexOf("=")
             ' Lines whose "=" belongs to break, debugmsg, return or a compound operator are not
             ' treated as assignments.
-            If nIndex = -1 OrElse sLine.ToLower.StartsWith("break") _
-                 OrElse sLine.ToLower.StartsWith("debugmsg") _
+            If nIndex = -1 OrElse moUtils.IsBeginKeyword(sLine, "break", mnOriLineNum) _
+                 OrElse moUtils.IsBeginKeyword(sLine, "debugmsg", mnOriLineNum) _
                  OrElse sLine.ToLower().StartsWith("return ") _
                  OrElse IsCombinedOptWithEqual(sLine, nIndex, True, bErr) Then
                 Continue While

@@ -1034,9 +1034,9 @@ Partial Friend Class CLangParser
 
         If CheckSubRoutines(sLine) Then Return Nothing ' Utility to check if they are subs.
 
-        ' Any line containing "Dim" in any case, even inside a longer word, is handled as a
+        ' A line starting with the word "Dim" or "ReDim" in any case is handled as a
         ' declaration and produces no code here.
-        If InStr(sLine, "Dim", CompareMethod.Text) > 0 Then
+        If moUtils.IsBeginKeyword(sLine, "Dim", mnOriLineNum) OrElse moUtils.IsBeginKeyword(sLine, "ReDim", mnOriLineNum) Then
             ' Parse variable declaration
             ParseVarDecl(sLine, sVarName) ' Get all the locally declared variables
             Return Nothing
@@ -1061,7 +1061,7 @@ Partial Friend Class CLangParser
             Return sExp
         Else
             ' Continue to process the lines!
-            If sLine.Trim.ToLower.StartsWith("break") OrElse sLine.Trim.ToLower.StartsWith("debugmsg") Then
+            If moUtils.IsBeginKeyword(sLine, "break", mnOriLineNum) OrElse moUtils.IsBeginKeyword(sLine, "debugmsg", mnOriLineNum) Then
                 If sLine.IndexOf("("c) > 0 Then
                     If CParserUtils.FindClosingPosition(sLine, sLine.IndexOf("("c)) > 0 Then
                         sLine = ParseExpression(sLine, sVarName, sExpLine, False)

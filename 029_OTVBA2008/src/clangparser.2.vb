@@ -531,7 +531,7 @@ Partial Friend Class CLangParser
         For Each sKey In moOriFile.Keys
             ' Every break/debugmsg entry is scanned whatever the left side is. The result is 0
             ' when there are none.
-            If sKey.ToLower.Trim.StartsWith("debugmsg") OrElse sKey.ToLower.Trim.StartsWith("break") Then
+            If moUtils.IsBeginKeyword(sKey, "debugmsg", mnOriLineNum) OrElse moUtils.IsBeginKeyword(sKey, "break", mnOriLineNum) Then
 
                 sDebugExp = CStr(moOriFile(sKey.Trim()))
 
