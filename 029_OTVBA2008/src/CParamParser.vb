@@ -103,10 +103,14 @@ Partial Friend Class CParamParser
         Else
             nCount = maoParamsList.Length
         End If
-        ' With no directives this gives a zero-length array.
-        ReDim asParams(nCount - 1)
+        ' Only param entries with arguments are listed, in the order that GenerateCode numbers
+        ' them, so the names line up with afParam. With none this gives a zero-length array.
+        ReDim asParams(-1)
         For i = 0 To nCount - 1
-            asParams(i) = maoParamsList(i).sParams.Split("|"c)(1) 'Second element is keyword for script
+            If maoParamsList(i).oValues.Count > 0 AndAlso StrComp(maoParamsList(i).sParams.Split("|"c)(0), "param", CompareMethod.Text) = 0 Then
+                ReDim Preserve asParams(asParams.Length)
+                asParams(asParams.Length - 1) = maoParamsList(i).sParams.Split("|"c)(1) 'Second element is keyword for script
+            End If
         Next
         Return asParams
     End Function
@@ -143,7 +147,7 @@ Partial Friend Class CParamParser
                 sLine = sLine.Trim()
                 ' The leading apostrophe turns the directive into a Visual Basic comment, so
                 ' the script still compiles.
-                sCode = sCode.Replace(sLine, "'" & sLine) ' to comment out
+                sCode = sCode.Insert(sCode.LastIndexOf(sLine, nSec - 1), "'") ' to comment out
                 ' This accounts for the apostrophe that was just inserted into sCode.
                 nSec += 1 'increment index
             End If
@@ -248,12 +252,14 @@ Partial Friend Class CParamParser
                     nCommaCount = 0
                 End If
                 If StrComp(asParamArr(0), "param", CompareMethod.Text) = 0 Then
+                    nCommaCount = nParamCount
                     nParamCount += 1
 
                 End If
                 ' For a parameter with arguments, this emits a line such as: Ref.param(0,
-                ' "Period", 14). The index is the position within the run of directives that
-                ' share a keyword.
+                ' "Period", 14). For param the index is the position among all param entries
+                ' with arguments; otherwise it is the position within the run of directives
+                ' that share a keyword.
                 msCode &= vbTab & msValRef & "." & asParamArr(0) & "(" & nCommaCount & ", """ & asParamArr(1) & """, "
                 For j = 0 To oValues.Count - 2
                     If oValues.Count = 1 Then
@@ -271,7 +277,9 @@ Partial Friend Class CParamParser
 
                 ' The plug-in variable takes its name from the directive value. This is why
                 ' param names are checked as valid .NET names.
-                msPlugIns &= vbTab & "Dim " & asParamArr(1) & " As Single = afParam(" & nCommaCount & ")" & vbCrLf
+                If StrComp(asParamArr(0), "param", CompareMethod.Text) = 0 Then
+                    msPlugIns &= vbTab & "Dim " & asParamArr(1) & " As Single = afParam(" & nCommaCount & ")" & vbCrLf
+                End If
             Else ' no argument or non parameter directive
                 msCode &= vbTab & msValRef & "." & asParamArr(0) & "(""" & asParamArr(1) & """)" & vbCrLf
                 moUtils.UpdateLineTable(maoParamsList(i).nLineNum)
