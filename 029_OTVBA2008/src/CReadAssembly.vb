@@ -54,7 +54,7 @@ Public Class CReadAssembly
         Dim aoParameters() As ParameterInfo
         Dim i As Integer
         Dim j As Integer
-        Dim sParamAttr As String = Nothing
+        Dim sParamAttr As String = String.Empty
 
         aoParameters = oMethodInfo.GetParameters()
         For i = 0 To aoParameters.Length - 1
@@ -69,7 +69,7 @@ Public Class CReadAssembly
         Next
 
         ' Drops the trailing pipe.
-        sParamAttr = Left(sParamAttr, sParamAttr.Length - 1)
+        If sParamAttr.Length > 0 Then sParamAttr = Left(sParamAttr, sParamAttr.Length - 1)
         Return sParamAttr
 
     End Function
