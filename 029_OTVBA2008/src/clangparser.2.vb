@@ -145,9 +145,10 @@ Partial Friend Class CLangParser
         ' and code-table handling.
         If moNNumVarList.ContainsKey(sExp1.Trim()) AndAlso StrComp(CStr(moNNumVarList(sExp1)), "String", CompareMethod.Text) <> 0 Then
             If bToWrap AndAlso InStr(sRetVal, "(" + sLoopVar, CompareMethod.Text) > 0 Then
-                ' Every occurrence of the loop variable text is replaced by the last record index.
+                ' Every whole-name occurrence of the loop variable outside string literals is
+                ' replaced by the last record index.
                 ' For example, with loop variable i and msNumRec nRec, "x(i)" becomes "x(nRec-1)".
-                sRetVal = sRetVal.Replace(sLoopVar, msNumRec + "-1")
+                sRetVal = CParserUtils.ReplaceNonString(sRetVal, sLoopVar, msNumRec + "-1", True)
             End If
             Return sRetVal
         End If
