@@ -492,8 +492,8 @@ Partial Public Class frmIDE
 
         ' Check if an ineligible directory is selected, if so select the Root node.
         Dim nSelectedNode As TreeNode = TreeView1.SelectedNode
-        If nSelectedNode.Parent IsNot Nothing Then nSelectedNode = nSelectedNode.Parent
-        Dim sDirectory As String = nSelectedNode.Text
+        If nSelectedNode IsNot Nothing AndAlso nSelectedNode.Parent IsNot Nothing Then nSelectedNode = nSelectedNode.Parent
+        Dim sDirectory As String = If(nSelectedNode Is Nothing, CIDE.GetScriptDirectory(nScriptType, ""), nSelectedNode.Text)
 
         ' New files are not placed in a global directory. They go to the default directory for
         ' their script type instead.
