@@ -326,10 +326,10 @@ Partial Public Class frmIDE
                 If IsNumeric(sLine) = True Then
                     ' -1 here because the editor lines are 0 based..
                     iCurrentLineNumber = CInt(sLine) - 1
-                    ' The clamp compares the typed value, not the rounded one. For example, 250
+                    ' The upper clamp compares the typed value, not the rounded one. For example, 250
                     ' typed in a 100-line document gives CSng 250 > 99, so the caret goes to line
                     ' index 99, the last line.
-                    If CSng(sLine) < 0 Then
+                    If iCurrentLineNumber < 0 Then
                         iCurrentLineNumber = 0
                     ElseIf CSng(sLine) > (iTotalNumberOfLines - 1) Then
                         iCurrentLineNumber = iTotalNumberOfLines - 1
@@ -363,6 +363,7 @@ Partial Public Class frmIDE
 
             ' A root node is itself the project folder. A child node compiles the project of its
             ' parent folder.
+            If (TreeView1.SelectedNode Is Nothing) Then Exit Sub
             If (TreeView1.SelectedNode.Parent Is Nothing) Then
                 sParentDirectory = TreeView1.SelectedNode.Text
             Else
