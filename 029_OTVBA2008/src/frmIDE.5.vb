@@ -522,7 +522,7 @@ Partial Public Class frmIDE
 
                     ' Without a line part, the file is still opened but the caret is not moved,
                     ' and the search goes on to later lines.
-                    If vParts(1).IndexOf(":") <> -1 Then
+                    If vParts.Length > 1 AndAlso vParts(1).IndexOf(":") <> -1 Then
                         sFileName = Split(vParts(1), ":")(1).Trim
                         nLine = Integer.Parse(sFileName) - 1
 
