@@ -67,7 +67,7 @@ Friend Class frmMsgBox
                     lblMessage.Width = sizeMesg.Width
                 End If
             End If
-            Me.Width = lblMessage.Left + lblMessage.Width
+            Me.Width = lblMessage.Left + lblMessage.Width + (Me.Width - Me.ClientSize.Width)
             cmdOK.Left = (Me.ClientRectangle.Width - cmdOK.Width) / 2
             cmdOK.Top = lblMessage.Top + lblMessage.Height + cmdOK.Height
             ' The extra 20% leaves room for the borders. For example, a caption height of 23, a

@@ -83,7 +83,7 @@ Partial Friend Class frmMsgBox
                     lblMessage.Width = CInt(sizeDisplayString.Width)
                 End If
             End If
-            Me.Width = lblMessage.Left + lblMessage.Width
+            Me.Width = lblMessage.Left + lblMessage.Width + (Me.Width - Me.ClientSize.Width)
 
             'Position OK button
             cmdOK.Left = CInt((Me.ClientRectangle.Width - cmdOK.Width) / 2)
@@ -97,6 +97,7 @@ Partial Friend Class frmMsgBox
             ' Sized for three digits, so counts up to 999 fit in the bottom-right corner.
             lblElapsed.Left = CInt(Me.ClientRectangle.Width - sizeDisplayString.Width)
             lblElapsed.Top = CInt(Me.ClientRectangle.Height - sizeDisplayString.Height)
+            g.Dispose()
 
             'Start timer
             mnTimeoutNumSec = nTimeout
