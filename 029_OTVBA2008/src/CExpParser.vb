@@ -1022,16 +1022,9 @@ Friend Class CExpParser
             ' "]", so the whole text through "]" stays in one operand.
             If nPos < nIndex AndAlso nIndex < nEndPos Then nIndex = sInput.IndexOfAny(chDelimeters, nEndPos + 1)
             If nIndex > 0 Then
-                If nPos < nIndex AndAlso nIndex < nEndPos Then 'added 19 May 2003
-                    'bug fixes here to avoid endless loop
-                    sParam += sInput.Substring(0, nEndPos + 1).Trim() + "|"
-                    sInput = sInput.Substring(nEndPos + 1)
-
-                Else
-                    sOperator += sInput(nIndex) & "|"
-                    sParam = sParam & sInput.Substring(0, nIndex).Trim() + "|"
-                    sInput = sInput.Substring(nIndex + 1).Trim()
-                End If
+                sOperator += sInput(nIndex) & "|"
+                sParam = sParam & sInput.Substring(0, nIndex).Trim() + "|"
+                sInput = sInput.Substring(nIndex + 1).Trim()
             ElseIf nIndex = -1 Then
                 sParam += sInput.Substring(nIndex + 1).Trim()
                 'check if it is only one parameter

@@ -363,21 +363,13 @@ Partial Friend Class CLangParser
             sParams = asResult(1)
             sParams = moUtils.RemoveParentheses(sParams, False).Trim
             ' Each name is added only once, compared without regard to case.
-            If Not ContainsNoCase(moPassedinVars, sParams) Then
+            moPassedinVars.Sort(New CaseInsensitiveComparer)
+            If moPassedinVars.BinarySearch(sParams, New CaseInsensitiveComparer) < 0 Then
                 moPassedinVars.Add(sParams)
             End If
         Next nCount
 
     End Sub
-
-    Private Function ContainsNoCase(ByVal oList As IList, ByVal sName As String) As Boolean
-        For Each oItem As Object In oList
-            If String.Compare(CStr(oItem), sName, True) = 0 Then
-                Return True
-            End If
-        Next
-        Return False
-    End Function
 
     Private Function GetTheVarOnly(ByVal sVar As String) As String
         Dim nindex As Integer
