@@ -1,2 +1,0 @@
-' The tests (tests/001_OTVotingEngine2008) reach the part's Friend signal and tree classes.
-<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("OT2008.Tests")>
