@@ -109,7 +109,7 @@ Partial Public Class COTProcessCallback
     ''' </summary>
     Public Sub SubmitLogs() Implements IOTProcessCallback.SubmitLogs
         Dim sLogs As String = AppPath() & "\Logs"
-        If Not CBool(goGlobals.goIni.LoadData("Global", "ParticipateInFeedback", True)) OrElse Not System.IO.Directory.Exists(sLogs) Then Exit Sub
+        If Not goGlobals.goIni.LoadData("Global", "ParticipateInFeedback", True) OrElse Not System.IO.Directory.Exists(sLogs) Then Exit Sub
         Dim oBody As New System.Text.StringBuilder
         For Each sLog As String In System.IO.Directory.GetFiles(sLogs, "*.log")
             oBody.AppendLine("--- " & System.IO.Path.GetFileName(sLog)).AppendLine(System.IO.File.ReadAllText(sLog))

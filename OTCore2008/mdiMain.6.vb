@@ -352,7 +352,7 @@ Partial Public Class mdiMain
         Dim bAny As Boolean
         For nIndex = 1 To NUMRECENTPROFILES
             oItem = mnuFile.DropDownItems("mnuFileRecentProfile" & nIndex)
-            sProfile = CStr(goGlobals.goIni.LoadData(INI_SECT_PROFILES, INI_ITEM_MRU_ & CStr(nIndex), ""))
+            sProfile = goGlobals.goIni.LoadData(INI_SECT_PROFILES, INI_ITEM_MRU_ & CStr(nIndex), "")
             oItem.Text = "&" & nIndex & " " & sProfile
             oItem.Visible = (Len(sProfile) > 0)
             bAny = bAny Or oItem.Visible
