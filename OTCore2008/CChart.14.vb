@@ -777,20 +777,20 @@ Partial Public Class CChart
     End Sub
 
     Private Sub DrawWindowButton(ByVal nArea As enuChartArea)
-        Dim t As tScale = AreaRect(nArea)
-        If t.fWidth <= 2 Then Exit Sub
+        Dim tButton As tScale = AreaRect(nArea)
+        If tButton.fWidth <= 2 Then Exit Sub
         Dim fInset As Single = 3 * mfOnePixelSizeX
-        moPicture.Line(enuLineFlags.B, t.fOriginX, t.fOriginY + mfOnePixelSizeY, t.fOriginX + t.fWidth, t.fOriginY + t.fHeight - mfOnePixelSizeY, mlColorDivider)
+        moPicture.Line(enuLineFlags.B, tButton.fOriginX, tButton.fOriginY + mfOnePixelSizeY, tButton.fOriginX + tButton.fWidth, tButton.fOriginY + tButton.fHeight - mfOnePixelSizeY, mlColorDivider)
         Select Case nArea
             Case enuChartArea.enuChartAreaControlsClose
-                moPicture.Line(0, t.fOriginX + fInset, t.fOriginY + fInset, t.fOriginX + t.fWidth - fInset, t.fOriginY + t.fHeight - fInset, mlColorText)
-                moPicture.Line(0, t.fOriginX + fInset, t.fOriginY + t.fHeight - fInset, t.fOriginX + t.fWidth - fInset, t.fOriginY + fInset, mlColorText)
+                moPicture.Line(0, tButton.fOriginX + fInset, tButton.fOriginY + fInset, tButton.fOriginX + tButton.fWidth - fInset, tButton.fOriginY + tButton.fHeight - fInset, mlColorText)
+                moPicture.Line(0, tButton.fOriginX + fInset, tButton.fOriginY + tButton.fHeight - fInset, tButton.fOriginX + tButton.fWidth - fInset, tButton.fOriginY + fInset, mlColorText)
             Case enuChartArea.enuChartAreaControlsMaximize
-                moPicture.Line(enuLineFlags.B, t.fOriginX + fInset, t.fOriginY + fInset, t.fOriginX + t.fWidth - fInset, t.fOriginY + t.fHeight - fInset, mlColorText)
+                moPicture.Line(enuLineFlags.B, tButton.fOriginX + fInset, tButton.fOriginY + fInset, tButton.fOriginX + tButton.fWidth - fInset, tButton.fOriginY + tButton.fHeight - fInset, mlColorText)
             Case enuChartArea.enuChartAreaControlsRestore
-                moPicture.Line(enuLineFlags.B, t.fOriginX + fInset, t.fOriginY + 2 * fInset, t.fOriginX + t.fWidth - 2 * fInset, t.fOriginY + t.fHeight - fInset, mlColorText)
+                moPicture.Line(enuLineFlags.B, tButton.fOriginX + fInset, tButton.fOriginY + 2 * fInset, tButton.fOriginX + tButton.fWidth - 2 * fInset, tButton.fOriginY + tButton.fHeight - fInset, mlColorText)
             Case enuChartArea.enuChartAreaControlsMinimize
-                moPicture.Line(0, t.fOriginX + fInset, t.fOriginY + t.fHeight - fInset, t.fOriginX + t.fWidth - fInset, t.fOriginY + t.fHeight - fInset, mlColorText)
+                moPicture.Line(0, tButton.fOriginX + fInset, tButton.fOriginY + tButton.fHeight - fInset, tButton.fOriginX + tButton.fWidth - fInset, tButton.fOriginY + tButton.fHeight - fInset, mlColorText)
         End Select
     End Sub
 
