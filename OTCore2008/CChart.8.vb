@@ -114,9 +114,9 @@ Partial Public Class CChart
             Dim eArea As enuChartArea
 
 
-            ' A plot of no pane (-1: the options form adds its plots so) is drawn in area 1, where it is kept below;
-            ' drawn in -1, its figures had no scale.
-            If nChartZone = CType(-1, AlbeTix.enuPCDChartZone) Then nChartZone = CType(1, AlbeTix.enuPCDChartZone)
+            ' A plot of no pane (the options form adds its plots so) is drawn in the price plot, area 1, where it is
+            ' kept below; in no pane its figures would have no scale.
+            If nChartZone = AlbeTix.enuPCDChartZone.enuChartZoneNone Then nChartZone = AlbeTix.enuPCDChartZone.enuChartZonePricePlot
 
             'Create a new IOTSystemPlotEx to represent this
             oSystemPlot = Me.SetupSystemPlot(oPlottable, sProgID, oPlottable.ShortNameParam, oPlottable.PlotType, "AddPlottable2: " & sProgID & " (" & mtSymbolInfo.sSymbol & ")", nChartZone)
