@@ -587,7 +587,7 @@ Public Class CParserUtils
         addVars(asNames, colList)
     End Sub
 
-    ''' <summary>One line of generated code, indented; the line table gets it too.</summary>
+    ''' <summary>One line of generated code, indented by a tab.</summary>
     Friend Function CodeHelper(ByVal sCode As String) As String
         Return vbTab & sCode
     End Function
