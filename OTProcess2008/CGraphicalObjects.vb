@@ -70,7 +70,7 @@ Public Class CGraphicalObjects
             If oGraph.Type = enuGraphType.enuGraphType_Tag OrElse oGraph.Type = enuGraphType.enuGraphType_Chart OrElse oGraph.Type = enuGraphType.enuPattern Then Continue For
             Dim abySettings() As Byte = CType(oGraph.GetSettings(), Byte())
             If abySettings Is Nothing Then Continue For
-            oPersist.AddSBlob2BBlob(abySettings, abySettings.Length, CStr(CInt(oGraph.GetProperties(-9999))))
+            oPersist.AddSBlob2BBlob(abySettings, abySettings.Length, CStr(CInt(oGraph.GetProperties(enuGraphProp.enuGraphPropChartZone))))
         Next
         SaveGO(sSymbol, sCountry, sExchange, nSymbolType, oPersist.BBlob)
     End Sub

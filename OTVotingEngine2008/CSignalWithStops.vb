@@ -182,12 +182,12 @@ Public Class CSignalWithStops
     End Function
 
     Public Function GetProperties(ByVal nPropId As Short) As Object Implements IOTGraph.GetProperties
-        If nPropId = -9999 Then Return mnGraphScale
+        If nPropId = enuGraphProp.enuGraphPropChartZone Then Return mnGraphScale
         Return Nothing
     End Function
 
     Public Sub SetProperties(ByVal nPropId As Short, ByVal oValue As Object) Implements IOTGraph.SetProperties
-        If nPropId = -9999 Then mnGraphScale = CInt(oValue)
+        If nPropId = enuGraphProp.enuGraphPropChartZone Then mnGraphScale = CInt(oValue)
     End Sub
 
     Public ReadOnly Property Type() As enuGraphType Implements IOTGraph.Type
