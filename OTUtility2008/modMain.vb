@@ -84,7 +84,7 @@ Public Module modMain
     ''' <summary>Writes "sText nn ms" to the trace when data tracing is on; lStartTicks is a DateTime.Ticks value.</summary>
     Public Sub TraceTiming(ByVal lStartTicks As Long, ByVal sText As String)
         If gbTraceData OrElse gbDebug Then
-            Trace.WriteLine(sText & CStr(CLng((Now.Ticks - lStartTicks) \ TimeSpan.TicksPerMillisecond)) & " ms")
+            Trace.WriteLine(sText & CStr((Now.Ticks - lStartTicks) \ TimeSpan.TicksPerMillisecond) & " ms")
         End If
     End Sub
 

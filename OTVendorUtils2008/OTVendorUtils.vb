@@ -158,7 +158,7 @@ Public Class OTVendorUtils
 
         qd = Database(nHandle).CreateQueryDef("", "PARAMETERS parVendorID Text ( 255 ), parValue Text ( 255 ); " & _
             "SELECT * FROM [Translations] WHERE [VendorID] = parVendorID AND [" & sKeyField & "] = parValue")
-        qd.Parameters("parVendorID").Value = CStr(sVendorID)
+        qd.Parameters("parVendorID").Value = sVendorID
         qd.Parameters("parValue").Value = sValue
         rs = qd.OpenRecordset(DAO.RecordsetTypeEnum.dbOpenSnapshot)
         Do While Not rs.EOF
