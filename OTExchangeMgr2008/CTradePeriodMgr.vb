@@ -68,7 +68,7 @@ Partial Public Class CTradePeriodMgr
         Dim oTP As CTradePeriod = Nothing
         Dim sKey As String = msDefaultCountry & ";" & msDefaultExchange & ";" & CInt(nPeriodicity) & ";" & nCompression
         If Not mcolDefaultTPs.TryGetValue(sKey, oTP) Then
-            oTP = New CTradePeriod(GetExchange(msDefaultCountry, msDefaultExchange), "", nPeriodicity, nCompression, CType(0, enuNSTimeZone))
+            oTP = New CTradePeriod(GetExchange(msDefaultCountry, msDefaultExchange), "", nPeriodicity, nCompression, enuNSTimeZone.enuTZSystem)
             mcolDefaultTPs.Add(sKey, oTP)
         End If
         Return oTP
@@ -79,7 +79,7 @@ Partial Public Class CTradePeriodMgr
     End Function
 
     Public Function MakeTradeDate(ByVal sCountry As String, ByVal sExchange As String, ByVal dDate As Date, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Date Implements ITradePeriodMgr.MakeTradeDate
-        Return GetReference("", sCountry, sExchange, nPeriodicity, nCompression, CType(0, enuNSTimeZone), Nothing).MakeTradeDate(dDate)
+        Return GetReference("", sCountry, sExchange, nPeriodicity, nCompression, enuNSTimeZone.enuTZSystem, Nothing).MakeTradeDate(dDate)
     End Function
 
     ''' <summary>Number of bars from the first to the last date a trade period can hold.</summary>

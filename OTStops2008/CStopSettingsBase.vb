@@ -117,7 +117,7 @@ Option Explicit On
 
     Public Overrides ReadOnly Property LineStyleDefault(ByVal nIndex As Integer) As enuLineStyle
         Get
-            Return CType(0, enuLineStyle)
+            Return enuLineStyle.enuLineStyleSolid
         End Get
     End Property
 

@@ -9,7 +9,7 @@ Public Class CPlotTemplate
     Implements IDisposable
 
     Private mnType As enuPlotType
-    Private mnPlotArea As enuPCDChartZone = CType(-1, enuPCDChartZone)
+    Private mnPlotArea As enuPCDChartZone = enuPCDChartZone.enuChartZoneNone
     Private moPlottable As INSPlottable
     Private msProgID As String = ""
     Private mnSubProgId As Integer
@@ -81,7 +81,7 @@ Public Class CPlotTemplate
     ''' <summary>Makes this an empty plot of type nType: no plottable, no ProgID, any chart zone.</summary>
     Public Sub Reset(ByVal nType As enuPlotType)
         mnType = nType
-        mnPlotArea = CType(-1, enuPCDChartZone)
+        mnPlotArea = enuPCDChartZone.enuChartZoneNone
         moPlottable = Nothing
         msProgID = ""
         mnSubProgId = 0
