@@ -196,8 +196,8 @@ Public Class RTManager
         For i As Integer = 0 To nNumRecs - 1
             adDates(i) = Date.FromOADate(adArrDateTime(i))
         Next
-        Dim o1() As Single = afOpen, h1() As Single = afHigh, l1() As Single = afLow, c1() As Single = afClose, v1() As Single = afVolume, oi1() As Single = afOpenInt
-        Raise(Sub(o) o.OnDataChange(lSymbolHandle, nPeriodicity, nCompression, nNumRecs, adDates, o1, h1, l1, c1, v1, oi1, bEndOfData, bCorrection))
+        Dim afOpens() As Single = afOpen, afHighs() As Single = afHigh, afLows() As Single = afLow, afCloses() As Single = afClose, afVolumes() As Single = afVolume, afOpenInts() As Single = afOpenInt
+        Raise(Sub(o) o.OnDataChange(lSymbolHandle, nPeriodicity, nCompression, nNumRecs, adDates, afOpens, afHighs, afLows, afCloses, afVolumes, afOpenInts, bEndOfData, bCorrection))
     End Sub
 
     Private Sub OnSymbolError(ByVal lSymbolHandle As Integer, ByVal nErrCode As enuErrorCode) Implements IOTRealTimeClient.OnSymbolError
