@@ -1,5 +1,5 @@
 ''' <summary>
-''' Module of the load/save library that 027 imports (mdiMain_Tools_File_Edit, frmChartOptions.2).
+''' Module of the load/save library that 027 imports (mdiMain_Tools_File_Edit, frmChartOptions).
 ''' No caller names a member of it.
 ''' </summary>
 Public Module modLoadSave
@@ -7,7 +7,7 @@ End Module
 
 Namespace OTXml
 
-    ''' <summary>Module that 027 frmChartOptions.2 imports; no caller names a member of it.</summary>
+    ''' <summary>Module that 027 frmChartOptions imports; no caller names a member of it.</summary>
     Public Module modXml
     End Module
 

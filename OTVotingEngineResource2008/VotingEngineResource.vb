@@ -6,7 +6,7 @@ Public Class VotingEngineResource
 End Class
 
 ''' <summary>
-''' 001 CStrategyManager.5 imports this module; its constants stand in AlbeTix.modVotingEngineConstants.
+''' 001 CStrategyManager imports this module; its constants stand in AlbeTix.modVotingEngineConstants.
 ''' </summary>
 Public Module modVotingEngineConstants
 End Module

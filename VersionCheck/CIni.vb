@@ -72,7 +72,7 @@ Partial Public Class CIni
 
   ' Get and Save to INI files
 
-#If False Then ' kernel32 is not here: GPPS and WPPS are managed, in OTUtility2008's CIni.2.vb
+#If False Then ' kernel32 is not here: GPPS and WPPS are managed, in OTUtility2008's CIni
   Private Declare Function GPPS Lib "kernel32" _
         Alias "GetPrivateProfileStringA" _
         (ByVal sSection As String, _
