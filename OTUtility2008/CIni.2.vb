@@ -2,7 +2,7 @@ Option Explicit On
 
 Imports System.IO
 
-' The missing half of CIni (VersionCheck\CIni.vb, joined into OTUtility2008): its constructors,
+' The rest of CIni (VersionCheck\CIni.vb, joined into OTUtility2008): its constructors,
 ' LoadData(Of T), and the managed INI-file reading and writing that stands in for kernel32's
 ' Get/WritePrivateProfileString.
 Partial Public Class CIni
