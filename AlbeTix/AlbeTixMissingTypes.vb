@@ -92,7 +92,7 @@ End Structure
 ''' <summary>
 ''' The user scales of a chart picture (IOTPicture.UserScales, WithinArea, YUserToDev): the chevron
 ''' strip beside the price scale, whose user Y is the price (CChart's enuChartAreaChevron). Used by
-''' 028 CTradePlanPlotManager, which draws a trade plan's chevrons there.
+''' OTTradePlanEngine2008 CTradePlanPlotManager, which draws a trade plan's chevrons there.
 ''' </summary>
 Public Enum enuUserScales
     UserScaleAgY = enuPCDChartZone.enuChartZoneChevron
@@ -100,7 +100,7 @@ End Enum
 
 ''' <summary>
 ''' The nFlags of IOTPicture.Line: a line, a filled box, a filled box with a border line.
-''' Used by 028 CTradePlanPlotManager.
+''' Used by OTTradePlanEngine2008 CTradePlanPlotManager.
 ''' </summary>
 Public Enum enuDrawingTools
     NoFill = 0

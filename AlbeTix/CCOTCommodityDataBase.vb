@@ -12,7 +12,7 @@ Public MustInherit Class CCOTCommodityDataBase
 	Public MustOverride ReadOnly Property Description() As String Implements IOTCOTCommodityData.Description
 
 	''' <summary>
-	''' The commodity's weekly reports, oldest first (017's COT calculation and indicators read them): each
+	''' The commodity's weekly reports, oldest first (OTIndi2008's COT calculation and indicators read them): each
 	''' has its date and the net long position (long minus short contracts) of the commercial (nGroup 0),
 	''' non-commercial (1) and non-reportable (2) traders. None until the subclass loads them.
 	''' </summary>

@@ -42,7 +42,7 @@ Option Explicit On
     Public nPeriodicity As enuPeriodicity
     Public nCompression As Short
     Public tCommissions As TypeTradeCommissions
-    ' Fields 027 (frmPortfolioSimulation, frmPortfolioSimulationSettings) reads and writes (see helpers/core.md).
+    ' Fields OTCore2008 (frmPortfolioSimulation, frmPortfolioSimulationSettings) reads and writes.
     Public sAccount As String
     Public sList As String
     Public sSymbol As String

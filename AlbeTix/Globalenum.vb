@@ -399,7 +399,7 @@ Public Enum enuSymbolType
     sytStock = enuSymbolTypeStock
     tySYMBOLTYPE_GENERIC = 67
     enuUOM = 68
-    ' Names 027 uses (added for 027, see helpers/core.md).
+    ' Names OTCore2008 uses.
     enuPerformance = 93
     enuSymbolTypeTickItem = 94
 End Enum
@@ -411,7 +411,7 @@ Public Enum enuSystemClass
     enuSystemClassTrend
     enuSystemClassPattern
     enuSystemClassDivergence
-    ' Name a caller uses (001 CBlockTradePlans, for the voting block's system assistant).
+    ' Name a caller uses (OTVotingEngine2008 CBlockTradePlans, for the voting block's system assistant).
     eVoting
 End Enum
 

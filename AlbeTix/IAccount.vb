@@ -49,7 +49,7 @@ Public Interface IAccount
     Trade = enuTrade
     enuCommissionReferences_First_Exchange_Second_Exchange_ECN = 8
     kPerShare = enuShareContract
-    ' Names 027 uses (added for 027, see helpers/core.md).
+    ' Names OTCore2008 uses.
     eReferenceByShare = enuShareContract
     eReferenceByTrade = enuTrade
     End Enum

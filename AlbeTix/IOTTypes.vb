@@ -329,7 +329,7 @@ Public Enum enuDrawCommand
     enuDrawFulcrum = 18
     ' Further names that callers use (added for the callers; see albetix notes).
     INS_FULCRUM = enuDrawFulcrum
-    ' Names 027 uses (added for 027, see helpers/core.md).
+    ' Names OTCore2008 uses.
     enuLine = enuDrawLine
     enuRay = enuDrawRay
     enuSegment = enuDrawSegment
@@ -368,7 +368,7 @@ Public Enum enuChartType
     Line = enuChartTypeLine
     enuChartTypeCandleStick = enuChartTypeCandle
     enuChartTypeWeb = 6
-    ' Names 027 uses (added for 027, see helpers/core.md).
+    ' Names OTCore2008 uses.
     enuChartTypeLineCandle = 11
     enuChartTypePrices = 12
     enuChartTypeTics = 13

@@ -15,7 +15,7 @@ End Enum
 Public Enum enuAllocationMode
     enuDefineSingleSymbolAllocation = 0
     enuDefineBuyingPower = 1
-    ' Names 027 uses (added for 027, see helpers/core.md).
+    ' Names OTCore2008 uses.
     ePerTradeAllocation = enuDefineSingleSymbolAllocation
     eTotalAllocation = enuDefineBuyingPower
 End Enum
@@ -62,7 +62,7 @@ Public Enum enuCalculationMethod
     enuPerShare = PerShare
     kDollars = Amount
     nCMClosedGross = 9
-    ' Names 027 uses (added for 027, see helpers/core.md).
+    ' Names OTCore2008 uses.
     eCalculationByAmount = Amount
     eCalculationByPercent = enuCalculationMethodPercent
 End Enum
@@ -156,7 +156,7 @@ Public Structure TypeTradeCommissions
     Dim fSlippage As Single
     Dim fEntryCommission As Single
     Dim fExitCommission As Single
-    ' The account commission's fields under the same names (027 frmPortfolioSimulation reads CEquityParameters.tCommissions as those; see helpers/core.md).
+    ' The account commission's fields under the same names (OTCore2008 frmPortfolioSimulation reads CEquityParameters.tCommissions as those).
     Dim dCommissionStocks As Double
     Dim nCommissionTypeStocks As enuCalculationMethod
     Dim nCommissionReferenceStocks As IAccount.enuCommissionReference

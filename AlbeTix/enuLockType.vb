@@ -12,7 +12,7 @@ Public Enum enuLockType
     ' Further names that callers use (added for the callers; see albetix notes).
     eNone = 6
     enuLockSymbol = enuLockSymbolSymbol
-    ' Names 027 uses (added for 027, see helpers/core.md).
+    ' Names OTCore2008 uses.
     enuLockGroup = enuLockSymbolGroup
     enuLockSector = enuLockSymbolSector
     enuLockSubGroup = enuLockSymbolSubGroup

@@ -17,7 +17,7 @@ Public Enum enuMode
     SIMULATION_MODE = 10
     HOT_STRATEGY_FINDER_MODE = 11
     ' Further names that callers use (added for the callers; see albetix notes). The toolbars name the modes they
-    ' are allowed in (022 frmTB*: Allow) in groups of four, in the order Real, Lab, Game, Auto.
+    ' are allowed in (OTToolbars2008 frmTB*: Allow) in groups of four, in the order Real, Lab, Game, Auto.
     ANALYSIS = REAL_MODE
     AutoMode = AUTO_MODE
     BACKTEST = 13

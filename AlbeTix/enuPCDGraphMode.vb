@@ -24,7 +24,7 @@ Public Enum enuPCDGraphMode
     enuPCDModeDaily = 16
     enuPointerMode = enuGraphModeNone
     enuTrendlineDelete = enuGraphModeDelete
-    ' Names 027 uses (added for 027, see helpers/core.md).
+    ' Names OTCore2008 uses.
     enuLineMode = enuGraphModeLine
     enuRayMode = enuGraphModeRay
     enuSegmentMode = enuGraphModeSegment

@@ -65,7 +65,7 @@ Public Enum enuPlotType
     SystemPlotType = enuPlotTypeSystem
     PatternPlotType = enuPlotTypePatterns
     MeasurePlotType = enuPlotTypeMeasurement
-    ' Names 027 uses (added for 027, see helpers/core.md).
+    ' Names OTCore2008 uses.
     ptPrice = enuPlotTypePrice
     ptFilter = enuPlotTypeFilter
     ptStop = enuPlotTypeStops

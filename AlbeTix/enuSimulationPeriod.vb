@@ -13,7 +13,7 @@ Public Enum enuSimulationPeriod
     ForwardTest = enuForwardTest
     SPIBACKTEST = enuBackTest
     SPIFORWARDTEST = enuForwardTest
-    ' Names 027 uses (added for 027, see helpers/core.md).
+    ' Names OTCore2008 uses.
     eBTOnly = enuBackTest
     eFTOnly = enuForwardTest
     eBTandFT = enuBoth

@@ -6,7 +6,7 @@ Public Enum enuSymbolSource
     enuPortfolio = 0
     enuSymbolList
     enuSymbol
-    ' Names 027 uses (added for 027, see helpers/core.md).
+    ' Names OTCore2008 uses.
     eAccount = enuPortfolio
     eList = enuSymbolList
     eSingleStock = enuSymbol

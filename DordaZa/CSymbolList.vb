@@ -663,7 +663,7 @@ Imports AlbeTix
         Return True
     End Function
 
-    ''' <summary>GetSymbols in AlbeTix's tSymbol form, which the data-packet manager (003 CDPMgr) reads.</summary>
+    ''' <summary>GetSymbols in AlbeTix's tSymbol form, which the data-packet manager (OTProcess2008 CDPMgr) reads.</summary>
     Public Function GetSymbolsUsedInVb60(ByRef atSymbols() As tSymbol, ByRef nNumSymbols As Integer) As Boolean
         Dim atList() As TypeSymbol = Nothing
         GetSymbolsUsedInVb60 = GetSymbols(atList, nNumSymbols)

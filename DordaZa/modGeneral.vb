@@ -18,7 +18,7 @@ Module modGeneral
 
 #Region "*** Dll Declares for Load/Save INI ***"
     'Dll declarations for loading/saving data to/from the INI files
-#If False Then ' kernel32 is not here: GPPS, WPPS and GPPI are managed, in modGeneral.2.vb
+#If False Then ' kernel32 is not here: GPPS, WPPS and GPPI are managed, in modGeneral.IniFiles.vb
     Private Declare Function GPPS Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal sSection As String, ByVal sItem As String, ByVal sDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
     Private Declare Function WPPS Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal sSection As String, ByVal sItem As String, ByVal sValue As String, ByVal sFileName As String) As Integer
     Private Declare Function GPPI Lib "kernel32" Alias "GetPrivateProfileIntA" (ByVal sSection As String, ByVal sItem As String, ByVal nDefault As Integer, ByVal lpFileName As String) As Integer

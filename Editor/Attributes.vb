@@ -129,7 +129,7 @@ Public Class CMethodSignature
 End Class
 
 Public Class Enums
-    ' The user levels the building blocks are shown for; 028 combines enuAdmin Or enuUser.
+    ' The user levels the building blocks are shown for; OTTradePlanEngine2008 combines enuAdmin Or enuUser.
     <Flags()> _
     Public Enum UserType
         RegularUser = 1

@@ -5,7 +5,7 @@ Option Explicit On
 ''' The broker's manager window: the accounts (ctlAccounts) with their cash transactions, the open
 ''' orders (ctlOpenOrders) and the open positions (ctlOpenPositions) of the account chosen. The
 ''' window does no brokerage itself: each request of the user is raised as an event for the broker
-''' (013 CPaperClient), which changes the orders, positions and accounts and tells the window through
+''' (MelneRex CPaperClient), which changes the orders, positions and accounts and tells the window through
 ''' the Add/Update/Remove members.
 ''' </summary>
 Public Class frmBrokerManager

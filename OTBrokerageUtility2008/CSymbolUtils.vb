@@ -3,7 +3,7 @@
 '**********************************************************************
 
 ''' <summary>
-''' Symbol-type rules that trade sizing (028 CTradeSize, ctlAllocation) relies on.
+''' Symbol-type rules that trade sizing (OTTradePlanEngine2008 CTradeSize, ctlAllocation) relies on.
 ''' </summary>
 Public Class CSymbolUtils
 

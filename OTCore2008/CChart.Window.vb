@@ -5,7 +5,7 @@ Imports AlbeTix
 
 ''' <summary>
 ''' The chart as a window: what its mouse, keys, right-click menu and the data and analysis notifications do (the
-''' INSChart, IOTGraph, IOTGraphManager, IOTDataNotify and IOTAnalyzeNotify members in CChart.12 hand on to these).
+''' INSChart, IOTGraph, IOTGraphManager, IOTDataNotify and IOTAnalyzeNotify members in CChart.Interfaces.vb hand on to these).
 ''' </summary>
 Partial Public Class CChart
 

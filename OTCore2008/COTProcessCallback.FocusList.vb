@@ -10,7 +10,7 @@ Imports OTUtility2008.modAppUtils
 Imports DordaZa
 
 ''' <summary>
-''' The focus list's side of the callback: the focus-list window (frmFocusList), its symbols and lists (007's symbol
+''' The focus list's side of the callback: the focus-list window (frmFocusList), its symbols and lists (DordaZa's symbol
 ''' list manager), File > Import > Symbol List and the group symbols.
 ''' </summary>
 Partial Public Class COTProcessCallback
@@ -221,7 +221,7 @@ Partial Public Class COTProcessCallback
 End Class
 
 ''' <summary>
-''' The data library (007 CNSDataLib) that the focus list's symbol lists and its scans control work through, and its start.
+''' The data library (DordaZa CNSDataLib) that the focus list's symbol lists and its scans control work through, and its start.
 ''' </summary>
 Friend Module modFocusList
 

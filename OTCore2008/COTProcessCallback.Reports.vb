@@ -9,7 +9,7 @@ Imports OTUtility2008.modMain
 Partial Public Class COTProcessCallback
 
     ''' <summary>
-    ''' The report chooser (014 frmReportSetup) over the open profile: the back-test performance of its strategies in
+    ''' The report chooser (OTReportingEngine2008 frmReportSetup) over the open profile: the back-test performance of its strategies in
     ''' each analyzed timeframe (the orders the analysis stored), its votes, and the default broker's accounts.
     ''' </summary>
     Private Sub PrintReports()

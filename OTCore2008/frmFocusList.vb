@@ -10,7 +10,7 @@ Imports OTUtility2008.modMain
 Imports DordaZa
 
 ''' <summary>
-''' The focus list: the open profile's symbol lists (007's symbol list manager) and the symbols of the chosen list
+''' The focus list: the open profile's symbol lists (DordaZa's symbol list manager) and the symbols of the chosen list
 ''' with their signals and the date of the signals, and the OmniScan control (the scans control) on its own tab.
 ''' A double-click or Enter on a symbol asks for its chart through the command queue.
 ''' </summary>

@@ -1,5 +1,5 @@
 ' mdiMain's designer part: the main window's menus, status strip, animation images, tool-pad picture boxes and timers,
-' with every item the handlers in mdiMain.2-.5, mdiMain_Tools_File_Edit.vb and frmmain.frm.vb name.
+' with every item the handlers in mdiMain.CancelAndError.vb, .ProcessStatus.vb, .Menus.vb, .StatusBarMenu.vb, mdiMain_Tools_File_Edit.vb and frmmain.frm.vb name.
 Partial Class mdiMain
 
     'Required by the Windows Form Designer
@@ -501,7 +501,7 @@ Partial Class mdiMain
         Me.tmrGame.Interval = 1000
         AddHandler Me.tmrGame.Tick, AddressOf tmrGame_Timer
         '
-        'handlers written without a Handles clause (mdiMain.3.vb) and the items no code joined
+        'handlers written without a Handles clause (mdiMain.ProcessStatus.vb) and the items no code joined
         '
         AddHandler Me.FormClosing, AddressOf mdiMain_FormClosing
         AddHandler Me.Move, AddressOf mdiMain_Move

@@ -108,7 +108,7 @@ Public Class CResultsMgr
     ''' <summary>
     ''' Keeps the results of the symbols that pass the list filter and deletes the others. A
     ''' static list filters the focus list, a dynamic one every symbol of the profile; the filter
-    ''' may name columns of FocusList and Stocks, as in the symbol list tables (014 COrders).
+    ''' may name columns of FocusList and Stocks, as in the symbol list tables (OTReportingEngine2008 COrders).
     ''' </summary>
     Public Sub DeleteResultsByFilter(ByVal sProfileDBPath As String, ByVal sOmniDataDBPath As String, ByVal sListID As String, ByVal sKeepFilter As String, ByVal bStaticList As Boolean)
         Dim sQuery As String

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Module of the results store that 001 imports (CStrategyManager). The helpers it used
+''' Module of the results store that OTVotingEngine2008 imports (CStrategyManager). The helpers it used
 ''' (SQLFixup and the DAO helpers) live in OTUtility2008.modDBUtils, where their callers reach them.
 ''' </summary>
 Public Module modFunctions

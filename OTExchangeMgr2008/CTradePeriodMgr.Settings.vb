@@ -7,7 +7,7 @@ Imports OTUtility2008
 Partial Public Class CTradePeriodMgr
 
     Private Const INI_SECT_EXCHANGES As String = "Exchanges"
-    ' The options the Edit > Exchange Info menu saves the defaults under (027 frmOptions' names).
+    ' The options the Edit > Exchange Info menu saves the defaults under (OTCore2008 frmOptions' names).
     Private Const INI_SECT_OPTIONS As String = "Options"
     Private Const INI_ITEM_DEFAULTCOUNTRY As String = "Default Country"
     Private Const INI_ITEM_DEFAULTEXCHANGENAME As String = "Default Exchange Name"

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' A genetic algorithm run of a strategy block: its name, population size and the folder of
-''' its knowledge bases. 001 CTesting asks CheckKBs whether the long and short knowledge bases
+''' its knowledge bases. OTVotingEngine2008 CTesting asks CheckKBs whether the long and short knowledge bases
 ''' were trained and whether any data was collected. The knowledge bases are the files
 ''' "name_Long.kb" and "name_Short.kb" in that folder: training writes them from the data it
 ''' collected, so a file that is there holds the data, and one with content a trained base.

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Library object of the genetic algorithm solver; 001 keeps one in goGeneticAlgorithmLib and
+''' Library object of the genetic algorithm solver; OTVotingEngine2008 keeps one in goGeneticAlgorithmLib and
 ''' imports the class. No caller uses a member of it.
 ''' </summary>
 <ComClass()> _

@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Runtime.InteropServices
 
 ''' <summary>
-''' COM entry of the graphs library (001 CTesting hands it to its speed tests and asks it whether
+''' COM entry of the graphs library (OTVotingEngine2008 CTesting hands it to its speed tests and asks it whether
 ''' an error was logged).
 ''' </summary>
 <ComClass(modGUIDs.COTGraphsLibClassId, modGUIDs.COTGraphsLibInterfaceId)> _

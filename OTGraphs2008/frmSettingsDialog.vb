@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 ''' <summary>
-''' A small settings dialog built in code (frmTrendlineSettings, 027 frmColorChartRule): a caption and a control on
+''' A small settings dialog built in code (frmTrendlineSettings, OTCore2008 frmColorChartRule): a caption and a control on
 ''' each row, OK and Cancel below them at the right; cmdColor, as a row's control, picks a colour.
 ''' </summary>
 Public Class frmSettingsDialog

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 ''' <summary>
-''' Shared storage of the data-period calculations that 001 CDP.GetDPCalculation creates: the
+''' Shared storage of the data-period calculations that OTVotingEngine2008 CDP.GetDPCalculation creates: the
 ''' parameters, the term, and the result arrays (Single, Integer or Date per array index), trend
 ''' lines and point-and-figure data. Each CCalc_* class names its arrays and parameters and fills
 ''' them in Calculate.
@@ -69,7 +69,7 @@ Public MustInherit Class CCalcBase
         End Set
     End Property
 
-    ''' <summary>The value each parameter starts with (001 CTesting resets its calculations to them).</summary>
+    ''' <summary>The value each parameter starts with (OTVotingEngine2008 CTesting resets its calculations to them).</summary>
     Public Overrides ReadOnly Property ParameterValueDefault(ByVal nIndex As Integer) As Single
         Get
             Return mafDefaultParam(nIndex)
@@ -413,7 +413,7 @@ Public Class CCalc_DPCOTData
 End Class
 
 ''' <summary>
-''' Point-and-figure chart of the bars (checked by 001 CTesting.TestPointAndFigure). Parameters:
+''' Point-and-figure chart of the bars (checked by OTVotingEngine2008 CTesting.TestPointAndFigure). Parameters:
 ''' 0 price basis (1 close; 2 high for rising and low for falling boxes; 3 typical price (H+L+C)/3),
 ''' 1 box size in percent (boxes on a percentage scale from the first record's price), 2 reversal
 ''' in boxes. nBox is the box's row counted downward from the first record's price (row 0; one box
@@ -544,8 +544,8 @@ Public Class CCalc_DPSWLevels
 End Class
 
 ''' <summary>
-''' Equity curve of simulation method ParameterValue(0) (027 frmPortfolioSimulation / CPortfolioSimulation):
-''' 014 CEquity.CalculateEquityCurve fills it through SetArray*Data (dates in array 0, equity in 1,
+''' Equity curve of simulation method ParameterValue(0) (OTCore2008 frmPortfolioSimulation / CPortfolioSimulation):
+''' OTReportingEngine2008 CEquity.CalculateEquityCurve fills it through SetArray*Data (dates in array 0, equity in 1,
 ''' amount invested in 2) with StringValue(0) the method's name and BooleanValue(0)/(1) its enabled and
 ''' passed flags. The curve comes from the replayed orders, not from the bars, so Calculate (run again
 ''' when bars are added) keeps it as it stands.
@@ -570,7 +570,7 @@ End Class
 
 ''' <summary>
 ''' Seasonality of the symbol's commodity (COTDPBase.SeasonalityData) by bar, in array 0. The seasonal
-''' values (003 season32.otd, by period number) spread evenly over the calendar year, so 12 values are
+''' values (OTProcess2008 season32.otd, by period number) spread evenly over the calendar year, so 12 values are
 ''' months, 52 weeks and 365 days: a bar takes value Int((day of year - 1) * NumRecs / days in its year).
 ''' 0 for a symbol without seasonal values.
 ''' </summary>

@@ -3,7 +3,7 @@ Option Explicit On
 
 ''' <summary>
 ''' Common plumbing of the indicator classes that callers create by ProgID "OTIndi2008.&lt;Class&gt;"
-''' (003 CAnalyze.CreateIndicatorObject, 027 chart templates, 006 script attributes): parameters,
+''' (OTProcess2008 CAnalyze.CreateIndicatorObject, OTCore2008 chart templates, OTLanguage2008 script attributes): parameters,
 ''' lines and their styles, symbol, plotting and entry-filter data. Each class names its
 ''' parameters and lines and computes the lines with the indicator library in Compute.
 ''' </summary>
@@ -129,7 +129,7 @@ Public MustInherit Class CIndicatorCore
         End Get
     End Property
 
-    ''' <summary>The class name without its leading C: the plug-in loader (001 modSDK) refuses names with white space.</summary>
+    ''' <summary>The class name without its leading C: the plug-in loader (OTVotingEngine2008 modSDK) refuses names with white space.</summary>
     Public Overrides ReadOnly Property Name() As String
         Get
             Return Me.GetType().Name.Substring(1)
@@ -1070,7 +1070,7 @@ End Class
 ''' <summary>
 ''' Relative Strength (ProgID OTIndi2008.CRelativeStrength): the percent return of the symbol over
 ''' Periods bars minus that of the reference symbol. The reference is the indicator's own symbol
-''' (SetSymbol; "$SPX" when none is set, as 006's RelativeStrength defaults it), with the country,
+''' (SetSymbol; "$SPX" when none is set, as OTLanguage2008's RelativeStrength defaults it), with the country,
 ''' exchange and type given there (else the symbol's), in the symbol's periodicity. Its bars are lined
 ''' up by date: each bar takes the reference's last close on or before its date; the bars before the
 ''' reference's first one stay 0.
@@ -1638,7 +1638,7 @@ Public Class CCOTIndex
 End Class
 
 ''' <summary>
-''' The library object of this plug-in DLL (OTIndicators2008.dll), which 001 modSDK looks up before
+''' The library object of this plug-in DLL (OTIndicators2008.dll), which OTVotingEngine2008 modSDK looks up before
 ''' it registers the DLL's indicators.
 ''' </summary>
 Public Class CIndicatorsLibrary

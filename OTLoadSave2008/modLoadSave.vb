@@ -1,5 +1,5 @@
 ''' <summary>
-''' Module of the load/save library that 027 imports (mdiMain_Tools_File_Edit, frmChartOptions).
+''' Module of the load/save library that OTCore2008 imports (mdiMain_Tools_File_Edit, frmChartOptions).
 ''' No caller names a member of it.
 ''' </summary>
 Public Module modLoadSave
@@ -7,7 +7,7 @@ End Module
 
 Namespace OTXml
 
-    ''' <summary>Module that 027 frmChartOptions imports; no caller names a member of it.</summary>
+    ''' <summary>Module that OTCore2008 frmChartOptions imports; no caller names a member of it.</summary>
     Public Module modXml
     End Module
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Library object of the neural network solver; 001 keeps one in goNeuralNetworkLib. No
+''' Library object of the neural network solver; OTVotingEngine2008 keeps one in goNeuralNetworkLib. No
 ''' caller uses a member of it.
 ''' </summary>
 <ComClass()> _

@@ -6,8 +6,8 @@ Imports OTUtility2008
 
 ''' <summary>
 ''' The pilot language's link to the main program: the program's signal-watch and walk-forward
-''' controls (026's CCTRLSignalWatch / CCTRLWalkForward), its brokerage, and the control whose
-''' thread runs the broker calls. The host (the pilot IDE, 008) sets them and is told through
+''' controls (PelriTia's CCTRLSignalWatch / CCTRLWalkForward), its brokerage, and the control whose
+''' thread runs the broker calls. The host (the pilot IDE, OmniPilot2008) sets them and is told through
 ''' OTStartedEvent / OTClosingEvent; scripts ask OTStarted / ProfileIsOpen before they act.
 ''' </summary>
 <CLSCompliant(False)>

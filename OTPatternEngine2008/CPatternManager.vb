@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 ''' <summary>
-''' The pattern manager (027 goPatternMgr): runs the pattern rules of CPatternEngineLib over a
+''' The pattern manager (OTCore2008 goPatternMgr): runs the pattern rules of CPatternEngineLib over a
 ''' symbol's bars, hands the final pattern of each power to the focus list (CPatternInfo), keeps
 ''' the last results and analysis dates per symbol (CPatternResult), and plots patterns on charts.
 ''' It also holds the debug pattern-manager tool's two controls (goPatternTool).
@@ -134,7 +134,7 @@ Public Class CPatternManager
     End Property
 
     ''' <summary>
-    ''' Debug pattern-manager tool run (003 CAnalyze, after the symbol's patterns are analyzed, while the
+    ''' Debug pattern-manager tool run (OTProcess2008 CAnalyze, after the symbol's patterns are analyzed, while the
     ''' tool is loaded): every pattern found on the symbol's bars goes to the tool's Signal Watch as a
     ''' signal on its break date (entry up for a long pattern, entry down for a short one), so the
     ''' symbol's chart there shows where each pattern completed.

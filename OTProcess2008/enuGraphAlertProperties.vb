@@ -1,5 +1,5 @@
 ''' <summary>
-''' Properties of a chart graph that carries an alert (027 CChart's alert menu reads and sets them
+''' Properties of a chart graph that carries an alert (OTCore2008 CChart's alert menu reads and sets them
 ''' through IOTGraph.GetProperties/SetProperties). Numbered above the general graph properties so
 ''' that a graph which does not carry alerts answers none of them.
 ''' </summary>

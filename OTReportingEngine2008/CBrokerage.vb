@@ -4,7 +4,7 @@ Option Explicit On
 Imports CrystalDecisions.CrystalReports.Engine
 
 ''' <summary>
-''' Brokerage reports of one broker (024 CReporting): hands out the empty data sets the caller
+''' Brokerage reports of one broker (OTBrokerageEngine2008 CReporting): hands out the empty data sets the caller
 ''' fills (accounts, positions, orders, transactions) and shows or prints the filled set.
 ''' </summary>
 Public Class CBrokerage
@@ -34,7 +34,7 @@ Public Class CBrokerage
         oDS.Merge(New TransactionData, False, MissingSchemaAction.Add)
     End Sub
 
-    ''' <summary>The Orders table (no typed data set holds one): the columns 024 fills.</summary>
+    ''' <summary>The Orders table (no typed data set holds one): the columns OTBrokerageEngine2008 fills.</summary>
     Public Sub GetOrderDataSchema(ByRef oDS As DataSet)
         Dim oTable As New DataTable("Orders")
         With oTable.Columns

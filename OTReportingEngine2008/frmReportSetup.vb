@@ -6,7 +6,7 @@ Option Explicit On
 ''' symbols) or of each symbol (frmSymbolReport) over the stored orders (COrders), for a timeframe, the trades (long,
 ''' short or both) and summary or detail; the vote-line reports of the open profile (CVoteline); the default broker's portfolio
 ''' reports (IBrokerManager.GenerateReport) of an account and dates. View shows the report, Print prints it.
-''' File > Print Reports and 001 frmStrategyMain's Reports button open it.
+''' File > Print Reports and OTVotingEngine2008 frmStrategyMain's Reports button open it.
 ''' </summary>
 Public Class frmReportSetup
     Inherits frmBase

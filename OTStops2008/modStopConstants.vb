@@ -1,3 +1,3 @@
-''' <summary>Constants of the stops library (001's CStrategyManager imports this module; it uses none yet).</summary>
+''' <summary>Constants of the stops library (OTVotingEngine2008's CStrategyManager imports this module; it uses none yet).</summary>
 Public Module modStopConstants
 End Module

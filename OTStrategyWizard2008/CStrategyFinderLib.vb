@@ -128,7 +128,7 @@ Public Class CStrategyFinderLib
        End Sub
 
        ''' <summary>
-       ''' The older Strategy Finder window (021), for a caller that hands in the strategy manager and
+       ''' The older Strategy Finder window (OTStrategyFinder2008), for a caller that hands in the strategy manager and
        ''' the analysis host itself. Shown modelessly.
        ''' </summary>
        Public Sub Display(ByVal oVote As CStrategyBlockBase, ByVal oOT As IOTWalkForward, ByVal sProfilePath As String, ByVal sProfileName As String, ByVal sResultsPath As String, ByRef tSettings As TypeAnalyzeSettings)

@@ -4,7 +4,7 @@ Option Explicit On
 Namespace Strategyform
 
     ''' <summary>
-    ''' The Strategy Finder's file names (namespace OTStrategyWizard2008.Strategyform, which 027 imports).
+    ''' The Strategy Finder's file names (namespace OTStrategyWizard2008.Strategyform, which OTCore2008 imports).
     ''' </summary>
     Public Module modStrategyForm
 

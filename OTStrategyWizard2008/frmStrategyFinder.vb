@@ -9,7 +9,7 @@ Imports OTStrategyFinder2008
 ''' Tools > Strategy Finder. Settings: the strategy and timeframe to search, the parameters to vary
 ''' (fixed value, range or true/false; Add/Edit/Delete/Clear), exhaustive or fast (genetic) search
 ''' and its settings, which statistics to read, the CSV output file; Load/Copy keep the settings in a
-''' file of their own, the profile INI keeps the last ones. Run searches through 021's CExperiment;
+''' file of their own, the profile INI keeps the last ones. Run searches through OTStrategyFinder2008's CExperiment;
 ''' each candidate becomes a row of the Output grid, ranked by the chosen fitness, and a point of the
 ''' 2D and 3D graphs. Create Strategy saves the selected row's parameters as a new strategy.
 ''' </summary>
@@ -503,7 +503,7 @@ Partial Class frmStrategyFinder
         Return oItem
     End Function
 
-    ''' <summary>Asks for the values of a parameter (021's dialog); False when cancelled.</summary>
+    ''' <summary>Asks for the values of a parameter (OTStrategyFinder2008's dialog); False when cancelled.</summary>
     Private Function AskValues(ByVal oParam As CParam) As Boolean
         Dim oDlg As New frmParamValues
         Dim bFixed As Boolean
@@ -704,7 +704,7 @@ Partial Class frmStrategyFinder
             Exit Sub
         End If
         If moOT Is Nothing Then
-            ' The main window's analysis host (walk-forward control), as 027's pattern tool gets it
+            ' The main window's analysis host (walk-forward control), as OTCore2008's pattern tool gets it
             Try
                 moOT = CreateObject("OT2008.CCtrlWalkforward")
             Catch ex As Exception

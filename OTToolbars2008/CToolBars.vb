@@ -5,7 +5,7 @@ Imports AlbeTix
 Imports OTUtility2008
 
 ''' <summary>
-''' The toolbars of the main window (goToolBars, created by 027 modStart once goToolbarExecute and
+''' The toolbars of the main window (goToolBars, created by OTCore2008 modStart once goToolbarExecute and
 ''' goOTCallBack are set). It creates the toolbar forms, docks them into the main window's tool pads
 ''' (mdiMain.InitToolPads) or lets them float, shows the ones the user chose that the current mode
 ''' allows (Redraw), keeps their places in the INI (CPersistToolBar), and is the main window's way to
@@ -75,7 +75,7 @@ Public Class CToolBars
         End Try
     End Sub
 
-    ''' <summary>Asks the main window for its four tool pads (027 mdiMain.InitToolPads).</summary>
+    ''' <summary>Asks the main window for its four tool pads (OTCore2008 mdiMain.InitToolPads).</summary>
     Private Sub InitToolPads()
         Dim oMDI As Object = CallbackMDIForm()
         If oMDI Is Nothing Then Exit Sub

@@ -1,7 +1,7 @@
 Option Explicit On
 
 ''' <summary>
-''' One pad along a side of the main window, where docked toolbars sit (027 mdiMain.InitToolPads
+''' One pad along a side of the main window, where docked toolbars sit (OTCore2008 mdiMain.InitToolPads
 ''' makes one per enuTB_Align side, CToolPadMDI). CToolBars puts the toolbar forms into PadControl
 ''' and gives the pad its depth through SetPadSize (0 hides it).
 ''' </summary>

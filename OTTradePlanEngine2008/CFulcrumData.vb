@@ -4,7 +4,7 @@ Imports AlbeTix
 Imports dao
 
 ''' <summary>
-''' The stored fulcrums: rows of the Fulcrums table of Brokerage.otd (columns as 024 modDBUpdates
+''' The stored fulcrums: rows of the Fulcrums table of Brokerage.otd (columns as OTBrokerageEngine2008 modDBUpdates
 ''' creates them, with ArmedRule and ArmWithinZone). Used by CFulcrumManager.
 ''' </summary>
 Friend Class CFulcrumData

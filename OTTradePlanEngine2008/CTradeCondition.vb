@@ -6,7 +6,7 @@ Imports AlbeTix
 ''' <summary>
 ''' One condition of a trade step: an order to place (ITradePlanOrder), a virtual stop or a script
 ''' rule that must be met (ITradeCondition), or both. Stored by ToBinary/FromBinary in the layout of
-''' 024 modDBUpdates' 2007 PR3K readers, followed by the fields added since.
+''' OTBrokerageEngine2008 modDBUpdates' 2007 PR3K readers, followed by the fields added since.
 ''' </summary>
 Public Class CTradeCondition
     Inherits MarshalByRefObject
@@ -116,7 +116,7 @@ Public Class CTradeCondition
         Write(oWriter, True)
     End Sub
 
-    ''' <summary>The 2007 PR3K layout (024 modDBUpdates' reader): without the fields added since.</summary>
+    ''' <summary>The 2007 PR3K layout (OTBrokerageEngine2008 modDBUpdates' reader): without the fields added since.</summary>
     Friend Sub ToBinary2007PR3K(ByVal oWriter As BinaryWriter)
         Write(oWriter, False)
     End Sub
@@ -486,7 +486,7 @@ Public Class CTradeCondition
                               ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, _
                               ByVal nStep As Integer, ByVal nCondition As Integer, ByVal nEntryRec As Integer, _
                               ByVal anLongScore() As Short, ByVal anShortScore() As Short, ByRef nExitRec As Integer) As Boolean Implements ITradeCondition.TestVBA_Strategy
-        ' The strategy's plans are compiled under the key "_<strategy>_<block>" (001 CBlockTradePlans.CompilePlan).
+        ' The strategy's plans are compiled under the key "_<strategy>_<block>" (OTVotingEngine2008 CBlockTradePlans.CompilePlan).
         If oDP Is Nothing OrElse nEntryRec < 0 OrElse nEntryRec >= oDP.NumRec Then Return False
         Dim sVBAKey As String = "_" & sStrategyName & "_" & sBlockID
         Dim sVBAFolder As String = OTUtility2008.modAppUtils.AppPath & "\VBA" & OTVBA2008.CIDE.GetScriptDirectory(enumVBAScriptType.tradeplan, sVBAKey)

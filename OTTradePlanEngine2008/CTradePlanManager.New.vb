@@ -7,7 +7,7 @@ Imports dao
 Partial Public Class CTradePlanManager
 
     ''' <summary>
-    ''' Made by 024 CBrokerManager (default manager, no client) and by each broker client's
+    ''' Made by OTBrokerageEngine2008 CBrokerManager (default manager, no client) and by each broker client's
     ''' TradePlanManager. The web link and the vendor symbol tables exist before Initialize
     ''' loads the plans.
     ''' </summary>

@@ -65,7 +65,7 @@ Friend Class frmTemplateEditor
         Me.Controls.Add(oButtons)
     End Sub
 
-    ''' <summary>bStrategyEdit/sStrategyName/delAddParam: the template of a strategy block (001 CBlockTradePlans).</summary>
+    ''' <summary>bStrategyEdit/sStrategyName/delAddParam: the template of a strategy block (OTVotingEngine2008 CBlockTradePlans).</summary>
     Friend Sub Initialize(ByVal oOrderSupport As IOrderSupport, ByVal colStops As SortedList, ByVal colTemplates As Specialized.StringCollection, _
                           ByVal bStrategyEdit As Boolean, ByVal sStrategyName As String, ByVal nParentHandle As Integer, _
                           ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter)

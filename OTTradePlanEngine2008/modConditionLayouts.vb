@@ -4,7 +4,7 @@ Option Explicit On
 Imports AlbeTix
 
 ''' <summary>
-''' The trade-condition layouts of earlier versions: the brokerage database's upgrade steps (024 modDBUpdates) and the
+''' The trade-condition layouts of earlier versions: the brokerage database's upgrade steps (OTBrokerageEngine2008 modDBUpdates) and the
 ''' prior-version plans of ITradePlanManager.TradePlanFromPriorBinary write and read conditions in them.
 ''' </summary>
 Public Module modConditionLayouts

@@ -32,7 +32,7 @@ Friend Module modTradePlanCompat
     ''' <summary>
     ''' Brings a template file (TradePlans\name.ott) to the layout this engine reads. A file
     ''' stamped TEMPLATE_VERSION needs nothing; older files (no Version table: written before
-    ''' 2007 PR2C) are converted by the version readers of 024's modDBUpdates.
+    ''' 2007 PR2C) are converted by the version readers of OTBrokerageEngine2008's modDBUpdates.
     ''' </summary>
     Friend Sub UpgradeTemplateDB(ByVal oDB As Database, ByVal oOTUtility As IOTUtility, ByVal sTemplateName As String)
         Dim sVersion As String = ""
@@ -95,7 +95,7 @@ Friend Module modTradePlanCompat
     End Sub
 
     ' The prior trade plan layouts of ITradePlanManager.TradePlanFromPriorBinary: each reader takes the plans the step
-    ' before its version wrote, each writer the layout the next version reads (024 modDBUpdates holds the same steps).
+    ' before its version wrote, each writer the layout the next version reads (OTBrokerageEngine2008 modDBUpdates holds the same steps).
     Friend Sub TradePlanFromBinary2007PR3A(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, _
                                            ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, _
                                            ByVal oOTUtility As IOTUtility, ByVal oReader As IO.BinaryReader, ByRef oTradePlan As ITradePlan)

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 ''' <summary>
-''' Edits a plottable's parameters and line styles (frmPlottable, 027 frmPlottableSettings), telling
+''' Edits a plottable's parameters and line styles (frmPlottable, OTCore2008 frmPlottableSettings), telling
 ''' the form when a parameter or the display settings change. A value that does not parse, or lies
 ''' outside the parameter's display range, is marked on its cell and makes HasErrors True until
 ''' it is corrected; the plottable keeps its last good value.

@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Xml
 
 ''' <summary>
-''' The program's shared state, set by the main program (027 mdiMain, 003 CProcessGlobals) and read
+''' The program's shared state, set by the main program (OTCore2008 mdiMain, OTProcess2008 CProcessGlobals) and read
 ''' by every part through OTUtility2008.modMain.
 ''' </summary>
 Public Module modMain
@@ -59,7 +59,7 @@ Public Module modMain
     Public goAlertManager As IAlertManager
     Public goBrokerManager As IBrokerManager
     Public goMainWindow As IWindowInfo
-    ' Objects of the higher parts (029 CIDE, 027 CChartTemplateMgr, the pattern tool, 003 CSeasonality/CCOTData):
+    ' Objects of the higher parts (OTVBA2008 CIDE, OTCore2008 CChartTemplateMgr, the pattern tool, OTProcess2008 CSeasonality/CCOTData):
     ' their classes live above this assembly, so they are held late-bound.
     Public goIDE As Object
     Public goPatternTool As Object

@@ -56,7 +56,7 @@ End Class
 Partial Public Class CIDE
 
     ''' <summary>
-    ''' Translates a script with SyraTo's parser (004), the translator whose look-ups are this
+    ''' Translates a script with SyraTo's parser (SyraTo), the translator whose look-ups are this
     ''' class's GetArgType, GetVBAArgType, IsNETConstant and IsOmniLanguageKeyword, into the module
     ''' form ParseScript gives: "_mod&lt;name&gt;" with the typed wrapper and the procedure GetProcInfo
     ''' declares. '#NATIVE scripts pass unchanged. Errors come back as "Line n, message"; the
@@ -110,7 +110,7 @@ End Class
 Partial Public Class CIDE
 
     ''' <summary>
-    ''' The compiled technical formula sFormulaName of the symbol list sListName (the scripts 007
+    ''' The compiled technical formula sFormulaName of the symbol list sListName (the scripts DordaZa
     ''' writes to VBA\Lists\&lt;list&gt;\&lt;list&gt;_&lt;i&gt;.TXT, compiled as the list's project),
     ''' or Nothing when the list's dll holds no such formula.
     ''' </summary>

@@ -2052,7 +2052,7 @@ Public Class CIDE
             As String()
 
         ' .txt files come before .vb files in the result.
-        ' The extension is compared without case (007 writes list formulas as .TXT), also where file names keep case.
+        ' The extension is compared without case (DordaZa writes list formulas as .TXT), also where file names keep case.
         Dim asfiles() As String = Array.FindAll(Directory.GetFiles(sDirectory), Function(sFile) StrComp(Path.GetExtension(sFile), VBA_EXTENSION, CompareMethod.Text) = 0)
         If bIncludeVBNetFiles Then
             Dim asfiles2() As String = Directory.GetFiles(sDirectory, "*" & VBNET_EXTENSION)

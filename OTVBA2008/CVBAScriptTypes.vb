@@ -64,7 +64,7 @@ Friend Class CVBAIndicator
 End Class
 
 ''' <summary>A stop script: the stop level of each bar, plotted. A trade plan's stop that runs one is a
-''' CStopBase of this type (001 CBlockTradePlans tests for it).</summary>
+''' CStopBase of this type (OTVotingEngine2008 CBlockTradePlans tests for it).</summary>
 Public MustInherit Class CVBAStop
     Inherits AlbeTix.CStopBase
     Public Shared Sub GetProcInfo(ByVal sName As String, ByRef sProcDeclaration As String, ByRef sParamID As String, _
@@ -113,7 +113,7 @@ Public Class CVBAFuncBool
     End Sub
 End Class
 
-''' <summary>A Single function: a value per bar (the NN Score block's inputs and targets, 001 modAIUtils).</summary>
+''' <summary>A Single function: a value per bar (the NN Score block's inputs and targets, OTVotingEngine2008 modAIUtils).</summary>
 Public Class CVBAFuncFloat
 
     Friend Delegate Function DelegateFuncFloat(ByVal afParam() As Single, ByVal bPlotFlag As Boolean) As Single()
@@ -152,7 +152,7 @@ Public Class CVBATechnicalFormula
     End Sub
 
     ''' <summary>
-    ''' The formula's value on the last bar of oDP (007 CTechnicalScans); False when the formula is
+    ''' The formula's value on the last bar of oDP (DordaZa CTechnicalScans); False when the formula is
     ''' not compiled, oDP has no bars or the formula failed on it.
     ''' </summary>
     Public Function Evaluate(ByVal oDP As AlbeTix.CNSDPBase, ByVal oIndiLib As AlbeTix.CIndicatorLibBase) As Boolean

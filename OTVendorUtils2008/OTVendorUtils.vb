@@ -1,7 +1,7 @@
 Imports AlbeTix
 Imports OTUtility2008
 
-''' <summary>The registration and translation calls 007 makes through the interface.</summary>
+''' <summary>The registration and translation calls DordaZa makes through the interface.</summary>
 Public Interface IOTVendorUtils
     Function RegisterDatabase(ByVal sPath As String) As Integer
     Sub UnregisterDatabase(ByVal nHandle As Integer)
@@ -82,7 +82,7 @@ Public Class OTVendorUtils
         Return sVendorSymbol
     End Function
 
-    ''' <summary>The program's symbol of a vendor's cross-reference symbol (013's name for GalvevanSymbol).</summary>
+    ''' <summary>The program's symbol of a vendor's cross-reference symbol (MelneRex's name for GalvevanSymbol).</summary>
     Public Function NirvSymbol(ByVal nHandle As Integer, ByVal sVendorID As String, ByVal sVendorSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As String
         Return GalvevanSymbol(nHandle, sVendorID, sVendorSymbol, sCountry, sExchange, nSymbolType)
     End Function
@@ -201,7 +201,7 @@ Public Class OTVendorUtils
 
 End Class
 
-''' <summary>The class name 007 creates the translator by.</summary>
+''' <summary>The class name DordaZa creates the translator by.</summary>
 Public Class OTVendorUtilsClass
     Inherits OTVendorUtils
 End Class

@@ -244,7 +244,7 @@ Public Module modAIUtils
 
     ''' <summary>
     ''' The older block kept one network for both sides: each of its tables (sUniqueID and the table's name) goes into the
-    ''' long and the short side's table of 009's network, which take the same values, and is dropped. A side that already
+    ''' long and the short side's table of OTNeuralNetworkSolver2008's network, which take the same values, and is dropped. A side that already
     ''' holds a network keeps it unless bForce.
     ''' </summary>
     Public Sub ConvertToOT2006(ByVal oConn As CADOConnection, ByVal sUniqueID As String, ByVal bForce As Boolean, ByVal sStrategyPath As String)

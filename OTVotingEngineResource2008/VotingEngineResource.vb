@@ -6,7 +6,7 @@ Public Class VotingEngineResource
 End Class
 
 ''' <summary>
-''' 001 CStrategyManager imports this module; its constants stand in AlbeTix.modVotingEngineConstants.
+''' OTVotingEngine2008 CStrategyManager imports this module; its constants stand in AlbeTix.modVotingEngineConstants.
 ''' </summary>
 Public Module modVotingEngineConstants
 End Module

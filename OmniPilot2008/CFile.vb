@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.IO
 
-''' <summary>Reading and writing a script file as text (029's CFile is Friend there).</summary>
+''' <summary>Reading and writing a script file as text (OTVBA2008's CFile is Friend there).</summary>
 Friend Class CFile
 
     Friend Shared Function Load(ByVal sPath As String) As String

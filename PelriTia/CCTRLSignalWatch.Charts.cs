@@ -5,10 +5,10 @@ using Microsoft.VisualBasic;
 
 namespace PelriTia {
     /// <summary>
-    /// The signal-watch control's charts: the main program's chart windows (027 frmChart, each with its chart, an
-    /// AlbeTix.INSChart and IOTGraphManager), its chart book's pages (027 goChartBook), the chart request command, the
-    /// toolbar's chart commands, the graphs' store (003 goGraphicalObjects), the indicator library and the plug-ins
-    /// (001 CVotingEngineLib). The chart windows and the chart book belong to the main program, above this library, so
+    /// The signal-watch control's charts: the main program's chart windows (OTCore2008 frmChart, each with its chart, an
+    /// AlbeTix.INSChart and IOTGraphManager), its chart book's pages (OTCore2008 goChartBook), the chart request command, the
+    /// toolbar's chart commands, the graphs' store (OTProcess2008 goGraphicalObjects), the indicator library and the plug-ins
+    /// (OTVotingEngine2008 CVotingEngineLib). The chart windows and the chart book belong to the main program, above this library, so
     /// they are reached late-bound by their public members, as the Visual Basic parts reach them.
     /// </summary>
     public partial class CCTRLSignalWatch {
@@ -101,7 +101,7 @@ namespace PelriTia {
             return oForm;
         }
 
-        /// <summary>The main program's chart book (027 modMain.goChartBook), found by its full name as CreateObject finds a class.</summary>
+        /// <summary>The main program's chart book (OTCore2008 modMain.goChartBook), found by its full name as CreateObject finds a class.</summary>
         private static object ChartBook() {
             return Type.GetType("OTCore2008.modMain, OTCore2008", true).GetField("goChartBook").GetValue(null);
         }

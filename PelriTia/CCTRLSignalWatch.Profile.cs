@@ -40,7 +40,7 @@ namespace PelriTia {
             return oManager.GetLists(bAnalyzedOnly, "").Cast<DordaZa.CSymbolList>();
         }
 
-        /// <summary>The main program's focus-list window (027 frmFocusList) once it is made.</summary>
+        /// <summary>The main program's focus-list window (OTCore2008 frmFocusList) once it is made.</summary>
         private static System.Windows.Forms.Form FocusListForm() {
             foreach (System.Windows.Forms.Form oForm in System.Windows.Forms.Application.OpenForms) if (oForm.GetType().Name == "frmFocusList") return oForm;
             return null;
@@ -332,7 +332,7 @@ namespace PelriTia {
             foreach (object oSymbol in oSource.StaticSymbols) bAll &= oCallback.frmFocusListSymbolExists(Convert.ToString(oSymbol), true, "");
             return bAll;
         }
-        /// <summary>A support e-mail through the program's web service (020's client; its server a setting of this machine).</summary>
+        /// <summary>A support e-mail through the program's web service (OTWeb2008's client; its server a setting of this machine).</summary>
         global::System.Boolean global::AlbeTix.IOTSignalWatch.SendEmail(global::System.Int32 @nCustNum, global::System.String @sFrom, global::System.String @sFromName, global::System.String @sTo, global::System.String @sToName, global::System.String @sSubject, global::System.String @sBody, global::System.Boolean @bHighPriority) {
             using (var oWeb = new global::OTWeb2008.CWebComm()) return oWeb.SendEMail(@nCustNum, @sFrom, @sFromName, @sTo, @sToName, @sSubject, @sBody, @bHighPriority);
         }
@@ -369,7 +369,7 @@ namespace PelriTia {
         }
         /// <summary>The trading subscription is checked by the web service, whose stand-in always refuses: trading stays as the licence leaves it (off).</summary>
         void global::AlbeTix.IOTSignalWatch.PerformNirvanaSubCheck() { global::AlbeTix.modOTError.Log("Subscription check: not subscribed; trading stays disabled."); }
-        /// <summary>The symbols of the list sListName in the main time frame as the table sTableName of the profile (014 COrders' work; it needs the OmniScan lists).</summary>
+        /// <summary>The symbols of the list sListName in the main time frame as the table sTableName of the profile (OTReportingEngine2008 COrders' work; it needs the OmniScan lists).</summary>
         void global::AlbeTix.IOTSignalWatch.CreateListSymbolsTable(global::System.String @sTableName, global::System.String @sListName, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression) {
             var oList = FindList(@sListName);
             global::AlbeTix.IOmniScans oScans = OTProcess2008.modMain.goOmniScans;

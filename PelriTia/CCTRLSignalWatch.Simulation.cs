@@ -1,6 +1,6 @@
 namespace PelriTia {
     /// <summary>
-    /// The signal-watch control's members that the portfolio simulation (027 CPortfolioSimulation) calls: the open
+    /// The signal-watch control's members that the portfolio simulation (OTCore2008 CPortfolioSimulation) calls: the open
     /// profile's analysis settings, the market date and a portfolio account's orders.
     /// </summary>
     public partial class CCTRLSignalWatch {

@@ -5,7 +5,7 @@ using System.Runtime.InteropServices;
 namespace PelriTia {
     /// <summary>
     /// The main program's signal-watch control (AlbeTix.IOTSignalWatch), created by ProgID
-    /// (027 Debug > Pattern Manager Tool, the pilot language's StartOT). It acts through the main
+    /// (OTCore2008 Debug > Pattern Manager Tool, the pilot language's StartOT). It acts through the main
     /// program's process callback (OTUtility2008.modMain.goOTProcessCallback), which the program
     /// sets at its start; it keeps the notification subscriptions of its clients.
     /// </summary>

@@ -3,11 +3,11 @@ using System.Runtime.InteropServices;
 
 namespace PelriTia {
     /// <summary>
-    /// The main program's walk-forward control (AlbeTix.IOTWalkForward), created by ProgID (027 Debug >
-    /// Pattern Manager Tool, 011 Strategy Finder, the pilot language). It acts through the main
+    /// The main program's walk-forward control (AlbeTix.IOTWalkForward), created by ProgID (OTCore2008 Debug >
+    /// Pattern Manager Tool, OTStrategyWizard2008 Strategy Finder, the pilot language). It acts through the main
     /// program's process callback (OTUtility2008.modMain.goOTProcessCallback); members that are
-    /// served by the open profile (goProfile), the data server (003 CDPMgr), the strategy
-    /// manager's results (014 COrders) and the brokerage's lab control.
+    /// served by the open profile (goProfile), the data server (OTProcess2008 CDPMgr), the strategy
+    /// manager's results (OTReportingEngine2008 COrders) and the brokerage's lab control.
     /// </summary>
     [ComVisible(true)]
     [Guid(modGUIDs.CCTRLWalkForwardClassID)]
@@ -146,7 +146,7 @@ namespace PelriTia {
             if (global::OTUtility2008.modMain.goBrokerManager != null) global::OTUtility2008.modMain.goBrokerManager.LabControl.AdvanceBar(oGlobals.MainPeriodicity, oGlobals.MainCompression);
             return oGlobals.LabMarketDate;
         }
-        /// <summary>The strategy's back-test trades between the dates, as CSV lines to sFile (014 COrders).</summary>
+        /// <summary>The strategy's back-test trades between the dates, as CSV lines to sFile (OTReportingEngine2008 COrders).</summary>
         void global::AlbeTix.IOTWalkForward.DumpTrades(global::System.String @sStrategy, global::AlbeTix.enuPeriodicity @nPeriodicity, global::System.Int16 @nCompression, global::System.DateTime @dStartDate, global::System.DateTime @dEndDate, global::System.String @sFile) {
             new global::OTReportingEngine2008.COrders().DumpTrades(@sStrategy, @nPeriodicity, @nCompression, @dStartDate, @dEndDate, @sFile);
         }

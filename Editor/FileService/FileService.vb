@@ -1,5 +1,5 @@
 Namespace FileService
-    ' 029 imports Editor.FileService; nothing in it is called. The namespace holds this marker so
+    ' OTVBA2008 imports Editor.FileService; nothing in it is called. The namespace holds this marker so
     ' that the import names something.
     Friend Module modFileService
     End Module

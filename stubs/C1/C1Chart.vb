@@ -1,5 +1,5 @@
 ' Stand-in for ComponentOne's 2D chart control (C1.Win.C1Chart.C1Chart). The program only places
-' it on a form (011 frmStrategyFinder) and gives it a designer PropBag; no code hands it series, so
+' it on a form (OTStrategyWizard2008 frmStrategyFinder) and gives it a designer PropBag; no code hands it series, so
 ' it draws its plot area and axes, empty.
 Imports System.ComponentModel
 Imports System.Drawing

@@ -1,5 +1,5 @@
 ' Stand-in for ComponentOne's 3D chart control (C1.Win.C1Chart3D.C1Chart3D). The program only places
-' it on a form (011 frmStrategyFinder) and gives it a designer PropBag; no code hands it data, so
+' it on a form (OTStrategyWizard2008 frmStrategyFinder) and gives it a designer PropBag; no code hands it data, so
 ' it draws its three axes, empty.
 Imports System.ComponentModel
 Imports System.Drawing

@@ -1,5 +1,5 @@
 ' STAND-IN: the end-of-day download server ("Gateway") is outside code that cannot be had. This
-' small server speaks the client's protocol (007 CGatewayConn and CBinaryData) on 127.0.0.1:
+' small server speaks the client's protocol (DordaZa CGatewayConn and CBinaryData) on 127.0.0.1:
 ' login (any credentials are accepted; the entitlements granted are only those set in
 ' Gateway.ini, none by default), ping/pong and logout. It names itself as the distribution server.
 

@@ -1,5 +1,5 @@
 ' Stand-in for ADODB (Microsoft ActiveX Data Objects 2.x, namespace ADODB): Connection, Command, Parameter(s),
-' Recordset, Field(s) and the enums, as 027's ctlChart and the files importing ADODB use them, over the Jet
+' Recordset, Field(s) and the enums, as OTCore2008's ctlChart and the files importing ADODB use them, over the Jet
 ' engine stand-in. A Jet connection string opens its Data Source file; any other provider (the SQL Server
 ' of ctlChart.SaveInMSSQLDB) is served by a local Jet file named after its Initial Catalog beside the program.
 Option Strict Off

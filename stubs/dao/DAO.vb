@@ -66,7 +66,7 @@ Namespace dao
         dbUpdateCurrentRecord = 2
     End Enum
 
-    ''' <summary>The name 024's modDBUpdates.3 gives the update type.</summary>
+    ''' <summary>The name OTBrokerageEngine2008's modDBUpdates.AccountsOrdersPositions.vb gives the update type.</summary>
     Public Enum RecordsetUpdateEnum
         dbUpdateBatch = 4
         dbUpdateRegular = 1

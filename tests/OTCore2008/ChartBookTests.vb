@@ -21,7 +21,7 @@ Public Class ChartBookTests
         modMain.goGlobals.gdbProfile.Execute("CREATE UNIQUE INDEX SymbolKey ON FocusList (Symbol)")
         Try
             Using frmMain As New mdiMain
-                ' The main window as the program's start makes it (027's module fields are Friend).
+                ' The main window as the program's start makes it (OTCore2008's module fields are Friend).
                 oCore.GetType("OTCore2008.modGlobals").GetField("gmdiMain", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, frmMain)
                 AlbeTix.modMain.goProcess = frmMain
                 Dim oExecute As OTToolbars2008.INSToolbarExecute = CType(Activator.CreateInstance(oCore.GetType("OTCore2008.CToolbarExecute"), True), OTToolbars2008.INSToolbarExecute)

@@ -24,7 +24,7 @@ Public Class ChartDrawingTests
     ''' <summary>The chart as its control joins it: the renderer on a picture box, the chart its graph, over the bars.</summary>
     Friend Shared Function DrawChart(ByVal oBox As Windows.Forms.PictureBox, ByVal oDP As OTVotingEngine2008.CDP, ByRef oChart As CChart, Optional ByVal oData As OTProcess2008.CRTData = Nothing) As CGDIPlus
         AlbeTix.modOTError.InitError(IO.Path.GetTempPath(), "ChartDrawingTests.log")
-        ' The program's start makes the pattern manager (027's own module field, Friend) and the broker manager.
+        ' The program's start makes the pattern manager (OTCore2008's own module field, Friend) and the broker manager.
         OTProcess2008.modMain.goPatternMgr = New OTPatternEngine2008.CPatternManager
         GetType(CChart).Assembly.GetType("OTCore2008.modMain").GetField("goPatternMgr", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, OTProcess2008.modMain.goPatternMgr)
         ' No broker draws chevrons on this chart.

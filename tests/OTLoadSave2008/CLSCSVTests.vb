@@ -2,7 +2,7 @@ Imports Xunit
 Imports AlbeTix
 Imports OTLoadSave2008
 
-''' <summary>File > Import data file: the CSV loader 027 calls.</summary>
+''' <summary>File > Import data file: the CSV loader OTCore2008 calls.</summary>
 Public Class CLSCSVTests
 
     <Fact>

@@ -2,7 +2,7 @@ Imports Xunit
 Imports AlbeTix
 Imports OTOmniPilotLanguage2008
 
-''' <summary>A pilot script's Broker.Tradeplans() over the host's delegates, as the pilot IDE (008 CBroker) hands them in.</summary>
+''' <summary>A pilot script's Broker.Tradeplans() over the host's delegates, as the pilot IDE (OmniPilot2008 CBroker) hands them in.</summary>
 Public Class BrokerTradeplansTests
 
     Private Sub LogAction(ByVal sMessage As String, ByVal nImportance As _CMisc.enuLogImportance)

@@ -2,7 +2,7 @@ Imports Xunit
 Imports AlbeTix
 Imports OTOmniPilotLanguage2008
 
-''' <summary>The pilot language's link to the main program, as the pilot IDE (008) joins it.</summary>
+''' <summary>The pilot language's link to the main program, as the pilot IDE (OmniPilot2008) joins it.</summary>
 Public Class PilotLanguageTests
 
     Private msLog As String = ""

@@ -46,7 +46,7 @@ Public Class ScriptFunctionTests
         Dim sList As String = "L" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim sFolder As String = OTUtility2008.modAppUtils.AppPath() & "\VBA\Lists\" & sList
         IO.Directory.CreateDirectory(sFolder)
-        ' As 007 CTechnicalScans.SaveFormulaToVBAPath writes them.
+        ' As DordaZa CTechnicalScans.SaveFormulaToVBAPath writes them.
         IO.File.WriteAllText(sFolder & "\" & sList & "_0.TXT", "#TechnicalFormula" & vbCrLf & "Return Close > 10.5")
         IO.File.WriteAllText(sFolder & "\" & sList & "_1.TXT", "#TechnicalFormula" & vbCrLf & "Return Close > Open")
         Dim sErrors As String = ""

@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>The genetic algorithm's knowledge bases as 001 CTesting checks them.</summary>
+''' <summary>The genetic algorithm's knowledge bases as OTVotingEngine2008 CTesting checks them.</summary>
 Public Class GeneticAlgorithmTests
 
     <Fact>

@@ -1,7 +1,7 @@
 Imports Xunit
 Imports AlbeTix
 
-''' <summary>026's controls as the main program and the pilot language reach them (by ProgID, through the interfaces).</summary>
+''' <summary>PelriTia's controls as the main program and the pilot language reach them (by ProgID, through the interfaces).</summary>
 Public Class PelriTiaTests
 
     Private Class CNotifee
