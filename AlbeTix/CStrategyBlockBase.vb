@@ -57,7 +57,7 @@ Public MustInherit Class CStrategyBlockBase
     Public Overridable ReadOnly Property AllowedAsLastBlock() As Boolean
         Get
             ' FilterNativeException fills sNativeStack while the filter runs, before the stack
-            ' unwinds, so IntPtr.Zero still refers to the exception in flight. If
+            ' unwinds, so Marshal.GetExceptionPointers still refers to the exception in flight. If
             ' the filter returns False, the Catch is skipped and the exception reaches the caller.
             ' Every wrapped member below follows this pattern.
             Dim sNativeStack As String = String.Empty

@@ -148,7 +148,7 @@ Public MustInherit Class CVotingSignalsBase
     ''' <summary>
     ''' The name is VotedFilter1 because the MustOverride VotedFilter below already has this
     ''' signature. Unlike the other forwarders, this one is Public and handles errors. The When
-    ''' filter runs before the stack unwinds, which is the only time IntPtr.Zero
+    ''' filter runs before the stack unwinds, which is the only time Marshal.GetExceptionPointers
     ''' still describes the failing frame. Exceptions the filter rejects propagate to the caller.
     ''' When one is caught and logged, the function returns 0, because nothing was assigned to
     ''' VotedFilter1.

@@ -106,8 +106,8 @@ Partial Public Class ctlOmniScans
             CriteriaRuleUpdated(oCriteriaRule)
 
         Catch exc As Exception When FilterNativeException(IntPtr.Zero, sErrors)
-            ' FilterNativeException runs inside the When filter, before the stack unwinds. It fills
-            ' sErrors for the log,
+            ' FilterNativeException runs inside the When filter, before the stack unwinds, because
+            ' Marshal.GetExceptionPointers only returns data there. It fills sErrors for the log,
             ' and when it returns False the exception is not caught here. The same pattern is used
             ' in every handler below.
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrors, True)

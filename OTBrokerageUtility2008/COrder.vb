@@ -88,7 +88,7 @@ Public Class COrder
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             ' Only exceptions that FilterNativeException accepts reach this line. The filter runs
-            ' before the stack unwinds, which is why IntPtr.Zero can still read
+            ' before the stack unwinds, which is why Marshal.GetExceptionPointers can still read
             ' the native exception details.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + sError, False)
         End Try

@@ -120,7 +120,7 @@ Public Class frmOptions
             End If
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
-            ' IntPtr.Zero only has meaning inside the When filter, before the
+            ' Marshal.GetExceptionPointers only has meaning inside the When filter, before the
             ' stack unwinds. An exception the filter rejects is not caught here and propagates.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try

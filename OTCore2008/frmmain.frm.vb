@@ -28,7 +28,7 @@ Partial Public Class mdiMain
             Dim strNativeExceptionInfo As String = String.Empty
             Dim bReturnValue As Boolean
 
-            ' The When filter runs before the stack unwinds, so IntPtr.Zero still
+            ' The When filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
             ' refers to this exception. If FilterNativeException returns False, the exception is
             ' not caught here and propagates to the caller.
             Try

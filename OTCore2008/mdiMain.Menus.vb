@@ -17,7 +17,7 @@ Partial Public Class mdiMain
 		Dim strNativeStackTrace As String = String.Empty
 
 		' Each handler in this class uses the same pattern. The catch filter runs before the stack
-		' unwinds, which is the only point where IntPtr.Zero still describes the
+		' unwinds, which is the only point where Marshal.GetExceptionPointers still describes the
 		' exception, so the native details are captured there. If FilterNativeException returns
 		' False, the catch is skipped and the exception propagates to the caller.
 		Try

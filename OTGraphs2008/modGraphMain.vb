@@ -22,7 +22,7 @@ Friend Module modGraphMain
     Public Sub Main()
         Dim sNativeInfo As String = String.Empty
         ' The When filter runs before the stack unwinds, which is when
-        ' IntPtr.Zero still describes the exception.
+        ' Marshal.GetExceptionPointers still describes the exception.
         Try
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)

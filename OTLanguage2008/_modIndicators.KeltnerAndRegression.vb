@@ -37,7 +37,7 @@ Partial Public Module _modIndicators
 
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, strStack)
-            ' The When filter runs before the stack unwinds, so IntPtr.Zero still
+            ' The When filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
             ' refers to the faulting exception and strStack can be filled there. Exceptions the
             ' filter rejects go on to the caller without being logged. VB fills Err from ex on
             ' entry to the Catch, so Err.Number and Err.Description describe this exception. The

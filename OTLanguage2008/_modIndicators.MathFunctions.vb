@@ -47,7 +47,7 @@ Partial Public Module _modIndicators
         CoSineH = OutData
     Catch Ex As Exception When FilterNativeException(IntPtr.Zero, ErrSource)
         ' Reached only when FilterNativeException returns True. The filter runs before the stack
-        ' unwinds, so IntPtr.Zero still describes the faulting context and native
+        ' unwinds, so Marshal.GetExceptionPointers still describes the faulting context and native
         ' details can be gathered into ErrSource. Exceptions the filter rejects are not caught
         ' here and pass up to the caller. After logging, CoSineH is never assigned, so the script
         ' gets Nothing rather than an array, and no failure flag is set. Every handler in this

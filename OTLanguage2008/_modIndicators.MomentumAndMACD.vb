@@ -22,7 +22,7 @@ Partial Public Module _modIndicators
         Try
             MarketFacilitationIndex = MarketFacilitationIndex(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrVolume)
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeStackTrace)
-            ' The When filter runs before the stack unwinds, so IntPtr.Zero still
+            ' The When filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
             ' describes the faulting context. If the filter returns False, the exception is not
             ' caught here and goes on to the caller.
             nativeStackTrace = ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeStackTrace

@@ -43,7 +43,7 @@ Partial Public Module _modIndicators
 
         Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             ' This handler runs only when FilterNativeException returns True. The filter runs
-            ' before the stack unwinds, while IntPtr.Zero still describes the
+            ' before the stack unwinds, while Marshal.GetExceptionPointers still describes the
             ' fault; any exception it rejects leaves this function unhandled. No result is
             ' assigned on this path, so the caller gets Nothing, not the zero-filled series of the
             ' failure branch.

@@ -62,7 +62,7 @@ Public Function VolumeOscillator(ByVal afData() As Single, ByVal nPeriods1 As In
 
             ' This handler is reached only when FilterNativeException accepts the exception. It
             ' runs as a When filter, before the stack unwinds, which is the only point where
-            ' IntPtr.Zero can still see the exception record. An exception the
+            ' Marshal.GetExceptionPointers can still see the exception record. An exception the
             ' filter rejects passes out of this function unhandled. Err.Number and Err.Description
             ' hold the caught exception, because a VB Catch block loads it into Err.
             AlbeTix.modOTError.LogError(exError, Err.Number, Err.Description, _

@@ -31,7 +31,7 @@ Partial Public Module _modIndicators
 
         Dim sExceptionInfo As String = String.Empty
 
-        ' The When filter runs before the stack unwinds, while IntPtr.Zero still
+        ' The When filter runs before the stack unwinds, while Marshal.GetExceptionPointers still
         ' refers to the fault being handled. Exceptions the filter rejects go on to the caller
         ' uncaught.
         Try

@@ -39,7 +39,7 @@ Partial Public Module _modIndicators
         Dim afOut() As Single
 
         ' The When filter runs before the stack unwinds, which is the point where
-        ' IntPtr.Zero still describes the failing exception. Exceptions the
+        ' Marshal.GetExceptionPointers still describes the failing exception. Exceptions the
         ' filter rejects are not caught here and propagate to the caller.
         Try
 

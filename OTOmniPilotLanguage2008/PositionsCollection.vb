@@ -38,7 +38,7 @@ Public Class PositionsCollection : Implements IEnumerable
         Get
             Dim sERROR_PREFIX As String = String.Empty
 
-            ' The filter runs before the stack unwinds, so IntPtr.Zero still
+            ' The filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
             ' describes the throw. If the filter accepts, the error is logged and the getter
             ' falls off the end, returning 0. If it declines, the exception propagates.
             Try

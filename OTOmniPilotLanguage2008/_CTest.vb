@@ -33,7 +33,7 @@ Imports System.Diagnostics
         Dim bIsError As Boolean
         Dim bIsStopped As Boolean
 
-        ' The When filter runs before the stack unwinds, so IntPtr.Zero still
+        ' The When filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
         ' sees the fault; exceptions the filter rejects pass on to the caller.
         Try
 

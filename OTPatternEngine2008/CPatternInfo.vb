@@ -34,7 +34,7 @@ Imports System.Runtime.InteropServices
 	Public Sub Reset()
 		
 		Dim sNatExData As String = String.Empty
-		' The When filter runs before the stack unwinds, which is why IntPtr.Zero
+		' The When filter runs before the stack unwinds, which is why Marshal.GetExceptionPointers
 		' can still reach the native exception data. Exceptions the filter rejects go on to the
 		' caller.
 		Try

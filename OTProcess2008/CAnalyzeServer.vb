@@ -61,7 +61,8 @@ Public Class CAnalyzeServer
             moSymbolObject = Nothing
 
         Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sPrevStack)
-            ' The When filter runs before the stack unwinds. The
+            ' The When filter runs before the stack unwinds, while
+            ' Marshal.GetExceptionPointers still describes the exception being thrown. The
             ' filter is what fills sPrevStack. Exceptions it does not accept pass to the
             ' caller.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPrevStack, False)

@@ -212,7 +212,7 @@ Friend Class frmTBBrokerage
         Dim sNative As String = String.Empty
 
         ' The When filter runs before the stack unwinds. Only then does
-        ' IntPtr.Zero describe the live exception, and FilterNativeException
+        ' Marshal.GetExceptionPointers describe the live exception, and FilterNativeException
         ' fills sNative at that point. An exception the filter rejects is not caught here and
         ' keeps propagating. The other click and selection handlers use the same pattern.
         Try

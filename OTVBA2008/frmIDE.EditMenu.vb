@@ -72,7 +72,7 @@ Partial Public Class frmIDE
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             ' The When filter runs before the stack unwinds, which is why
-            ' IntPtr.Zero is called there and not inside the Catch block.
+            ' Marshal.GetExceptionPointers is called there and not inside the Catch block.
             ' Exceptions for which FilterNativeException returns False are not caught here and
             ' propagate to the caller. Every handler in this form uses the same pattern.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)

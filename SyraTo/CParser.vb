@@ -60,7 +60,7 @@ Public Class CParser
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
 
-            ' The filter runs before the stack unwinds, so IntPtr.Zero still
+            ' The filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
             ' refers to the faulting context. sMsg holds whatever the filter left in it.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                      "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
