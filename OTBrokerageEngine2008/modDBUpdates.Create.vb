@@ -181,9 +181,9 @@ Partial Module modDBUpdates
                 ' The fields PositionFromBinary3G reads (without its two leading strings), each transaction now with its price and commission.
         oWriter.Write(oPosition.EntryDate.ToOADate)
         oWriter.Write(oPosition.ExitDate.ToOADate)
-        oWriter.Write(CSng(oPosition.CloseableQuantity))
-        oWriter.Write(CSng(oPosition.PendingBuyQuantity))
-        oWriter.Write(CSng(oPosition.PendingSellQuantity))
+        oWriter.Write(oPosition.CloseableQuantity)
+        oWriter.Write(oPosition.PendingBuyQuantity)
+        oWriter.Write(oPosition.PendingSellQuantity)
         For Each dValue As Double In New Double() {oPosition.PriceFactor, oPosition.Margin, oPosition.EntryPrice, oPosition.ExitPrice, oPosition.RealizedPL}
             oWriter.Write(dValue)
         Next
@@ -255,8 +255,8 @@ Partial Module modDBUpdates
         For Each nValue As Integer In New Integer() {oOrder.OrderAction, oOrder.OrderType, oOrder.OrderEvent, oOrder.TimeInForce, oOrder.VolumeType}
             oWriter.Write(CShort(nValue))
         Next
-        oWriter.Write(CInt(oOrder.TimeLimit))
-        oWriter.Write(CBool(oOrder.Acknowledged))
+        oWriter.Write(oOrder.TimeLimit)
+        oWriter.Write(oOrder.Acknowledged)
         If bBarDates Then
             oWriter.Write(oOrder.BarExecutedDate.ToOADate)
             oWriter.Write(oOrder.BarSubmittedDate.ToOADate)
@@ -264,14 +264,14 @@ Partial Module modDBUpdates
         oWriter.Write(oOrder.OrderDate.ToOADate)
         oWriter.Write(oOrder.ExecutionDate.ToOADate)
         oWriter.Write(oOrder.OrderAtTime.ToOADate)
-        If bBarDates Then oWriter.Write(CDbl(oOrder.ExecutionPrice))
+        If bBarDates Then oWriter.Write(oOrder.ExecutionPrice)
         For Each dValue As Double In New Double() {oOrder.PriceFactor, oOrder.Margin, oOrder.LastPrice, oOrder.LimitPrice, oOrder.StopPrice}
             oWriter.Write(dValue)
         Next
-        oWriter.Write(CSng(oOrder.Quantity))
-        oWriter.Write(CSng(oOrder.QuantityFilled))
-        oWriter.Write(CDbl(oOrder.Commission))
-        oWriter.Write(CBool(oOrder.Submitted))
+        oWriter.Write(oOrder.Quantity)
+        oWriter.Write(oOrder.QuantityFilled)
+        oWriter.Write(oOrder.Commission)
+        oWriter.Write(oOrder.Submitted)
     End Sub
 
     ''' <summary>A position with its account at the head; bBarDates: the bar entry and exit dates that 2006 PR5H's reader takes.</summary>
@@ -289,9 +289,9 @@ Partial Module modDBUpdates
         End If
         oWriter.Write(oPosition.EntryDate.ToOADate)
         oWriter.Write(oPosition.ExitDate.ToOADate)
-        oWriter.Write(CSng(oPosition.CloseableQuantity))
-        oWriter.Write(CSng(oPosition.PendingBuyQuantity))
-        oWriter.Write(CSng(oPosition.PendingSellQuantity))
+        oWriter.Write(oPosition.CloseableQuantity)
+        oWriter.Write(oPosition.PendingBuyQuantity)
+        oWriter.Write(oPosition.PendingSellQuantity)
         For Each dValue As Double In New Double() {oPosition.PriceFactor, oPosition.Margin, oPosition.EntryPrice, oPosition.ExitPrice, oPosition.OrderPrice, _
                                                    oPosition.CurrentPL, oPosition.RealizedPL, oPosition.CurrentCommission, oPosition.LastPrice}
             oWriter.Write(dValue)
@@ -302,7 +302,7 @@ Partial Module modDBUpdates
 
     ''' <summary>The position's transactions: their count, then date, action, type, quantity, price, commission and amount each.</summary>
     Private Sub PositionTransactionsToBinary(ByVal oPosition As AlbeTix.IPosition, ByVal oWriter As IO.BinaryWriter)
-        oWriter.Write(CInt(oPosition.NumTransactions))
+        oWriter.Write(oPosition.NumTransactions)
         For nIndex As Integer = 0 To oPosition.NumTransactions - 1
             Dim tTransaction As AlbeTix.IPosition.TypePositionTransaction = oPosition.Transaction(nIndex)
             oWriter.Write(tTransaction.dTransDate.ToOADate)
