@@ -2,7 +2,7 @@ Partial Public Module _modIndicators
 
     ''' <summary>
     ''' moIndicators (and the COT and seasonality indicators of .9) are the program's indicator
-    ''' library, OTIndi2008's OTIndi2008; made once, on the first symbol a script runs on.
+    ''' library, OTIndi2008; made once, on the first symbol a script runs on.
     ''' </summary>
     Friend Sub InitIndicatorLibrary()
         If moIndicators Is Nothing Then moIndicators = New OTIndi2008.CIndicatorLib

@@ -109,7 +109,7 @@ Public Class CGDIPlus
     End Sub
 
     ''' <summary>
-    ''' A system plot (OTGraphs2008 OTGraphs2008.CSystemPlot, reached by its name as COM's CreateObject would)
+    ''' A system plot (OTGraphs2008.CSystemPlot, reached by its name as COM's CreateObject would)
     ''' whose figures this manager draws: sProgId is the plotted object's ProgID, oChild the object.
     ''' </summary>
     Public Function CreateSystemPlot(ByVal oDP As IOTDP, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sCaption As String, ByVal sName As String, ByVal nPlotType As enuPlotType, ByVal sProgId As String, ByVal oChild As Object) As IOTSystemPlotEx Implements IOTGraphManager.CreateSystemPlot

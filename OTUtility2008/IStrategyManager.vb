@@ -5,7 +5,7 @@ Imports System.IO
 Imports System.Runtime.InteropServices
 
 ''' <summary>
-''' The strategy manager (OTVotingEngine2008 OTVotingEngine2008.CStrategyManager) as the other parts see it through
+''' The strategy manager (OTVotingEngine2008.CStrategyManager) as the other parts see it through
 ''' modMain.goVote: its strategies, periods, results and signals.
 ''' </summary>
 <Guid("F1CF21C9-E6E3-4b9c-A57B-57370A42562D")> _

@@ -56,7 +56,7 @@ End Class
 Partial Public Class CIDE
 
     ''' <summary>
-    ''' Translates a script with SyraTo's parser (SyraTo), the translator whose look-ups are this
+    ''' Translates a script with SyraTo's parser, the translator whose look-ups are this
     ''' class's GetArgType, GetVBAArgType, IsNETConstant and IsOmniLanguageKeyword, into the module
     ''' form ParseScript gives: "_mod&lt;name&gt;" with the typed wrapper and the procedure GetProcInfo
     ''' declares. '#NATIVE scripts pass unchanged. Errors come back as "Line n, message"; the
