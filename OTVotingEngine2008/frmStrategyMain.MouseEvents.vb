@@ -248,6 +248,8 @@ Partial Friend Class frmStrategyMain
 
         bytes = oData.GetData("System.Byte[]")
         oStream = New MemoryStream(bytes)
+        ' The clipboard may hold any process's bytes: only the types BlockCopy writes are read.
+        formatter.Binder = New CBlockClipboardBinder()
         oBlock = formatter.Deserialize(oStream)
 
         goProcess.ProcessMajor = TL("Copying block: %1", oBlock.Name)
@@ -805,5 +807,25 @@ Partial Friend Class frmStrategyMain
         End Try
 
     End Sub
+
+End Class
+
+''' <summary>
+''' Binds only the types that BlockCopy puts on the clipboard: a block, the settings and networks
+''' it holds, and the framework types these are made of. Any other type stops the paste.
+''' </summary>
+Friend NotInheritable Class CBlockClipboardBinder
+    Inherits System.Runtime.Serialization.SerializationBinder
+
+    Private Shared ReadOnly maoTypes() As Type = {GetType(CIni), GetType(OTNeuralNetworkSolver2008.CNeuralNetwork), GetType(DataTable), _
+        GetType(SortedList), GetType(CaseInsensitiveComparer), GetType(Globalization.CompareInfo), GetType(Globalization.SortVersion), _
+        GetType(Guid), GetType(Version), GetType(System.Collections.Generic.List(Of Single))}
+
+    Public Overrides Function BindToType(ByVal sAssemblyName As String, ByVal sTypeName As String) As Type
+        Dim oType As Type = Type.GetType(sTypeName & ", " & sAssemblyName, False)
+
+        If oType IsNot Nothing AndAlso (GetType(CStrategyBlockBase).IsAssignableFrom(oType) OrElse oType.IsEnum OrElse Array.IndexOf(maoTypes, oType) >= 0) Then Return oType
+        Throw New System.Runtime.Serialization.SerializationException("Not a strategy block: " & sTypeName)
+    End Function
 
 End Class

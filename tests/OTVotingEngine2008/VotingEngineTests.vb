@@ -177,4 +177,18 @@ Public Class VotingEngineTests
         Assert.Equal({False}, abShown.ToArray())
     End Sub
 
+    ''' <summary>The flowchart's paste reads the block its copy put on the clipboard, and no object of another type.</summary>
+    <Fact>
+    Public Sub PasteReadsACopiedBlockAndNoOtherObject()
+        Dim fnBytes As Func(Of Object, IO.MemoryStream) = Function(oObject)
+                                                             Dim oStream As New IO.MemoryStream
+                                                             Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(oStream, oObject)
+                                                             oStream.Position = 0
+                                                             Return oStream
+                                                         End Function
+        Dim oFormatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter With {.Binder = New CBlockClipboardBinder}
+        Assert.IsType(Of CBlockTradePlans)(oFormatter.Deserialize(fnBytes(New CBlockTradePlans With {.UniqueID = "Plans"})))
+        Assert.Throws(Of Runtime.Serialization.SerializationException)(Function() oFormatter.Deserialize(fnBytes(New Hashtable From {{"Plans", 1}})))
+    End Sub
+
 End Class
