@@ -1953,7 +1953,7 @@ Partial Public Class CBlockTradePlans
                 ' We have a true conflict in the timebar.  It is IMPOSSIBLE to tell which one occurred first in a bar
                 ' consisting of more data than we receive.  Since we have a bar that has both an order condition and a virtual
                 ' stop condition that occurs within it, the level closest to the open breaks the tie.
-                dOpen = oDP.Open(nExitRec)
+                dOpen = oDP.Open(nTriggerRec)
                 dA = System.Math.Abs(dStop - dOpen)
                 If dA < System.Math.Abs(dOrderLevel - dOpen) Then
                     oOrder = Nothing
