@@ -1519,6 +1519,7 @@ Friend Class CTokenize
                 ' Tokenize shares colVars, so a Dim in a branch declares the name for the rest of
                 ' the script too.
                 oThenStatement = Tokenize(sThenStatement, colVars, oInfo)
+                If Not oInfo.oStatus.bOK Then Return False
                 sElseStatement = String.Join(" ", asWords, nElseIndex + 1, asWords.Length - nElseIndex - 1)
                 oElseStatement = Tokenize(sElseStatement, colVars, oInfo)
             Else

@@ -65,4 +65,11 @@ Public Class SyraToTests
         Assert.Contains("GoTo", oStatus.sErrorMsg)
     End Sub
 
+    <Fact>
+    Public Sub ThenBranchErrorOfSingleLineIfIsKeptWhenElseIsValid()
+        Dim oStatus As New SyraTo.CParseStatus
+        Translate("If Close > 1 Then Indicator = Else Indicator = 2", oStatus)
+        Assert.False(oStatus.bOK)
+    End Sub
+
 End Class
