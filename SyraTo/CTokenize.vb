@@ -1625,9 +1625,9 @@ Friend Class CTokenize
                             ' holds the case values.
                             oCaseExpr = DirectCast(TokenizeExpression("func ( " & sSelectExpr & " )", colVars, oInfo, _
                                                                       nStartLine), CExprFunctionCall)
-                            oCaseExpr.FunctionName = ""
+                            If oCaseExpr IsNot Nothing Then oCaseExpr.FunctionName = ""
                             oExprsCase(nNumCase) = oCaseExpr
-                            If oExprOn Is Nothing Then
+                            If oCaseExpr Is Nothing Then
                                 SetStatus(oInfo, nStartLine, "Expression expected.")
                                 Return New CStatementInvalidSyntax(asLines(nStartLine))
                             End If

@@ -72,4 +72,12 @@ Public Class SyraToTests
         Assert.False(oStatus.bOK)
     End Sub
 
+    <Fact>
+    Public Sub InvalidCaseValueIsReportedWithoutACrash()
+        Dim oStatus As New SyraTo.CParseStatus
+        Dim sCode As String = Translate(String.Join(vbCrLf, "Select Case Close", "Case 1 +", "Indicator = 1", "End Select"), oStatus)
+        Assert.NotNull(sCode)
+        Assert.False(oStatus.bOK)
+    End Sub
+
 End Class
