@@ -1340,9 +1340,9 @@ Public Module modDBUtils
                 ' 100-character source field copied into a 50-character destination keeps the
                 ' first 50 characters.
                 If CType(rsSource.Fields(CObj(sSourceField)), dao._Field).Size > CType(rsDest.Fields(CObj(sDestField)), dao._Field).Size Then
-                    sData = CStr(ScreenForNull(Microsoft.VisualBasic.Left( _
-                            CStr(CType(rsSource.Fields(CObj(sSourceField)), dao._Field).Value), _
-                            CType(rsDest.Fields(CObj(sDestField)), dao._Field).Size), ""))
+                    sData = Microsoft.VisualBasic.Left( _
+                            CStr(ScreenForNull(CType(rsSource.Fields(CObj(sSourceField)), dao._Field).Value, "")), _
+                            CType(rsDest.Fields(CObj(sDestField)), dao._Field).Size)
                 Else
                     sData = CStr(ScreenForNull(CType(rsSource.Fields(CObj(sSourceField)), dao._Field).Value, ""))
                 End If

@@ -20,4 +20,19 @@ Public Class VersionCheckTests
         Assert.False(modAssemblyInfo.IsAssemblyInGAC("NoSuchAssembly12345.dll", sVersion))
     End Sub
 
+    ''' <summary>A null text value copied into a narrower text field becomes the blank that stands for empty.</summary>
+    <Fact>
+    Public Sub NullTextIsCopiedIntoANarrowerField()
+        Dim oDB As dao.Database = New dao.DBEngine().CreateDatabase(IO.Path.Combine(IO.Path.GetTempPath(), "copy" & Guid.NewGuid().ToString("N") & ".mdb"), ";LANGID=0x0409;CP=1252;COUNTRY=0")
+        oDB.Execute("CREATE TABLE [Src] ([Name] TEXT(100))")
+        oDB.Execute("CREATE TABLE [Dst] ([Name] TEXT(50))")
+        oDB.Execute("INSERT INTO [Src] ([Name]) VALUES (NULL)")
+        Dim rsDst As dao.Recordset = oDB.OpenRecordset("Dst")
+        rsDst.AddNew()
+        OTUtility2008.modDBUtils.DAOCopyField(rsDst, oDB.OpenRecordset("Src"), "Name", "Name")
+        rsDst.Update()
+        Assert.Equal(" ", oDB.OpenRecordset("SELECT [Name] FROM [Dst]").Fields("Name").Value)
+        oDB.Close()
+    End Sub
+
 End Class
