@@ -69,12 +69,11 @@ Module modTextUtils
 
         If sValue.Length > 0 AndAlso IsNumeric(sValue) Then
 
-            ' This throws if the text does not parse under the local culture, so the text must be
-            ' valid in both cultures.
+            ' This throws if the text does not parse under the local culture.
             Dim decTest As Decimal = Decimal.Parse(sValue, oLocalCultureInfo)
 
-            ' Always return decValue in (en-US) format.
-            decValue = CType(Decimal.Parse(sValue, oNAmerCultureInfo), Decimal)
+            ' The text is in the local format, so it is read under the local culture.
+            decValue = CType(Decimal.Parse(sValue, oLocalCultureInfo), Decimal)
 
         End If
 
