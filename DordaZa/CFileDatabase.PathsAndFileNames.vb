@@ -381,7 +381,7 @@ Partial Public Class CFileDatabase
     End Function
 
     Public Shared Function GetFileCommandsFileName(ByVal sRootPath As String, ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date) As String
-        Return GetQuotesPath(sRootPath, sCountry, nType) & "\" & DateToFile(dDate) & SQLCMD_EXT
+        Return GetQuotesPath(sRootPath, sCountry, nType) & "\" & DateToFile(dDate) & FILECMD_EXT
     End Function
 
     Public Function GetFileName(ByVal nFileType As enuFileType, ByVal sCountry As String, ByVal nType As enuSymbolType, _

@@ -186,4 +186,15 @@ Public Class FileDatabaseTests
         Assert.Equal(55.0F, atBars(0).tQuote.fClose)
     End Sub
 
+    <Fact>
+    Public Sub FileCommandsDoNotOverwriteTheSqlCommandsOfTheDay()
+        Dim oDB As New CFileDatabase
+        oDB.Initialize(NewRoot(), False, True, False)
+        IO.Directory.CreateDirectory(oDB.GetQuotesPath("US", enuSymbolType.enuStock))
+        oDB.SaveBinaryData(enuFileType.enuSQLCommands, "US", enuSymbolType.enuStock, #1/5/2026#, New Byte() {1})
+        oDB.SaveBinaryData(enuFileType.enuFileCommands, "US", enuSymbolType.enuStock, #1/5/2026#, New Byte() {2})
+
+        Assert.Equal(New Byte() {1}, IO.File.ReadAllBytes(oDB.GetFileName(enuFileType.enuSQLCommands, "US", enuSymbolType.enuStock, #1/5/2026#)))
+    End Sub
+
 End Class
