@@ -738,9 +738,9 @@ Partial Public Class CFileDatabase
 			If nTargetPos < 0 Then
 				nTargetPos = Not nTargetPos
 			End If
-			If nTargetPos > 0 Then
-				Array.Copy(atAllBars, nTargetPos, atAllBars, 0, nNumAllBars - nTargetPos)
-				nNumAllBars -= nTargetPos
+			' The bars before the first new date stay; the new bars replace those from it on.
+			If nTargetPos < nNumAllBars Then
+				nNumAllBars = nTargetPos
 				ReDim Preserve atAllBars(nNumAllBars - 1)
 				bModify = True
 			End If

@@ -197,4 +197,20 @@ Public Class FileDatabaseTests
         Assert.Equal(New Byte() {1}, IO.File.ReadAllBytes(oDB.GetFileName(enuFileType.enuSQLCommands, "US", enuSymbolType.enuStock, #1/5/2026#)))
     End Sub
 
+    <Fact>
+    Public Sub AppendOnlyUpdateKeepsTheEarlierHistory()
+        Dim oDB As New CFileDatabase
+        oDB.Initialize(NewRoot(), False, True, False)
+        Dim tSymbol As New TypeSymbol("IBM", "US", "NYSE", enuSymbolType.enuStock)
+        oDB.SaveHistory(tSymbol, New TypeBar() {Bar(#1/5/2026#, 100, 1000), Bar(#1/6/2026#, 102, 1000)}, 2, False)
+        Dim atBack() As TypeBar = Nothing
+        Dim nNumBars As Integer
+
+        Assert.True(oDB.UpdateHistory(tSymbol, New TypeBar() {Bar(#1/7/2026#, 104, 1000)}, 1, True))
+
+        Assert.True(oDB.LoadHistory(tSymbol, atBack, nNumBars))
+        Assert.Equal(3, nNumBars)
+        Assert.Equal(#1/5/2026#, atBack(0).dDate)
+    End Sub
+
 End Class
