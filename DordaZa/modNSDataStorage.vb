@@ -967,7 +967,7 @@ Public Module modNSDataStorage
         Public Function Size(ByVal bTimeStamps As Boolean, ByVal nPriceType As enuPriceType) As Integer
             Dim sNativeInfo As String = String.Empty
             Try
-                Size = tSymbol.Size + TypeQuote.Size(nPriceType)
+                Size = VB.Len(CByte(0)) + tSymbol.sSymbol.Length + TypeQuote.Size(nPriceType)
                 If bTimeStamps Then Size += VB.Len(CDbl(0.0))
             Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -1279,7 +1279,7 @@ Public Module modNSDataStorage
         Public Function Size(ByVal bTimeStamps As Boolean, ByVal nPriceType As enuPriceType) As Integer
             Dim sNativeInfo As String = String.Empty
             Try
-                Size = tSymbol.Size + CInt(VB.Len(CInt(0))) + nNumCorrections * TypeCorrection.Size(nPriceType, bTimeStamps)
+                Size = VB.Len(CByte(0)) + tSymbol.sSymbol.Length + CInt(VB.Len(CShort(0))) + nNumCorrections * TypeCorrection.Size(nPriceType, bTimeStamps)
             Catch e As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try

@@ -213,4 +213,28 @@ Public Class FileDatabaseTests
         Assert.Equal(#1/5/2026#, atBack(0).dDate)
     End Sub
 
+    ''' <summary>
+    ''' The size of a quote or correction record is the bytes its ToBinary writes: the symbol
+    ''' text alone, and for a correction a 2-byte count.
+    ''' </summary>
+    <Fact>
+    Public Sub QuoteAndCorrectionSizesAreTheBytesWritten()
+        Dim tSymbol As New TypeSymbol("IBM", "US", "NYSE", enuSymbolType.enuStock)
+        Dim oQuote As New CSymbolQuote
+        oQuote.tSymbol = tSymbol
+        Dim oCorrection As New CSymbolCorrection
+        oCorrection.tSymbol = tSymbol
+        Dim tCorrection As TypeCorrection
+        tCorrection.tBar = Bar(#1/5/2026#, 110, 1000)
+        oCorrection.Add(tCorrection)
+        Dim oStream As New IO.MemoryStream
+        Dim oBin As New IO.BinaryWriter(oStream, System.Text.Encoding.ASCII)
+
+        oQuote.ToBinary(oBin, enuPriceType.enuOHLC, True)
+        Assert.Equal(CInt(oStream.Length), oQuote.Size(True, enuPriceType.enuOHLC))
+        oStream.SetLength(0)
+        oCorrection.ToBinary(oBin, enuPriceType.enuOHLC, True)
+        Assert.Equal(CInt(oStream.Length), oCorrection.Size(True, enuPriceType.enuOHLC))
+    End Sub
+
 End Class
