@@ -745,7 +745,7 @@ Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTA
                             nType = AlbeTix.enuGraphType.enuRelativeStrengthGraph Or _
                             nType = AlbeTix.enuGraphType.enuPNFGraph Or _
                             nType = AlbeTix.enuGraphType.enuLineGraph Or _
-                            nType = mnFIBAREAWIDTHPX Or _
+                            nType = AlbeTix.enuGraphType.enuGraphTypeFibonacciRetracement Or _
                             nType = AlbeTix.enuGraphType.enuGraphIndicator Or _
                             nType = AlbeTix.enuGraphType.enuaccumulateGraph Or _
                             nType = AlbeTix.enuGraphType.enudifferenceGraph Or _

@@ -112,6 +112,28 @@ Public Class ChartDrawingTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub FibonacciRetracementOfAnotherPeriodIsNotDrawn()
+        Using oForm As New Windows.Forms.Form, oBox As New Windows.Forms.PictureBox
+            oBox.Size = New Drawing.Size(600, 400)
+            oForm.Controls.Add(oBox)
+            Dim oChart As CChart = Nothing
+            Dim oGDI As CGDIPlus = DrawChart(oBox, RisingBars(), oChart)
+            ' A retracement drawn on the weekly chart keeps that period; the daily chart leaves it out.
+            Dim bDrawn As Boolean
+            Dim oFib As IOTGraph = CFake.Make(Of IOTGraph)(Function(sMember, aoArgs)
+                                                                 If sMember = "get_Type" Then Return enuGraphType.enuGraphTypeFibonacciRetracement
+                                                                 If sMember = "GetProperties" AndAlso CShort(aoArgs(0)) = enuGraphProp.enuGraphPropDataPeriod Then Return enuPeriodicity.enuPeriodWeekly
+                                                                 If sMember = "GetProperties" AndAlso CShort(aoArgs(0)) = enuGraphProp.enuGraphPropDataCompression Then Return 1S
+                                                                 If sMember = "Draw" Then bDrawn = True
+                                                                 Return Nothing
+                                                             End Function)
+            CType(oChart, IOTGraphManager).AddGraph(oFib, enuPCDChartZone.enuChartZone_Unknown)
+            oGDI.Render()
+            Assert.False(bDrawn)
+        End Using
+    End Sub
+
     ''' <summary>A graph (test stand-in) that draws through the picture it is put on.</summary>
     Private Shared Function Graph(ByVal fnDraw As Action(Of IOTPicture)) As IOTGraph
         Dim oPicture As IOTPicture = Nothing
