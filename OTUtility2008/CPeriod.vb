@@ -411,7 +411,7 @@ Imports System.Runtime.InteropServices
                         Case "A"
                             nPeriodicity = 255
                         Case Else
-                            sDescription = Trim(Replace(sDescription, TL("M"), "", 1, -1, CompareMethod.Text))
+                            sDescription = Trim(Replace(sDescription, "M", "", 1, -1, CompareMethod.Text))
                             If IsNumeric(sDescription) Then
                                 nPeriodicity = enuPeriodicity.enuPeriodicity_MINUTE
                                 nCompression = CShort(sDescription)
