@@ -243,14 +243,22 @@ Public Class CBrokerSettings
 	' SaveBrokers
 	Private Sub SaveBrokers(ByVal dtBrokers As DataTable)
 		Dim osSql As String
+		Dim oTrans As OleDb.OleDbTransaction = moBrokerageDB.Connection.BeginTransaction
 
+		Try
         osSql = "Delete From [Brokers]"
         moBrokerageDB.ExecuteNonQuery(osSql)
 
         osSql = "Select * From [Brokers]"
         ' Every stored row is deleted before the edited table is written back, so the table from
-        ' the dialog becomes the whole broker list, including any removals made there.
+        ' the dialog becomes the whole broker list, including any removals made there. Both run in
+        ' one transaction, so a failed write-back leaves the stored list as it was.
         moBrokerageDB.Update(CADOConnection.CopyAdd(dtBrokers), osSql)
+		oTrans.Commit()
+		Catch
+		oTrans.Rollback()
+		Throw
+		End Try
 
     End Sub
 

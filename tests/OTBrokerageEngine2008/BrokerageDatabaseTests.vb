@@ -37,4 +37,22 @@ Public Class BrokerageDatabaseTests
         oDB.Close()
     End Sub
 
+    <Fact>
+    Public Sub FailedSaveOfTheBrokersKeepsTheStoredBrokers()
+        Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"), "Brokerage", "Brokerage.otd")
+        Dim oSettings As New CBrokerSettings(sPath)
+        Dim nFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim dt As DataTable = DirectCast(GetType(CBrokerSettings).GetMethod("LoadBrokers", nFlags).Invoke(oSettings, Nothing), DataTable)
+        dt.Rows.Add("IB", "Interactive Brokers", "user", "pass", False)
+        GetType(CBrokerSettings).GetMethod("SaveBrokers", nFlags).Invoke(oSettings, New Object() {dt})
+
+        ' The broker's user ID cleared in the dialog is refused by the table; the stored broker stays as it was.
+        dt.Rows(0)("UserID") = DBNull.Value
+        Assert.Throws(Of Reflection.TargetInvocationException)(Sub() GetType(CBrokerSettings).GetMethod("SaveBrokers", nFlags).Invoke(oSettings, New Object() {dt}))
+        Dim asNames() As String = Nothing
+        Assert.Equal(1, oSettings.GetNames(asNames))
+        Assert.Equal("IB", asNames(0))
+        oSettings.Dispose()
+    End Sub
+
 End Class
