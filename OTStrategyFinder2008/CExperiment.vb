@@ -772,6 +772,8 @@ Friend Class CExperiment
                 End If
             Next
         Next
+        ' With an odd population the last sorted member has no partner: its child takes its genes.
+        If mnPopulationSize Mod 2 = 1 Then matPopulation(mnPopulationSize - 1).anGenes.CopyTo(atPopulation(mnPopulationSize - 1).anGenes, 0)
 
         'Rewrite the old members
         For nMem1 = 0 To mnPopulationSize - 1

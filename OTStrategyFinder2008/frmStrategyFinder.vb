@@ -564,8 +564,9 @@ Partial Friend Class frmStrategyFinder
 
         'add columns to the data table
         mdtStatistics = New DataTable
-        ' Iteration and trade counts are Int16 columns, so they hold values only up to 32767.
-        mdtStatistics.Columns.Add("Iteration", Type.GetType("System.Int16"))
+        ' Trade counts are Int16 columns, so they hold values only up to 32767; a search can run
+        ' more candidates than that, so the iteration is an Int32.
+        mdtStatistics.Columns.Add("Iteration", Type.GetType("System.Int32"))
         mdtStatistics.Columns.Add("Parameters", Type.GetType("System.String"))
         mdtStatistics.Columns.Add("BT NT", Type.GetType("System.Int16"))
         mdtStatistics.Columns.Add("BT HR", Type.GetType("System.Single"))

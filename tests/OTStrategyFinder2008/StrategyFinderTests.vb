@@ -48,4 +48,32 @@ Public Class StrategyFinderTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub EveryChildOfAnOddPopulationCanBeApplied()
+        Const F As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static
+        Dim oExperiment As New CExperiment With {.PopulationSize = 3, .Survivors = 0}
+        oExperiment.Add("Trend", "1", "Length", 5.0F, 15.0F, 5.0F)
+        GetType(CExperiment).GetMethod("InitializePopulation", F).Invoke(oExperiment, Nothing)
+        GetType(CExperiment).GetMethod("Evolve", F).Invoke(oExperiment, Nothing)
+        ' A genetic search applies each member's genes to the strategy by their names.
+        For Each tMember As CExperiment.TypeChromosome In DirectCast(GetType(CExperiment).GetField("matPopulation", F).GetValue(oExperiment), CExperiment.TypeChromosome())
+            Dim colList As New SortedList
+            GetType(CExperiment).GetMethod("AddParameterValue", F).Invoke(Nothing, {colList, tMember.anGenes(0)})
+            Assert.True(colList.Contains("Trend"))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub OldWindowListsIterationsBeyond32767()
+        Const F As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Using frm As New OTStrategyFinder2008.frmStrategyFinder
+            GetType(OTStrategyFinder2008.frmStrategyFinder).GetMethod("InitializeDataTables", F).Invoke(frm, Nothing)
+            GetType(OTStrategyFinder2008.frmStrategyFinder).GetMethod("BindDataTables", F).Invoke(frm, Nothing)
+            GetType(OTStrategyFinder2008.frmStrategyFinder).GetField("moExperiment", F).SetValue(frm, New CExperiment With {.Exhaustive = True})
+            frm.Experiment_Progress("", "5", New CEquityStatistics, New CEquityStatistics, 0, 40000, 40000)
+            Dim oView As DataView = DirectCast(GetType(OTStrategyFinder2008.frmStrategyFinder).GetField("mdvStatistics", F).GetValue(frm), DataView)
+            Assert.Equal(40000, CInt(oView(0)("Iteration")))
+        End Using
+    End Sub
+
 End Class
