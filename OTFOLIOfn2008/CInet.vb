@@ -29,6 +29,11 @@ Friend Class CInet
         Private moWebRequest As WebRequest
         Private moWebResponse As WebResponse
         Private moResponseStream As System.IO.Stream
+        ''' <summary>
+        ''' The site's pages are UTF-8. One decoder serves every read, so a character whose bytes
+        ''' are split between two reads is still decoded whole.
+        ''' </summary>
+        Public ReadOnly Decoder As System.Text.Decoder = System.Text.Encoding.UTF8.GetDecoder()
 
         Public Sub New()
             moRequestData = New System.Text.StringBuilder("")
@@ -297,7 +302,8 @@ Friend Class CInet
             nBytesRead = oResponseStream.EndRead(oResult)
             If nBytesRead > 0 Then
                 'We got some data, save it, and schedule a read
-                oState.RequestData.Append(System.Text.Encoding.ASCII.GetString(oState.ReadBuffer, 0, nBytesRead))
+                Dim acChars(oState.Decoder.GetCharCount(oState.ReadBuffer, 0, nBytesRead) - 1) As Char
+                oState.RequestData.Append(acChars, 0, oState.Decoder.GetChars(oState.ReadBuffer, 0, nBytesRead, acChars, 0))
                 Dim oReadResult As IAsyncResult = oResponseStream.BeginRead(oState.ReadBuffer, oState.Offset, oState.BufferSize, AddressOf ReadResponseCallback, oState)
             Else
                 'We got nothing, so we are done.

@@ -8,7 +8,7 @@ Public Class CFOLIOfnTests
         Dim nPort As Integer = New Random().Next(20000, 40000)
         IO.File.WriteAllLines(sState, New String() {"U" & vbTab & "demo" & vbTab & "pw",
             "F" & vbTab & "A1" & vbTab & "1" & vbTab & "Growth", "F" & vbTab & "A1" & vbTab & "2" & vbTab & "Income",
-            "H" & vbTab & "A1" & vbTab & "1" & vbTab & "AAA" & vbTab & "Aaa Inc" & vbTab & "1" & vbTab & "40" & vbTab & "2008-01-02",
+            "H" & vbTab & "A1" & vbTab & "1" & vbTab & "AAA" & vbTab & "Soci" & ChrW(233) & "t" & ChrW(233) & " Aaa" & vbTab & "1" & vbTab & "40" & vbTab & "2008-01-02",
             "H" & vbTab & "A1" & vbTab & "1" & vbTab & "BBB" & vbTab & "Bbb Inc" & vbTab & "0" & vbTab & "35" & vbTab & "2008-01-02",
             "H" & vbTab & "A1" & vbTab & "2" & vbTab & "CCC" & vbTab & "Ccc Inc" & vbTab & "0" & vbTab & "20" & vbTab & "2008-01-02"})
         sURL = "http://localhost:" & nPort & "/folio/"
@@ -34,6 +34,8 @@ Public Class CFOLIOfnTests
             Assert.True(oReloaded.Load("demo", "pw"))
             Assert.Equal(100.0!, oReloaded.PercentageAllocated("A1"))
             Assert.True(oReloaded.ActiveSecurities("A1", "1") >= oReloaded.FolioSymbolLimit)
+            ' A name with letters beyond ASCII comes back as the site keeps it.
+            Assert.Equal("Soci" & ChrW(233) & "t" & ChrW(233) & " Aaa", CStr(oReloaded.Holdings.Select("Symbol = 'AAA'")(0)("Name")))
         Finally
             oSite.Stop()
         End Try
