@@ -3083,7 +3083,7 @@ Public Class COrders
 
     ''' <summary>
     ''' Share of the high-to-low range captured between entry and exit, in percent. Long entry 50,
-    ''' exit 55, high 60, low 45 gives 5 / 15 = 33.3.
+    ''' exit 55, high 60, low 45 gives 5 / 15 = 33.3; a loss gives a negative share.
     ''' </summary>
     Private Shared Function Efficiency(ByVal tOrder As COrderRecord, ByVal fHighestHigh As Single, ByVal fLowestLow As Single) As Single
         Dim fEfficiency As Single
@@ -3092,9 +3092,9 @@ Public Class COrders
         If fHighestHigh = fLowestLow Then Return 0.0#
 
         If tOrder.IsLong Then
-            fEfficiency = Math.Abs((tOrder.ExitPrice - tOrder.EntryPrice) / (fHighestHigh - fLowestLow))
+            fEfficiency = (tOrder.ExitPrice - tOrder.EntryPrice) / (fHighestHigh - fLowestLow)
         Else
-            fEfficiency = Math.Abs((tOrder.EntryPrice - tOrder.ExitPrice) / (fHighestHigh - fLowestLow))
+            fEfficiency = (tOrder.EntryPrice - tOrder.ExitPrice) / (fHighestHigh - fLowestLow)
         End If
 
         Return fEfficiency * 100.0!

@@ -28,6 +28,8 @@ Public Class ReportingEngineTests
         Assert.Equal(66.67!, oOrders.AverageHitRate("AAA", True, enuTradeTypes.enuBoth), 2)
         Assert.Equal(5.0!, oOrders.HighestProfit("AAA", True, enuTradeTypes.enuBoth), 4)
         Assert.Equal(15.0!, oOrders.WorstWDD("AAA", True, enuTradeTypes.enuBoth), 3)
+        ' 2 / 3.5, the loss -2 / 4 and 5 / 5 of each range.
+        Assert.Equal(35.71!, oOrders.AverageEfficiency("AAA", True, enuTradeTypes.enuBoth), 2)
         Assert.Equal(0, oOrders.NumberofTrades("AAA", False, enuTradeTypes.enuBoth))
     End Sub
 
