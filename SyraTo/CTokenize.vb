@@ -672,14 +672,20 @@ Friend Class CTokenize
         Dim i As Integer
         Dim j As Integer
         Dim nNumParen As Integer
+        Dim bInString As Boolean
         Dim asChars() As Char
 
         For i = 0 To asLines.Length - 1
             If asLines(i).Contains("(") Or asLines(i).Contains(")") Then
                 nNumParen = 0
+                bInString = False
                 asChars = asLines(i).Trim.ToCharArray
 
                 For j = 0 To asChars.Length - 1
+                    ' Parentheses and apostrophes inside a string literal do not count.
+                    If asChars(j) = """"c Then bInString = Not bInString
+                    If bInString Then Continue For
+
                     If asChars(j) = "(" Then
                         nNumParen += 1
                     End If
@@ -1141,7 +1147,7 @@ Friend Class CTokenize
                 Case "Param"
                     ' The parameter name is the third word and must be a quoted identifier.
                     ' GetWords keeps a quoted string as one word.
-                    nParamName = asWords(2).Trim
+                    nParamName = If(asWords.Length > 2, asWords(2).Trim, "")
                     If nParamName.StartsWith("""") AndAlso nParamName.EndsWith("""") AndAlso nParamName.Length > 2 Then
                         nParamName = nParamName.Substring(1, nParamName.Length - 2)
                     ElseIf nParamName.StartsWith("""") OrElse nParamName.EndsWith("""") OrElse nParamName.Length < 1 Then
@@ -1150,6 +1156,10 @@ Friend Class CTokenize
                     End If
                     If Not IsName(nParamName, False) Then
                         SetStatus(oInfo, nLine, "Invalid parameter name '" & nParamName & "'.")
+                        Return New CStatementInvalidSyntax(sLine)
+                    End If
+                    If colVars.ContainsKey(nParamName) Then
+                        SetStatus(oInfo, nLine, "Parameter '" & nParamName & "' is already declared.")
                         Return New CStatementInvalidSyntax(sLine)
                     End If
                     ' The parameter becomes a Single entry in colVars, so expressions may read it.
@@ -2559,8 +2569,8 @@ Friend Class CTokenize
                     asSegments(i) = InfiniteReplace(asSegments(i), "  ", " ")
 
                     ' The spacing step broke compound operators such as "<=" into "< =", and these
-                    ' replacements join them again. "& H" is joined so a hex literal like "&HFF"
-                    ' stays one word.
+                    ' replacements join them again. "& H" is joined only before hex digits, so a
+                    ' hex literal like "&HFF" stays one word and "& High" stays a concatenation.
                     asSegments(i) = asSegments(i).Replace("^ =", "^=")
                     asSegments(i) = asSegments(i).Replace("* =", "*=")
                     asSegments(i) = asSegments(i).Replace("/ =", "/=")
@@ -2575,7 +2585,7 @@ Friend Class CTokenize
                     asSegments(i) = asSegments(i).Replace("= >", "=>")
                     asSegments(i) = asSegments(i).Replace("< =", "<=")
                     asSegments(i) = asSegments(i).Replace("= <", "=<")
-                    asSegments(i) = asSegments(i).Replace("& H", "&H")
+                    asSegments(i) = Text.RegularExpressions.Regex.Replace(asSegments(i), "& H(?=[0-9A-Fa-f]+[SILUsilu]*\b)", "&H")
                 End If
             End If
         Next

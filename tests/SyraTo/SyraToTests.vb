@@ -80,4 +80,29 @@ Public Class SyraToTests
         Assert.False(oStatus.bOK)
     End Sub
 
+    <Fact>
+    Public Sub ParenthesesAndApostrophesInsideStringsAreText()
+        Dim oStatus As New SyraTo.CParseStatus
+        Translate("Dim s As String = "":-)'"" & "")""" & vbCrLf & "Indicator = Close", oStatus)
+        Assert.True(oStatus.bOK, oStatus.sErrorMsg)
+    End Sub
+
+    <Fact>
+    Public Sub ConcatenationWithANameStartingWithHIsNoHexLiteral()
+        Dim oStatus As New SyraTo.CParseStatus
+        Dim sCode As String = Squeeze(Translate("Dim Hello As String = ""a""" & vbCrLf & "Dim s As String = ""b"" & Hello & &HFF" & vbCrLf & "Indicator = Close", oStatus))
+        Assert.True(oStatus.bOK, oStatus.sErrorMsg)
+        Assert.Contains("Hello", sCode)
+    End Sub
+
+    <Theory>
+    <InlineData("#param ""Period"", 3" & vbCrLf & "#param ""period"", 4", "already declared")>
+    <InlineData("#param", "double quotes")>
+    Public Sub BadParamDirectiveIsAScriptError(ByVal sDirective As String, ByVal sMessage As String)
+        Dim oStatus As New SyraTo.CParseStatus
+        Translate(sDirective & vbCrLf & "Indicator = Close", oStatus)
+        Assert.False(oStatus.bOK)
+        Assert.Contains(sMessage, oStatus.sErrorMsg)
+    End Sub
+
 End Class
